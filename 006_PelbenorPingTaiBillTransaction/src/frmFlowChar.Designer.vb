@@ -1,0 +1,57 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class frmFlowChar
+    Inherits System.Windows.Forms.Form
+
+    'Form 重写 Dispose，以清理组件列表。
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Windows 窗体设计器所必需的
+    Private components As System.ComponentModel.IContainer
+
+    '注意: 以下过程是 Windows 窗体设计器所必需的
+    '可以使用 Windows 窗体设计器修改它。
+    '不要使用代码编辑器修改它。
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.FlowShow1 = New FlowCtl.FlowShow
+        Me.Button1 = New System.Windows.Forms.Button
+        Me.SuspendLayout()
+        '
+        'FlowShow1
+        '
+        Me.FlowShow1.BackColor = System.Drawing.SystemColors.Control
+        Me.FlowShow1.Location = New System.Drawing.Point(0, 0)
+        Me.FlowShow1.Name = "FlowShow1"
+        Me.FlowShow1.Size = New System.Drawing.Size(535, 350)
+        Me.FlowShow1.TabIndex = 0
+        '
+        'Button1
+        '
+        Me.Button1.Location = New System.Drawing.Point(541, 25)
+        Me.Button1.Name = "Button1"
+        Me.Button1.Size = New System.Drawing.Size(75, 23)
+        Me.Button1.TabIndex = 1
+        Me.Button1.Text = "Button1"
+        Me.Button1.UseVisualStyleBackColor = True
+        '
+        'frmFlowChar
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 12.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(624, 350)
+        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.FlowShow1)
+        Me.Name = "frmFlowChar"
+        Me.Text = "frmFlowChar"
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents FlowShow1 As FlowCtl.FlowShow
+    Friend WithEvents Button1 As System.Windows.Forms.Button
+End Class

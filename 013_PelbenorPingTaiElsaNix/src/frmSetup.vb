@@ -1,0 +1,3 @@
+Public Class frmSetup
+
+End Class
