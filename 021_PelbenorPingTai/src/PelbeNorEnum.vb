@@ -86,6 +86,12 @@ Public Class PelbeNorEnum
     Public Enum TabCtlType
         DgViewCtl = 1
         DgViewList = 2
+        Dataview = 1
+        ListGrid = 2
+        GridList = 2
+        BaseText = 3
+        Seven = 4
+        TabControl = 5
     End Enum
 
     Public Enum PelbeNorStripButton
@@ -94,12 +100,38 @@ Public Class PelbeNorEnum
         ToolStripTextBox = 3
         ToolStripComboBox = 4
         ToolStripLabel = 5
+        Button = 1
+        Normal = 1
+        PelbeNorButton = 1
+        CommandButton = 1
+        按钮 = 1
+        主菜单按钮 = 1
+        Separator = 2
+        PelbeNorSeparator = 2
+        Splite = 2
+        分隔线 = 2
+        TextBox = 3
+        PelbeNorTextBox = 3
+        Edit = 3
+        Text = 3
+        文本框 = 3
+        ComboBox = 4
+        PelbeNorComboBox = 4
+        复合框 = 4
+        Label = 5
+        DropNull = 6
     End Enum
 
     Public Enum ActiveCtl
         TreeView = 1
         TopGrid = 2
         BottomGrid = 3
+        TV = 1
+        Top = 2
+        DataGrid = 2
+        DG = 2
+        Bottom = 3
+        DataGridBottom = 3
     End Enum
 
     Public Enum CtlType
@@ -129,6 +161,10 @@ Public Class PelbeNorEnum
         TabProperty = -13
         Filter = -14
         DGFilter = -15 '过滤器现在写死为DataGridView
+        JingHaoDuoJi = -16
+        BuyBill = -17
+        SaleBill = -18
+        ptScanBill = -19
     End Enum
 
     Public Enum ColumnType
@@ -145,6 +181,122 @@ Public Class PelbeNorEnum
         RadioButton = 11
         Button = 12
         PictureBox = 13
+        ' Names of other versions of this enum; a name that means the same as one above shares its value.
+        Text = 1
+        FText = 1
+        FChieseText = 1
+        chinese = 1
+        String_Type = 1
+        PInputTxt = 1
+        d_string = 1
+        d_memo = 1
+        longtext = 1
+        TextBoxType = 1
+        Reference = 1
+        OWN = 1
+        FTextBox = 1
+        FTextAppData = 1
+        FLabelText = 1
+        LabelCol = 1
+        BarCode = 1
+        PopedomText = 1
+        [Decimal] = 2
+        EditTxt = 2
+        Num = 2
+        Number = 2
+        Numeric = 2
+        Dou = 2
+        Curr = 2
+        Money = 2
+        Amount = 2
+        d_decimal = 2
+        Dec_Type = 2
+        Number_Type = 2
+        小数 = 2
+        金额 = 2
+        数量 = 2
+        C_COL_JE = 2
+        C_COL_SL = 2
+        C_COL_BHSJE = 2
+        ESM_EMoney = 2
+        ESM_ENumber = 2
+        ESM_EPrice = 2
+        ESM_ETaxes = 2
+        DecimalSumText = 2
+        SumUpText = 2
+        Combo = 3
+        ComboBox = 3
+        FCombo = 3
+        FCombobox = 3
+        CbxOrOtherBase = 3
+        CommonCbx = 3
+        ComtolBox = 3
+        ComtolBoxClsList = 3
+        d_select = 3
+        Popup = 3
+        choice = 3
+        ClsSelectItem = 3
+        MapCol = 3
+        SelCtl_Type = 3
+        AdvancedComboxCls = 3
+        AdvancedComboxItem = 3
+        基础资料 = 3
+        下拉或编辑列 = 3
+        编码下拉或编辑列 = 3
+        choiceid = 4
+        d_mulselect = 4
+        Bool = 5
+        Bool_Type = 5
+        check = 5
+        d_check = 5
+        FCheckBox = 5
+        [Date] = 6
+        Date_ = 6
+        DateTime = 6
+        DateTimeCol = 6
+        DateType = 6
+        FDateTime = 6
+        FDateTimePick = 6
+        d_datetime = 6
+        ViewDate = 6
+        ClntDate = 6
+        time = 6
+        时间 = 6
+        格式化日期列 = 6
+        ESM_EComboDate = 6
+        Int = 7
+        identity = 7
+        EditNum = 7
+        Joinin = 7
+        HideTxt = 8
+        流水关联 = 8
+        Datetimedisabledits = 9
+        FgoupBox = 10
+        RadioBox = 11
+        bBtnBtn = 12
+        Picture = 13
+        ImageBox = 13
+        FPictureBox = 13
+        ColorValue = 14
+    End Enum
+
+    ''' <summary>
+    ''' g_DbType values: 0 connects through SqlClient, anything else through OleDb.
+    ''' </summary>
+    Public Enum DataBaseType
+        单机版 = 0
+    End Enum
+
+    Public Enum DbType
+        SqlServer = 0
+    End Enum
+
+    ''' <summary>
+    ''' FHEditRight / FHViewRight values of the data-right rows.
+    ''' </summary>
+    Public Enum RightRestrict
+        编辑 = 1
+        只看制单人 = 2
     End Enum
 
     ''' <summary>

@@ -341,7 +341,7 @@ Partial Public Class BaseFunction
         GetSystemProfile = ExecReturnName(StrSql, "FValue")
     End Function
 
-    Public Shared Function GetSysItem(ByVal FHKey As String, ByVal FTempID As Integer) As String
+    Public Shared Function GetSysItem(ByVal FHKey As String, Optional ByVal FTempID As Integer = 0) As String
         Dim StrSql As String
         StrSql = "select * from SysItem where FHKey='" & Replace(FHKey, "'", "''") & "' and FBillID=" & FTempID
         GetSysItem = ExecReturnName(StrSql, "FHRealValue")

@@ -1,0 +1,2 @@
+// The C# files name 021's class as PelbeNorPublicEnum.PelbeNorEnum.
+global using PelbeNorPublicEnum = Pelbenor.PingTai;
