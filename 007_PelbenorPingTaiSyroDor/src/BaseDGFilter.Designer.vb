@@ -1,5 +1,5 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Partial Class BaseDGFilter
+Partial Class BaseDG
     Inherits BaseForm
 
     'Form 重写 Dispose，以清理组件列表。

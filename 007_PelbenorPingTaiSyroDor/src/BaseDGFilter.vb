@@ -1,4 +1,4 @@
-Imports Pelbenor.PingTai.BaseFunction
+﻿Imports Pelbenor.PingTai.BaseFunction
 Imports Pelbenor.PingTai.SelvaBex
 Imports Pelbenor.PingTai.DormeZo
 Imports PelbeNor.PingTai.ListGrid
@@ -7,12 +7,12 @@ Imports CalsaVan.PingTai.SoftTools
 Imports Pelbenor.PingTai.FormConfig
 
 
-Public Class BaseDGFilter
+Public Class BaseDG
     Inherits BaseForm
     Private m_DataSet As DataSet
     Public m_FPage As Integer = 0
     Public m_PrimaryKeyIsIdentity As Integer = 0
-    Private m_Trans As New BaseDGFilterEvent
+    Private m_Trans As New BaseDGEvent
     Private m_bEnter As Boolean
     Private m_DgGridTextObject As Object
 
@@ -240,6 +240,8 @@ Public Class BaseDGFilter
     Public m_SaveSqlAfter As String = ""
     Public m_FHHeadTextFromBaseItemTempID As Integer
     Public m_FHHeadTextFromBaseItemMapName As String
+    Public m_FHBillTypeID As Integer
+    Public m_HadUpdateData As Boolean
 
     Private Sub delete()
         Try
@@ -301,6 +303,7 @@ Public Class BaseDGFilter
             bsh = New Hashtable
             If SQL <> "" Then
                 ExecNoReturn(SQL)
+                m_HadUpdateData = True
                 ShowMsgBox("保存成功", MsgBoxStyle.OkOnly)
                 bsh("OK") = True
                 m_Trans.SaveEnd(bsh)

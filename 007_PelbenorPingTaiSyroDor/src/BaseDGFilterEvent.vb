@@ -14,7 +14,7 @@ Public Class BaseDGFilterEvent
     ''' Must be set before any relay or cell helper is called. The helpers read m_Bill.DG without a
     ''' check, so an unset m_Bill throws.
     ''' </summary>
-    Public m_Bill As BaseDGFilter
+    Public m_Bill As BaseDG
     ''' <summary>
     ''' Each relay passes ExecEventFunction the event's own name as a string. Renaming an event
     ''' means changing that string in its relay as well.

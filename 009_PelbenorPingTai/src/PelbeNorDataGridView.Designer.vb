@@ -1,3 +1,4 @@
+Namespace PelbeNorDataView
 Partial Class PelbeNorDataGridView
     Inherits System.Windows.Forms.DataGridView
 
@@ -14,3 +15,4 @@ Partial Class PelbeNorDataGridView
 
     End Sub
 End Class
+End Namespace

@@ -4,6 +4,7 @@ Imports System.Drawing.Drawing2D
 Imports Pelbenor.PingTai.PelbeNorEnum
 Imports Pelbenor.PingTai.baseFunction
 
+Namespace PelbeNorDataView
 Partial Public Class PelbeNorDataGridView
     Inherits DataGridView
 
@@ -492,7 +493,7 @@ Partial Public Class PelbeNorDataGridView
                             If IsDate(GetDsValue(m_DT, j, Columns(i).Name).ToString.Trim) Then
                                 ' Valid dates use FHFormat, or yyyy-MM-dd when it is empty; other
                                 ' text is kept as is, trimmed.
-                                Rows(j).Cells(i).Value = Format(CDate(GetDsValue(m_DT, j, FieldName).ToString.Trim), IIf(m_HeadCol(i + 1)("FHFormat") = "", "yyyy-MM-dd", m_HeadCol(i + 1)("FHFormat")))
+                                Rows(j).Cells(i).Value = Strings.Format(CDate(GetDsValue(m_DT, j, FieldName).ToString.Trim), IIf(m_HeadCol(i + 1)("FHFormat") = "", "yyyy-MM-dd", m_HeadCol(i + 1)("FHFormat")))
                             Else
                                 Rows(j).Cells(i).Value = GetDsValue(m_DT, j, FieldName).ToString.Trim
                             End If
@@ -631,7 +632,7 @@ Partial Public Class PelbeNorDataGridView
                         FieldName = Me.Columns(i).Name
                         For j As Integer = 0 To FRow
                             If IsDate(GetDataRowViewValue(m_DTView(j), FieldName).ToString.Trim) Then
-                                Rows(j).Cells(i).Value = Format(CDate(GetDataRowViewValue(m_DTView(j), FieldName).ToString.Trim), IIf(m_HeadCol(i + 1)("FHFormat") = "", "yyyy-MM-dd", m_HeadCol(i + 1)("FHFormat")))
+                                Rows(j).Cells(i).Value = Strings.Format(CDate(GetDataRowViewValue(m_DTView(j), FieldName).ToString.Trim), IIf(m_HeadCol(i + 1)("FHFormat") = "", "yyyy-MM-dd", m_HeadCol(i + 1)("FHFormat")))
                             Else
                                 Rows(j).Cells(i).Value = GetDataRowViewValue(m_DTView(j), FieldName).ToString.Trim
                             End If
@@ -738,7 +739,7 @@ Partial Public Class PelbeNorDataGridView
                                     ' round-trip in the current culture.
                                     Dim FDate As Date = CDate(DataRows(j)(FieldName))
                                     Dim FDateString As String = FDate.ToString.Trim
-                                    Me.Rows(j).Cells(i).Value = Format(CDate(FDateString), IIf(m_HeadCol(i + 1)("FHFormat") = "", "yyyy-MM-dd", m_HeadCol(i + 1)("FHFormat")))
+                                    Me.Rows(j).Cells(i).Value = Strings.Format(CDate(FDateString), IIf(m_HeadCol(i + 1)("FHFormat") = "", "yyyy-MM-dd", m_HeadCol(i + 1)("FHFormat")))
                                 Else
                                     Me.Rows(j).Cells(i).Value = DataRows(j)(FieldName).ToString.Trim
                                 End If
@@ -1978,3 +1979,4 @@ Partial Public Class PelbeNorDataGridView
         SetRowHeader()
     End Sub
 End Class
+End Namespace

@@ -1,3 +1,4 @@
+Namespace PelbeNorDataView
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class PelbeNorTreeView
     Inherits System.Windows.Forms.UserControl
@@ -44,3 +45,4 @@ Partial Class PelbeNorTreeView
     Public WithEvents TV As System.Windows.Forms.TreeView
 
 End Class
+End Namespace

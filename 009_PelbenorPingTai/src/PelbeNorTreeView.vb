@@ -1,5 +1,6 @@
 Imports Pelbenor.PingTai.BaseFunction
 
+Namespace PelbeNorDataView
 Public Class PelbeNorTreeView
     Public m_TempID As Integer
     Public m_FGroupType As Integer
@@ -327,3 +328,4 @@ Public Class PelbeNorTreeView
     End Sub
 
 End Class
+End Namespace

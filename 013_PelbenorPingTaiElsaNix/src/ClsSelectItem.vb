@@ -268,7 +268,7 @@ Public Class ClsSelectItem
             ' The filter is added only for non-empty FFilter. It is an "in" filter on FNo, so
             ' FFilter is a list of codes.
             If FFilter <> "" Then
-                FilterCol.Add(PackageFilter("编号", "in", FFilter, "FNo"))
+                FilterCol.Add(PackageFilter("编号", "in", FFilter, "FNo", ColumnType.Text, "", 0, ""))
                 Ht("Filter") = FilterCol
             End If
             SelItemTreeViewList = Cpub.SelItemTreeViewList(Ht, Selected)
@@ -291,7 +291,7 @@ Public Class ClsSelectItem
             Ht("HeadCol") = HeadCol
             Ht("FSettingName") = FIniFileName
             If FFilter <> "" Then
-                FilterCol.Add(PackageFilter("编号", "in", FFilter, "FNo"))
+                FilterCol.Add(PackageFilter("编号", "in", FFilter, "FNo", ColumnType.Text, "", 0, ""))
                 Ht("Filter") = FilterCol
             End If
             SelItemTreeViewList = Cpub.SelItemTreeViewList(Ht, Selected)
@@ -359,7 +359,7 @@ Public Class ClsSelectItem
                         FSQL = "select * from BsSQL where fid=" & CInt(Ht("TempID"))
                         FSQL = ExecReturnName(FSQL, "FSQL")
                         If Not FSQL.Trim = "" Then
-                            FSQL = ReplaceglobalPar(FSQL)
+                            FSQL = ReplaceglobalPar(FSQL, CInt(Ht("TempID")))
                             ItemSelect.m_SQL = FSQL
                         Else
                             ItemSelect.m_SQL = Ht("SQL")

@@ -17,6 +17,12 @@ Public Class frmSelectItem
     Public m_FSettingName As String = ""
     Public m_ReturnType As Integer = 0
     Public m_OK As Boolean
+    Public m_MutiSelect As Integer           '1: several rows are picked; they come back in m_SelDataCol
+    Public m_SelDataCol As Collection        'DataRows picked when m_MutiSelect = 1
+    Public m_TempID As Integer               'template whose head columns and list SQL are used when none are given
+    Public m_LockSelect As Boolean           'rows whose m_LockSelectFieldName holds m_LockSelectValue cannot be picked
+    Public m_LockSelectFieldName As String = ""
+    Public m_LockSelectValue As String = ""
     Private Sub TB_ButtonClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles TB.ButtonClick
         Dim strTag As String = e.Button.Text
         ' Buttons are matched by caption, so renaming a caption breaks this check.
@@ -30,6 +36,7 @@ Public Class frmSelectItem
     End Sub
 
     Private Sub frmSelectItem_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        If m_HeadCol Is Nothing AndAlso m_TempID <> 0 Then m_HeadCol = PackageHeadTextEx(m_TempID, 0, 0)
         SetGridHead(DG, m_HeadCol, True)
         AddMappingEvent()
         FillData()
@@ -46,6 +53,7 @@ Public Class frmSelectItem
 
     Private Sub FillData()
         If m_Ds Is Nothing Then
+            If m_SQL = "" AndAlso m_TempID <> 0 Then m_SQL = GetSelectSQLByTemplateIDEx(m_TempID, 0, Nothing)
             m_Ds = GetDataSet(m_SQL, "DefaultTable")
         End If
         ' A data set passed in must name its first table DefaultTable, or the column styles are
@@ -54,8 +62,43 @@ Public Class frmSelectItem
         DG.DataSource = m_Ds.Tables(0)
         DG.ReadOnly = True
         DG.AllowSorting = True
-
+        ' In multi-select mode the rows whose selection column (FHSelected or #Selected) holds 1
+        ' start selected.
+        If m_MutiSelect = 1 AndAlso GetSelectedColName() <> "" Then
+            Dim cm As CurrencyManager = CType(DG.BindingContext(DG.DataSource, DG.DataMember), CurrencyManager)
+            For i As Integer = 0 To cm.Count - 1
+                If Val(CType(cm.List(i), DataRowView).Row(GetSelectedColName()).ToString) = 1 Then DG.Select(i)
+            Next
+        End If
     End Sub
+
+    Private Function GetSelectedColName() As String
+        For Each FName As String In New String() {"FHSelected", "#Selected"}
+            If m_Ds.Tables(0).Columns.Contains(FName) Then Return FName
+        Next
+        Return ""
+    End Function
+
+    ''' <summary>
+    ''' The rows selected in the grid (the current row when none is), without locked rows. The
+    ''' selection column, where the data has one, is set to 1 on picked rows and 0 on the others.
+    ''' </summary>
+    Private Function GetMutiSelectedRows(ByVal cm As CurrencyManager) As Collection
+        Dim Col As New Collection, FSelCol As String = GetSelectedColName(), bAny As Boolean
+        For i As Integer = 0 To cm.Count - 1
+            If DG.IsSelected(i) Then bAny = True
+        Next
+        For i As Integer = 0 To cm.Count - 1
+            Dim selRow As DataRow = CType(cm.List(i), DataRowView).Row
+            Dim bPick As Boolean = IIf(bAny, DG.IsSelected(i), i = DG.CurrentCell.RowNumber)
+            If bPick AndAlso m_LockSelect AndAlso m_LockSelectFieldName <> "" Then
+                If selRow.Table.Columns.Contains(m_LockSelectFieldName) AndAlso selRow(m_LockSelectFieldName).ToString.Trim = m_LockSelectValue Then bPick = False
+            End If
+            If FSelCol <> "" Then selRow(FSelCol) = IIf(bPick, 1, 0)
+            If bPick Then Col.Add(selRow)
+        Next
+        Return Col
+    End Function
 
     Private Sub DG_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles DG.DoubleClick
         SelectItem()
@@ -64,6 +107,7 @@ Public Class frmSelectItem
     Private Sub SelectItem()
         m_SelDataRow = Nothing
         m_SelCol = Nothing
+        m_SelDataCol = Nothing
         If m_Ds IsNot Nothing Then
             If m_Ds.Tables(0).Rows.Count > 0 Then
                 ' Rows are read through the CurrencyManager because sorting changes the display
@@ -72,7 +116,9 @@ Public Class frmSelectItem
                 ' Mode 0 returns the current row in m_SelDataRow. Any other value returns one
                 ' Hashtable per selected row, with FEID and FEIndex, so the table must have both
                 ' columns.
-                If m_ReturnType = 0 Then
+                If m_MutiSelect = 1 Then
+                    m_SelDataCol = GetMutiSelectedRows(cm)
+                ElseIf m_ReturnType = 0 Then
                     m_SelDataRow = CType(cm.List(DG.CurrentCell.RowNumber), DataRowView).Row
                 Else
                     m_SelCol = New Collection

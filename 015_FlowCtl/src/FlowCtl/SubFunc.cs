@@ -264,6 +264,8 @@ namespace FlowCtl
 		public Rectangle oldSizeDocRect;
 		public int index;
 		public Guid id = Guid.Empty;
+		// FlowShow.ShowFlow puts the tile's menu row (FMenuID, FTempID, FName) here for AEvHeadLabelClick.
+		public object tag;
 		#endregion
 	}
 

@@ -1,0 +1,183 @@
+// Stand-in for Excel's Workbook and Worksheet automation objects (Microsoft.Office.Interop.Excel), which cannot be
+// had here. A Workbook is a real .xls (HSSF) or .xlsx (XSSF) workbook held by NPOI.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using NPOI.HSSF.UserModel;
+using NPOI.SS.UserModel;
+using NPOI.XSSF.UserModel;
+
+namespace Microsoft.Office.Interop.Excel
+{
+    public class Workbook
+    {
+        private readonly Application _app;
+        private readonly Dictionary<int, Worksheet> _sheets = new Dictionary<int, Worksheet>();
+        private readonly Dictionary<string, ICellStyle> _formatStyles = new Dictionary<string, ICellStyle>();
+
+        private Workbook(Application app, IWorkbook book, string fullName)
+        {
+            _app = app;
+            Book = book;
+            FullName = fullName;
+        }
+
+        internal IWorkbook Book { get; private set; }
+
+        public Application Application { get { return _app; } }
+
+        /// <summary>The file the workbook was opened from or last saved to.</summary>
+        public string FullName { get; private set; }
+
+        public string Name { get { return Path.GetFileName(FullName); } }
+
+        internal static Workbook Load(Application app, string fileName)
+        {
+            if (!File.Exists(fileName))
+                throw new FileNotFoundException("Excel cannot find the file '" + fileName + "'.", fileName);
+            IWorkbook book;
+            // The file is read whole and released, so the caller may write it again.
+            using (var ms = new MemoryStream(File.ReadAllBytes(fileName)))
+                book = WorkbookFactory.Create(ms);
+            return new Workbook(app, book, fileName);
+        }
+
+        internal static Workbook CreateNew(Application app)
+        {
+            var book = new HSSFWorkbook();
+            book.CreateSheet("Sheet1");
+            return new Workbook(app, book, "Book1.xls");
+        }
+
+        public Worksheet ActiveSheet
+        {
+            get
+            {
+                if (Book.NumberOfSheets == 0) Book.CreateSheet("Sheet1");
+                return SheetAt(Book.ActiveSheetIndex);
+            }
+        }
+
+        internal Worksheet SheetAt(int index)
+        {
+            Worksheet ws;
+            if (!_sheets.TryGetValue(index, out ws))
+            {
+                ws = new Worksheet(this, Book.GetSheetAt(index));
+                _sheets[index] = ws;
+            }
+            return ws;
+        }
+
+        /// <summary>
+        /// Saves to Filename in the workbook's own format (.xls stays BIFF8, .xlsx stays OOXML), as Excel's SaveAs
+        /// does when no FileFormat is given. An existing file is replaced.
+        /// </summary>
+        public void SaveAs(object Filename)
+        {
+            string name = Convert.ToString(Filename);
+            WriteTo(name);
+            FullName = name;
+        }
+
+        public void Save()
+        {
+            WriteTo(FullName);
+        }
+
+        /// <summary>Closes the workbook without saving.</summary>
+        public void Close()
+        {
+            _app.Workbooks.Remove(this);
+        }
+
+        /// <summary>Prints the workbook as it stands now (see PrintSpool).</summary>
+        public void PrintOut()
+        {
+            PrintSpool.Print(this, false);
+        }
+
+        /// <summary>Shows the print preview (see PrintSpool).</summary>
+        public void PrintPreview()
+        {
+            PrintSpool.Print(this, true);
+        }
+
+        internal string Extension { get { return Book is XSSFWorkbook ? ".xlsx" : ".xls"; } }
+
+        internal void WriteTo(string fileName)
+        {
+            // Excel recalculates formulas that read the filled cells; the file asks for the same on opening.
+            for (int i = 0; i < Book.NumberOfSheets; i++)
+                Book.GetSheetAt(i).ForceFormulaRecalculation = true;
+            using (var ms = new MemoryStream())
+            {
+                Book.Write(ms, true);
+                File.WriteAllBytes(fileName, ms.ToArray());
+            }
+        }
+
+        /// <summary>A copy of a cell style with another number format, made once per style and format.</summary>
+        internal ICellStyle StyleWithFormat(ICellStyle baseStyle, string format)
+        {
+            string key = baseStyle.Index + "\u0001" + format;
+            ICellStyle style;
+            if (!_formatStyles.TryGetValue(key, out style))
+            {
+                style = Book.CreateCellStyle();
+                style.CloneStyleFrom(baseStyle);
+                style.DataFormat = Book.CreateDataFormat().GetFormat(format);
+                _formatStyles[key] = style;
+            }
+            return style;
+        }
+    }
+
+    public class Worksheet
+    {
+        private readonly Workbook _book;
+
+        internal Worksheet(Workbook book, ISheet sheet)
+        {
+            _book = book;
+            Sheet = sheet;
+        }
+
+        internal ISheet Sheet { get; private set; }
+        internal Workbook Book { get { return _book; } }
+
+        internal int MaxRow { get { return _book.Book.SpreadsheetVersion.LastRowIndex; } }
+        internal int MaxColumn { get { return _book.Book.SpreadsheetVersion.LastColumnIndex; } }
+
+        public string Name { get { return Sheet.SheetName; } }
+
+        /// <summary>Every cell of the sheet.</summary>
+        public Range Cells { get { return new Range(this, 0, 0, MaxRow, MaxColumn, RangeKind.Cells); } }
+
+        /// <summary>Every row of the sheet; Rows(n) is row n (1-based).</summary>
+        public Range Rows { get { return new Range(this, 0, 0, MaxRow, MaxColumn, RangeKind.Rows); } }
+
+        /// <summary>Every column of the sheet; Columns(n) is column n (1-based).</summary>
+        public Range Columns { get { return new Range(this, 0, 0, MaxRow, MaxColumn, RangeKind.Columns); } }
+
+        /// <summary>The block from the first to the last row and column that hold a cell.</summary>
+        public Range UsedRange
+        {
+            get
+            {
+                int firstRow = -1, lastRow = -1, firstCol = int.MaxValue, lastCol = -1;
+                for (int r = Sheet.FirstRowNum; r <= Sheet.LastRowNum; r++)
+                {
+                    IRow row = Sheet.GetRow(r);
+                    if (row == null || row.FirstCellNum < 0) continue;
+                    if (firstRow < 0) firstRow = r;
+                    lastRow = r;
+                    firstCol = Math.Min(firstCol, row.FirstCellNum);
+                    lastCol = Math.Max(lastCol, row.LastCellNum - 1);
+                }
+                if (firstRow < 0) return new Range(this, 0, 0, 0, 0, RangeKind.Cells);
+                return new Range(this, firstRow, firstCol, lastRow, lastCol, RangeKind.Cells);
+            }
+        }
+    }
+}
