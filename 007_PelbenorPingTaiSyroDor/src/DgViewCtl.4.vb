@@ -440,7 +440,7 @@ Partial Public Class DgViewCtl
                 End If
                 ' When the button row matching FKey has FHFillData 1, the query result replaces
                 ' the grid's table. Otherwise the SQL is only executed.
-                If CInt(Val(Pelbenor.PingTai.PelbeNorPublicEnum.BaseFunction.GetDsRowIndexValue(m_BsButtonDt, "FHKey", FKey, "FHFillData"))) = 1 Then
+                If CInt(Val(PelbeNorPublicEnum.BaseFunction.GetDsRowIndexValue(m_BsButtonDt, "FHKey", FKey, "FHFillData"))) = 1 Then
                     DG.m_DataTable = PelbeNorPublicEnum.BaseFunction.GetDataSet(a, "DefaultTable").Tables(0)
                 Else
                     PelbeNorPublicEnum.BaseFunction.ExecNoReturn(a)

@@ -110,20 +110,17 @@ Public Module ModPub
     End Function
 
     ''' <summary>
-    ''' Full path of a print template kept in the PrintFileTemplate folder; "" (with a message)
-    ''' when none is named or the file is missing.
+    ''' The print template name as the printers take it (relative to the application folder or
+    ''' its PrintFileTemplate folder); "" with a message when none is named or the file is missing.
     ''' </summary>
     Public Function GetPrintFile(ByVal TaoDaFileName As String) As String
         If TaoDaFileName Is Nothing OrElse TaoDaFileName.Trim = "" Then Return ""
         Dim FileName As String = TaoDaFileName.Trim
-        If Not (FileName.StartsWith("\") Or FileName.StartsWith("/") Or FileName.IndexOf(":") > 0) Then
-            FileName = GetAppPath() & "\PrintFileTemplate\" & FileName
+        If System.IO.File.Exists(GetAppPath() & "\" & FileName) Or System.IO.File.Exists(GetAppPath() & "\PrintFileTemplate\" & FileName) Then
+            Return FileName
         End If
-        If Not System.IO.File.Exists(FileName) Then
-            ShowMsgBox("打印模板文件不存在:" & FileName, MsgBoxStyle.OkOnly)
-            Return ""
-        End If
-        Return FileName
+        ShowMsgBox("打印模板文件不存在:" & FileName, MsgBoxStyle.OkOnly)
+        Return ""
     End Function
 
     Public Function GetButtonDs(ByVal TempID As Integer) As DataSet
@@ -242,24 +239,67 @@ Public Module ModPub
         Return 0
     End Function
 
-    ''' <summary>The template rows of TempID with the base-item template's rows added as columns.</summary>
+    ''' <summary>
+    ''' The template rows of TempID for the grid, where the MapName field is spread into one
+    ''' quantity column per record of the base-item template SubTempID, named MapName_FID and
+    ''' titled with the record's name (the shape GalriFen.GetEntrySqlForHeadTextFromBaseItem saves).
+    ''' </summary>
     Public Function GetFHHeadTextFromBaseItem(ByVal TempID As Integer, ByVal SubTempID As Integer, ByVal MapName As String, ByVal n As Integer) As DataSet
         Dim Ds As DataSet = GetBsTemplate(TempID)
-        Dim SubDs As DataSet = GetBsTemplate(SubTempID)
+        Dim Dt As DataTable = Ds.Tables(0)
+        Dim Pattern As DataRow = Nothing
         Dim Row As DataRow
-        For Each Row In SubDs.Tables(0).Rows
-            If Row("MapName").ToString = MapName Then Continue For
-            If Ds.Tables(0).Select("MapName='" & Row("MapName").ToString.Replace("'", "''") & "'").Length > 0 Then Continue For
-            Ds.Tables(0).ImportRow(Row)
+        For Each Row In Dt.Rows
+            If String.Compare(Row("MapName").ToString, "FEQty", True) = 0 Then Pattern = Row
         Next
+        Dim Spread() As DataRow = Dt.Select("MapName='" & MapName.Replace("'", "''") & "'")
+        If Pattern Is Nothing AndAlso Spread.Length > 0 Then Pattern = Spread(0)
+        Dim Trans As DataTable = GetBsTransaction(SubTempID).Tables(0)
+        If Pattern Is Nothing Or Trans.Rows.Count = 0 Then Return Ds
+        Dim Values() As Object = Pattern.ItemArray
+        Dim Items As DataTable = GetDataSet("select * from " & Trans.Rows(0)("FHeadTable").ToString & " order by fid", "DefaultTable").Tables(0)
+        Dim NameField As String = IIf(Items.Columns.Contains("FHName"), "FHName", IIf(Items.Columns.Contains("FName"), "FName", "FID"))
+        For Each Row In Items.Rows
+            Dim NewRow As DataRow = Dt.NewRow
+            NewRow.ItemArray = Values
+            NewRow("MapName") = MapName & "_" & Row("FID").ToString
+            NewRow("HeadText") = Row(NameField).ToString
+            If Dt.Columns.Contains("NeedSave") Then NewRow("NeedSave") = 0
+            If Dt.Columns.Contains("Visible") Then NewRow("Visible") = 1
+            Dt.Rows.Add(NewRow)
+        Next
+        For Each Row In Spread
+            Dt.Rows.Remove(Row)
+        Next
+        Dt.AcceptChanges()
         Return Ds
     End Function
 
-    ''' <summary>Adds to loaded data the columns of the base-item template that it lacks.</summary>
+    ''' <summary>
+    ''' Loaded entry rows hold one base item each (MapName = item id, FEQty); the grid shows one
+    ''' row per FERow (or FEIndex) with the quantities in the MapName_FID columns.
+    ''' </summary>
     Public Function FillDataSQLFHHeadTextFromBaseItem(ByVal Ds As DataSet, ByVal MapName As String) As DataSet
-        If Ds Is Nothing Then Return Ds
-        If Not Ds.Tables(0).Columns.Contains(MapName) Then Ds.Tables(0).Columns.Add(MapName)
-        Return Ds
+        If Ds Is Nothing OrElse Ds.Tables.Count = 0 Then Return Ds
+        Dim Src As DataTable = Ds.Tables(0)
+        If Not Src.Columns.Contains(MapName) Or Not Src.Columns.Contains("FEQty") Then Return Ds
+        Dim KeyCol As String = IIf(Src.Columns.Contains("FERow"), "FERow", "FEIndex")
+        Dim Dt As DataTable = Src.Clone
+        Dim Rows As New Dictionary(Of String, DataRow)
+        Dim Row As DataRow
+        For Each Row In Src.Rows
+            Dim Key As String = Row("FEID").ToString & "|" & Row(KeyCol).ToString
+            Dim Col As String = MapName & "_" & Row(MapName).ToString
+            If Not Dt.Columns.Contains(Col) Then Dt.Columns.Add(Col, GetType(Decimal))
+            If Not Rows.ContainsKey(Key) Then
+                Dt.ImportRow(Row)
+                Rows(Key) = Dt.Rows(Dt.Rows.Count - 1)
+            End If
+            Rows(Key)(Col) = CDec(Val(Row("FEQty").ToString))
+        Next
+        Dim Result As New DataSet
+        Result.Tables.Add(Dt)
+        Return Result
     End Function
 #End Region
 

@@ -88,7 +88,7 @@ Partial Public Class CSGroupBox
                     ' The -5 branch passes HeadCol before SQL, the other branch SQL before
                     ' HeadCol. Both branches leave the method whether or not a row was picked.
                     If iType = -5 Then
-                        dw = CType(Pelbenor.PingTai.ElsaNix.ClsSelectItem.SelectItem(hsFilterMap.Item("HeadCol"), hsFilterMap.Item("SQL"), "SelItem" & CType(m_Headcol(FRow), Hashtable).Item("SelItemCls"), True, True, False, iSelBill), DataRow)
+                        dw = CType(Pelbenor.PingTai.ElsaNix.ClsSelectItem.SelectItem(hsFilterMap.Item("HeadCol"), hsFilterMap.Item("SQL"), "SelItem" & CType(m_Headcol(FRow), Hashtable).Item("SelItemCls"), iSelBill), DataRow)
                         If iSelBill = 1 Then
                             If CType(m_Headcol(FRow), Hashtable).Item("FHProperty").ToString.IndexOf("FHSelbillFromRpt^") <> -1 Then
                                 Call SetReturnDRow(dw)
@@ -99,7 +99,7 @@ Partial Public Class CSGroupBox
                         End If
                     Else
 
-                        dw = CType(Pelbenor.PingTai.ElsaNix.ClsSelectItem.SelectItem(hsFilterMap.Item("SQL"), hsFilterMap.Item("HeadCol"), "SelItem" & CType(m_Headcol(FRow), Hashtable).Item("SelItemCls"), True, True, False, iSelBill), DataRow)
+                        dw = CType(Pelbenor.PingTai.ElsaNix.ClsSelectItem.SelectItem(hsFilterMap.Item("HeadCol"), hsFilterMap.Item("SQL"), "SelItem" & CType(m_Headcol(FRow), Hashtable).Item("SelItemCls"), iSelBill), DataRow)
                         If iSelBill = 1 Then
                             If CType(m_Headcol(FRow), Hashtable).Item("FHProperty").ToString.IndexOf("FHSelbillFromRpt^") <> -1 Then
                                 Call SetReturnDRow(dw)

@@ -26,6 +26,56 @@ Public Class ResizeControls
     Public Event MouseUpEnd()
     Private IsMoving As Boolean
     Private theRectangle As System.Drawing.Rectangle
+    ' The control that has the handles now; a new selection releases the one before.
+    Private Shared s_Current As ResizeControls
+
+    ''' <summary>
+    ''' Selects ctrl inside container for moving (drag), resizing (drag within 10 px of the right or
+    ''' bottom edge) and arrow-key steps; MouseUpEnd is raised when a drag ends.
+    ''' </summary>
+    Public Sub New(ByVal ctrl As Control, ByVal container As Control)
+        If s_Current IsNot Nothing Then s_Current.Release()
+        s_Current = Me
+        m_ctrl = ctrl
+        frm = container
+        AddHandler m_ctrl.MouseDown, AddressOf MouseDown
+        AddHandler m_ctrl.MouseMove, AddressOf MouseMove
+        AddHandler m_ctrl.MouseUp, AddressOf MouseUp
+        AddHandler m_ctrl.KeyDown, AddressOf KeyDown
+        m_ctrl.Focus()
+    End Sub
+
+    Private Sub Release()
+        RemoveHandler m_ctrl.MouseDown, AddressOf MouseDown
+        RemoveHandler m_ctrl.MouseMove, AddressOf MouseMove
+        RemoveHandler m_ctrl.MouseUp, AddressOf MouseUp
+        RemoveHandler m_ctrl.KeyDown, AddressOf KeyDown
+    End Sub
+
+    Private Sub MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        If Not isDrag Then Exit Sub
+        If IsMoving Then
+            m_ctrl.Left = m_ctrl.Left + e.X - m_left
+            m_ctrl.Top = m_ctrl.Top + e.Y - m_Top
+        Else
+            If e.X > 30 Then m_ctrl.Width = e.X
+            If e.Y > 20 Then m_ctrl.Height = e.Y
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The end of a drag snaps the control to the 8 px (left) / 7 px (top) grid of the keys.
+    ''' </summary>
+    Private Sub MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        If Not isDrag Then Exit Sub
+        isDrag = False
+        If IsMoving Then
+            m_ctrl.Left = CInt(m_ctrl.Left / 8) * 8
+            m_ctrl.Top = CInt(m_ctrl.Top / 7) * 7
+        End If
+        IsMoving = False
+        RaiseEvent MouseUpEnd()
+    End Sub
 
     Private Sub MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         Try
@@ -111,6 +161,8 @@ Public Class ResizeControls
 
 End Class
 
+' SysMenuSelector is built once, in 015 (C#, namespace FlowCtl); this copy stays out of the build.
+#If SYSMENUSELECTOR_IN_008 Then
 Public Class SysMenuSelector
     Inherits UITypeEditor
 
@@ -155,3 +207,4 @@ Public Class SysMenuSelector
     End Property
 
 End Class
+#End If

@@ -167,6 +167,12 @@ Public Class PelbeNorEnum
         ptScanBill = -19
     End Enum
 
+    ' Kinds of BsTransaction.FType under another version's names (042 FrmSetUp); same values as BillType.
+    Public Enum TransactionType
+        ptBill = -4
+        ptPurchaseReturn = -20
+    End Enum
+
     Public Enum ColumnType
         TextBoxString = 1
         TextBoxDecimal = 2
@@ -260,12 +266,12 @@ Public Class PelbeNorEnum
         d_datetime = 6
         ViewDate = 6
         ClntDate = 6
-        time = 6
         时间 = 6
         格式化日期列 = 6
         ESM_EComboDate = 6
         Int = 7
-        identity = 7
+        time = 7 ' 009: an integer column (Integer.Parse, aligned with the numbers), not a date
+        identity = 15 ' 009: the record's id column, always hidden; a meaning of its own
         EditNum = 7
         Joinin = 7
         HideTxt = 8
@@ -285,6 +291,17 @@ Public Class PelbeNorEnum
     ''' </summary>
     Public Enum DataBaseType
         单机版 = 0
+    End Enum
+
+    ' Status ids kept in FHStatus_FHStatusID, FHZuoFei_FHZuoFeiID and FHClosed_FHClosedID (51 audited, 57 void, 55 closed).
+    Public Enum StatusEnumID
+        Check_Close_ZuoFei = 51
+    End Enum
+    Public Enum ZuoFei
+        zuofei = 57
+    End Enum
+    Public Enum Closed
+        Close = 55
     End Enum
 
     Public Enum DbType

@@ -230,38 +230,38 @@ Partial Public Class BaseFunction
             Dim ts As DataGridTableStyle
             ts = New DataGridTableStyle
             For I = 1 To HeadCol.Count
-                If HeadCol.Item(I).ColType = ColumnType.Text Then
+                If HeadCol.Item(I)("ColType") = ColumnType.Text Then
                     myObject = New DataGridTextBoxColumn
                     ' Text columns get a minimum length of 25. For example, FDec 10 gives 25 and
                     ' FDec 40 gives 40.
-                    myObject.TextBox.MaxLength = IIf(Val(HeadCol.Item(I).FDec) < 25, 25, Val(HeadCol.Item(I).FDec))
-                ElseIf HeadCol.Item(I).ColType = ColumnType.Num Then
+                    myObject.TextBox.MaxLength = IIf(Val(HeadCol.Item(I)("FDec")) < 25, 25, Val(HeadCol.Item(I)("FDec")))
+                ElseIf HeadCol.Item(I)("ColType") = ColumnType.Num Then
                     myObject = New DataGridTextBoxColumn
                     ' FDec is the number of decimals, so 2 gives format "F2". A negative FDec
                     ' keeps the default format.
-                    If HeadCol.Item(I).FDec >= 0 Then
-                        myObject.Format = "F" & HeadCol.Item(I).FDec
+                    If HeadCol.Item(I)("FDec") >= 0 Then
+                        myObject.Format = "F" & HeadCol.Item(I)("FDec")
                     End If
-                ElseIf HeadCol.Item(I).ColType = ColumnType.Date Then
+                ElseIf HeadCol.Item(I)("ColType") = ColumnType.Date Then
                     myObject = New DataGridTextBoxColumn
                     myObject.Format = "yyyy-MM-dd"
-                ElseIf HeadCol.Item(I).ColType = ColumnType.Bool Then
+                ElseIf HeadCol.Item(I)("ColType") = ColumnType.Bool Then
                     myObject = New DataGridBoolColumn
-                ElseIf HeadCol.Item(I).ColType = ColumnType.Popup Then
+                ElseIf HeadCol.Item(I)("ColType") = ColumnType.Popup Then
                     myObject = New DataGridTextBoxColumn
                 Else
                     myObject = New DataGridTextBoxColumn
                 End If
-                myObject.MappingName = HeadCol.Item(I).MapName
-                myObject.ReadOnly = HeadCol.Item(I).FReadOnly
+                myObject.MappingName = HeadCol.Item(I)("MapName")
+                myObject.ReadOnly = HeadCol.Item(I)("FReadOnly")
                 myObject.NullText = ""
                 myObject.Alignment = HorizontalAlignment.Center
                 ' Hidden fields stay in the style with zero width and no header, so column
                 ' positions still line up with HeadCol.
-                If HeadCol.Item(I).Visible = 0 Then
+                If HeadCol.Item(I)("Visible") = 0 Then
                     myObject.Width = 0
                 Else
-                    myObject.HeaderText = HeadCol.Item(I).HeadText
+                    myObject.HeaderText = HeadCol.Item(I)("HeadText")
                 End If
                 ts.GridColumnStyles.Add(myObject)
             Next

@@ -2,7 +2,6 @@
 // A Range is a block of cells of an NPOI sheet; reading and writing a cell works on the real workbook.
 using System;
 using System.Globalization;
-using System.Reflection;
 using NPOI.SS.UserModel;
 
 namespace Microsoft.Office.Interop.Excel
@@ -19,7 +18,6 @@ namespace Microsoft.Office.Interop.Excel
     /// gives one cell (or, on a Rows/Columns range, one row or column); assigning to it sets the cell's value,
     /// so Cells(2, 3) = "x" works as in Excel.
     /// </summary>
-    [DefaultMember("Item")]
     public class Range
     {
         private readonly Worksheet _ws;

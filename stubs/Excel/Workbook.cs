@@ -29,7 +29,8 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>The file the workbook was opened from or last saved to.</summary>
         public string FullName { get; private set; }
 
-        public string Name { get { return Path.GetFileName(FullName); } }
+        /// <summary>The file name without its folder (the folder may be written with backslashes).</summary>
+        public string Name { get { return Path.GetFileName(FullName.Replace('\\', '/')); } }
 
         internal static Workbook Load(Application app, string fileName)
         {

@@ -222,7 +222,7 @@ public static class Funcs
         F("t_floor", a => N(a[0]) switch { null => null, long l => l, var o => Math.Floor(Conv.ToDouble(o).Value) });
         F("t_ceiling", a => N(a[0]) switch { null => null, long l => l, var o => Math.Ceiling(Conv.ToDouble(o).Value) });
         F("t_power", a => N(a[0]) == null ? null : Math.Pow(Conv.ToDouble(a[0]).Value, Conv.ToDouble(a[1]).Value));
-        F("t_convert", a => Conv(S(a[0]), a[1], a.Length > 2 ? N(a[2]) : null));
+        F("t_convert", a => DoConvert(S(a[0]), a[1], a.Length > 2 ? N(a[2]) : null));
         F("t_dt", a => N(a[0]) == null ? null : Conv.TryDate(a[0], out var d) ? Conv.DtText(d) : a[0]);
         F("t_datepart", a => N(a[1]) == null ? null : (object)DatePart(S(a[0]), Conv.ToDate(a[1])));
         F("t_datename", a => N(a[1]) == null ? null : Unit(S(a[0])) == "month" ? Conv.ToDate(a[1]).ToString("MMMM", Inv) : Unit(S(a[0])) == "weekday" ? Conv.ToDate(a[1]).DayOfWeek.ToString() : DatePart(S(a[0]), Conv.ToDate(a[1])).ToString(Inv));
@@ -292,14 +292,14 @@ public static class Funcs
         return Conv.ToDouble(a) + Conv.ToDouble(b);
     }
 
-    static object Conv(string type, object v, object style)
+    static object DoConvert(string type, object v, object style)
     {
         var t = SqlType.Parse(type) ?? throw new SqlError(243, $"Type {type} is not a defined system type.");
         v = N(v);
         if (v == null) return null;
-        if (t.IsString && style != null && (v is string && !global::SqlServerStandIn.Conv.IsNumericText(v)) && global::SqlServerStandIn.Conv.TryDate(v, out var d))
+        if (t.IsString && style != null && (v is string && !Conv.IsNumericText(v)) && Conv.TryDate(v, out var d))
         {
-            string f = global::SqlServerStandIn.Conv.ToLong(style) switch
+            string f = Conv.ToLong(style) switch
             {
                 120 or 20 => "yyyy-MM-dd HH:mm:ss", 121 or 21 or 25 => "yyyy-MM-dd HH:mm:ss.fff", 23 => "yyyy-MM-dd", 112 => "yyyyMMdd", 102 => "yyyy.MM.dd",
                 111 => "yyyy/MM/dd", 101 => "MM/dd/yyyy", 103 => "dd/MM/yyyy", 104 => "dd.MM.yyyy", 105 => "dd-MM-yyyy", 110 => "MM-dd-yyyy", 108 or 8 or 24 => "HH:mm:ss",
@@ -308,8 +308,8 @@ public static class Funcs
             var r = d.ToString(f, Inv);
             return t.Len > 0 && r.Length > t.Len ? r.Substring(0, t.Len) : r;
         }
-        if (t.Name == "int" && v is string s && !global::SqlServerStandIn.Conv.IsNumericText(s)) throw new SqlError(245, $"Conversion failed when converting the varchar value '{s}' to data type int.");
-        return global::SqlServerStandIn.Conv.ToStore(v, t);
+        if (t.Name == "int" && v is string s && !Conv.IsNumericText(s)) throw new SqlError(245, $"Conversion failed when converting the varchar value '{s}' to data type int.");
+        return Conv.ToStore(v, t);
     }
 
     public static string Unit(string u) => u.ToLowerInvariant() switch
