@@ -108,7 +108,7 @@ Public Class BaseManage
                         MyFrm.ShowDialog()
                     End If
                 Case "QuanXian" '权限
-                    Dim MyPub As New ClsPub
+                    Dim MyPub As New SyroDor.ClsPub
                     Dim Hs As New Hashtable
                     Hs("TempID") = Val(m_Trans.m_Bill.TV.SelectedNode.Tag) '切换主菜单
                     Hs("FHKey") = m_Trans.m_Bill.DG.GetGridCurrentRowCellValue("FHKey").Trim
@@ -176,7 +176,7 @@ Public Class BaseManage
                 If m_Trans.m_Bill.DG.CurrentCell Is Nothing Then
                     Exit Sub
                 End If
-                Dim MyPub As New ClsPub
+                Dim MyPub As New SyroDor.ClsPub
                 Dim Hs As New Hashtable
                 Hs("FHFuncNoID") = Val(m_Trans.m_Bill.DG.GetGridCurrentRowCellValue("FID"))
                 MyPub.ShowFrom(CType(m_Trans.m_Bill, Control).Parent, True, "EventFunction1143", 1143, Hs)

@@ -67,7 +67,7 @@ Public Class BaseQueryTrans
                 Dim aDs As DataSet
 
                 aDs = GetDataSet("select * from PTBaseFunctionExec where FHTempID=" & Val(m_Trans.m_Bill.m_ParCol("TempID")) & " order by fid", "DefaultTable")
-                ShowHelpText(CreateInsertSqlbyDs(aDs, "PTBaseFunctionExec"))
+                ShowHelpText(CreateInsertSqlbyDs(aDs, "PTBaseFunctionExec"), True)
             End If
         End If
     End Sub

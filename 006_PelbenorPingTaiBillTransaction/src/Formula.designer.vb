@@ -31,7 +31,7 @@ Partial Class Formula
         Me.Button6 = New System.Windows.Forms.Button
         Me.Button7 = New System.Windows.Forms.Button
         Me.Button8 = New System.Windows.Forms.Button
-        Me.DGField = New Pelbenor.PingTai.PelbeNorDataGridView
+        Me.DGField = New Pelbenor.PingTai.PelbeNorDataView.PelbeNorDataGridView
         Me.Lg = New System.Windows.Forms.Label
         Me.Label3 = New System.Windows.Forms.Label
         Me.Button9 = New System.Windows.Forms.Button
@@ -40,7 +40,7 @@ Partial Class Formula
         Me.Button11 = New System.Windows.Forms.Button
         Me.DG = New Pelbenor.PingTai.DataGridEdit.GalriFen
         Me.Button12 = New System.Windows.Forms.Button
-        Me.DGFieldEvent = New Pelbenor.PingTai.PelbeNorDataGridView
+        Me.DGFieldEvent = New Pelbenor.PingTai.PelbeNorDataView.PelbeNorDataGridView
         Me.Label5 = New System.Windows.Forms.Label
         Me.CheckBox1 = New System.Windows.Forms.CheckBox
         CType(Me.DGField, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -314,7 +314,7 @@ Partial Class Formula
     Friend WithEvents Button6 As System.Windows.Forms.Button
     Friend WithEvents Button7 As System.Windows.Forms.Button
     Friend WithEvents Button8 As System.Windows.Forms.Button
-    Friend WithEvents DGField As Pelbenor.PingTai.PelbeNorDataGridView
+    Friend WithEvents DGField As Pelbenor.PingTai.PelbeNorDataView.PelbeNorDataGridView
     Friend WithEvents Lg As System.Windows.Forms.Label
     Friend WithEvents DG As Pelbenor.PingTai.DataGridEdit.GalriFen
     Friend WithEvents Label3 As System.Windows.Forms.Label
@@ -323,7 +323,7 @@ Partial Class Formula
     Friend WithEvents Button10 As System.Windows.Forms.Button
     Friend WithEvents Button11 As System.Windows.Forms.Button
     Friend WithEvents Button12 As System.Windows.Forms.Button
-    Friend WithEvents DGFieldEvent As Pelbenor.PingTai.PelbeNorDataGridView
+    Friend WithEvents DGFieldEvent As Pelbenor.PingTai.PelbeNorDataView.PelbeNorDataGridView
     Friend WithEvents Label5 As System.Windows.Forms.Label
     Friend WithEvents CheckBox1 As System.Windows.Forms.CheckBox
 End Class

@@ -25,7 +25,7 @@ Partial Class frmImportTemplate
         Me.TV = New System.Windows.Forms.TreeView
         Me.Button1 = New System.Windows.Forms.Button
         Me.Button2 = New System.Windows.Forms.Button
-        Me.DG = New Pelbenor.PingTai.GalriFen.PelbeNorDataGridView
+        Me.DG = New Pelbenor.PingTai.PelbeNorDataView.PelbeNorDataGridView
         Me.Gb.SuspendLayout()
         Me.SplitContainer1.Panel1.SuspendLayout()
         Me.SplitContainer1.Panel2.SuspendLayout()
@@ -123,5 +123,5 @@ Partial Class frmImportTemplate
     Friend WithEvents TV As System.Windows.Forms.TreeView
     Friend WithEvents Button1 As System.Windows.Forms.Button
     Friend WithEvents Button2 As System.Windows.Forms.Button
-    Friend WithEvents DG As Pelbenor.PingTai.GalriFen.PelbeNorDataGridView
+    Friend WithEvents DG As Pelbenor.PingTai.PelbeNorDataView.PelbeNorDataGridView
 End Class

@@ -28,7 +28,7 @@ Partial Class BaseDG
         Dim DataGridViewCellStyle2 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle
         Me.SplitContainer1 = New System.Windows.Forms.SplitContainer
         Me.GB = New Pelbenor.PingTai.DataGridEdit.CSGroupBox
-        Me.DataGridViewSumRow = New Pelbenor.PingTai.PelbeNorDataGridView.PelbeNorDataGridView
+        Me.DataGridViewSumRow = New Pelbenor.PingTai.PelbeNorDataView.PelbeNorDataGridView
         Me.DG = New Pelbenor.PingTai.DataGridEdit.GalriFen
         Me.Button1 = New System.Windows.Forms.Button
         Me.SplitContainer1.Panel1.SuspendLayout()
@@ -178,7 +178,7 @@ Partial Class BaseDG
     End Sub
     Public WithEvents SplitContainer1 As System.Windows.Forms.SplitContainer
     Public WithEvents GB As Pelbenor.PingTai.DataGridEdit.CSGroupBox
-    Public WithEvents DataGridViewSumRow As Pelbenor.PingTai.PelbeNorDataGridView.PelbeNorDataGridView
+    Public WithEvents DataGridViewSumRow As Pelbenor.PingTai.PelbeNorDataView.PelbeNorDataGridView
     Public WithEvents DG As Pelbenor.PingTai.DataGridEdit.GalriFen
     Friend WithEvents Button1 As System.Windows.Forms.Button
 End Class

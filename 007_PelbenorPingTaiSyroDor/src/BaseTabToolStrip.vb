@@ -36,7 +36,7 @@ Partial Public Class BaseTabToolStrip
             CsTab.m_ParentID = m_ParentID
             CsTab.m_ParentFNo = m_ParentFNo
             If m_BsTransactionDs Is Nothing Then
-                m_BsTransactionDs = Pelbenor.PingTai.SyroDor.BaseFunction.GetBsTransaction(m_TempID)
+                m_BsTransactionDs = BaseFunction.GetBsTransaction(m_TempID)
             End If
             ' The transaction dataset must hold at least one row; otherwise the error is caught
             ' below and shown.
@@ -106,7 +106,7 @@ Partial Public Class BaseTabToolStrip
             Select Case e.ClickedItem.Name
                 Case "Save"   '保存单据到数据库
                     If CsTab.m_LockBill Then
-                        Pelbenor.PingTai.SyroDor.BaseFunction.ShowMsgBox("不能进行操作", MsgBoxStyle.OkOnly)
+                        BaseFunction.ShowMsgBox("不能进行操作", MsgBoxStyle.OkOnly)
                         Exit Sub
                     End If
 
@@ -116,7 +116,7 @@ Partial Public Class BaseTabToolStrip
                         m_QueryRightNo = m_TempID.ToString + "_003"
                     End If
                     If m_QueryRightNo <> "" Then
-                        If Not Pelbenor.PingTai.SyroDor.BaseFunction.CheckRightEx(m_QueryRightNo, m_RightListDs, m_RightGrandDs) Then Exit Sub
+                        If Not BaseFunction.CheckRightEx(m_QueryRightNo, m_RightListDs, m_RightGrandDs) Then Exit Sub
                     End If
                     m_FID = CsTab.m_FID
                     m_FNo = CsTab.m_FNo
@@ -210,7 +210,7 @@ Partial Public Class BaseTabToolStrip
         Try
             ' A bill ID of 0 means the bill is not saved yet, and attachments need a saved bill.
             If m_FID = 0 Then
-                Pelbenor.PingTai.SyroDor.BaseFunction.ShowMsgBox("必须先保存单据", MsgBoxStyle.OkOnly)
+                BaseFunction.ShowMsgBox("必须先保存单据", MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
             Dim Util As New Pelbenor.PingTai.SyroDor.ClsPub
@@ -249,7 +249,7 @@ Partial Public Class BaseTabToolStrip
         Try
             Dim m_FormInfo As String
             m_FormInfo = Me.Width & "," & Me.Height
-            Pelbenor.PingTai.SyroDor.BaseFunction.SaveSettingIniFile(m_Path, m_Section, Me.Name & m_TempID.ToString, m_FormInfo)
+            BaseFunction.SaveSettingIniFile(m_Path, m_Section, Me.Name & m_TempID.ToString, m_FormInfo)
             CsTab.SaveDGColWidth(Me.Name & m_TempID.ToString, m_Section)
         Catch ex As Exception
 
@@ -261,17 +261,17 @@ Partial Public Class BaseTabToolStrip
     Private Sub BaseTabToolStrip_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Dim m_FormInfo As String
-            m_FormInfo = Pelbenor.PingTai.SyroDor.BaseFunction.GetIniFileInfo(m_Path, m_Section, Me.Name & m_TempID.ToString)
+            m_FormInfo = BaseFunction.GetIniFileInfo(m_Path, m_Section, Me.Name & m_TempID.ToString)
             If Not m_FormInfo = "" Then
                 Dim d As Double
-                d = Val(Pelbenor.PingTai.SyroDor.BaseFunction.GetTextNo(m_FormInfo, ","))
+                d = Val(BaseFunction.GetTextNo(m_FormInfo, ","))
                 ' Val yields 0 for a missing or non-numeric part, so a bad entry leaves the
                 ' designer size. For example "800,600" sets width 800 and height 600; a width of
                 ' 50 or less or a height of 30 or less is ignored.
                 If d > 50 Then
                     Me.Width = d
                 End If
-                d = Val(Pelbenor.PingTai.SyroDor.BaseFunction.GetTextName(m_FormInfo, ","))
+                d = Val(BaseFunction.GetTextName(m_FormInfo, ","))
                 If d > 30 Then
                     Me.Height = d
                 End If

@@ -236,9 +236,9 @@ Partial Public Class BaseTextDG
             If m_FHHeadTextFromBaseItemTempID <> 0 Then
                 ' The sum row takes its columns from the same template as the grid, with a
                 ' header row of 0.
-                DataGridViewSumRow.m_HeadCol = PackageHeadTextEx(m_FHHeadTextFromBaseItemTemplateDs, , 0)
+                DataGridViewSumRow.m_HeadCol = PackageHeadTextEx(m_FHHeadTextFromBaseItemTemplateDs, 1, 0)
             Else
-                DataGridViewSumRow.m_HeadCol = PackageHeadTextEx(m_BsTemplateDs, , 0)
+                DataGridViewSumRow.m_HeadCol = PackageHeadTextEx(m_BsTemplateDs, 1, 0)
             End If
             DataGridViewSumRow.InitRun()
             ' A matching row header width and a left offset of 2 keep the sum row columns

@@ -338,7 +338,7 @@ Partial Public Class BaseTextDG
     '描述:锁定单据
     '创建时间:2010-08-19
     '**************************************************
-    Public Sub lockbill(ByVal bLock As Boolean)
+    Public Sub lockbill(Optional ByVal bLock As Boolean = True)
         '程序:lockbill
         Try
             m_LockBill = bLock

@@ -30,8 +30,8 @@ Partial Class TreeDgCtl
         Me.ToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem()
         Me.ToolStripMenuItem2 = New System.Windows.Forms.ToolStripMenuItem()
         Me.TreeViewTB = New System.Windows.Forms.ToolStrip()
-        Me.TV = New Pelbenor.PingTai.SyroDor.PelbeNorTreeView()
-        Me.DG = New Pelbenor.PingTai.SyroDor.PelbeNorDataGridView()
+        Me.TV = New Pelbenor.PingTai.PelbeNorDataView.PelbeNorTreeView()
+        Me.DG = New Pelbenor.PingTai.PelbeNorDataView.PelbeNorDataGridView()
         Me.Ilst = New System.Windows.Forms.ImageList(Me.components)
         Me.SplitContainer1.Panel1.SuspendLayout()
         Me.SplitContainer1.Panel2.SuspendLayout()
@@ -198,8 +198,8 @@ Partial Class TreeDgCtl
     Public WithEvents Timer1 As System.Windows.Forms.Timer
     Friend WithEvents SplitContainer1 As System.Windows.Forms.SplitContainer
     Friend WithEvents TreeViewTB As System.Windows.Forms.ToolStrip
-    Public WithEvents TV As Pelbenor.PingTai.SyroDor.PelbeNorTreeView
-    Public WithEvents DG As Pelbenor.PingTai.SyroDor.PelbeNorDataGridView
+    Public WithEvents TV As Pelbenor.PingTai.PelbeNorDataView.PelbeNorTreeView
+    Public WithEvents DG As Pelbenor.PingTai.PelbeNorDataView.PelbeNorDataGridView
     Friend WithEvents SplitMenu As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents ToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem

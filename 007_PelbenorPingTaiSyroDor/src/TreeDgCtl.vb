@@ -1700,13 +1700,13 @@ Public Class TreeDgCtl
                             If bFirst = True Then
                                 TmpPar = PackageFilter(q.Rows(i).Item("HeadText"), m_QuitFindLuoJi, sender.text.trim, _
                                                      q.Rows(i).Item("MapName"), _
-                                                     q.Rows(i).Item("ColType"), , q.Rows(i).Item("SelParentID"), q.Rows(i).Item("SelFieldName"), " Or ")
+                                                     q.Rows(i).Item("ColType"), "", q.Rows(i).Item("SelParentID"), q.Rows(i).Item("SelFieldName"), " Or ")
                                 Col.Add(TmpPar)
                             Else
                                 bFirst = True
                                 TmpPar = PackageFilter(q.Rows(i).Item("HeadText"), m_QuitFindLuoJi, sender.text.trim,
                                                      q.Rows(i).Item("MapName"),
-                                                     q.Rows(i).Item("ColType"), , q.Rows(i).Item("SelParentID"), q.Rows(i).Item("SelFieldName"), " And ")
+                                                     q.Rows(i).Item("ColType"), "", q.Rows(i).Item("SelParentID"), q.Rows(i).Item("SelFieldName"), " And ")
                                 Col.Add(TmpPar)
                             End If
                         End If
@@ -1714,7 +1714,7 @@ Public Class TreeDgCtl
                         q = Nothing
                     Next
                 Else
-                    TmpPar = PackageFilter(SQL, m_QuitFindLuoJi, sender.text.trim, m_QuitFindMapName, m_QuitFindColType, , 0, m_QuitFindSelFieldName, " And ")
+                    TmpPar = PackageFilter(SQL, m_QuitFindLuoJi, sender.text.trim, m_QuitFindMapName, m_QuitFindColType, "", 0, m_QuitFindSelFieldName, " And ")
                     Col.Add(TmpPar)
                 End If
 
@@ -1812,7 +1812,7 @@ Public Class TreeDgCtl
                 Next
             End If
             If e.KeyCode = Keys.F1 Then
-                ShowSystemHelp(Me.m_TempID)
+                ShowSystemHelp(Me.m_TempID, 0, "0", Nothing)
             End If
         Catch ex As Exception
 

@@ -64,6 +64,10 @@ Public Class ExportToExcel
             MsgBox(ee.ToString)
         End Try
     End Function
+    ''' <summary>The name 007's tree list (TreeDgCtl) calls Expor2xls by.</summary>
+    Public Function ExportToExcel(ByVal Ds As DataSet, ByVal HeadCol As Collection, Optional ByVal Path As String = "", Optional ByVal Direct As Boolean = False) As Integer
+        Return Expor2xls(Ds, HeadCol, Path, Direct)
+    End Function
 
 
     Private Sub FillCellValue(ByVal FValue As String, ByVal row As Integer, ByVal Col As Integer, ByVal ColType As Integer, ByVal Dec As Integer)
@@ -89,7 +93,7 @@ Public Class ExportToExcel
     Public Sub FillGridHead(ByVal Ds As DataSet, ByVal HeadCol As Collection)
 
         For j As Integer = 1 To HeadCol.Count
-            FillCellValue(HeadCol(j).HeadText, 1, j, CShort(PelbeNorEnum.ColumnType.Text), 0)
+            FillCellValue(HeadCol(j)("HeadText"), 1, j, CShort(PelbeNorEnum.ColumnType.Text), 0)
         Next
 
     End Sub
@@ -100,14 +104,14 @@ Public Class ExportToExcel
         For i As Integer = 0 To Ds.Tables(0).Rows.Count - 1
             For j As Integer = 1 To HeadCol.Count
                 Dim FValue As String
-                FValue = GetDsValue(Ds, i, HeadCol(j).MapName)
+                FValue = GetDsValue(Ds, i, HeadCol(j)("MapName"))
 
                 ' Non-empty date text is reduced to the date part before writing.
-                If HeadCol(j).ColType = PelbeNorEnum.ColumnType.DateTime _
+                If HeadCol(j)("ColType") = PelbeNorEnum.ColumnType.DateTime _
                 And FValue <> "" Then
                     FValue = Format(CDate(FValue), "yyyy-MM-dd")
                 End If
-                FillCellValue(FValue, i + 2, j, HeadCol(j).ColType, CInt(HeadCol(j).FDec))
+                FillCellValue(FValue, i + 2, j, HeadCol(j)("ColType"), CInt(HeadCol(j)("FDec")))
             Next
         Next
     End Sub
@@ -143,7 +147,7 @@ Public Class ExportToExcel
             ' original order.
             If Trim(ColStr) = "" Then
                 For i = 0 To HeadCol.Count - 1
-                    If HeadCol(i + 1).Visible = 1 Then
+                    If HeadCol(i + 1)("Visible") = 1 Then
                         NewCol.Add(HeadCol(i + 1))
                     End If
                 Next
@@ -159,7 +163,7 @@ Public Class ExportToExcel
                     ' A result of -1 means the saved name matched no column, so that pair is
                     ' skipped.
                     If ColIndex > -1 Then
-                        If HeadCol(ColIndex).Visible = 1 _
+                        If HeadCol(ColIndex)("Visible") = 1 _
                         And ValueArray(i) = "True" Then
                             NewCol.Add(HeadCol(ColIndex))
                         End If

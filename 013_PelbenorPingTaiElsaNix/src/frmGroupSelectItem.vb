@@ -93,13 +93,13 @@ Public Class frmGroupSelectItem
         Me.Close()
     End Sub
 
-    Private Sub TS_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles TS.ItemClicked
-        If e.ClickedItem Is TsSelect Then
-            SelectRow()
-        ElseIf e.ClickedItem Is TsExit Then
-            m_Selected = 0
-            Me.Close()
-        End If
+    Private Sub TsSelect_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TsSelect.Click
+        SelectRow()
+    End Sub
+
+    Private Sub TsExit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles TsExit.Click
+        m_Selected = 0
+        Me.Close()
     End Sub
 
     Private Sub DG_CellDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles DG.CellDoubleClick

@@ -25,15 +25,15 @@ Public Class frmEditPwd
         TxtOld = New TextBox : TxtNew = New TextBox : TxtNew2 = New TextBox
         BtnOK = New Button : BtnCancel = New Button
         Me.SuspendLayout()
-        LabUser.SetBounds(20, 15, 280, 20)
-        Label1.SetBounds(20, 48, 80, 20) : Label1.Text = "原密码"
-        Label2.SetBounds(20, 80, 80, 20) : Label2.Text = "新密码"
-        Label3.SetBounds(20, 112, 80, 20) : Label3.Text = "确认新密码"
-        TxtOld.SetBounds(105, 45, 190, 21) : TxtOld.PasswordChar = "*"c
-        TxtNew.SetBounds(105, 77, 190, 21) : TxtNew.PasswordChar = "*"c
-        TxtNew2.SetBounds(105, 109, 190, 21) : TxtNew2.PasswordChar = "*"c
-        BtnOK.SetBounds(125, 150, 80, 25) : BtnOK.Text = "确定"
-        BtnCancel.SetBounds(215, 150, 80, 25) : BtnCancel.Text = "取消"
+        LabUser.SetBounds(20, 15, 280, 20) : LabUser.Name = "LabUser"
+        Label1.SetBounds(20, 48, 80, 20) : Label1.Text = "原密码" : Label1.Name = "Label1"
+        Label2.SetBounds(20, 80, 80, 20) : Label2.Text = "新密码" : Label2.Name = "Label2"
+        Label3.SetBounds(20, 112, 80, 20) : Label3.Text = "确认新密码" : Label3.Name = "Label3"
+        TxtOld.SetBounds(105, 45, 190, 21) : TxtOld.PasswordChar = "*"c : TxtOld.Name = "TxtOld"
+        TxtNew.SetBounds(105, 77, 190, 21) : TxtNew.PasswordChar = "*"c : TxtNew.Name = "TxtNew"
+        TxtNew2.SetBounds(105, 109, 190, 21) : TxtNew2.PasswordChar = "*"c : TxtNew2.Name = "TxtNew2"
+        BtnOK.SetBounds(125, 150, 80, 25) : BtnOK.Text = "确定" : BtnOK.Name = "BtnOK"
+        BtnCancel.SetBounds(215, 150, 80, 25) : BtnCancel.Text = "取消" : BtnCancel.Name = "BtnCancel"
         BtnCancel.DialogResult = DialogResult.Cancel
         Me.Controls.AddRange(New Control() {LabUser, Label1, Label2, Label3, TxtOld, TxtNew, TxtNew2, BtnOK, BtnCancel})
         Me.AcceptButton = BtnOK

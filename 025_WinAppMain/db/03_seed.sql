@@ -14,7 +14,6 @@ insert into BsSystemProfile(FKey,FValue,FRemark) values('CustName','PingTai','�
 insert into BsSystemProfile(FKey,FValue,FRemark) values('AccountType','','帐套类型')
 insert into BsSystemProfile(FKey,FValue,FRemark) values('DataAlignment','0','数据对齐方式')
 insert into BsSystemProfile(FKey,FValue,FRemark) values('FastOpenManu','','启动时打开的菜单编号,逗号分隔')
-insert into BsSystemProfile(FKey,FValue,FRemark) values('UseMonthBeginDate','False','按自定义月初日计算本月')
 
 -- groups: designer groups of forms (FType -102), system item groups (FType -116)
 insert into tgroup(FID,FNo,FName,FType,FParentID) values(1,'01','平台单据',-102,0)
@@ -29,28 +28,31 @@ insert into SysItem(FID,FNo,FParentID,FHeadText,FHValue,FHRealValue,FBillID,FHKe
 insert into SysItem(FID,FNo,FParentID,FHeadText,FHValue,FHRealValue,FBillID,FHKey,FHName,FHRemark) values(6,'6',2,'自动展开菜单','1','1',0,'AutoExpandMenu','自动展开菜单','主界面菜单树自动展开')
 insert into SysItem(FID,FNo,FParentID,FHeadText,FHValue,FHRealValue,FBillID,FHKey,FHName,FHRemark) values(7,'7',2,'主界面不显示消息','0','0',0,'MainFormNotShowMsg','主界面不显示消息','1 主界面不显示消息')
 
--- menus (tgroup FType -100): -10 system menu with the built-in commands, -31 favourites,
--- -32 platform menu with the administration forms
+-- menus (tgroup FType -100), root > group > item: -10 system menu with the built-in commands
+-- (ShowNForm), -31 favourites, -32 platform menu with the administration forms
 insert into tgroup(FID,FNo,FName,FType,FParentID) values(-10,'99','系统',-100,0)
-insert into tgroup(FID,FNo,FName,FType,FParentID) values(-19,'9901','主界面',-100,-10)
-insert into tgroup(FID,FNo,FName,FType,FParentID) values(-24,'9902','权限管理',-100,-10)
-insert into tgroup(FID,FNo,FName,FType,FParentID) values(-23,'9903','修改密码',-100,-10)
-insert into tgroup(FID,FNo,FName,FType,FParentID) values(-22,'9904','数据备份与还原',-100,-10)
-insert into tgroup(FID,FNo,FName,FType,FParentID) values(-17,'9905','系统选项',-100,-10)
-insert into tgroup(FID,FNo,FName,FType,FParentID) values(-11,'9906','快速打开',-100,-10)
-insert into tgroup(FID,FNo,FName,FType,FParentID) values(-14,'9907','数据库升级',-100,-10)
-insert into tgroup(FID,FNo,FName,FType,FParentID) values(-18,'9908','关于',-100,-10)
+insert into tgroup(FID,FNo,FName,FType,FParentID) values(-20,'9901','系统设置',-100,-10)
+insert into tgroup(FID,FNo,FName,FType,FParentID) values(-19,'990101','主界面',-100,-20)
+insert into tgroup(FID,FNo,FName,FType,FParentID) values(-24,'990102','权限管理',-100,-20)
+insert into tgroup(FID,FNo,FName,FType,FParentID) values(-23,'990103','修改密码',-100,-20)
+insert into tgroup(FID,FNo,FName,FType,FParentID) values(-22,'990104','数据备份与还原',-100,-20)
+insert into tgroup(FID,FNo,FName,FType,FParentID) values(-17,'990105','系统选项',-100,-20)
+insert into tgroup(FID,FNo,FName,FType,FParentID) values(-11,'990106','快速打开',-100,-20)
+insert into tgroup(FID,FNo,FName,FType,FParentID) values(-14,'990107','数据库升级',-100,-20)
+insert into tgroup(FID,FNo,FName,FType,FParentID) values(-21,'9902','帮助',-100,-10)
+insert into tgroup(FID,FNo,FName,FType,FParentID) values(-18,'990201','关于',-100,-21)
 insert into tgroup(FID,FNo,FName,FType,FParentID,FVisible) values(-31,'98','常用菜单',-100,0,0)
 insert into tgroup(FID,FNo,FName,FType,FParentID) values(-32,'97','平台',-100,0)
-insert into tgroup(FID,FNo,FName,FType,FParentID) values(-12,'9701','单据定义',-100,-32)
-insert into tgroup(FID,FNo,FName,FType,FParentID) values(-13,'9702','菜单管理',-100,-32)
-insert into tgroup(FID,FNo,FName,FType,FParentID) values(-27,'9703','用户管理',-100,-32)
-insert into tgroup(FID,FNo,FName,FType,FParentID) values(-15,'9704','系统参数',-100,-32)
+insert into tgroup(FID,FNo,FName,FType,FParentID) values(-33,'9701','平台管理',-100,-32)
+insert into tgroup(FID,FNo,FName,FType,FParentID) values(-12,'970101','单据定义',-100,-33)
+insert into tgroup(FID,FNo,FName,FType,FParentID) values(-13,'970102','菜单管理',-100,-33)
+insert into tgroup(FID,FNo,FName,FType,FParentID) values(-27,'970103','用户管理',-100,-33)
+insert into tgroup(FID,FNo,FName,FType,FParentID) values(-15,'970104','系统参数',-100,-33)
 -- menu items: FTypeID = BsTransaction to open; -15 opens the system items through 014's Pubcls
-insert into sysmanu(FID,FNo,FParentID,FTypeID,FHIndex) values(1,'9701',-12,-102,1)
-insert into sysmanu(FID,FNo,FParentID,FTypeID,FHIndex) values(2,'9702',-13,-100,2)
-insert into sysmanu(FID,FNo,FParentID,FTypeID,FHIndex) values(3,'9703',-27,9,3)
-insert into sysmanu(FID,FNo,FParentID,FTypeID,FHIndex,FHTransName,FHTransType,FHKey) values(4,'9704',-15,0,4,'Pelbenor.PingTai.GalveTia.dll','Pelbenor.PingTai.GalveTia.Pubcls','SysItem')
+insert into sysmanu(FID,FNo,FParentID,FTypeID,FHIndex) values(1,'970101',-12,-102,1)
+insert into sysmanu(FID,FNo,FParentID,FTypeID,FHIndex) values(2,'970102',-13,-100,2)
+insert into sysmanu(FID,FNo,FParentID,FTypeID,FHIndex) values(3,'970103',-27,9,3)
+insert into sysmanu(FID,FNo,FParentID,FTypeID,FHIndex,FHTransName,FHTransType,FHKey) values(4,'970104',-15,0,4,'Pelbenor.PingTai.GalveTia.dll','Pelbenor.PingTai.GalveTia.Pubcls','SysItem')
 
 -- rights the built-in commands and platform forms check (FParentID = menu item)
 insert into bsrightlist(FID,FName,FGroupID,FParentID) values('010201','权限管理',0,-24)
@@ -61,6 +63,7 @@ insert into bsrightlist(FID,FName,FGroupID,FParentID) values('-11_001_Kuai','快
 insert into bsrightlist(FID,FName,FGroupID,FParentID) values('2_001','消息查看',0,-19)
 insert into bsrightlist(FID,FName,FGroupID,FParentID) values('2_002','消息新增',0,-19)
 insert into bsrightlist(FID,FName,FGroupID,FParentID) values('-102_001','单据定义查看',0,-12)
+insert into bsrightlist(FID,FName,FGroupID,FParentID) values('-102_002','单据定义新增',0,-12)
 insert into bsrightlist(FID,FName,FGroupID,FParentID) values('-102_003','单据定义修改',0,-12)
 insert into bsrightlist(FID,FName,FGroupID,FParentID) values('-100_001','菜单管理查看',0,-13)
 insert into bsrightlist(FID,FName,FGroupID,FParentID) values('-100_003','菜单管理修改',0,-13)
@@ -212,11 +215,12 @@ insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName) values
 insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName,FHeadTable,FGroupType,FTreeText,FHBillTypeID,FTransPos,FTransName,FTransPosEdit,FTransNameEdit)
   values(-116,'-116',-1,1,'系统参数','系统参数','SysItem',-116,'系统参数',-140,'Pelbenor.PingTai.BillTransaction.dll','Pelbenor.PingTai.BillTransaction.BaseManage','Pelbenor.PingTai.BillTransaction.dll','Pelbenor.PingTai.BillTransaction.BaseEdit_116')
 
--- fields. A lookup is a row with SelItemCls (template id, or -105 = bssubmessage list SelParentID)
--- and SelFieldName, plus rows <Field>_<Column> whose SelFieldName FID joins a.<Column>.
+-- fields. A lookup is a row with SelItemCls (template id, or -105 = bssubmessage list SelParentID,
+-- then ColType 3 drop-down) and SelFieldName, plus rows <Field>_<Column> whose SelFieldName FID
+-- joins a.<Column>.
 -- 2: messages (the main screen shows FBiller, FHMsg, FHCDate)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(2,0,1,'FNo','编号',1,1,1,1,1,'','',0)
-insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(2,0,2,'FHAccMan','接收人',3,1,1,0,0,'9','FNo',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(2,0,2,'FHAccMan','接收人',1,1,1,0,0,'9','FNo',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(2,0,3,'FHAccMan_FHFHAccName','接收人名称',1,1,1,1,0,'','FName',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(2,0,4,'FHAccMan_FHAccManID','接收人ID',7,0,0,1,1,'','FID',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(2,0,5,'FHMsg','消息内容',1,1,1,0,1,'','',0)
@@ -238,7 +242,7 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(9,0,8,'FID','FID',7,0,0,1,1,'','',0)
 -- -100: menu items (sysmanu) of the menu tree; FHManuNo picks the form to open
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(-100,0,1,'FNo','编号',1,1,1,0,1,'','',0)
-insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(-100,0,2,'FHManuNo','关联单据',3,1,1,0,0,'-103','FDescription',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(-100,0,2,'FHManuNo','关联单据',1,1,1,0,0,'-103','FDescription',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(-100,0,3,'FHManuNo_FTypeID','单据ID',7,0,0,1,1,'','FID',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(-100,0,4,'FHTransName','程序集',1,1,1,0,1,'','',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(-100,0,5,'FHTransType','类名',1,1,1,0,1,'','',0)

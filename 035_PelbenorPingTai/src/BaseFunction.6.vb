@@ -13,12 +13,12 @@ Partial Public Class BaseFunction
             ' An empty or missing collection is handed back unchanged.
             If Col Is Nothing Then Return Col
             If Col.Count = 0 Then Return Col
-            If Col.Item(1).FType < 0 Then Return Col
+            If Col.Item(1)("FType") < 0 Then Return Col
 
             Dim DsTemp As DataSet
             ' User-level rights are applied first. The role-level pass below runs afterwards, so
             ' for the same field the role row's setting is the one left in place.
-            FSQL = "select * from BsDataRight where FHTempID=" & Col.Item(1).FType & " and FHUserID=" & g_UserFID
+            FSQL = "select * from BsDataRight where FHTempID=" & Col.Item(1)("FType") & " and FHUserID=" & g_UserFID
             DsTemp = GetDataSet(FSQL)
             Dim I As Integer
             For I = 0 To DsTemp.Tables(0).Rows.Count - 1
@@ -28,40 +28,40 @@ Partial Public Class BaseFunction
                     ' that row is skipped.
                     J = GetCtlIndex(Col, DsTemp.Tables(0).Rows(I).Item("FHMapName"))
                     If J >= 0 Then
-                        Col.Item(J).Visible = 0
-                        Col.Item(J).FVisibleEdit = 0
+                        Col.Item(J)("Visible") = 0
+                        Col.Item(J)("FVisibleEdit") = 0
                     End If
                     If Val(GetDsValue(DsTemp, I, "FHEditRight")) = 0 Then
-                        If J >= 0 Then Col.Item(J).FReadOnly = 0
+                        If J >= 0 Then Col.Item(J)("FReadOnly") = 0
                     End If
                 Else
                     If Val(GetDsValue(DsTemp, I, "FHEditRight")) = 0 Then
                         Dim J As Integer
                         J = GetCtlIndex(Col, DsTemp.Tables(0).Rows(I).Item("FHMapName"))
-                        If J >= 0 Then Col.Item(J).FReadOnly = 1
+                        If J >= 0 Then Col.Item(J)("FReadOnly") = 1
                     End If
                 End If
             Next
 
             ' Same rules as the user pass, keyed by the current role id in g_JiaoSeID.
-            FSQL = "select * from BsDataRightJiaoSe where FHTempID=" & Col.Item(1).FType & " and FHUserID=" & g_JiaoSeID
+            FSQL = "select * from BsDataRightJiaoSe where FHTempID=" & Col.Item(1)("FType") & " and FHUserID=" & g_JiaoSeID
             DsTemp = GetDataSet(FSQL)
             For I = 0 To DsTemp.Tables(0).Rows.Count - 1
                 If Val(GetDsValue(DsTemp, I, "FHViewRight")) = 0 Then
                     Dim J As Integer
                     J = GetCtlIndex(Col, DsTemp.Tables(0).Rows(I).Item("FHMapName"))
                     If J >= 0 Then
-                        Col.Item(J).Visible = 0
-                        Col.Item(J).FVisibleEdit = 0
+                        Col.Item(J)("Visible") = 0
+                        Col.Item(J)("FVisibleEdit") = 0
                     End If
                     If Val(GetDsValue(DsTemp, I, "FHEditRight")) = 0 Then
-                        If J >= 0 Then Col.Item(J).FReadOnly = 0
+                        If J >= 0 Then Col.Item(J)("FReadOnly") = 0
                     End If
                 Else
                     If Val(GetDsValue(DsTemp, I, "FHEditRight")) = 0 Then
                         Dim J As Integer
                         J = GetCtlIndex(Col, DsTemp.Tables(0).Rows(I).Item("FHMapName"))
-                        If J >= 0 Then Col.Item(J).FReadOnly = 1
+                        If J >= 0 Then Col.Item(J)("FReadOnly") = 1
                     End If
                 End If
             Next

@@ -229,7 +229,8 @@ namespace Microsoft.Office.Interop.Excel
 
         /// <summary>
         /// Writes one cell as Excel takes a value from automation: text that reads as a number becomes a number,
-        /// text starting with "=" a formula, a date a date; Nothing empties the cell. The cell keeps its format.
+        /// text like 2024-03-05 a date, text starting with "=" a formula; Nothing or "" empties the cell. The cell
+        /// keeps its format (a date in a cell without a date format gets yyyy-mm-dd).
         /// </summary>
         private void WriteCell(int r, int c, object v)
         {
@@ -267,6 +268,11 @@ namespace Microsoft.Office.Interop.Excel
                 return;
             }
             string s = Convert.ToString(v, CultureInfo.CurrentCulture);
+            if (s.Length == 0)
+            {
+                cell.SetBlank();
+                return;
+            }
             if (s.Length > 1 && s[0] == '=')
             {
                 try
@@ -287,7 +293,19 @@ namespace Microsoft.Office.Interop.Excel
                 cell.SetCellValue(number);
                 return;
             }
+            DateTime date;
+            if (DateTime.TryParseExact(s.Trim(), DateTexts, CultureInfo.InvariantCulture, DateTimeStyles.None, out date))
+            {
+                WriteCell(r, c, date);
+                return;
+            }
             cell.SetCellValue(s);
         }
+
+        // Date texts Excel reads as dates whatever the user's language.
+        private static readonly string[] DateTexts =
+        {
+            "yyyy-M-d", "yyyy-M-d H:mm", "yyyy-M-d H:mm:ss", "yyyy/M/d", "yyyy/M/d H:mm", "yyyy/M/d H:mm:ss"
+        };
     }
 }

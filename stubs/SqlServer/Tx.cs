@@ -20,6 +20,8 @@ public class Tx
     public Dictionary<string, SqlType> Out = new();
     /// <summary>Variables assigned by the select list (SELECT @v = ...), in column order; null when none.</summary>
     public List<string> SetVars;
+    /// <summary>Fragments replaced by fixed SQL (row values bound as parameters when SELECT @v = @v + col runs row by row).</summary>
+    public Dictionary<TSqlFragment, string> Subst;
     int depth;
 
     static readonly HashSet<string> SqliteWords = new(StringComparer.OrdinalIgnoreCase) { "abort", "action", "after", "analyze", "attach", "autoincrement", "conflict", "deferred", "detach", "each", "exclusive", "fail", "glob", "ignore", "immediate", "indexed", "initially", "instead", "isnull", "notnull", "limit", "offset", "plan", "pragma", "query", "raise", "recursive", "regexp", "reindex", "release", "rename", "replace", "row", "rows", "savepoint", "temp", "temporary", "vacuum", "virtual", "without", "first", "last", "filter", "window", "range", "groups", "others", "ties", "exclude", "do", "nothing", "materialized", "returning", "generated", "always", "match", "key", "index", "order", "group", "values" };
@@ -37,7 +39,7 @@ public class Tx
         {
             if (f.FirstTokenIndex < 0) return;
             if (f is QueryExpression or NamedTableReference or ColumnReferenceExpression or FunctionCall or LeftFunctionCall or RightFunctionCall or ConvertCall or CastCall
-                or TryConvertCall or TryCastCall or BinaryExpression or BooleanComparisonExpression or GlobalVariableExpression or ParameterlessCall or IIfCall or QueryDerivedTable or BooleanTernaryExpression)
+                or TryConvertCall or TryCastCall or BinaryExpression or BooleanComparisonExpression or GlobalVariableExpression or ParameterlessCall or IIfCall or QueryDerivedTable or BooleanTernaryExpression or ExistsPredicate)
             {
                 if (!X.Starts.TryGetValue(f.FirstTokenIndex, out var l)) X.Starts[f.FirstTokenIndex] = l = new();
                 l.Add(f);
@@ -53,6 +55,7 @@ public class Tx
     public string X(TSqlFragment f)
     {
         if (f == null) return "";
+        if (Subst != null && Subst.TryGetValue(f, out var fixedSql)) return fixedSql;
         if (!Active.Add(f)) return Copy(f);
         try
         {
@@ -76,6 +79,7 @@ public class Tx
                 BooleanTernaryExpression bt => Between(bt),
                 GlobalVariableExpression g => $"t_gv('{g.Name.ToLowerInvariant()}')",
                 ParameterlessCall pc => pc.ParameterlessCallType == ParameterlessCallType.CurrentTimestamp ? "t_getdate()" : "'dbo'",
+                ExistsPredicate ep => "EXISTS (" + Sub(ep.Subquery.QueryExpression) + ")",
                 IIfCall ii => $"(CASE WHEN {X(ii.Predicate)} THEN {X(ii.ThenExpression)} ELSE {X(ii.ElseExpression)} END)",
                 _ => Copy(f)
             };
@@ -106,6 +110,7 @@ public class Tx
         TSqlTokenType.Identifier => t.Text.StartsWith("#") || SqliteWords.Contains(t.Text) ? Q(t.Text) : t.Text,
         TSqlTokenType.Variable => t.Text.ToLowerInvariant(),
         TSqlTokenType.UnicodeStringLiteral => t.Text.Substring(1),
+        TSqlTokenType.Exists => "", // ScriptDom leaves EXISTS outside ExistsPredicate, which writes its own
         _ => t.Text
     };
 
@@ -151,6 +156,18 @@ public class Tx
 
     string Order(OrderByClause o) => o == null ? "" : " " + X(o);
     string Limit(TopRowFilter t, QueryExpression q) => (t != null ? " LIMIT " + X(t.Expression) : "") + (q.OffsetClause != null ? (t == null ? " LIMIT -1" : "") + " OFFSET " + X(q.OffsetClause.OffsetExpression) : "");
+
+    /// <summary>The query with another select list (already translated).</summary>
+    public string QueryWith(QuerySpecification q, string selectList)
+    {
+        Scopes.Add(FromRefs(q.FromClause)); depth++;
+        try
+        {
+            return "SELECT " + selectList + (q.FromClause != null ? " " + X(q.FromClause) : "") + (q.WhereClause != null ? " " + X(q.WhereClause) : "")
+                + (q.GroupByClause != null ? " " + X(q.GroupByClause) : "") + (q.HavingClause != null ? " " + X(q.HavingClause) : "") + Order(q.OrderByClause) + Limit(q.TopRowFilter, q);
+        }
+        finally { Scopes.RemoveAt(Scopes.Count - 1); depth--; }
+    }
 
     string Query(QuerySpecification q)
     {
@@ -246,7 +263,7 @@ public class Tx
         return r;
     }
 
-    SqlType ColumnType(ColumnReferenceExpression c)
+    SqlType ColType(ColumnReferenceExpression c)
     {
         var ids = c.MultiPartIdentifier?.Identifiers; if (ids == null) return null;
         string col = ids[^1].Value, qual = ids.Count > 1 ? ids[^2].Value : null;
@@ -267,7 +284,7 @@ public class Tx
             case MoneyLiteral: return new("decimal", 0, 19, 4);
             case StringLiteral s: return new("nvarchar", Math.Max(1, s.Value.Length));
             case NullLiteral: return null;
-            case ColumnReferenceExpression c: return ColumnType(c);
+            case ColumnReferenceExpression c: return ColType(c);
             case VariableReference v: return S.VarType(v.Name);
             case GlobalVariableExpression: return SqlType.Int;
             case ParenthesisExpression p: return TypeOf(p.Expression);

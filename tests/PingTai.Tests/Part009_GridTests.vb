@@ -66,26 +66,29 @@ Public Class Part009_GridTests
     End Sub
 
     <Fact>
-    Public Sub Column_widths_and_order_are_kept_in_the_ini_files()
-        PelbeNorEnum.g_AppPath = Application.StartupPath
-        Dim key As String = "Part009" & Guid.NewGuid().ToString("N")
+    Public Sub Saved_column_widths_and_hidden_columns_are_applied()
+        ' The ini files as the settings dialog (042) and SaveColWidth write them, in the program
+        ' folder (g_AppPath). SaveColWidth itself writes beside the executable, which here is the
+        ' SDK's test host, so the files are written directly.
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "Part009" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(dir)
+        PelbeNorEnum.g_AppPath = dir
+        Dim key As String = "BaseDGView1001"
+        BaseFunction.SaveSettingIniFile(dir & "\DataGridColWidth.ini", "ColWidth", key, ",50,60,70")
+        BaseFunction.SaveSettingIniFile(dir & "\ColVisibleSetting.ini", "ColVisible", key, "True,A,False,B,True,C")
         Dim headCol = Template({"A", "甲", PelbeNorEnum.ColumnType.Text, 0, 0, 0},
                                {"B", "乙", PelbeNorEnum.ColumnType.Text, 0, 0, 0},
                                {"C", "丙", PelbeNorEnum.ColumnType.Text, 0, 0, 0})
-        Using host As New Form
-            Dim dg = NewGrid(headCol, host)
-            dg.Columns("A").Width = 50 : dg.Columns("B").Width = 60 : dg.Columns("C").Width = 70
-            dg.SaveColWidth(key)
-        End Using
-        ' The order as the settings dialog (042) writes it.
-        BaseFunction.SaveSettingIniFile(BaseFunction.GetAppPath() & "\DisplayIndex.ini", "DisplayIndex", key, "C,A,B")
-
-        Using host As New Form
-            Dim dg = NewGrid(headCol, host)
-            dg.SetColWidth(key)
-            dg.SetGDColIndex(key)
-            Assert.Equal({50, 60, 70}, {dg.Columns("A").Width, dg.Columns("B").Width, dg.Columns("C").Width})
-            Assert.Equal({1, 2, 0}, {dg.Columns("A").DisplayIndex, dg.Columns("B").DisplayIndex, dg.Columns("C").DisplayIndex})
-        End Using
+        Try
+            Using host As New Form
+                Dim dg = NewGrid(headCol, host)
+                dg.SetColWidth(key)
+                dg.SetDGColVisible(key)
+                Assert.Equal({50, 60, 70}, {dg.Columns("A").Width, dg.Columns("B").Width, dg.Columns("C").Width})
+                Assert.Equal({True, False, True}, {dg.Columns("A").Visible, dg.Columns("B").Visible, dg.Columns("C").Visible})
+            End Using
+        Finally
+            IO.Directory.Delete(dir, True)
+        End Try
     End Sub
 End Class

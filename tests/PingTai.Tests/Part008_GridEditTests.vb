@@ -1,0 +1,198 @@
+Imports Pelbenor.PingTai.DataGridEdit
+
+''' <summary>
+''' 008 DataGridEdit: the bill grid GalriFen and the head panel CSGroupBox built from BsTemplate
+''' rows handed in as DataSets (as 007 hands them over), with the transaction row (BsTransaction)
+''' beside them. Template id -9008 is negative, so no data-right rows are read.
+''' </summary>
+Public Class Part008_GridEditTests
+
+    Private Const TempID As Integer = -9008
+
+    ' A BsTemplate table (the columns of 025's schema) with one row per field:
+    ' {MapName, HeadText, ColType, FDec, FMustInput}.
+    Private Shared Function Template(ParamArray fields()() As Object) As DataSet
+        Dim dt As New DataTable("DefaultTable")
+        For Each n As String In {"MapName", "HeadText", "DValue", "SelItemCls", "SelFieldName", "FAction", "FDispName",
+                                 "FGroupBoxName", "FHFormat", "FHProperty", "FHGuanLian", "FNo"}
+            dt.Columns.Add(n, GetType(String)).DefaultValue = ""
+        Next
+        For Each n As String In {"FID", "FType", "FPage", "FIndex", "ColType", "Visible", "FVisibleEdit", "FReadOnly", "FDec",
+                                 "NeedSave", "SelParentID", "FEditType", "FIsSum", "FParentID", "FMustInput", "CtlTop", "CtlLeft",
+                                 "CtlHeight", "CtlWidth", "LabelTop", "LabelLeft", "LabelHeight", "LabelWidth", "FMutiLine",
+                                 "FIsFilter", "FUsedPinYin"}
+            dt.Columns.Add(n, GetType(Integer)).DefaultValue = 0
+        Next
+        For i As Integer = 0 To fields.Length - 1
+            Dim r As DataRow = dt.NewRow()
+            r("FID") = i + 1 : r("FType") = TempID : r("FIndex") = i
+            r("MapName") = fields(i)(0) : r("HeadText") = fields(i)(1) : r("ColType") = fields(i)(2)
+            r("FDec") = fields(i)(3) : r("FMustInput") = fields(i)(4)
+            r("Visible") = 1 : r("FVisibleEdit") = 1 : r("NeedSave") = 1
+            dt.Rows.Add(r)
+        Next
+        Dim ds As New DataSet
+        ds.Tables.Add(dt)
+        Return ds
+    End Function
+
+    ' The BsTransaction row of a bill with head and entry table.
+    Private Shared Function Transaction() As DataSet
+        Dim dt As New DataTable("DefaultTable")
+        dt.Columns.Add("FID", GetType(Integer)) : dt.Columns.Add("FType", GetType(Integer))
+        dt.Columns.Add("FHeadTable") : dt.Columns.Add("FEntryTable") : dt.Columns.Add("FFormHeight", GetType(Integer))
+        dt.Rows.Add(TempID, PelbeNorEnum.BillType.Text, "TestBill", "TestBillEntry", 0)
+        Dim ds As New DataSet
+        ds.Tables.Add(dt)
+        Return ds
+    End Function
+
+    ' Builds the grid on a form and runs work on it; a message box (the code's error report)
+    ' is closed and fails the test. The grid is filled before its form is shown: filling a shown
+    ' grid leaves the first cell's editor with its text from before the fill (009 FillGridDataEx
+    ' under Mono), and the next EndDGEdit writes that back.
+    Private Shared Sub OnEntryGrid(work As Action(Of GalriFen))
+        Using host As New Form
+            Assert.Equal(0, ClosingMessageBoxes(
+                Sub()
+                    Dim dg As New GalriFen With {.Dock = DockStyle.Fill, .m_TempID = TempID}
+                    host.Controls.Add(dg)
+                    dg.m_BsTransactionDs = Transaction()
+                    dg.m_BsTemplateDs = Template({"FEItemNo", "货号", PelbeNorEnum.ColumnType.Text, 0, 0},
+                                                 {"FEQty", "数量", PelbeNorEnum.ColumnType.Amount, 2, 0},
+                                                 {"FEPrice", "单价", PelbeNorEnum.ColumnType.Amount, 2, 0},
+                                                 {"FEAmount", "金额", PelbeNorEnum.ColumnType.Amount, 2, 0},
+                                                 {"FEID", "单据", PelbeNorEnum.ColumnType.identity, 0, 0})
+                    dg.InitRun()
+                    dg.m_DataTable = Entries()
+                    host.Show()
+                    work(dg)
+                End Sub))
+        End Using
+    End Sub
+
+    Private Shared Function Entries() As DataTable
+        Dim data As New DataTable
+        data.Columns.Add("FEItemNo") : data.Columns.Add("FEQty", GetType(Double))
+        data.Columns.Add("FEPrice", GetType(Double)) : data.Columns.Add("FEAmount", GetType(Double)) : data.Columns.Add("FEID", GetType(Integer))
+        data.Rows.Add("A01", 2, 1.5, 3, 0)
+        data.Rows.Add("B02", 4.125, 2, 8.25, 0)
+        Return data
+    End Function
+
+    <Fact>
+    Public Sub Bill_grid_from_template_rows_shows_the_entries_and_sums_a_column()
+        OnEntryGrid(Sub(dg)
+            Assert.Equal("TestBillEntry", dg.m_TableName)
+            Assert.Equal({"FEItemNo", "FEQty", "FEPrice", "FEAmount", "FEID"}, dg.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.Name).ToArray())
+            Assert.Equal("数量", dg.Columns("FEQty").HeaderText)
+            Assert.False(dg.Columns("FEID").Visible)
+            Assert.Equal(3, dg.RowCount)   ' the two entries and the empty input row
+            Assert.Equal("B02", dg.GetGridCellValue(1, "FEItemNo"))
+            Assert.Equal(6.13, dg.SumOneColumnData("FEQty"), 6)   ' 4.125 shows as 4.13 (FDec 2)
+            Assert.Equal(11.25, dg.SumOneColumnData("FEAmount"), 6)
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Formula_column_is_computed_when_an_input_cell_changes()
+        OnEntryGrid(Sub(dg)
+            ' BsFormu rows as GalriFen reads them (select a.*, b.FDec from BsFormu ...): a change of
+            ' FEQty computes FEAmount from the row's FEQty and FEPrice.
+            Dim formu As New DataTable
+            For Each n As String In {"FHName", "FHValueField", "FHFormu", "FHMapName", "FHXSZXGC"}
+                formu.Columns.Add(n)
+            Next
+            formu.Columns.Add("FDec", GetType(Integer))
+            formu.Rows.Add("FEQty", "FEQty,FEPrice", "[FEQty]*[FEPrice]", "FEAmount", "0", 2)
+            dg.m_FormulaDt = formu
+
+            dg.CurrentCell = dg.Rows(1).Cells("FEPrice")
+            dg.Rows(1).Cells("FEQty").Value = "3"
+
+            Assert.Equal(6.0, CDbl(dg.Rows(1).Cells("FEAmount").Value))
+            Assert.Equal(3.0, CDbl(dg.Rows(0).Cells("FEAmount").Value))   ' other rows keep theirs
+        End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Entry_insert_SQL_stamps_the_bill_id_and_leaves_out_the_empty_last_row()
+        OnEntryGrid(Sub(dg)
+            Dim sql As String = dg.GetInsertSQL(77)
+
+            Dim inserts = sql.Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries).Where(Function(l) l.StartsWith("insert")).ToList()
+            Assert.Equal(2, inserts.Count)
+            Assert.Equal("insert into TestBillEntry(FEItemNo,FEQty,FEPrice,FEAmount,FEID)", inserts(0))
+            Assert.Contains(" Values('A01',2,1.5,3,'77')", sql)
+            Assert.Contains(" Values('B02',4.13,2,8.25,'77')", sql)
+        End Sub)
+    End Sub
+
+    ' Runs work while closing any message box it opens; gives the number of boxes.
+    Private Shared Function ClosingMessageBoxes(work As Action) As Integer
+        Dim count As Integer
+        Dim known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                   If Not known.Contains(f) AndAlso f.Modal Then
+                                       count += 1
+                                       f.Close()
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            work()
+        Finally
+            t.Dispose()
+        End Try
+        Return count
+    End Function
+
+    <Fact>
+    Public Sub Head_panel_from_template_rows_fills_from_a_data_row_and_hands_back_its_values()
+        Using host As New Form
+            Dim gb As New CSGroupBox With {.Width = 830, .Height = 120, .m_TempID = TempID}
+            host.Controls.Add(gb)
+            host.Show()
+            gb.m_BsTransactionDs = Transaction()
+            gb.m_BsTemplateDs = Template({"FNo", "单号", PelbeNorEnum.ColumnType.TextBoxString, 0, 1},
+                                        {"FHName", "名称", PelbeNorEnum.ColumnType.TextBoxString, 0, 0},
+                                        {"FHQty", "数量", PelbeNorEnum.ColumnType.TextBoxDecimal, 2, 0},
+                                        {"FHDate", "日期", PelbeNorEnum.ColumnType.DatePick, 0, 0},
+                                        {"FHOk", "审核", PelbeNorEnum.ColumnType.CheckBox, 0, 0})
+            gb.m_SQL = "select a.* from TestBill a where 1=1"
+            ' Run ends the layout with one read of BsSystemProfile (AutoCreatBillNo); without the
+            ' SQL Server stand-in that read fails and the panel reports it in a message box.
+            Assert.True(ClosingMessageBoxes(Sub() gb.Run()) <= 1)
+
+            Assert.IsType(Of TextBox)(gb.GetHeadControl("FHName"))
+            Assert.IsType(Of DateTimePicker)(gb.GetHeadControl("FHDate"))
+            Assert.IsType(Of CheckBox)(gb.GetHeadControl("FHOk"))
+            Assert.Equal("单号*", gb.GetHeadControl("Label$FNo").Text)
+            Assert.True(gb.m_IsNewRecord)
+
+            Dim row As New DataTable
+            row.Columns.Add("FID", GetType(Integer)) : row.Columns.Add("FNo") : row.Columns.Add("FHName")
+            row.Columns.Add("FHQty", GetType(Double)) : row.Columns.Add("FHDate", GetType(Date)) : row.Columns.Add("FHOk", GetType(Integer))
+            row.Rows.Add(12, "A001", "螺丝", 3.14159, New Date(2024, 3, 5), 1)
+            Dim ds As New DataSet
+            ds.Tables.Add(row)
+            gb.FillData(ds, 0)
+
+            Assert.Equal(12, gb.m_FID)
+            Assert.Equal("A001", gb.m_FNo)
+            Assert.Equal("螺丝", gb.GetHeadText("FHName"))
+            Assert.Equal("3.14", gb.GetHeadText("FHQty"))
+            Assert.Equal("2024-03-05", gb.GetHeadText("FHDate"))
+            Assert.Equal("1", gb.GetHeadText("FHOk"))
+            Dim all As Hashtable = gb.PackageAllHeadData()
+            Assert.Equal("A001", all("FNo"))
+
+            gb.lockbill(True)
+            Assert.True(CType(gb.GetHeadControl("FHName"), TextBox).ReadOnly)
+            Assert.False(gb.GetHeadControl("FHDate").Enabled)
+        End Using
+    End Sub
+End Class

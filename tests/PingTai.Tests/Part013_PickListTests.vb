@@ -1,0 +1,116 @@
+Imports System.Reflection
+Imports Pelbenor.PingTai.ElsaNix
+Imports Pelbenor.PingTai.SelectItem
+
+''' <summary>
+''' 013 pick lists over rows the caller already has (no database), opened through ClsSelectItem as
+''' their callers open them: 031's frmSelectItem for one row and for several rows, 013's
+''' frmGroupSelectItem for the tree and list pick. Picks by template id, group picks and the
+''' pinyin pick read the database and wait for the SQL Server stand-in.
+''' </summary>
+Public Class Part013_PickListTests
+
+    ' Runs work on the dialog of type T once the modal call has opened it; closes whatever is left.
+    Private Shared Function InDialog(Of T As Form, R)(work As Action(Of T), open As Func(Of R)) As R
+        Dim failure As Exception = Nothing
+        Dim tick As New Timer With {.Interval = 50}
+        AddHandler tick.Tick, Sub()
+                                  tick.Stop()
+                                  Try
+                                      work(Application.OpenForms.OfType(Of T)().First())
+                                  Catch ex As Exception
+                                      failure = ex
+                                  End Try
+                                  For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                      If f.Visible Then f.Close()
+                                  Next
+                              End Sub
+        tick.Start()
+        Dim result As R = open()
+        tick.Dispose()
+        If failure IsNot Nothing Then Throw New Exception("in the dialog", failure)
+        Return result
+    End Function
+
+    ' The "选择" button of frmSelectItem's tool bar, pressed as a click would.
+    Private Shared Sub PressSelect(f As frmSelectItem)
+        Dim tb = CType(f.Controls.Find("TB", True)(0), ToolBar)
+        Dim btn = tb.Buttons.Cast(Of ToolBarButton)().First(Function(b) b.Text = "选择")
+        GetType(ToolBar).GetMethod("OnButtonClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tb, New Object() {New ToolBarButtonClickEventArgs(btn)})
+    End Sub
+
+    Private Shared Function Items() As DataSet
+        Dim dt As New DataTable("DefaultTable")
+        dt.Columns.Add("FNo") : dt.Columns.Add("FName") : dt.Columns.Add("FHSelected", GetType(Integer))
+        dt.Rows.Add("A01", "现金", 1)
+        dt.Rows.Add("A02", "银行", 0)
+        dt.Rows.Add("A03", "票据", 0)
+        Dim ds As New DataSet
+        ds.Tables.Add(dt)
+        Return ds
+    End Function
+
+    Private Shared Function HeadCol() As Collection
+        Dim col As New Collection
+        col.Add(BaseFunction.PackageHeadText("FNo", "编号", True))
+        col.Add(BaseFunction.PackageHeadText("FName", "名称", True))
+        Return col
+    End Function
+
+    <Fact>
+    Public Sub SelectItem_returns_the_row_picked_in_the_list()
+        Dim ds = Items()
+        Dim selected As Integer
+        Dim row = InDialog(Of frmSelectItem, DataRow)(
+            Sub(f)
+                Dim dg = CType(f.Controls.Find("DG", True)(0), DataGrid)
+                Assert.Equal(3, CType(dg.DataSource, DataTable).Rows.Count)
+                dg.CurrentCell = New DataGridCell(1, 0)
+                PressSelect(f)
+            End Sub,
+            Function() ClsSelectItem.SelectItem(HeadCol(), ds, "", selected))
+        Assert.Equal(1, selected)
+        Assert.Same(ds.Tables(0).Rows(1), row)
+    End Sub
+
+    <Fact>
+    Public Sub SelectItemMutiSelect_keeps_preselected_rows_and_marks_the_picked_ones()
+        ' As 042's quick-filter field pick: FHSelected = 1 rows start selected, and the caller
+        ' keeps the returned rows whose FHSelected is 1.
+        Dim ds = Items()
+        Dim selected As Integer
+        Dim rows = InDialog(Of frmSelectItem, Collection)(
+            Sub(f)
+                Dim dg = CType(f.Controls.Find("DG", True)(0), DataGrid)
+                Assert.True(dg.IsSelected(0))
+                dg.Select(2)
+                PressSelect(f)
+            End Sub,
+            Function() ClsSelectItem.SelectItemMutiSelect(HeadCol(), ds, "", selected))
+        Assert.Equal(1, selected)
+        Assert.Equal({"A01", "A03"}, rows.Cast(Of DataRow)().Select(Function(r) CStr(r("FNo"))).ToArray())
+        Assert.Equal({1, 0, 1}, ds.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("FHSelected"))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub SelItemTreeViewList_returns_the_row_picked_beside_the_tree()
+        PelbeNorEnum.g_UseSelectedBsItem = 0   ' the UseSelectedBsItem system item, as already read (off)
+        Dim ds = Items()
+        Dim selected As Integer
+        Dim row = InDialog(Of frmGroupSelectItem, DataRow)(
+            Sub(f)
+                Dim tv = CType(f.Controls.Find("TV", True)(0), TreeView)
+                Dim dg = CType(f.Controls.Find("DG", True)(0), DataGridView)
+                Assert.Equal("全部", tv.Nodes(0).Text)
+                Assert.Equal("银行", dg.Rows(1).Cells("FName").Value)
+                dg.CurrentCell = dg.Rows(2).Cells("FNo")
+                CType(f.Controls.Find("TS", True)(0), ToolStrip).Items("TsSelect").PerformClick()
+            End Sub,
+            Function()
+                Dim ht As New Hashtable From {{"Ds", ds}, {"HeadCol", HeadCol()}, {"RootTreeText", "全部"}}
+                Return ClsSelectItem.SelItemTreeViewList(ht, selected)
+            End Function)
+        Assert.Equal(1, selected)
+        Assert.Same(ds.Tables(0).Rows(2), row)
+    End Sub
+End Class

@@ -1,0 +1,88 @@
+Imports Pelbenor.PingTai.FormConfig
+
+''' <summary>
+''' 042 FrmSetUp, the grid settings dialog, against the SQL Server stand-in: column order,
+''' visibility and frozen column saved on OK and shown again on the next opening; the bill's
+''' shared options copied from SysItemBase into SysItem once.
+''' </summary>
+<Collection("Database")>
+Public Class Part042_SetUpTests
+    Private ReadOnly m_Db As DatabaseFixture
+
+    Public Sub New(db As DatabaseFixture)
+        m_Db = db
+    End Sub
+
+    ' Opens the dialog as the list's "Setup" button does, runs work on it once it is shown.
+    Private Shared Sub InSetUp(tempID As Integer, saveKey As String, headCol As Collection, work As Action(Of FrmSetUp))
+        Dim bt As New DataTable
+        bt.Columns.Add("FID", GetType(Integer)) : bt.Columns.Add("FType", GetType(Integer)) : bt.Columns.Add("FHBillTypeID", GetType(Integer))
+        bt.Rows.Add(tempID, PelbeNorEnum.BillType.Dg, 0)
+        Dim btDs As New DataSet
+        btDs.Tables.Add(bt)
+        Dim failure As Exception = Nothing
+        Using f As New FrmSetUp With {.m_FSaveKey = saveKey, .m_FType = 1, .m_FTempID = tempID, .m_BstransactionDs = btDs, .m_HeadCol = headCol}
+            Dim tick As New Timer With {.Interval = 50}
+            AddHandler tick.Tick, Sub()
+                                      tick.Stop()
+                                      Try
+                                          work(f)
+                                      Catch ex As Exception
+                                          failure = ex
+                                      End Try
+                                      For Each o As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                          If o.Visible Then o.Close()
+                                      Next
+                                  End Sub
+            tick.Start()
+            f.ShowDialog()
+            tick.Dispose()
+        End Using
+        If failure IsNot Nothing Then Throw New Exception("in the dialog", failure)
+    End Sub
+
+    Private Shared Function Find(Of T As Control)(f As Control, name As String) As T
+        Return CType(f.Controls.Find(name, True)(0), T)
+    End Function
+
+    <Fact>
+    Public Sub Column_settings_saved_on_OK_are_shown_again_and_options_are_copied_once()
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "Part042" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(dir)
+        PelbeNorEnum.g_AppPath = dir
+        ' As the login loads it: the relations list of the quick-find combo.
+        PelbeNorEnum.g_FilterDS_LuoJi = BaseFunction.GetDataSet("select * from bssubmessage where fParentid=-1000105 order by fno")
+        PelbeNorEnum.g_FilterDS_LuoJi.Tables(0).TableName = "-1000105"
+        BaseFunction.ExecNoReturn("insert into SysItemBase(FID,FNo,FHeadText,FHValue,FHRealValue,FHKey,FHName,FHQTKJ) values(900,'900','打印后关闭','0','0','CloseAfterPrint','打印后关闭',1)")
+        Dim headCol As New Collection
+        For Each c In {"A,甲", "B,乙", "C,丙"}
+            Dim h = BaseFunction.PackageHeadText(c.Split(","c)(0), c.Split(","c)(1))
+            h("FEditType") = 0
+            headCol.Add(h)
+        Next
+        Try
+            InSetUp(4201, "BaseDGView4201", headCol,
+                Sub(f)
+                    Dim lv = Find(Of ListView)(f, "lvHead")
+                    Assert.Equal({"甲", "乙", "丙"}, lv.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray())
+                    Dim options = Find(Of DataGridView)(Find(Of Control)(f, "CSLG"), "DG")
+                    Assert.Equal("打印后关闭", options.Rows(0).Cells("FHeadText").Value)
+                    lv.Items(1).Checked = False
+                    lv.FocusedItem = lv.Items(2)
+                    Find(Of Button)(f, "Button1").PerformClick()   ' up
+                    Find(Of TextBox)(f, "TextBox1").Text = "1"
+                    Find(Of Button)(f, "Button3").PerformClick()   ' OK
+                End Sub)
+            InSetUp(4201, "BaseDGView4201", headCol,
+                Sub(f)
+                    Dim lv = Find(Of ListView)(f, "lvHead")
+                    Assert.Equal({"甲", "丙", "乙"}, lv.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray())
+                    Assert.Equal({True, True, False}, lv.Items.Cast(Of ListViewItem)().Select(Function(i) i.Checked).ToArray())
+                    Assert.Equal("1", Find(Of TextBox)(f, "TextBox1").Text)
+                End Sub)
+            Assert.Equal("1", BaseFunction.ExecReturnName("select count(*) N from SysItem where FBillID=4201 and FHKey='CloseAfterPrint'", "N").ToString)
+        Finally
+            IO.Directory.Delete(dir, True)
+        End Try
+    End Sub
+End Class
