@@ -38,6 +38,105 @@ Partial Public Class frmSelfDefAdd
         ' "数据关联": the select-bill SQL of a saved select-bill field.
         AddHandler ButtonSelbill.Click, AddressOf Button3_Click
         AddHandler CheckBox3.CheckedChanged, AddressOf CheckBox3_CheckedChanged
+        AddHandler ComboFieldType.SelectedIndexChanged, AddressOf ComboFieldType_SelectedIndexChanged
+        AddHandler TxtSelItemCls.DoubleClick, AddressOf TxtSelItemCls_DoubleClick
+        AddHandler TxtSelFieldName.DoubleClick, AddressOf TxtSelFieldName_DoubleClick
+    End Sub
+
+    ''' <summary>
+    ''' "保留字段": a reserved field fixes the column name (read-only, so Save/AddCloumn treat it
+    ''' as reserved: FHChecker1 also adds FHStatusID) and the caption; closed and void fields pick
+    ''' their status lists (auxiliary data categories 386 and 387). The names are those FillData
+    ''' recognises; the blank item gives the name back to the user.
+    ''' </summary>
+    Private Sub ComboFieldType_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+        If m_Loading Or m_FID <> 0 Then Exit Sub
+        Dim FName As String = ""
+        Dim FList As String = ""
+        Select Case ComboFieldType.Text.Trim
+            Case "审核人一" : FName = "FHChecker1"
+            Case "审核人二" : FName = "FHChecker2"
+            Case "审核人三" : FName = "FHChecker3"
+            Case "审核人四" : FName = "FHChecker4"
+            Case "关闭/反关闭" : FName = "FHClosed" : FList = "386"
+            Case "作废/反作废" : FName = "FHZuoFei" : FList = "387"
+            Case "批号" : FName = "FEBatchNo"
+            Case "仓库" : FName = "FEStNo"
+            Case "数量" : FName = "FEQty"
+            Case "金额" : FName = "FEAmount"
+        End Select
+        If FName = "" Then
+            TxtColName.ReadOnly = False
+            TxtColName.Text = IIf(m_FPage = 0, "FH", "FE")
+            TxtSelItemCls.Text = ""
+            TxtSelFieldName.Text = ""
+            Exit Sub
+        End If
+        TxtColName.Text = FName
+        TxtColName.ReadOnly = True
+        TxtHeadText.Text = ComboFieldType.Text.Trim.Split("/"c)(0)
+        If FList <> "" Then
+            TxtSelItemCls.Text = "-105 辅助资料"
+            TxtSelFieldName.Text = ExecReturnName("select fno +' ' + FName  FName from tgroup where ftype=-105 and fno='" & FList & "'", "FName")
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' "基础资料(双击选择)": the source of a lookup field, "-105 辅助资料" (auxiliary lists),
+    ''' "-115 组别资料" (tree groups of a form) or a form "FID FDescription".
+    ''' </summary>
+    Private Sub TxtSelItemCls_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs)
+        Try
+            Dim HeadCol As New Collection
+            HeadCol.Add(PackageHeadText("FID", "ID", True))
+            HeadCol.Add(PackageHeadText("FDescription", "名称", True))
+            Dim Ds As DataSet = GetDataSet("select -105 FID,'辅助资料' FDescription union all select -115,'组别资料' union all " & _
+                "select FID,FDescription from bstransaction where FType in (-1,-2,-3,-4,-6) and FHeadTable<>''", "DefaultTable")
+            Dim FSelected As Integer
+            Dim DRow As DataRow = ElsaNix.ClsSelectItem.SelectItem(HeadCol, Ds, "SelfDefAddSelItemCls", FSelected)
+            If FSelected <> 1 Or DRow Is Nothing Then Exit Sub
+            TxtSelItemCls.Text = DRow("FID").ToString & " " & DRow("FDescription").ToString
+            TxtSelFieldName.Text = ""
+        Catch ex As Exception
+            ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The second half of the lookup: for -105 the list category ("FNo FName" of tgroup FType
+    ''' -105), for -115 the form whose groups are picked ("FID FDescription"), otherwise the field
+    ''' of the source form whose value is kept (its HeadText).
+    ''' </summary>
+    Private Sub TxtSelFieldName_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs)
+        Try
+            Dim FSour As String = GetTextNo(TxtSelItemCls.Text.Trim, " ")
+            If FSour = "" Then Exit Sub
+            Dim HeadCol As New Collection
+            Dim SQL As String
+            If FSour = "-105" Then
+                HeadCol.Add(PackageHeadText("FNo", "编号", True))
+                HeadCol.Add(PackageHeadText("FName", "名称", True))
+                SQL = "select FNo,FName from tgroup where FType=-105 order by FNo"
+            ElseIf FSour = "-115" Then
+                HeadCol.Add(PackageHeadText("FNo", "ID", True))
+                HeadCol.Add(PackageHeadText("FName", "名称", True))
+                SQL = "select convert(varchar(20),FID) FNo,FDescription FName from bstransaction where FType in (-1,-3,-11) order by FID"
+            Else
+                HeadCol.Add(PackageHeadText("FNo", "字段", True))
+                HeadCol.Add(PackageHeadText("FName", "名称", True))
+                SQL = "select MapName FNo,HeadText FName from bstemplate where ftype=" & Val(FSour) & " and FPage=0 and NeedSave=1 order by FIndex,FID"
+            End If
+            Dim FSelected As Integer
+            Dim DRow As DataRow = ElsaNix.ClsSelectItem.SelectItem(HeadCol, GetDataSet(SQL, "DefaultTable"), "SelfDefAddSelFieldName", FSelected)
+            If FSelected <> 1 Or DRow Is Nothing Then Exit Sub
+            If FSour = "-105" Or FSour = "-115" Then
+                TxtSelFieldName.Text = DRow("FNo").ToString & " " & DRow("FName").ToString
+            Else
+                TxtSelFieldName.Text = DRow("FName").ToString
+            End If
+        Catch ex As Exception
+            ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
+        End Try
     End Sub
 
     Private Sub TxtHeadText_Leave(ByVal sender As Object, ByVal e As System.EventArgs)

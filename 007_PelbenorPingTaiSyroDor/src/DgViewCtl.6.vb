@@ -14,7 +14,7 @@ Partial Public Class DgViewCtl
     Public m_QuitFindLuoJi As String      '逻辑性质
     Public m_QuitFindSelFieldName As String   '当字段类型为5时的，选择表字段名称
     Dim m_BeginRow As Integer
-    Friend WithEvents TS As System.Windows.Forms.ToolStrip
+    Public WithEvents TS As System.Windows.Forms.ToolStrip
 #End Region
 #Region "命令开始"
     Private Sub QuitFindItem_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)

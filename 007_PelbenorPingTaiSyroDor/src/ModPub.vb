@@ -20,13 +20,15 @@ Public Module ModPub
 
     ''' <summary>
     ''' The rows configured for a template: PTBaseFunctionExec joined with the PTBaseFunction
-    ''' catalogue, whose FNo is the function name (FHFuncNoID) or the event name (FHEventNoID).
+    ''' catalogue, whose FHFuncName (else FNo) names the function (FHFuncNoID) and the event
+    ''' (FHEventNoID: events are catalogued in the same table, e.g. AEvFormLoadEnd).
     ''' </summary>
     Public Function GetEventDatable(ByVal TempID As Integer) As DataTable
         Try
-            Dim SQL As String = "select a.*,isnull(f.FNo,'') FHFunctionName,isnull(v.FNo,'') FHEventName " & _
+            Dim SQL As String = "select a.*,case when isnull(f.FHFuncName,'')='' then isnull(f.FNo,'') else f.FHFuncName end FHFunctionName," & _
+                "case when isnull(v.FHFuncName,'')='' then isnull(v.FNo,'') else v.FHFuncName end FHEventName " & _
                 "from PTBaseFunctionExec a left join PTBaseFunction f on a.FHFuncNoID=f.FID " & _
-                "left join PTBaseFunction v on a.FHEventNoID=v.FID where a.FHTempID=@TempID order by a.FID"
+                "left join PTBaseFunction v on a.FHEventNoID=v.FID where a.FHTempID=@TempID order by a.FHIndex,a.FID"
             Return GetDataTableParam(SQL, "@TempID", TempID)
         Catch ex As Exception
             ' Without the tables (or the database) a form simply has no event functions.
@@ -35,7 +37,7 @@ Public Module ModPub
     End Function
 
     ''' <summary>
-    ''' Runs, in FID order, every function configured for EventName in EventDt. A function that
+    ''' Runs, in FHIndex order, every function configured for EventName in EventDt. A function that
     ''' sets bCancel stops the ones after it, and the caller then skips its own action.
     ''' </summary>
     Public Sub ExecEventFunction(ByVal EventName As String, ByVal EventDt As DataTable, ByVal Sender As Object, ByVal e As Object, ByVal Bill As Object, ByVal Ht As Hashtable, ByRef bCancel As Boolean)

@@ -248,9 +248,12 @@ Partial Public Class CSGroupBox
 
     Private Sub HeadKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
         ' F7 opens the lookup of the field, as a double click does (g_BaseItemHelpText).
-        If e.KeyCode = Keys.F7 Then
-            e.Handled = True
-            txtHead_DoubleClick(sender, EventArgs.Empty)
+        If e.KeyCode <> Keys.F7 Then Exit Sub
+        e.Handled = True
+        Dim index As Integer = GetCtlIndex(m_Headcol, sender.name)
+        If index = -1 Then Exit Sub
+        If Trim(m_Headcol(index)("SelItemCls")) <> "querybill" And Trim(m_Headcol(index)("SelItemCls")) <> "" Or m_Headcol(index)("FHProperty").ToString.IndexOf("FHSelbillFromRpt^") <> -1 Then
+            SelectItem(sender, index)
         End If
     End Sub
 

@@ -53,6 +53,8 @@ Partial Public Class GalriFen
                     Else
                         FValue = "'" & Format(CDate(GetGridCellValue(I, m_HeadCol(J)("MapName").ToString)), "yyyy-MM-dd") & "'"
                     End If
+                ElseIf m_HeadCol(J)("ColType") = PelbeNorEnum.ColumnType.CheckBox Then
+                    FValue = IIf(GetGridCellValue(I, m_HeadCol(J)("MapName").ToString) = "True" OrElse Val(GetGridCellValue(I, m_HeadCol(J)("MapName").ToString)) <> 0, "1", "0")
                 ElseIf ValChar = "" Then
                     FValue = Val(GetGridCellValue(I, m_HeadCol(J)("MapName").ToString)).ToString(Globalization.CultureInfo.InvariantCulture)
                 Else
@@ -71,20 +73,22 @@ Partial Public Class GalriFen
     End Sub
 
     ''' <summary>
-    ''' Rows 0 to FLastRow of a record grid (BaseDGFilter, SelItemData, Formula): a row that
-    ''' already has an FID is written over by that FID, a new row is inserted.
+    ''' Rows 0 to FLastRow of a record grid (BaseDGFilter, SelItemData, Formula), by the rule of
+    ''' BaseFunction.GetSharedUpdateSql: a row with FInDb = 0 (not stored yet) is inserted, a stored
+    ''' one is updated by its FID. A grid without FInDb and FID columns inserts every row.
     ''' </summary>
     Private Function GetUpdateSql(ByVal FTableName As String, ByVal FLastRow As Integer) As String
         Dim Sql As String = ""
         Dim ListInsert As String = "", ListValue As String = "", ListUpdate As String = ""
-        Dim HasFID As Boolean = GetCtlIndex(m_HeadCol, "FID") <> -1
+        Dim CanUpdate As Boolean = GetCtlIndex(m_HeadCol, "FInDb") <> -1 AndAlso GetCtlIndex(m_HeadCol, "FID") <> -1
         For I As Integer = 0 To FLastRow
             GetRowSqlParts(I, ListInsert, ListValue, ListUpdate)
             If ListInsert = "" Then Continue For
-            If HasFID AndAlso Val(GetGridCellValue(I, "FID")) <> 0 Then
-                Sql &= "delete from " & FTableName & " where FID=" & CLng(Val(GetGridCellValue(I, "FID"))) & vbCrLf
+            If CanUpdate AndAlso Val(GetGridCellValue(I, "FInDb")) <> 0 Then
+                Sql &= "update " & FTableName & " set " & ListUpdate & " where FID=" & CLng(Val(GetGridCellValue(I, "FID"))) & vbCrLf
+            Else
+                Sql &= "insert into " & FTableName & "(" & ListInsert & ")" & vbCrLf & " Values(" & ListValue & ")" & vbCrLf
             End If
-            Sql &= "insert into " & FTableName & "(" & ListInsert & ")" & vbCrLf & " Values(" & ListValue & ")" & vbCrLf
         Next
         Return Sql
     End Function
@@ -187,8 +191,9 @@ Partial Public Class GalriFen
 
 #Region "remark box of a cell (m_SelftSoft_TextBoxRemark)"
     ' Remarks typed into the multi-line box for one cell: items of m_CalsaVan_TextBoxItem with Row,
-    ' MapName and Text. No template setting in the code names remark cells, so m_GridCellRemark
-    ' starts off and the box stays unused unless a form switches it on.
+    ' MapName and Text. Nothing in the code (template field, property marker or caller) says which
+    ' cells take remarks or sets m_GridCellRemark, so the box stays unused and these helpers only
+    ' keep the calls of the pieces and of 007 (FillTextBoxRemarkData/CellColor) working.
     Private Sub Initm_CalsaVan_TextItem()
         m_CalsaVan_TextBoxItem = New Collection
     End Sub

@@ -7,7 +7,7 @@ Imports Pelbenor.PingTai.BaseFunction
 ''' Opens record-picking dialogs, builds the selection SQL they run and returns the picked row or
 ''' rows. Nothing is returned when nothing is picked or an error is shown.
 ''' </summary>
-Public Class ClsPub
+Friend Class ClsPub
 
 
 #Region "选择开单项目"

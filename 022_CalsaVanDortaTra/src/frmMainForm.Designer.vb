@@ -30,11 +30,11 @@ Partial Class frmMainForm
         Me.TreeManu = New System.Windows.Forms.TreeView
         Me.SplitContainer2 = New System.Windows.Forms.SplitContainer
         Me.GroupBox2 = New System.Windows.Forms.GroupBox
-        Me.DGMSG = New Pelbenor.PingTai.PelbeNorDataGridView
+        Me.DGMSG = New Pelbenor.PingTai.PelbeNorDataView.PelbeNorDataGridView
         Me.SplitContainer3 = New System.Windows.Forms.SplitContainer
         Me.GroupBox1 = New System.Windows.Forms.GroupBox
         Me.Label3 = New System.Windows.Forms.Label
-        Me.FlowCtl1 = New Pelbenor.PingTai.DataGridEdit.FlowCtl
+        Me.FlowCtl1 = New FlowCtl.FlowShow
         Me.PictureBox1 = New System.Windows.Forms.PictureBox
         Me.Label1 = New System.Windows.Forms.Label
         Me.CoMenu = New System.Windows.Forms.ContextMenuStrip(Me.components)
@@ -299,10 +299,10 @@ Partial Class frmMainForm
     Friend WithEvents Label1 As System.Windows.Forms.Label
     Friend WithEvents CoMenu As System.Windows.Forms.ContextMenuStrip
     Friend WithEvents SplitContainer3 As System.Windows.Forms.SplitContainer
-    Friend WithEvents DGMSG As Pelbenor.PingTai.PelbeNorDataGridView
+    Friend WithEvents DGMSG As Pelbenor.PingTai.PelbeNorDataView.PelbeNorDataGridView
     Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
     Friend WithEvents Label3 As System.Windows.Forms.Label
     Friend WithEvents RichTextBox1 As System.Windows.Forms.RichTextBox
     Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
-    Friend WithEvents FlowCtl1 As Pelbenor.PingTai.DataGridEdit.FlowCtl
+    Friend WithEvents FlowCtl1 As FlowCtl.FlowShow
 End Class

@@ -49,12 +49,15 @@ Public Class frmLogin
         Button2.Text = "取消" : Button2.SetBounds(205, 110, 75, 25)
         Me.AcceptButton = Button1
         Me.CancelButton = Button2
+        ComboBox1.Name = "ComboBox1" : TextBox3.Name = "TextBox3" : TextBox4.Name = "TextBox4"
+        Button1.Name = "Button1" : Button2.Name = "Button2"
         Me.Controls.AddRange(New Control() {Label1, Label2, Label3, ComboBox1, TextBox3, TextBox4, Button1, Button2})
     End Sub
 
     ''' <summary>Loads the account list from Account.ini beside the program.</summary>
     Public Sub Run()
-        g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c, "/"c)
+        ' The program's folder, unless the caller has set one already.
+        If g_AppPath = "" Then g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c, "/"c)
         g_DbType = 0
         g_InternetServer = 0
         Dim iniFile As String = g_AppPath & "\Account.ini"
@@ -109,8 +112,9 @@ Public Class frmLogin
             If g_CustName = "" Then g_CustName = m_AccountName
             Using cn As New SqlConnection(conn)
                 cn.Open()
-                Dim cmd As New SqlCommand("insert into bsdenglu(FHUserID,FHComputer) values(@FHUserID,@FHComputer) select cast(scope_identity() as int)", cn)
+                Dim cmd As New SqlCommand("insert into bsdenglu(FHUserID,FHUserName,FHComputer) values(@FHUserID,@FHUserName,@FHComputer) select cast(scope_identity() as int)", cn)
                 cmd.Parameters.AddWithValue("@FHUserID", g_UserFID)
+                cmd.Parameters.AddWithValue("@FHUserName", g_UserName)
                 cmd.Parameters.AddWithValue("@FHComputer", Environment.MachineName)
                 g_ZhanDianID = cmd.ExecuteScalar()
             End Using

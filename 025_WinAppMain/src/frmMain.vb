@@ -302,9 +302,9 @@ Public Class frmMain
         If FSys = "Bs" Then
             Dim obj As Object
             obj = New SyroDor.ClsPub
-            Dim ReturnValue As Integer
+            Dim ReturnValue As Object
             ReturnValue = obj.ShowFrom(Me, False, FKey, FID)
-            If ReturnValue = -1 Then
+            If ReturnValue Is Nothing Then
                 Exit Sub
             End If
         ElseIf FSys = "Sys" Then
@@ -547,9 +547,31 @@ Public Class frmMain
         End Try
     End Sub
     Private Sub manuclic(ByVal sender As Object, ByVal e As System.EventArgs)
-        manuclicex(sender, e, 1)
+        manuclicex(MainMenuItem(sender), e, 1)
     End Sub
-    Private Sub manuclicex(ByVal sender As Object, ByVal e As Object, ByVal FType As Integer)
+    ' While an MDI child is active, Mono shows a merged copy of the main menu whose items have
+    ' neither Name nor Tag, and the click comes from the copy: this finds the main menu's own item
+    ' by the texts on its way (Windows raises the click on the original item itself).
+    Private Function MainMenuItem(ByVal Item As MenuItem) As MenuItem
+        If Item.Name <> "" OrElse Me.Menu Is Nothing Then Return Item
+        Dim Path As New List(Of String)
+        Dim m As MenuItem = Item
+        Do While m IsNot Nothing
+            Path.Insert(0, m.Text)
+            m = TryCast(m.Parent, MenuItem)
+        Loop
+        Dim Found As Menu = Me.Menu
+        For Each t As String In Path
+            Dim Next1 As MenuItem = Nothing
+            For Each c As MenuItem In Found.MenuItems
+                If c.Text = t Then Next1 = c : Exit For
+            Next
+            If Next1 Is Nothing Then Return Item
+            Found = Next1
+        Next
+        Return Found
+    End Function
+    Public Sub manuclicex(ByVal sender As Object, ByVal e As Object, ByVal FType As Integer)
         Dim manuclick As Boolean
         Dim FKey, FText As String
         Dim args As Hashtable

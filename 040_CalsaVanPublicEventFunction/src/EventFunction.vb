@@ -115,7 +115,7 @@ Public Class EventFunction
             ' Global parameters are replaced first and the row placeholders after. If the text is
             ' blank after the global replacement, the method stops.
             SQL = Canshu.CanShu3
-            SQL = ReplaceglobalPar(SQL)
+            SQL = ReplaceglobalPar(SQL, Canshu.ObjForm.m_TempID)
             If SQL.Trim = "" Then
                 ShowMsgBox("参数设置有误,SQL沒有设置", MsgBoxStyle.Critical)
                 Return
@@ -176,7 +176,7 @@ Public Class EventFunction
             End If
             Dim SQL As String
             SQL = Canshu.CanShu3
-            SQL = ReplaceglobalPar(SQL)
+            SQL = ReplaceglobalPar(SQL, Canshu.ObjForm.m_TempID)
             If SQL.Trim = "" Then
                 ShowMsgBox("参数设置有误,SQL沒有设置", MsgBoxStyle.Critical)
                 Return
@@ -228,7 +228,7 @@ Public Class EventFunction
             End If
             Dim SQL As String
             SQL = Canshu.CanShu3
-            SQL = ReplaceglobalPar(SQL)
+            SQL = ReplaceglobalPar(SQL, Canshu.ObjForm.m_TempID)
             If SQL.Trim = "" Then
                 ShowMsgBox("参数设置有误,SQL沒有设置", MsgBoxStyle.Critical)
                 Return
@@ -294,7 +294,7 @@ Public Class EventFunction
             End If
             Dim SQL As String
             SQL = Canshu.CanShu3
-            SQL = ReplaceglobalPar(SQL)
+            SQL = ReplaceglobalPar(SQL, Canshu.ObjForm.m_TempID)
             If SQL.Trim = "" Then
                 ShowMsgBox("参数设置有误,SQL沒有设置", MsgBoxStyle.Critical)
                 Return
@@ -400,7 +400,7 @@ Public Class EventFunction
 
             Dim SQL As String
             SQL = Canshu.CanShu3
-            SQL = ReplaceglobalPar(SQL)
+            SQL = ReplaceglobalPar(SQL, Canshu.ObjForm.m_TempID)
             If SQL.Trim = "" Then
                 ShowMsgBox("参数设置有误,SQL沒有设置", MsgBoxStyle.Critical)
                 Return
@@ -489,7 +489,7 @@ Public Class EventFunction
             End If
             Dim SQL As String
             SQL = Canshu.CanShu3
-            SQL = ReplaceglobalPar(SQL)
+            SQL = ReplaceglobalPar(SQL, Canshu.ObjForm.m_TempID)
             If SQL.Trim = "" Then
                 ShowMsgBox("参数设置有误,SQL沒有设置", MsgBoxStyle.Critical)
                 Return

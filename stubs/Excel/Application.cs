@@ -70,10 +70,6 @@ namespace Microsoft.Office.Interop.Excel
 
         internal Workbook Active { get { return _list.Count == 0 ? null : _list[_list.Count - 1]; } }
 
-        public int Count { get { return _list.Count; } }
-
-        public Workbook this[int index] { get { return _list[index - 1]; } }
-
         /// <summary>Opens an existing .xls or .xlsx file; it becomes the active workbook.</summary>
         public Workbook Open(string Filename)
         {
@@ -82,23 +78,10 @@ namespace Microsoft.Office.Interop.Excel
             return wb;
         }
 
-        /// <summary>Adds a new workbook with one sheet.</summary>
-        public Workbook Add()
-        {
-            Workbook wb = Workbook.CreateNew(_app);
-            _list.Add(wb);
-            return wb;
-        }
-
         /// <summary>Closes every workbook without saving.</summary>
         public void Close()
         {
             _list.Clear();
-        }
-
-        internal void Remove(Workbook wb)
-        {
-            _list.Remove(wb);
         }
 
         public IEnumerator GetEnumerator()

@@ -34,8 +34,6 @@ namespace Microsoft.Office.Interop.Excel
             _kind = kind;
         }
 
-        public Worksheet Worksheet { get { return _ws; } }
-
         /// <summary>Item(n): the n-th row of a Rows range, the n-th column of a Columns range, else the n-th cell
         /// counted along the rows.</summary>
         public object this[object RowIndex]
@@ -78,8 +76,6 @@ namespace Microsoft.Office.Interop.Excel
 
         public Range Columns { get { return new Range(_ws, _r0, _c0, _r1, _c1, RangeKind.Columns); } }
 
-        public Range Cells { get { return new Range(_ws, _r0, _c0, _r1, _c1, RangeKind.Cells); } }
-
         /// <summary>Rows in a Rows range, columns in a Columns range, else cells.</summary>
         public int Count
         {
@@ -94,12 +90,6 @@ namespace Microsoft.Office.Interop.Excel
                 }
             }
         }
-
-        /// <summary>1-based number of the first row.</summary>
-        public int Row { get { return _r0 + 1; } }
-
-        /// <summary>1-based number of the first column.</summary>
-        public int Column { get { return _c0 + 1; } }
 
         /// <summary>
         /// The value of the top left cell: Nothing for an empty cell, a Double for a number, a Date for a number
@@ -117,27 +107,8 @@ namespace Microsoft.Office.Interop.Excel
             }
         }
 
-        public object Value2
-        {
-            get
-            {
-                object v = Value;
-                return v is DateTime ? (object)((DateTime)v).ToOADate() : v;
-            }
-            set { Value = value; }
-        }
-
-        public object Text
-        {
-            get
-            {
-                ICell cell = GetCell(_r0, _c0, false);
-                return cell == null ? "" : new DataFormatter(CultureInfo.CurrentCulture).FormatCellValue(cell);
-            }
-        }
-
-        /// <summary>The number format (Excel format code) of the cells.</summary>
-        public object NumberFormat
+        /// <summary>The number format of the cells (an Excel format code, stored as given).</summary>
+        public object NumberFormatLocal
         {
             get
             {
@@ -154,13 +125,6 @@ namespace Microsoft.Office.Interop.Excel
                         cell.CellStyle = _ws.Book.StyleWithFormat(cell.CellStyle, format);
                     }
             }
-        }
-
-        /// <summary>The number format in the user's language; format codes are stored as given.</summary>
-        public object NumberFormatLocal
-        {
-            get { return NumberFormat; }
-            set { NumberFormat = value; }
         }
 
         /// <summary>

@@ -24,8 +24,6 @@ namespace Microsoft.Office.Interop.Excel
 
         internal IWorkbook Book { get; private set; }
 
-        public Application Application { get { return _app; } }
-
         /// <summary>The file the workbook was opened from or last saved to.</summary>
         public string FullName { get; private set; }
 
@@ -41,13 +39,6 @@ namespace Microsoft.Office.Interop.Excel
             using (var ms = new MemoryStream(File.ReadAllBytes(fileName)))
                 book = WorkbookFactory.Create(ms);
             return new Workbook(app, book, fileName);
-        }
-
-        internal static Workbook CreateNew(Application app)
-        {
-            var book = new HSSFWorkbook();
-            book.CreateSheet("Sheet1");
-            return new Workbook(app, book, "Book1.xls");
         }
 
         public Worksheet ActiveSheet
@@ -79,17 +70,6 @@ namespace Microsoft.Office.Interop.Excel
             string name = Convert.ToString(Filename);
             WriteTo(name);
             FullName = name;
-        }
-
-        public void Save()
-        {
-            WriteTo(FullName);
-        }
-
-        /// <summary>Closes the workbook without saving.</summary>
-        public void Close()
-        {
-            _app.Workbooks.Remove(this);
         }
 
         /// <summary>Prints the workbook as it stands now (see PrintSpool).</summary>
@@ -150,16 +130,11 @@ namespace Microsoft.Office.Interop.Excel
         internal int MaxRow { get { return _book.Book.SpreadsheetVersion.LastRowIndex; } }
         internal int MaxColumn { get { return _book.Book.SpreadsheetVersion.LastColumnIndex; } }
 
-        public string Name { get { return Sheet.SheetName; } }
-
         /// <summary>Every cell of the sheet.</summary>
         public Range Cells { get { return new Range(this, 0, 0, MaxRow, MaxColumn, RangeKind.Cells); } }
 
         /// <summary>Every row of the sheet; Rows(n) is row n (1-based).</summary>
         public Range Rows { get { return new Range(this, 0, 0, MaxRow, MaxColumn, RangeKind.Rows); } }
-
-        /// <summary>Every column of the sheet; Columns(n) is column n (1-based).</summary>
-        public Range Columns { get { return new Range(this, 0, 0, MaxRow, MaxColumn, RangeKind.Columns); } }
 
         /// <summary>The block from the first to the last row and column that hold a cell.</summary>
         public Range UsedRange

@@ -10,7 +10,7 @@ namespace SqlServerStandIn;
 public interface ISink
 {
     void Result(Result r, bool browse);
-    void Done(bool count, long rows);
+    void Done(bool count, long rows, bool select = false);
     void Error(SqlError e);
     void Info(string msg);
 }
@@ -19,7 +19,7 @@ public class NullSink : ISink
 {
     public bool Log;
     public void Result(Result r, bool browse) { }
-    public void Done(bool count, long rows) { }
+    public void Done(bool count, long rows, bool select = false) { }
     public void Error(SqlError e) { if (Log) Console.Error.WriteLine("error " + e.Number + ": " + e.Message); }
     public void Info(string msg) { if (Log) Console.Error.WriteLine(msg); }
 }
@@ -99,11 +99,10 @@ public class Session : IDisposable
     public void Dispose() { try { Conn.Close(); Conn.Dispose(); } catch { } }
 
     /// <summary>RESETCONNECTION: temp tables, cursors, variables, options and open transaction go.</summary>
-    public void Reset()
+    public void Reset(bool keepTran)
     {
-        if (TranCount > 0 || !raw.sqlite3_get_autocommit(Db).Equals(1)) { try { ExecSql("ROLLBACK"); } catch (SqlError) { } }
-        TranCount = 0;
-        foreach (var t in Query("SELECT name FROM temp.sqlite_master WHERE type = 'table' AND name LIKE '#%'").Rows) ExecSql("DROP TABLE temp." + Tx.Q((string)t[0]));
+        if (!keepTran) { if (raw.sqlite3_get_autocommit(Db) == 0) try { ExecSql("ROLLBACK"); } catch (SqlError) { } TranCount = 0; }
+        foreach (var t in TempTables()) ExecSql("DROP TABLE temp." + Tx.Q(t));
         Cursors.Clear(); Frames.Clear(); Frames.Push(new()); NoCount = FmtOnly = Browse = false; Identity = null; RowCount = 0;
         Interlocked.Increment(ref schemaVer);
     }
@@ -222,7 +221,7 @@ public class Session : IDisposable
             try { for (int j = 0; j < vals.Length; j++) vals[j] = Conv.ToWire(r.Rows[j][i], c.Type); }
             catch (Exception) when (c.Type.Name != "nvarchar")
             {
-                c.Type = r.Rows.Any(x => x[i] is byte[]) ? SqlType.Binary : SqlType.Text;
+                c.Type = c.Type.Name == "int" && r.Rows.All(x => x[i] is long or null) ? SqlType.BigInt : r.Rows.Any(x => x[i] is byte[]) ? SqlType.Binary : SqlType.Text;
                 for (int j = 0; j < vals.Length; j++) vals[j] = Conv.ToWire(r.Rows[j][i], c.Type);
             }
             if (c.Type.Len > 0 && vals.Any(v => v is string s && s.Length > c.Type.Len || v is byte[] b && b.Length > c.Type.Len)) c.Type = c.Type with { Len = -1 };
@@ -529,7 +528,7 @@ public class Session : IDisposable
         RowCount = r.Rows.Count;
         if (FmtOnly) r.Rows.Clear();
         Out.Result(r, Browse);
-        Done(r.Rows.Count);
+        Out.Done(!NoCount, r.Rows.Count, true);
     }
 
     class Refs : TSqlFragmentVisitor
@@ -825,6 +824,15 @@ public class Session : IDisposable
         finally { Frames.Pop(); Out = save; RowCount = rc; }
     }
 
+    List<string> TempTables() => Query("SELECT name FROM temp.sqlite_master WHERE type = 'table' AND name LIKE '#%'").Rows.Select(r => (string)r[0]).ToList();
+
+    /// <summary>Temp tables made inside EXEC or a procedure go when it returns, as in SQL Server.</summary>
+    void DropTempsSince(List<string> before)
+    {
+        foreach (var t in TempTables().Except(before)) try { ExecSql("DROP TABLE temp." + Tx.Q(t)); } catch (SqlError) { }
+        Invalidate();
+    }
+
     Flow DoExecute(ExecuteSpecification spec, Tx tx)
     {
         switch (spec.ExecutableEntity)
@@ -834,8 +842,8 @@ public class Session : IDisposable
                     var text = string.Concat(sl.Strings.Select(s => Conv.ToStr(Eval(s, tx))));
                     var (f, err) = Parse(text);
                     if (f == null) throw new SqlError(102, err, 15);
-                    Frames.Push(new());
-                    try { RunScript(f, new Tx(this, f)); } finally { Frames.Pop(); }
+                    var before = TempTables(); Frames.Push(new());
+                    try { RunScript(f, new Tx(this, f)); } finally { Frames.Pop(); DropTempsSince(before); }
                     return Flow.Next;
                 }
             case ExecutableProcedureReference pr:
@@ -875,9 +883,9 @@ public class Session : IDisposable
             if (key == null || !frame.TryGetValue(key, out var v)) throw new SqlError(8144, $"Procedure or function {name} has too many arguments specified.");
             v.Value = Conv.ToStore(args[i].value, v.Type);
         }
-        bool wasIn = InProc; InProc = true; Frames.Push(frame); ReturnValue = 0L;
+        bool wasIn = InProc; InProc = true; Frames.Push(frame); ReturnValue = 0L; var before = TempTables();
         try { Block(pb.StatementList?.Statements ?? new List<TSqlStatement>(), tx); }
-        finally { Frames.Pop(); InProc = wasIn; }
+        finally { Frames.Pop(); InProc = wasIn; DropTempsSince(before); }
         outs = new();
         for (int i = 0; i < ps.Count; i++) { var val = frame[ps[i].VariableName.Value.ToLowerInvariant()].Value; outs[ps[i].VariableName.Value.ToLowerInvariant()] = val; outs["#" + i] = val; }
         return ReturnValue ?? 0L;
@@ -889,7 +897,7 @@ class Capture : ISink
 {
     public Result First; public SqlError Err;
     public void Result(Result r, bool browse) => First ??= r;
-    public void Done(bool count, long rows) { }
+    public void Done(bool count, long rows, bool select = false) { }
     public void Error(SqlError e) => Err ??= e;
     public void Info(string msg) { }
 }

@@ -95,7 +95,7 @@ public class TdsConnection : ISink
             while ((m = ReadMessage()) != null)
             {
                 var (type, status, data) = m.Value;
-                if ((status & 0x18) != 0) S.Reset();
+                if ((status & 0x18) != 0) S.Reset((status & 0x10) != 0);
                 failed = false;
                 switch (type)
                 {
@@ -154,7 +154,7 @@ public class TdsConnection : ISink
                 case 8: S.Rollback(); EnvChange(10, Array.Empty<byte>(), desc); break;
             }
         }
-        catch (SqlError e) { Error(e); }
+        catch (Exception e) { Error(e as SqlError ?? new SqlError(50000, e.Message)); }
         DoneToken(0xFD, failed ? 2 : 0, 0);
     }
 
@@ -301,6 +301,7 @@ public class TdsConnection : ISink
                 }
             }
             catch (SqlError e) { Error(e); }
+            catch (Exception e) { Error(new SqlError(50000, e.Message)); }
             finally { inRpc = false; S.InProc = false; }
             B(0x79); I32(0);
             DoneToken(0xFE, (i < calls.Count - 1 ? 1 : 0) | (failed ? 2 : 0), 0);
@@ -313,9 +314,17 @@ public class TdsConnection : ISink
     public void Error(SqlError e) { failed = true; if (Program.Verbose) Console.Error.WriteLine("error: " + e.Message); Message(0xAA, e.Number, e.Class, e.Message); }
     void Message(int token, int number, int cls, string msg) => Token(token, () => { I32(number); B(1); B(cls); USVar(msg); BVar("127.0.0.1"); BVar(""); I32(1); });
 
-    public void Done(bool count, long rows) => DoneToken(S.InProc || inRpc ? 0xFF : 0xFD, 1 | (count ? 0x10 : 0), rows);
+    /// <summary>DONE (DONEINPROC inside RPCs and procedures); a SELECT's count is marked by CurCmd 0xC1, which SqlClient leaves out of RecordsAffected.</summary>
+    public void Done(bool count, long rows, bool select) { B(S.InProc || inRpc ? 0xFF : 0xFD); U16(1 | (count ? 0x10 : 0)); U16(select ? 0xC1 : 0); I64(rows); }
 
     public void Result(Result r, bool browse)
+    {
+        long start = w.Position;
+        try { WriteResult(r, browse); }
+        catch (Exception e) when (e is not SqlError) { w.SetLength(start); w.Position = start; throw new SqlError(50000, "The stand-in could not send the result: " + e.Message); }
+    }
+
+    void WriteResult(Result r, bool browse)
     {
         B(0x81); U16(r.Cols.Count);
         foreach (var c in r.Cols)

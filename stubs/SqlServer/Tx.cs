@@ -155,7 +155,7 @@ public class Tx
     }
 
     string Order(OrderByClause o) => o == null ? "" : " " + X(o);
-    string Limit(TopRowFilter t, QueryExpression q) => (t != null ? " LIMIT " + X(t.Expression) : "") + (q.OffsetClause != null ? (t == null ? " LIMIT -1" : "") + " OFFSET " + X(q.OffsetClause.OffsetExpression) : "");
+    string Limit(TopRowFilter t, QueryExpression q) => (t != null && !t.Percent ? " LIMIT " + X(t.Expression) : "") + (q.OffsetClause != null ? (t == null ? " LIMIT -1" : "") + " OFFSET " + X(q.OffsetClause.OffsetExpression) : "");
 
     /// <summary>The query with another select list (already translated).</summary>
     public string QueryWith(QuerySpecification q, string selectList)
@@ -198,14 +198,47 @@ public class Tx
                         break;
                 }
             }
-            if (q.FromClause != null) sb.Append(' ').Append(X(q.FromClause));
+            var outer = OuterJoins(q);
+            if (outer != null) sb.Append(' ').Append(outer);
+            else if (q.FromClause != null) sb.Append(' ').Append(X(q.FromClause));
             if (q.WhereClause != null) sb.Append(' ').Append(X(q.WhereClause));
+            if (outer != null) foreach (var k in Subst.Where(kv => kv.Value == "1").Select(kv => kv.Key).ToList()) Subst.Remove(k);
             if (q.GroupByClause != null) sb.Append(' ').Append(X(q.GroupByClause));
             if (q.HavingClause != null) sb.Append(' ').Append(X(q.HavingClause));
             sb.Append(Order(q.OrderByClause)).Append(Limit(q.TopRowFilter, q));
             return sb.ToString();
         }
         finally { Scopes.RemoveAt(Scopes.Count - 1); depth--; }
+    }
+
+    /// <summary>The old outer joins (a.x *= b.y in WHERE, comma joins in FROM) as LEFT JOINs; null when the query has none.
+    /// The *= conditions are replaced by 1 in WHERE through Subst.</summary>
+    string OuterJoins(QuerySpecification q)
+    {
+        var conds = new List<BooleanComparisonExpression>();
+        void Walk(BooleanExpression b)
+        {
+            if (b is BooleanBinaryExpression { BinaryExpressionType: BooleanBinaryExpressionType.And } a) { Walk(a.FirstExpression); Walk(a.SecondExpression); }
+            else if (b is BooleanParenthesisExpression p) Walk(p.Expression);
+            else if (b is BooleanComparisonExpression { ComparisonType: BooleanComparisonType.LeftOuterJoin or BooleanComparisonType.RightOuterJoin } c) conds.Add(c);
+        }
+        if (q.FromClause == null || q.WhereClause?.SearchCondition == null) return null;
+        Walk(q.WhereClause.SearchCondition);
+        if (conds.Count == 0) return null;
+        var refs = q.FromClause.TableReferences.ToList();
+        var joins = new List<string>();
+        Subst ??= new();
+        foreach (var c in conds)
+        {
+            var side = (c.ComparisonType == BooleanComparisonType.LeftOuterJoin ? c.SecondExpression : c.FirstExpression) as ColumnReferenceExpression;
+            var alias = side?.MultiPartIdentifier.Identifiers.Count > 1 ? side.MultiPartIdentifier.Identifiers[^2].Value : null;
+            var r = refs.OfType<NamedTableReference>().FirstOrDefault(n => Eq(n.Alias?.Value ?? Name(n.SchemaObject), alias));
+            if (r == null) continue;
+            refs.Remove(r);
+            joins.Add($" LEFT JOIN {X(r)} ON {X(c.FirstExpression)} = {X(c.SecondExpression)}");
+            Subst[c] = "1";
+        }
+        return "FROM " + string.Join(", ", refs.Select(r => X(r))) + string.Concat(joins);
     }
 
     // ---------------------------------------------------------------- scopes and types
@@ -354,6 +387,8 @@ public class Tx
         ["object_id"] = "t_object_id", ["objectproperty"] = "t_objectproperty", ["col_length"] = "t_col_length", ["count_big"] = "count", ["left"] = "t_left", ["right"] = "t_right"
     };
 
+    static readonly HashSet<string> Builtin = new() { "sum", "count", "max", "min", "avg", "abs", "upper", "lower", "ltrim", "rtrim", "coalesce", "nullif", "sqrt", "sign", "exp", "log" };
+
     string Function(FunctionCall f)
     {
         var name = f.FunctionName.Value.ToLowerInvariant();
@@ -372,7 +407,7 @@ public class Tx
             case "user_name": case "suser_sname": case "current_user": case "host_name": case "app_name": return "'dbo'";
             case "count" when args.Count == 0 || f.Parameters[0] is ColumnReferenceExpression { ColumnType: ColumnType.Wildcard }: return "count(*)";
         }
-        if (S.IsUserFunction(name)) return S.UserFunction(name) + "(" + string.Join(", ", args) + ")";
+        if (!Renamed.ContainsKey(name) && !Builtin.Contains(name) && S.IsUserFunction(name)) return S.UserFunction(name) + "(" + string.Join(", ", args) + ")";
         return (Renamed.TryGetValue(name, out var n) ? n : name) + "(" + (f.UniqueRowFilter == UniqueRowFilter.Distinct ? "DISTINCT " : "") + string.Join(", ", args) + ")";
     }
 
@@ -386,8 +421,9 @@ public class Tx
     {
         string a = X(b.FirstExpression), c = X(b.SecondExpression);
         if (b.BinaryExpressionType == BinaryExpressionType.BitwiseXor) return $"(({a}) | ({c})) - (({a}) & ({c}))";
-        if (b.BinaryExpressionType != BinaryExpressionType.Add) return $"({a} {Op(b.BinaryExpressionType)} {c})";
         SqlType ta = TypeOf(b.FirstExpression), tc = TypeOf(b.SecondExpression);
+        if (b.BinaryExpressionType == BinaryExpressionType.Subtract && ta?.Name == "datetime" && tc?.Name != "datetime") return $"t_dateadd('day', -({c}), {a})";
+        if (b.BinaryExpressionType != BinaryExpressionType.Add) return $"({a} {Op(b.BinaryExpressionType)} {c})";
         if (ta?.IsString == true && tc?.IsString == true) return $"({a} || {c})";
         if (ta?.IsNumeric == true && tc?.IsNumeric == true) return $"({a} + {c})";
         if (ta?.IsString == true && tc?.IsNumeric == true || tc?.IsString == true && ta?.IsNumeric == true) return $"(t_convert('float', {a}) + t_convert('float', {c}))";

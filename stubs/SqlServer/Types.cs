@@ -31,8 +31,7 @@ public sealed record SqlType(string Name, int Len = 0, int Prec = 0, int Scale =
             case "smallint": return new("smallint");
             case "tinyint": return new("tinyint");
             case "bit": case "boolean": return Bit;
-            case "float": case "double": case "double precision": case "real" when false: return Float;
-            case "real": return new("real");
+            case "float": case "double": case "double precision": case "real": return Float;
             case "decimal": case "numeric": case "dec": return new("decimal", 0, a == 0 ? 18 : Math.Min(a, 38), b);
             case "money": return new("decimal", 0, 19, 4);
             case "smallmoney": return new("decimal", 0, 10, 4);
@@ -40,8 +39,8 @@ public sealed record SqlType(string Name, int Len = 0, int Prec = 0, int Scale =
             case "char": case "varchar": case "nchar": case "nvarchar": case "sysname": case "character varying":
                 return a < 0 || a > 4000 ? Text : new("nvarchar", a == 0 ? (n == "sysname" ? 128 : 30) : a);
             case "text": case "ntext": case "xml": case "clob": return Text;
-            case "binary": case "varbinary": case "image": case "blob": case "timestamp": case "rowversion":
-                return n is "image" or "blob" || a < 0 || a > 8000 ? Binary : new("varbinary", a == 0 ? 1 : a);
+            case "binary": case "varbinary": case "image": case "timestamp": case "rowversion":
+                return n is "image" || a < 0 || a > 8000 ? Binary : new("varbinary", a == 0 ? 1 : a);
             case "uniqueidentifier": return Guid;
             default: return null;
         }
@@ -85,7 +84,8 @@ public static class Conv
     }
 
     public static DateTime ToDate(object v) => TryDate(v, out var d) ? d : throw new SqlError(241, $"Conversion failed when converting date and/or time from character string.");
-    public static string DtText(DateTime d) => d.ToString(DtFmt, Inv);
+    /// <summary>The stored form of a datetime, at SQL Server's precision (1/300 s), so values survive a round trip.</summary>
+    public static string DtText(DateTime d) => d.Date.AddTicks((long)Math.Round(Math.Round(d.TimeOfDay.Ticks * 300.0 / 1e7) * 1e7 / 300)).ToString(DtFmt, Inv);
 
     public static double? ToDouble(object v)
     {
@@ -237,7 +237,20 @@ public static class Funcs
         F("t_rowcount", a => s.Scalar($"SELECT count(*) FROM {Tx.Q(S(a[0]))}"));
         F("t_xtype", a => (long)(SqlType.Parse(S(a[0]))?.Name switch { "int" => 56, "bigint" => 127, "smallint" => 52, "tinyint" => 48, "bit" => 104, "float" => 62, "real" => 59, "decimal" => 106, "datetime" => 61, "uniqueidentifier" => 36, "varbinary" => 34, _ => 167 }));
         F("t_typelen", a => (long)(SqlType.Parse(S(a[0])) is { } t ? t.Name switch { "int" => 4, "bigint" or "float" or "datetime" => 8, "smallint" => 2, "tinyint" or "bit" => 1, "real" => 4, "decimal" => 17, "uniqueidentifier" => 16, _ => t.Len < 0 ? 16 : t.Len } : 0));
+        // T-SQL LIKE: case-insensitive, with [a-z] / [^x] classes and ESCAPE
+        c.CreateFunction<object, object, object>("like", (p, v) => Like(p, v, null), true);
+        c.CreateFunction<object, object, object, object>("like", (p, v, e) => Like(p, v, e), true);
         c.CreateCollation("CI", (x, y) => string.Compare(x.TrimEnd(' '), y.TrimEnd(' '), StringComparison.OrdinalIgnoreCase));
+    }
+
+    static readonly System.Collections.Concurrent.ConcurrentDictionary<string, Regex> likeCache = new();
+    static object Like(object p, object v, object esc)
+    {
+        if (N(p) == null || N(v) == null) return DBNull.Value;
+        var pat = S(p); var e = S(esc);
+        if (!string.IsNullOrEmpty(e)) pat = Regex.Replace(pat, Regex.Escape(e) + "(.)", m => "[" + m.Groups[1].Value + "]");
+        var rx = likeCache.GetOrAdd(pat, x => new Regex("^" + LikeToRegex(x) + "$", RegexOptions.IgnoreCase | RegexOptions.Singleline));
+        return rx.IsMatch(S(v).TrimEnd(' ')) || rx.IsMatch(S(v)) ? 1L : 0L;
     }
 
     public static long ObjId(string name) { uint h = 2166136261; foreach (var ch in name.ToLowerInvariant()) h = (h ^ ch) * 16777619; return (h & 0x3FFFFFFF) + 1000; }

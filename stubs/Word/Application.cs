@@ -70,8 +70,6 @@ namespace Microsoft.Office.Interop.Word
 
         internal Document Active { get { return _list.Count == 0 ? null : _list[_list.Count - 1]; } }
 
-        public int Count { get { return _list.Count; } }
-
         /// <summary>Opens an existing .docx file; it becomes the active document.</summary>
         public Document Open(object FileName)
         {

@@ -21,8 +21,6 @@ namespace Microsoft.Office.Interop.Word
 
         internal XWPFDocument Doc { get; private set; }
 
-        public Application Application { get { return _app; } }
-
         /// <summary>The file the document was opened from or last saved to.</summary>
         public string FullName { get; private set; }
 
@@ -95,16 +93,9 @@ namespace Microsoft.Office.Interop.Word
             FullName = name;
         }
 
-        public void Save()
+        internal void Save()
         {
             WriteTo(FullName);
-        }
-
-        /// <summary>Closes the document without saving.</summary>
-        public void Close(object SaveChanges = null, object OriginalFormat = null, object RouteDocument = null)
-        {
-            if (SaveChanges is bool && (bool)SaveChanges) Save();
-            _app.Documents.Remove(this);
         }
 
         /// <summary>Prints the document as it stands now (see PrintSpool).</summary>

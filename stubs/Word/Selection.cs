@@ -36,34 +36,6 @@ namespace Microsoft.Office.Interop.Word
             return 0;
         }
 
-        /// <summary>Selects the whole main story.</summary>
-        public void WholeStory()
-        {
-            List<XWPFParagraph> story = _doc.MainStory();
-            StartPara = StartOffset = 0;
-            EndPara = Math.Max(0, story.Count - 1);
-            EndOffset = story.Count == 0 ? 0 : TextOf(story[EndPara]).Length;
-        }
-
-        /// <summary>The selected text (paragraph marks as vbCr, as Word gives them).</summary>
-        public string Text
-        {
-            get
-            {
-                List<XWPFParagraph> story = _doc.MainStory();
-                var sb = new StringBuilder();
-                for (int p = StartPara; p <= EndPara && p < story.Count; p++)
-                {
-                    string t = TextOf(story[p]);
-                    int from = p == StartPara ? StartOffset : 0;
-                    int to = p == EndPara ? EndOffset : t.Length;
-                    if (to > from) sb.Append(t, from, to - from);
-                    if (p < EndPara) sb.Append('\r');
-                }
-                return sb.ToString();
-            }
-        }
-
         // The text pieces (w:t elements) of a paragraph in order; their values joined are the paragraph's text.
         internal static List<CT_Text> Pieces(XWPFParagraph p)
         {

@@ -1,17 +1,17 @@
 Imports Pelbenor.PingTai.DataGridEdit
 
 ''' <summary>
-''' 008 DataGridEdit: the bill grid GalriFen and the head panel CSGroupBox built from BsTemplate
+''' 008 DataGridEdit: the bill grid GalriFen built from BsTemplate
 ''' rows handed in as DataSets (as 007 hands them over), with the transaction row (BsTransaction)
-''' beside them. Template id -9008 is negative, so no data-right rows are read.
+''' beside them; no database. Template id -9008 is negative, so no data-right rows are read.
 ''' </summary>
 Public Class Part008_GridEditTests
 
-    Private Const TempID As Integer = -9008
+    Friend Const TempID As Integer = -9008
 
     ' A BsTemplate table (the columns of 025's schema) with one row per field:
     ' {MapName, HeadText, ColType, FDec, FMustInput}.
-    Private Shared Function Template(ParamArray fields()() As Object) As DataSet
+    Friend Shared Function Template(ParamArray fields()() As Object) As DataSet
         Dim dt As New DataTable("DefaultTable")
         For Each n As String In {"MapName", "HeadText", "DValue", "SelItemCls", "SelFieldName", "FAction", "FDispName",
                                  "FGroupBoxName", "FHFormat", "FHProperty", "FHGuanLian", "FNo"}
@@ -37,7 +37,7 @@ Public Class Part008_GridEditTests
     End Function
 
     ' The BsTransaction row of a bill with head and entry table.
-    Private Shared Function Transaction() As DataSet
+    Friend Shared Function Transaction() As DataSet
         Dim dt As New DataTable("DefaultTable")
         dt.Columns.Add("FID", GetType(Integer)) : dt.Columns.Add("FType", GetType(Integer))
         dt.Columns.Add("FHeadTable") : dt.Columns.Add("FEntryTable") : dt.Columns.Add("FFormHeight", GetType(Integer))
@@ -55,7 +55,7 @@ Public Class Part008_GridEditTests
         Using host As New Form
             Assert.Equal(0, ClosingMessageBoxes(
                 Sub()
-                    Dim dg As New GalriFen With {.Dock = DockStyle.Fill, .m_TempID = TempID}
+                    Dim dg As New GalriFen With {.Dock = DockStyle.Fill, .m_TempID = Part008_GridEditTests.TempID}
                     host.Controls.Add(dg)
                     dg.m_BsTransactionDs = Transaction()
                     dg.m_BsTemplateDs = Template({"FEItemNo", "货号", PelbeNorEnum.ColumnType.Text, 0, 0},
@@ -128,8 +128,38 @@ Public Class Part008_GridEditTests
         End Sub)
     End Sub
 
+    <Fact>
+    Public Sub Record_grid_SQL_updates_stored_rows_and_inserts_new_ones()
+        Using host As New Form
+            Assert.Equal(0, ClosingMessageBoxes(
+                Sub()
+                    Dim dg As New GalriFen With {.Dock = DockStyle.Fill, .m_TempID = TempID, .m_TableName = "TestItem"}
+                    host.Controls.Add(dg)
+                    dg.m_BsTransactionDs = Transaction()
+                    dg.m_BsTemplateDs = Template({"FID", "FID", PelbeNorEnum.ColumnType.identity, 0, 0},
+                                                 {"FInDb", "FInDb", PelbeNorEnum.ColumnType.identity, 0, 0},
+                                                 {"FName", "名称", PelbeNorEnum.ColumnType.Text, 0, 0})
+                    For Each r As DataRow In dg.m_BsTemplateDs.Tables(0).Rows
+                        If r("MapName").ToString <> "FName" Then r("NeedSave") = 0
+                    Next
+                    dg.InitRun()
+                    Dim data As New DataTable
+                    data.Columns.Add("FID", GetType(Integer)) : data.Columns.Add("FInDb", GetType(Integer)) : data.Columns.Add("FName")
+                    data.Rows.Add(5, 1, "O'Brien")
+                    data.Rows.Add(0, 0, "新")
+                    dg.m_DataTable = data
+                    host.Show()
+
+                    Dim sql As String = dg.GetInsertUpdateSQL()
+
+                    Assert.Equal("update TestItem set FName='O''Brien' where FID=5" & vbCrLf &
+                                 "insert into TestItem(FName)" & vbCrLf & " Values('新')" & vbCrLf, sql)
+                End Sub))
+        End Using
+    End Sub
+
     ' Runs work while closing any message box it opens; gives the number of boxes.
-    Private Shared Function ClosingMessageBoxes(work As Action) As Integer
+    Friend Shared Function ClosingMessageBoxes(work As Action) As Integer
         Dim count As Integer
         Dim known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
         Dim t As New Timer With {.Interval = 50}
@@ -149,23 +179,35 @@ Public Class Part008_GridEditTests
         End Try
         Return count
     End Function
+End Class
+
+''' <summary>
+''' 008 CSGroupBox over the SQL Server stand-in (the panel reads BsSystemProfile as it lays out its
+''' fields): filled from a data row and read back; a lookup field (SelItemCls -105, the
+''' bssubmessage lists) fills its linked fields from the row it finds.
+''' </summary>
+<Collection("Database")>
+Public Class Part008_HeadPanelTests
+    Private ReadOnly m_Db As DatabaseFixture
+
+    Public Sub New(db As DatabaseFixture)
+        m_Db = db
+    End Sub
 
     <Fact>
     Public Sub Head_panel_from_template_rows_fills_from_a_data_row_and_hands_back_its_values()
         Using host As New Form
-            Dim gb As New CSGroupBox With {.Width = 830, .Height = 120, .m_TempID = TempID}
+            Dim gb As New CSGroupBox With {.Width = 830, .Height = 120, .m_TempID = Part008_GridEditTests.TempID}
             host.Controls.Add(gb)
             host.Show()
-            gb.m_BsTransactionDs = Transaction()
-            gb.m_BsTemplateDs = Template({"FNo", "单号", PelbeNorEnum.ColumnType.TextBoxString, 0, 1},
-                                        {"FHName", "名称", PelbeNorEnum.ColumnType.TextBoxString, 0, 0},
-                                        {"FHQty", "数量", PelbeNorEnum.ColumnType.TextBoxDecimal, 2, 0},
-                                        {"FHDate", "日期", PelbeNorEnum.ColumnType.DatePick, 0, 0},
-                                        {"FHOk", "审核", PelbeNorEnum.ColumnType.CheckBox, 0, 0})
+            gb.m_BsTransactionDs = Part008_GridEditTests.Transaction()
+            gb.m_BsTemplateDs = Part008_GridEditTests.Template({"FNo", "单号", PelbeNorEnum.ColumnType.TextBoxString, 0, 1},
+                                                               {"FHName", "名称", PelbeNorEnum.ColumnType.TextBoxString, 0, 0},
+                                                               {"FHQty", "数量", PelbeNorEnum.ColumnType.TextBoxDecimal, 2, 0},
+                                                               {"FHDate", "日期", PelbeNorEnum.ColumnType.DatePick, 0, 0},
+                                                               {"FHOk", "审核", PelbeNorEnum.ColumnType.CheckBox, 0, 0})
             gb.m_SQL = "select a.* from TestBill a where 1=1"
-            ' Run ends the layout with one read of BsSystemProfile (AutoCreatBillNo); without the
-            ' SQL Server stand-in that read fails and the panel reports it in a message box.
-            Assert.True(ClosingMessageBoxes(Sub() gb.Run()) <= 1)
+            Assert.Equal(0, Part008_GridEditTests.ClosingMessageBoxes(Sub() gb.Run()))   ' no error reported
 
             Assert.IsType(Of TextBox)(gb.GetHeadControl("FHName"))
             Assert.IsType(Of DateTimePicker)(gb.GetHeadControl("FHDate"))
@@ -193,6 +235,67 @@ Public Class Part008_GridEditTests
             gb.lockbill(True)
             Assert.True(CType(gb.GetHeadControl("FHName"), TextBox).ReadOnly)
             Assert.False(gb.GetHeadControl("FHDate").Enabled)
+        End Using
+    End Sub
+
+    ' Raises a mouse event on a control as WinForms would (OnMouseDown/OnMouseMove/OnMouseUp).
+    Private Shared Sub Mouse(ctl As Control, name As String, x As Integer, y As Integer)
+        GetType(Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ctl, New Object() {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
+    End Sub
+
+    <Fact>
+    Public Sub Layout_mode_drags_a_field_and_snaps_it_to_the_grid()
+        Using host As New Form
+            Dim gb As New CSGroupBox With {.Width = 830, .Height = 120, .m_TempID = Part008_GridEditTests.TempID, .m_EditControl = True}
+            host.Controls.Add(gb)
+            host.Show()
+            gb.m_BsTransactionDs = Part008_GridEditTests.Transaction()
+            gb.m_BsTemplateDs = Part008_GridEditTests.Template({"FHName", "名称", PelbeNorEnum.ColumnType.TextBoxString, 0, 0})
+            gb.m_SQL = "select a.* from TestBill a where 1=1"
+            Assert.Equal(0, Part008_GridEditTests.ClosingMessageBoxes(Sub() gb.Run()))
+            Dim txt As Control = gb.GetHeadControl("FHName")
+            Assert.Equal(New Point(72, 14), txt.Location)   ' first cell of the default layout
+
+            ' A click selects the field (ResizeControls); a drag from inside it moves it.
+            GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(txt, New Object() {EventArgs.Empty})
+            Mouse(txt, "OnMouseDown", 5, 5)
+            Mouse(txt, "OnMouseMove", 42, 15)
+            Mouse(txt, "OnMouseUp", 42, 15)
+
+            Assert.Equal(New Point(112, 21), txt.Location)   ' 109,24 snapped to 8 px across, 7 px down
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Lookup_field_fills_its_linked_fields_from_the_found_row()
+        Dim tpl As DataSet = Part008_GridEditTests.Template({"FNo", "单号", PelbeNorEnum.ColumnType.TextBoxString, 0, 0},
+                                                           {"FHStatus", "状态", PelbeNorEnum.ColumnType.TextBoxString, 0, 0},
+                                                           {"FHStatus_FHStatusName", "状态名", PelbeNorEnum.ColumnType.TextBoxString, 0, 0},
+                                                           {"FHStatus_FHStatusID", "状态ID", PelbeNorEnum.ColumnType.TextBoxInt, 0, 0})
+        ' Status list 385 (bssubmessage): the field holds the FNo, the linked fields FName and FID.
+        For Each r As DataRow In tpl.Tables(0).Rows
+            If r("MapName").ToString.StartsWith("FHStatus") Then
+                r("SelItemCls") = "-105" : r("SelParentID") = 385
+            End If
+        Next
+        tpl.Tables(0).Rows(1)("SelFieldName") = "FNo"
+        tpl.Tables(0).Rows(2)("SelFieldName") = "FName"
+        tpl.Tables(0).Rows(3)("SelFieldName") = "FID"
+        Using host As New Form
+            Dim gb As New CSGroupBox With {.Width = 830, .Height = 120, .m_TempID = Part008_GridEditTests.TempID}
+            host.Controls.Add(gb)
+            host.Show()
+            gb.m_BsTransactionDs = Part008_GridEditTests.Transaction()
+            gb.m_BsTemplateDs = tpl
+            gb.m_SQL = "select a.* from TestBill a where 1=1"
+            Assert.Equal(0, Part008_GridEditTests.ClosingMessageBoxes(Sub() gb.Run()))   ' no error reported
+
+            gb.SetHeadCtlText("FHStatus", "2")
+            Assert.Equal("已审核", gb.GetHeadText("FHStatus_FHStatusName"))
+            Assert.Equal("51", gb.GetHeadText("FHStatus_FHStatusID"))
+
+            gb.SetHeadCtlText("FHStatus", "9")   ' no such item: the linked fields are cleared
+            Assert.Equal("", gb.GetHeadText("FHStatus_FHStatusName"))
         End Using
     End Sub
 End Class

@@ -10,28 +10,6 @@ Imports Pelbenor.PingTai.SelectItem
 ''' </summary>
 Public Class Part013_PickListTests
 
-    ' Runs work on the dialog of type T once the modal call has opened it; closes whatever is left.
-    Private Shared Function InDialog(Of T As Form, R)(work As Action(Of T), open As Func(Of R)) As R
-        Dim failure As Exception = Nothing
-        Dim tick As New Timer With {.Interval = 50}
-        AddHandler tick.Tick, Sub()
-                                  tick.Stop()
-                                  Try
-                                      work(Application.OpenForms.OfType(Of T)().First())
-                                  Catch ex As Exception
-                                      failure = ex
-                                  End Try
-                                  For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                                      If f.Visible Then f.Close()
-                                  Next
-                              End Sub
-        tick.Start()
-        Dim result As R = open()
-        tick.Dispose()
-        If failure IsNot Nothing Then Throw New Exception("in the dialog", failure)
-        Return result
-    End Function
-
     ' The "选择" button of frmSelectItem's tool bar, pressed as a click would.
     Private Shared Sub PressSelect(f As frmSelectItem)
         Dim tb = CType(f.Controls.Find("TB", True)(0), ToolBar)
@@ -61,7 +39,7 @@ Public Class Part013_PickListTests
     Public Sub SelectItem_returns_the_row_picked_in_the_list()
         Dim ds = Items()
         Dim selected As Integer
-        Dim row = InDialog(Of frmSelectItem, DataRow)(
+        Dim row = ModalDriver.RunModal(Of frmSelectItem, DataRow)(
             Sub(f)
                 Dim dg = CType(f.Controls.Find("DG", True)(0), DataGrid)
                 Assert.Equal(3, CType(dg.DataSource, DataTable).Rows.Count)
@@ -79,7 +57,7 @@ Public Class Part013_PickListTests
         ' keeps the returned rows whose FHSelected is 1.
         Dim ds = Items()
         Dim selected As Integer
-        Dim rows = InDialog(Of frmSelectItem, Collection)(
+        Dim rows = ModalDriver.RunModal(Of frmSelectItem, Collection)(
             Sub(f)
                 Dim dg = CType(f.Controls.Find("DG", True)(0), DataGrid)
                 Assert.True(dg.IsSelected(0))
@@ -97,7 +75,7 @@ Public Class Part013_PickListTests
         PelbeNorEnum.g_UseSelectedBsItem = 0   ' the UseSelectedBsItem system item, as already read (off)
         Dim ds = Items()
         Dim selected As Integer
-        Dim row = InDialog(Of frmGroupSelectItem, DataRow)(
+        Dim row = ModalDriver.RunModal(Of frmGroupSelectItem, DataRow)(
             Sub(f)
                 Dim tv = CType(f.Controls.Find("TV", True)(0), TreeView)
                 Dim dg = CType(f.Controls.Find("DG", True)(0), DataGridView)
@@ -114,3 +92,61 @@ Public Class Part013_PickListTests
         Assert.Same(ds.Tables(0).Rows(2), row)
     End Sub
 End Class
+
+''' <summary>
+''' Drives the program's modal dialogs in tests. A message box is the program's error path
+''' (ShowMsgBox in every Catch): it is closed and the test fails with its text instead of hanging.
+''' </summary>
+Friend Module ModalDriver
+    Private Function IsMessageBox(f As Form) As Boolean
+        Return f.Visible AndAlso f.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox")
+    End Function
+
+    ' Runs action while closing any message box it raises; throws with the box's text.
+    Sub Watch(action As Action)
+        Dim shown As String = Nothing
+        Dim watchdog As New Timer With {.Interval = 100}
+        AddHandler watchdog.Tick, Sub()
+                                      For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(AddressOf IsMessageBox).ToArray()
+                                          Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                          shown = If(shown, If(fld Is Nothing, f.Text, CStr(fld.GetValue(f))))
+                                          f.Close()
+                                      Next
+                                  End Sub
+        watchdog.Start()
+        Try
+            action()
+        Finally
+            watchdog.Dispose()
+        End Try
+        If shown IsNot Nothing Then Throw New Exception("message box: " & shown)
+    End Sub
+
+    ' Runs work on the first shown form of type T while open() is in its modal loop, then closes
+    ' what is left open.
+    Function RunModal(Of T As Form, R)(work As Action(Of T), open As Func(Of R)) As R
+        Dim failure As Exception = Nothing, result As R
+        Dim tick As New Timer With {.Interval = 50}
+        AddHandler tick.Tick, Sub()
+                                  Dim target = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible)
+                                  If target Is Nothing Then Exit Sub
+                                  tick.Stop()
+                                  Try
+                                      work(target)
+                                  Catch ex As Exception
+                                      failure = ex
+                                  End Try
+                                  For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible).ToArray()
+                                      f.Close()
+                                  Next
+                              End Sub
+        tick.Start()
+        Try
+            Watch(Sub() result = open())
+        Finally
+            tick.Dispose()
+        End Try
+        If failure IsNot Nothing Then Throw New Exception("in the dialog", failure)
+        Return result
+    End Function
+End Module

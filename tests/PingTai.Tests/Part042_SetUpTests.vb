@@ -20,25 +20,14 @@ Public Class Part042_SetUpTests
         bt.Rows.Add(tempID, PelbeNorEnum.BillType.Dg, 0)
         Dim btDs As New DataSet
         btDs.Tables.Add(bt)
-        Dim failure As Exception = Nothing
-        Using f As New FrmSetUp With {.m_FSaveKey = saveKey, .m_FType = 1, .m_FTempID = tempID, .m_BstransactionDs = btDs, .m_HeadCol = headCol}
-            Dim tick As New Timer With {.Interval = 50}
-            AddHandler tick.Tick, Sub()
-                                      tick.Stop()
-                                      Try
-                                          work(f)
-                                      Catch ex As Exception
-                                          failure = ex
-                                      End Try
-                                      For Each o As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                                          If o.Visible Then o.Close()
-                                      Next
-                                  End Sub
-            tick.Start()
-            f.ShowDialog()
-            tick.Dispose()
-        End Using
-        If failure IsNot Nothing Then Throw New Exception("in the dialog", failure)
+        ModalDriver.RunModal(Of FrmSetUp, Object)(
+            work,
+            Function()
+                Using f As New FrmSetUp With {.m_FSaveKey = saveKey, .m_FType = 1, .m_FTempID = tempID, .m_BstransactionDs = btDs, .m_HeadCol = headCol}
+                    f.ShowDialog()
+                End Using
+                Return Nothing
+            End Function)
     End Sub
 
     Private Shared Function Find(Of T As Control)(f As Control, name As String) As T

@@ -1,0 +1,103 @@
+Imports System.IO
+Imports NPOI.XSSF.UserModel
+Imports Pelbenor.PingTai.SyroDor
+
+''' <summary>
+''' 007, the form framework: Excel import into a grid's dataset, the base-item matrix of a bill's
+''' lines, and the event-function rows of a template read from the database.
+''' </summary>
+Public Class Part007_FrameworkTests
+
+    Private Shared Function Field(headText As String, mapName As String) As Hashtable
+        Dim h As New Hashtable
+        h("HeadText") = headText
+        h("MapName") = mapName
+        h("DValue") = ""
+        Return h
+    End Function
+
+    <Fact>
+    Public Sub ImportFromExcel_MapsTitlesToFieldsAndSkipsEmptyRows()
+        Dim file As String = Path.Combine(Path.GetTempPath(), "pt007-" & Guid.NewGuid().ToString("N") & ".xlsx")
+        Dim book As New XSSFWorkbook
+        Dim sheet = book.CreateSheet("S")
+        Dim r0 = sheet.CreateRow(0)
+        r0.CreateCell(0).SetCellValue("数量")
+        r0.CreateCell(1).SetCellValue("备注")
+        r0.CreateCell(2).SetCellValue("编号")
+        Dim r1 = sheet.CreateRow(1)
+        r1.CreateCell(0).SetCellValue(3.5)
+        r1.CreateCell(1).SetCellValue("x")
+        r1.CreateCell(2).SetCellValue("A01")
+        sheet.CreateRow(2)
+        Dim r3 = sheet.CreateRow(3)
+        r3.CreateCell(2).SetCellValue("A02")
+        Using s As New FileStream(file, FileMode.Create)
+            book.Write(s)
+        End Using
+        Dim importCol As New Collection
+        importCol.Add(Field("编号", "FENo"))
+        importCol.Add(Field("数量", "FEQty"))
+        Dim ds As New DataSet
+        Dim dt = ds.Tables.Add("DefaultTable")
+        dt.Columns.Add("FENo", GetType(String))
+        dt.Columns.Add("FEQty", GetType(Decimal))
+        Try
+            Dim result = New ImportFromExcel().ImportFromExcel(importCol, ds, file)
+            Assert.Equal(2, result.Tables(0).Rows.Count)
+            Assert.Equal("A01", result.Tables(0).Rows(0)("FENo"))
+            Assert.Equal(3.5D, result.Tables(0).Rows(0)("FEQty"))
+            Assert.Equal("A02", result.Tables(0).Rows(1)("FENo"))
+            Assert.True(IsDBNull(result.Tables(0).Rows(1)("FEQty")))
+        Finally
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub BaseItemLines_OneGridRowPerLineWithAQuantityColumnPerItem()
+        Dim ds As New DataSet
+        Dim dt = ds.Tables.Add("DefaultTable")
+        dt.Columns.Add("FEID", GetType(Integer))
+        dt.Columns.Add("FERow", GetType(Integer))
+        dt.Columns.Add("FEItem", GetType(String))
+        dt.Columns.Add("FESizeID", GetType(Integer))
+        dt.Columns.Add("FEQty", GetType(Decimal))
+        dt.Rows.Add(7, 1, "shirt", 11, 3D)
+        dt.Rows.Add(7, 1, "shirt", 12, 5D)
+        dt.Rows.Add(7, 2, "coat", 11, 2D)
+        Dim grid = ModPub.FillDataSQLFHHeadTextFromBaseItem(ds, "FESizeID").Tables(0)
+        Assert.Equal(2, grid.Rows.Count)
+        Assert.Equal("shirt", grid.Rows(0)("FEItem"))
+        Assert.Equal(3D, grid.Rows(0)("FESizeID_11"))
+        Assert.Equal(5D, grid.Rows(0)("FESizeID_12"))
+        Assert.Equal(2D, grid.Rows(1)("FESizeID_11"))
+        Assert.True(IsDBNull(grid.Rows(1)("FESizeID_12")))
+    End Sub
+End Class
+
+<Collection("Database")>
+Public Class Part007_EventFunctionTests
+    Private ReadOnly m_Db As DatabaseFixture
+
+    Public Sub New(db As DatabaseFixture)
+        m_Db = db
+    End Sub
+
+    <Fact>
+    Public Sub GetEventDatable_NamesEachRowsFunctionAndEventInOrder()
+        BaseFunction.ExecNoReturn("delete from PTBaseFunction where FID in (9701,9702,9703)" & vbCrLf &
+            "delete from PTBaseFunctionExec where FHTempID=9700" & vbCrLf &
+            "insert into PTBaseFunction(FID,FNo,FName,FHFuncName) values(9701,'F01','取单号','SetFNo')" & vbCrLf &
+            "insert into PTBaseFunction(FID,FNo,FName,FHFuncName) values(9702,'AEvButtonClick','按钮','')" & vbCrLf &
+            "insert into PTBaseFunction(FID,FNo,FName,FHFuncName) values(9703,'E02','保存后','AEvSaveEnd')" & vbCrLf &
+            "insert into PTBaseFunctionExec(FID,FHTempID,FHFuncNoID,FHEventNoID,FHCanShu3,FHIndex) values(9711,9700,9701,9703,'select 1',2)" & vbCrLf &
+            "insert into PTBaseFunctionExec(FID,FHTempID,FHFuncNoID,FHEventNoID,FHIndex) values(9712,9700,9701,9702,1)")
+        Dim dt = ModPub.GetEventDatable(9700)
+        Assert.Equal(2, dt.Rows.Count)
+        Assert.Equal("AEvButtonClick", dt.Rows(0)("FHEventName"))
+        Assert.Equal("SetFNo", dt.Rows(0)("FHFunctionName"))
+        Assert.Equal("AEvSaveEnd", dt.Rows(1)("FHEventName"))
+        Assert.Equal("select 1", dt.Rows(1)("FHCanShu3"))
+    End Sub
+End Class
