@@ -47,7 +47,7 @@ Partial Public Class frmSelfDefAdd
     ''' "保留字段": a reserved field fixes the column name (read-only, so Save/AddCloumn treat it
     ''' as reserved: FHChecker1 also adds FHStatusID) and the caption; closed and void fields pick
     ''' their status lists (auxiliary data categories 386 and 387). The names are those FillData
-    ''' recognises; the blank item gives the name back to the user.
+    ''' recognises; the blank item gives a reserved name back to the user.
     ''' </summary>
     Private Sub ComboFieldType_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         If m_Loading Or m_FID <> 0 Then Exit Sub
@@ -66,6 +66,9 @@ Partial Public Class frmSelfDefAdd
             Case "金额" : FName = "FEAmount"
         End Select
         If FName = "" Then
+            ' The data-type handler also resets this combo to the blank item; a name the user
+            ' typed stays, only a reserved one is given back.
+            If Not TxtColName.ReadOnly Then Exit Sub
             TxtColName.ReadOnly = False
             TxtColName.Text = IIf(m_FPage = 0, "FH", "FE")
             TxtSelItemCls.Text = ""

@@ -87,6 +87,12 @@ Partial Public Class DgViewCtl
             DG.SetColWidth(Me.Name & m_TempID, "ColWidth")
             SetQuitFind()
             AddDataBaseButton()
+            ' The list's own query (all records); filters and plug-ins append "and ..." to it.
+            Dim SqlPar As New Hashtable
+            SqlPar("BsTransactionDs") = m_BsTransactionDs
+            SqlPar("BsTemplateDs") = m_BsTemplateDs
+            SqlPar("FilterSQL") = m_FilterStringInside
+            m_SQLOrg = GetSelectSQLByTemplateIDEx(m_TempID, 0, SqlPar)
 
             ' Default filters: template fields with a default value that take part in filtering.
             m_FilterColDefault = New Collection
@@ -103,13 +109,11 @@ Partial Public Class DgViewCtl
         End Try
     End Sub
 
-    ''' <summary>Runs the current query again (or the saved one when there is none yet).</summary>
+    ''' <summary>Runs the current query again; before any query, the list's own (all records).</summary>
     Public Sub Reflash()
         Try
-            If m_SQL Is Nothing OrElse m_SQL = "" Then
-                ShowFilter(1)
-                Exit Sub
-            End If
+            If m_SQL Is Nothing OrElse m_SQL = "" Then m_SQL = m_SQLOrg
+            If m_SQL Is Nothing OrElse m_SQL = "" Then Exit Sub
             m_Ds = GetDataSet(m_SQL, "DefaultTable")
             If m_FHHeadTextFromBaseItemTempID <> 0 Then m_Ds = FillDataSQLFHHeadTextFromBaseItem(m_Ds, m_FHHeadTextFromBaseItemMapName)
             FillDataToGrid(m_Ds)

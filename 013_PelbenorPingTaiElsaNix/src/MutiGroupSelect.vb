@@ -23,7 +23,7 @@ Public Class MutiGroupSelect
             ' Tag holds the group id, and ExpandNode uses it as fparentid, so 0 makes the root
             ' load the top-level groups.
             TempNode.Tag = 0
-            AddTreeNode(DS.Tables(0), TempNode, 0)
+            ' ExpandNode adds the top-level groups (fparentid 0) itself; adding DS here as well listed them twice.
             ExpandNode(TempNode)
             Me.TV.Nodes(0).Expand()
         Catch ex As Exception

@@ -53,7 +53,7 @@ Public Class FastOpen
     ''' <summary>
     ''' Opens menu FID on the main window: its menu item is clicked when the main menu shows it;
     ''' otherwise the main window's click routine gets a menu item made like the start path's
-    ''' (Name = FID, Tag = FTransID, Text = FName). Returns False when neither is there.
+    ''' (Name = FID, Tag = FTransID, Text = FName). Returns False without a main window.
     ''' </summary>
     Public Shared Function OpenMenu(ByVal Main As Form, ByVal FID As Integer, ByVal FName As String, ByVal FTransID As Integer) As Boolean
         If Main Is Nothing Then Return False
@@ -64,14 +64,13 @@ Public Class FastOpen
                 Return True
             End If
         End If
-        Dim Click As System.Reflection.MethodInfo = Main.GetType().GetMethod("manuclicex", _
-            System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Public Or System.Reflection.BindingFlags.IgnoreCase)
-        If Click Is Nothing Then Return False
         Dim Tag As New MenuItem
         Tag.Name = CStr(FID)
         Tag.Text = FName
         Tag.Tag = FTransID
-        Click.Invoke(Main, New Object() {Tag, Nothing, 1})
+        ' The main window's own click routine (025 frmMain.manuclicex), late bound.
+        Dim MainObj As Object = Main
+        MainObj.manuclicex(Tag, Nothing, 1)
         Return True
     End Function
 

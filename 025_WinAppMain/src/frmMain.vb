@@ -421,7 +421,7 @@ Public Class frmMain
                                 ClickShowForm(Val(GetDsValue(ds, j, "FTransID")), Val(GetDsValue(ds, j, "FID")))
                             Else
                                 Dim tag As New MenuItem
-                                tag.Name = ds.Tables(0).Rows(j).Item("FTransID")
+                                tag.Name = ds.Tables(0).Rows(j).Item("FID")
                                 tag.Text = ds.Tables(0).Rows(j).Item("FName")
                                 manuclicex(tag, Nothing, 1)
                             End If

@@ -483,6 +483,24 @@ public class Session : IDisposable
             case CommitTransactionStatement: Commit(); break;
             case RollbackTransactionStatement: Rollback(); break;
             case SaveTransactionStatement: break;
+            case BackupDatabaseStatement bk:
+                {
+                    // BACKUP DATABASE x TO DISK = 'file': a copy of the data file
+                    var file = Conv.ToStr(Eval(bk.Devices[0].PhysicalDevice, tx));
+                    if (File.Exists(file)) File.Delete(file);
+                    ExecSql($"VACUUM INTO {Lit(file)}");
+                    break;
+                }
+            case RestoreStatement rs:
+                {
+                    // RESTORE DATABASE x FROM DISK = 'file' WITH REPLACE: the data file's content is replaced by the copy's
+                    var file = Conv.ToStr(Eval(rs.Devices[0].PhysicalDevice, tx));
+                    if (!File.Exists(file)) throw new SqlError(3201, $"Cannot open backup device '{file}'. Operating system error 2(The system cannot find the file specified.).");
+                    using (var src = new SqliteConnection(new SqliteConnectionStringBuilder { DataSource = file, Mode = SqliteOpenMode.ReadOnly, Pooling = false }.ToString()))
+                    { src.Open(); src.BackupDatabase(Conn); }
+                    Invalidate();
+                    break;
+                }
             case TryCatchStatement tc:
                 try { return Block(tc.TryStatements.Statements, tx); }
                 catch (SqlError) { return Block(tc.CatchStatements.Statements, tx); }
@@ -595,7 +613,14 @@ public class Session : IDisposable
         }
     }
 
-    static string Wrap(string sql, SqlType t) => t?.Name == "datetime" ? $"t_dt({sql})" : sql;
+    /// <summary>A value stored into a column: dates in the stored form, numbers converted as T-SQL does ('' is 0).</summary>
+    static string Wrap(string sql, SqlType t) => t?.Name switch
+    {
+        "datetime" => $"t_dt({sql})",
+        "decimal" => $"t_convert('decimal({t.Prec},{t.Scale})', {sql})",
+        "int" or "bigint" or "smallint" or "tinyint" or "bit" or "float" or "real" => $"t_convert('{t.Name}', {sql})",
+        _ => sql
+    };
 
     void DoInsert(InsertSpecification ins, Tx tx)
     {
@@ -618,7 +643,7 @@ public class Session : IDisposable
                 case SelectInsertSource s:
                     {
                         var q = tx.TopQuery(s.Select);
-                        sql = !types.Any(t => t?.Name == "datetime") ? head + q
+                        sql = !types.Any(t => t != null && !t.IsString) ? head + q
                             : $"WITH __q({string.Join(", ", cols.Select((_, i) => "c" + i))}) AS ({q}) " + head + "SELECT " + string.Join(", ", cols.Select((_, i) => Wrap("c" + i, types[i]))) + " FROM __q";
                         break;
                     }
@@ -742,6 +767,9 @@ public class Session : IDisposable
         }
         ExecSql($"CREATE {(table.StartsWith("#") ? "TEMP " : "")}TABLE {Tx.Q(table)} ({string.Join(", ", parts)})");
         Invalidate();
+        var seed = defs.ColumnDefinitions.FirstOrDefault(d => d.IdentityOptions?.IdentitySeed != null)?.IdentityOptions.IdentitySeed;
+        if (seed != null && Conv.ToLong(Eval(seed, tx)) is long first && first != 1)
+            ExecSql($"INSERT INTO {(table.StartsWith("#") ? "temp" : "main")}.sqlite_sequence (name, seq) VALUES ({Lit(table)}, {first - 1})");
     }
 
     void CreateView(ViewStatementBody v, Tx tx)

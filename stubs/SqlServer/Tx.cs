@@ -423,12 +423,16 @@ public class Tx
         if (b.BinaryExpressionType == BinaryExpressionType.BitwiseXor) return $"(({a}) | ({c})) - (({a}) & ({c}))";
         SqlType ta = TypeOf(b.FirstExpression), tc = TypeOf(b.SecondExpression);
         if (b.BinaryExpressionType == BinaryExpressionType.Subtract && ta?.Name == "datetime" && tc?.Name != "datetime") return $"t_dateadd('day', -({c}), {a})";
+        // integer division only between integers: decimals that hold whole numbers are stored as SQLite integers
+        if (b.BinaryExpressionType == BinaryExpressionType.Divide && !(IsInt(ta) && IsInt(tc))) return $"(CAST({a} AS REAL) / {c})";
         if (b.BinaryExpressionType != BinaryExpressionType.Add) return $"({a} {Op(b.BinaryExpressionType)} {c})";
         if (ta?.IsString == true && tc?.IsString == true) return $"({a} || {c})";
         if (ta?.IsNumeric == true && tc?.IsNumeric == true) return $"({a} + {c})";
         if (ta?.IsString == true && tc?.IsNumeric == true || tc?.IsString == true && ta?.IsNumeric == true) return $"(t_convert('float', {a}) + t_convert('float', {c}))";
         return $"t_add({a}, {c})";
     }
+
+    static bool IsInt(SqlType t) => t?.Name is "int" or "bigint" or "smallint" or "tinyint" or "bit";
 
     /// <summary>A string literal compared with a datetime is rewritten in the stored form.</summary>
     string DateSide(ScalarExpression e, ScalarExpression other)

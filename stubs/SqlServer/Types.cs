@@ -76,6 +76,7 @@ public static class Conv
             case double f: d = new DateTime(1900, 1, 1).AddDays(f); return true;
             case string s:
                 s = s.Trim();
+                if (s == "") { d = new DateTime(1900, 1, 1); return true; } // '' converts to 1900-01-01 in T-SQL
                 if (DateTime.TryParseExact(s, DtFormats, Inv, DateTimeStyles.AllowWhiteSpaces, out d)) { if (s.Length <= 8 && s.Contains(':')) d = new DateTime(1900, 1, 1) + d.TimeOfDay; return true; }
                 if (DateTime.TryParse(s, Inv, DateTimeStyles.AllowWhiteSpaces, out d)) return true;
                 return DateTime.TryParse(s, CultureInfo.GetCultureInfo("zh-CN"), DateTimeStyles.AllowWhiteSpaces, out d);
@@ -133,7 +134,7 @@ public static class Conv
         switch (t.Name)
         {
             case "int": case "bigint": case "smallint": case "tinyint":
-                if (v is string s1 && TryDate(s1, out _) && !IsNumericText(s1)) throw new SqlError(245, $"Conversion failed when converting the varchar value '{s1}' to data type {t.Name}.");
+                if (v is string s1 && s1.Trim() != "" && !IsNumericText(s1) && TryDate(s1, out _)) throw new SqlError(245, $"Conversion failed when converting the varchar value '{s1}' to data type {t.Name}.");
                 if (v is DateTime d1) return (long)(d1 - new DateTime(1900, 1, 1)).TotalDays;
                 return ToLong(v);
             case "bit": return ToDouble(v) != 0 ? 1L : 0L;
@@ -298,7 +299,7 @@ public static class Funcs
         if (a == null || b == null) return null;
         if (a is string sa && b is string sb) return sa + sb;
         if (a is byte[] ba && b is byte[] bb) return ba.Concat(bb).ToArray();
-        if (a is string da && !Conv.IsNumericText(da) && Conv.TryDate(da, out var d1)) return Conv.DtText(d1.AddDays(Conv.ToDouble(b).Value));
+        if (a is string da && da.Trim() != "" && !Conv.IsNumericText(da) && Conv.TryDate(da, out var d1)) return Conv.DtText(d1.AddDays(Conv.ToDouble(b).Value));
         if (a is long la && b is long lb) return la + lb;
         if (a is string && b is long) return Conv.ToLong(a) + (long)b;
         if (b is string && a is long) return (long)a + Conv.ToLong(b);
@@ -310,7 +311,7 @@ public static class Funcs
         var t = SqlType.Parse(type) ?? throw new SqlError(243, $"Type {type} is not a defined system type.");
         v = N(v);
         if (v == null) return null;
-        if (t.IsString && style != null && (v is string && !Conv.IsNumericText(v)) && Conv.TryDate(v, out var d))
+        if (t.IsString && style != null && (v is string sv && sv.Trim() != "" && !Conv.IsNumericText(v)) && Conv.TryDate(v, out var d))
         {
             string f = Conv.ToLong(style) switch
             {
@@ -321,7 +322,7 @@ public static class Funcs
             var r = d.ToString(f, Inv);
             return t.Len > 0 && r.Length > t.Len ? r.Substring(0, t.Len) : r;
         }
-        if (t.Name == "int" && v is string s && !Conv.IsNumericText(s)) throw new SqlError(245, $"Conversion failed when converting the varchar value '{s}' to data type int.");
+        if (t.Name == "int" && v is string s && s.Trim() != "" && !Conv.IsNumericText(s)) throw new SqlError(245, $"Conversion failed when converting the varchar value '{s}' to data type int.");
         return Conv.ToStore(v, t);
     }
 

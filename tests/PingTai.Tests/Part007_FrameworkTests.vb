@@ -100,4 +100,22 @@ Public Class Part007_EventFunctionTests
         Assert.Equal("AEvSaveEnd", dt.Rows(1)("FHEventName"))
         Assert.Equal("select 1", dt.Rows(1)("FHCanShu3"))
     End Sub
+
+    <Fact>
+    Public Sub ListFromClsPub_RefreshShowsTheTablesRecords()
+        BaseFunction.ExecNoReturn("delete from BsTransaction where FID=9750" & vbCrLf & "delete from BsTemplate where FType=9750" & vbCrLf &
+            "insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName,FHeadTable) values(9750,'9750',-2,1,'日志','日志9750','BsLog')" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) select 9750,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave from BsTemplate where FType=1114" & vbCrLf &
+            "delete from BsLog where FID in (9751,9752)" & vbCrLf &
+            "insert into BsLog(FID,FUserName,FText) values(9751,'a','one')" & vbCrLf & "insert into BsLog(FID,FUserName,FText) values(9752,'b','two')")
+        Dim expected As Integer = CInt(BaseFunction.ExecReturnName("select count(*) n from BsLog", "n"))
+        Dim f = CType(New ClsPub().ShowFromNoRightCheck(Nothing, False, "L9750", 9750), BaseDGView)
+        Try
+            f.DgView.Reflash()
+            Assert.Equal(expected, f.DgView.m_Ds.Tables(0).Rows.Count)
+            Assert.Equal("日志9750      共查到" & expected & "条记录", f.Text)
+        Finally
+            f.Close()
+        End Try
+    End Sub
 End Class

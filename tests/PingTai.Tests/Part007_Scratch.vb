@@ -7,64 +7,38 @@ Public Class Part007_Scratch
         m_Db = db
     End Sub
 
-    Private Shared Function Dump(f As Control, depth As Integer) As String
-        Dim s As String = New String(" "c, depth) & f.GetType.Name & " '" & f.Text & "'" & vbLf
-        If f.GetType.Name = "MessageBoxForm" Then
-            For Each fi In f.GetType.GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                If fi.FieldType Is GetType(String) Then s &= "  MSG " & fi.Name & "=" & CStr(fi.GetValue(f)) & vbLf
-            Next
-        End If
-        For Each c As Control In f.Controls
-            If depth < 3 Then s &= Dump(c, depth + 1)
-        Next
-        Return s
-    End Function
-
-    Private Shared Function Run(work As Func(Of Object)) As String
+    <Fact>
+    Public Sub Smoke()
         Dim log As String = ""
-        Dim tick As New Timer With {.Interval = 1500}
+        BaseFunction.ExecNoReturn("delete from BsTransaction where FID=9760" & vbCrLf & "delete from BsTemplate where FType=9760" & vbCrLf &
+            "insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName,FHeadTable) values(9760,'9760',-6,1,'日志','日志9760','BsLog')" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) select 9760,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave from BsTemplate where FType=1114" & vbCrLf &
+            "delete from PTBaseFunction where FID in (9761,9762)" & vbCrLf & "delete from PTBaseFunctionExec where FHTempID=9760" & vbCrLf &
+            "insert into PTBaseFunction(FID,FNo,FName,FHFuncName) values(9761,'F9761','按SQL填','FillRowDataBySQL')" & vbCrLf &
+            "insert into PTBaseFunction(FID,FNo,FName,FHFuncName) values(9762,'E9762','加载后','AEvFormLoadEnd')" & vbCrLf &
+            "insert into PTBaseFunctionExec(FID,FHTempID,FHFuncNoID,FHEventNoID,FHCanShu2,FHCanShu3) values(9763,9760,9761,9762,'FText','select ''filled'' FText')")
+        PelbeNorEnum.g_AppPath = IO.Path.Combine(DatabaseFixture.RepoRoot(), "bin")
+        Dim tick As New Timer With {.Interval = 3000}
         AddHandler tick.Tick, Sub()
                                   tick.Stop()
                                   For Each o As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                                      log &= "OPEN: " & Dump(o, 0)
+                                      If o.GetType.Name = "MessageBoxForm" Then
+                                          Dim ty As Type = o.GetType
+                                          Dim fi = ty.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                          log &= "MSG: " & CStr(fi?.GetValue(o)) & vbLf
+                                      End If
                                       o.Close()
                                   Next
                               End Sub
         tick.Start()
-        Dim r As Object = Nothing
         Try
-            r = work()
-            log &= "RESULT: " & If(r Is Nothing, "Nothing", r.GetType.FullName) & vbLf
-            Dim t As Date = Now
-            Do While Now < t.AddSeconds(2.5)
-                Application.DoEvents()
-                Threading.Thread.Sleep(20)
-            Loop
+            Dim f = CType(New ClsPub().ShowBaseText(Nothing, False, "T9760", 9760), BaseText)
+            log &= "FText=" & f.GetHeadText("FText") & vbLf
+            f.Close()
         Catch ex As Exception
-            log &= "EX: " & ex.ToString & vbLf
+            log &= "EX: " & ex.ToString
         End Try
-        Return log
-    End Function
-
-    <Fact>
-    Public Sub Smoke()
-        Dim log As String = ""
-        PelbeNorEnum.g_UserFID = 1
-        log &= "== list 1114" & vbLf & Run(Function()
-                                               Dim p As New ClsPub
-                                               Dim f = p.ShowFromNoRightCheck(Nothing, False, "L1114", 1114)
-                                               If TypeOf f Is BaseDGView Then
-                                                   Dim v = CType(f, BaseDGView)
-                                                   log &= "rows=" & v.DgView.DG.RowCount & " cols=" & v.DgView.DG.ColumnCount & " ts=" & v.DgView.TS.Items.Count & " text=" & v.Text & vbLf
-                                               End If
-                                               Return f
-                                           End Function)
-        log &= "== edit 1114" & vbLf & Run(Function()
-                                               Dim p As New ClsPub
-                                               Dim ht As New Hashtable
-                                               ht("ShowDialog") = False
-                                               Return p.ShowEdit("E1114", 1114, 0, ht)
-                                           End Function)
-        IO.File.WriteAllText("/tmp/smoke007.txt", log)
+        tick.Stop()
+        IO.File.WriteAllText("/tmp/smoke007b.txt", log)
     End Sub
 End Class
