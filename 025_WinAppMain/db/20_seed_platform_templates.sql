@@ -165,6 +165,9 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
   select -103,0,21,'FHXSGJGNXX','显示高级功能选项',5,1,1,0,0,'0' where not exists(select * from BsTemplate where FType=-103 and MapName='FHXSGJGNXX')
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue,FMutiLine)
   select -103,0,22,'FHBZSM','帮助说明',1,1,1,1,0,'',1 where not exists(select * from BsTemplate where FType=-103 and MapName='FHBZSM')
+-- A picture field's name is written into a column of the form's table when the record is saved
+-- (CSGroupBox.SavePicToDb), so BsTransaction gets the column FHYSTP (01_schema.sql lacks it).
+alter table BsTransaction add FHYSTP varchar(200) not null default('')
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue)
   select -103,0,23,'FHYSTP','预览',13,1,1,1,0,'' where not exists(select * from BsTemplate where FType=-103 and MapName='FHYSTP')
 

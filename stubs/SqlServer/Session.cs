@@ -435,7 +435,14 @@ public class Session : IDisposable
             case PrintStatement p: Out.Info(Conv.ToStr(Eval(p.Expression, tx)) ?? ""); break;
             case RaiseErrorStatement re: RaiseError(re, tx); break;
             case ExecuteStatement ex: return DoExecute(ex.ExecuteSpecification, tx);
-            case CreateTableStatement ct: CreateTable(ct, tx); break;
+            case CreateTableStatement ct: CreateTable(Tx.Name(ct.SchemaObjectName), ct.Definition, tx); break;
+            case DeclareTableVariableStatement tv:
+                {
+                    var n = tv.Body.VariableName.Value.ToLowerInvariant();
+                    ExecSql($"DROP TABLE IF EXISTS temp.{Tx.Q(n)}");
+                    CreateTable(n, tv.Body.Definition, tx);
+                    break;
+                }
             case AlterTableAddTableElementStatement at:
                 foreach (var d in at.Definition.ColumnDefinitions) ExecSql($"ALTER TABLE {Tx.Q(Tx.Name(at.SchemaObjectName))} ADD COLUMN {ColDef(d, tx, false, true)}");
                 Invalidate(); break;
@@ -624,8 +631,7 @@ public class Session : IDisposable
 
     void DoInsert(InsertSpecification ins, Tx tx)
     {
-        if (ins.Target is not NamedTableReference target) throw new SqlError(50000, "INSERT target not supported by the stand-in");
-        string table = Tx.Name(target.SchemaObject);
+        string table = TargetName(ins.Target);
         var all = Columns(table);
         if (all.Count == 0) throw new SqlError(208, $"Invalid object name '{table}'.");
         var cols = ins.Columns.Count > 0 ? ins.Columns.Select(c => c.MultiPartIdentifier.Identifiers[^1].Value).ToList() : all.Where(c => !c.Identity).Select(c => c.Name).ToList();
@@ -667,6 +673,13 @@ public class Session : IDisposable
         Done(n);
     }
 
+    static string TargetName(TableReference t) => t switch
+    {
+        NamedTableReference n => Tx.Name(n.SchemaObject),
+        VariableTableReference v => v.Variable.Name.ToLowerInvariant(),
+        _ => throw new SqlError(50000, "This kind of target is not supported by the stand-in")
+    };
+
     /// <summary>Finds the table an UPDATE/DELETE target names: an alias or a table in the FROM clause.</summary>
     static (string table, string alias) Target(string name, FromClause from)
     {
@@ -683,8 +696,7 @@ public class Session : IDisposable
 
     void DoUpdate(UpdateSpecification u, Tx tx)
     {
-        if (u.Target is not NamedTableReference target) throw new SqlError(50000, "UPDATE target not supported by the stand-in");
-        var (table, alias) = Target(Tx.Name(target.SchemaObject), u.FromClause);
+        var (table, alias) = Target(TargetName(u.Target), u.FromClause);
         var all = Columns(table);
         var sets = u.SetClauses.OfType<AssignmentSetClause>().ToList();
         string sql;
@@ -715,8 +727,7 @@ public class Session : IDisposable
 
     void DoDelete(DeleteSpecification d, Tx tx)
     {
-        if (d.Target is not NamedTableReference target) throw new SqlError(50000, "DELETE target not supported by the stand-in");
-        var (table, alias) = Target(Tx.Name(target.SchemaObject), d.FromClause);
+        var (table, alias) = Target(TargetName(d.Target), d.FromClause);
         string sql;
         tx.PushScope(alias ?? table, d.FromClause);
         try
@@ -753,10 +764,9 @@ public class Session : IDisposable
         return sb.ToString();
     }
 
-    void CreateTable(CreateTableStatement ct, Tx tx)
+    /// <summary>CREATE TABLE; temp tables (#t) and table variables (@t) go into SQLite's temp schema.</summary>
+    void CreateTable(string table, TableDefinition defs, Tx tx)
     {
-        string table = Tx.Name(ct.SchemaObjectName);
-        var defs = ct.Definition;
         bool ident = defs.ColumnDefinitions.Any(d => d.IdentityOptions != null);
         var parts = defs.ColumnDefinitions.Select(d => ColDef(d, tx, ident, false)).ToList();
         foreach (var u in defs.TableConstraints.OfType<UniqueConstraintDefinition>())
@@ -765,11 +775,12 @@ public class Session : IDisposable
             if (ident && cols.Count == 1 && defs.ColumnDefinitions.Any(d => d.IdentityOptions != null && string.Equals(d.ColumnIdentifier.Value, cols[0], StringComparison.OrdinalIgnoreCase))) continue;
             parts.Add((u.IsPrimaryKey && !ident ? "PRIMARY KEY (" : "UNIQUE (") + string.Join(", ", cols.Select(Tx.Q)) + ")");
         }
-        ExecSql($"CREATE {(table.StartsWith("#") ? "TEMP " : "")}TABLE {Tx.Q(table)} ({string.Join(", ", parts)})");
+        bool temp = table.StartsWith("#") || table.StartsWith("@");
+        ExecSql($"CREATE {(temp ? "TEMP " : "")}TABLE {Tx.Q(table)} ({string.Join(", ", parts)})");
         Invalidate();
         var seed = defs.ColumnDefinitions.FirstOrDefault(d => d.IdentityOptions?.IdentitySeed != null)?.IdentityOptions.IdentitySeed;
         if (seed != null && Conv.ToLong(Eval(seed, tx)) is long first && first != 1)
-            ExecSql($"INSERT INTO {(table.StartsWith("#") ? "temp" : "main")}.sqlite_sequence (name, seq) VALUES ({Lit(table)}, {first - 1})");
+            ExecSql($"INSERT INTO {(temp ? "temp" : "main")}.sqlite_sequence (name, seq) VALUES ({Lit(table)}, {first - 1})");
     }
 
     void CreateView(ViewStatementBody v, Tx tx)
@@ -852,7 +863,7 @@ public class Session : IDisposable
         finally { Frames.Pop(); Out = save; RowCount = rc; }
     }
 
-    List<string> TempTables() => Query("SELECT name FROM temp.sqlite_master WHERE type = 'table' AND name LIKE '#%'").Rows.Select(r => (string)r[0]).ToList();
+    List<string> TempTables() => Query("SELECT name FROM temp.sqlite_master WHERE type = 'table' AND (name LIKE '#%' OR name LIKE '@%')").Rows.Select(r => (string)r[0]).ToList();
 
     /// <summary>Temp tables made inside EXEC or a procedure go when it returns, as in SQL Server.</summary>
     void DropTempsSince(List<string> before)

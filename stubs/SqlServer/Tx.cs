@@ -39,7 +39,7 @@ public class Tx
         {
             if (f.FirstTokenIndex < 0) return;
             if (f is QueryExpression or NamedTableReference or ColumnReferenceExpression or FunctionCall or LeftFunctionCall or RightFunctionCall or ConvertCall or CastCall
-                or TryConvertCall or TryCastCall or BinaryExpression or BooleanComparisonExpression or GlobalVariableExpression or ParameterlessCall or IIfCall or QueryDerivedTable or BooleanTernaryExpression or ExistsPredicate)
+                or TryConvertCall or TryCastCall or BinaryExpression or BooleanComparisonExpression or GlobalVariableExpression or ParameterlessCall or IIfCall or QueryDerivedTable or BooleanTernaryExpression or ExistsPredicate or VariableTableReference)
             {
                 if (!X.Starts.TryGetValue(f.FirstTokenIndex, out var l)) X.Starts[f.FirstTokenIndex] = l = new();
                 l.Add(f);
@@ -65,6 +65,7 @@ public class Tx
                 BinaryQueryExpression b => Binary(b),
                 QueryParenthesisExpression p => depth > 0 && p.OrderByClause == null ? "SELECT * FROM (" + X(p.QueryExpression) + ")" : X(p.QueryExpression),
                 NamedTableReference n => Q(Name(n.SchemaObject)) + (n.Alias != null ? " AS " + Q(n.Alias.Value) : ""),
+                VariableTableReference vt => Q(vt.Variable.Name.ToLowerInvariant()) + (vt.Alias != null ? " AS " + Q(vt.Alias.Value) : ""),
                 QueryDerivedTable d => "(" + Sub(d.QueryExpression) + ")" + (d.Alias != null ? " AS " + Q(d.Alias.Value) : ""),
                 ColumnReferenceExpression c => Column(c),
                 FunctionCall fc => Function(fc),
@@ -256,6 +257,7 @@ public class Tx
         {
             case NamedTableReference n: l.Add(new(n.Alias?.Value ?? Name(n.SchemaObject), Name(n.SchemaObject), S.ColumnTypes(Name(n.SchemaObject)))); break;
             case QueryDerivedTable d: l.Add(new(d.Alias?.Value, null, QueryTypes(d.QueryExpression))); break;
+            case VariableTableReference v: l.Add(new(v.Alias?.Value ?? v.Variable.Name, v.Variable.Name, S.ColumnTypes(v.Variable.Name.ToLowerInvariant()))); break;
             case JoinTableReference j: AddRefs(j.FirstTableReference, l); AddRefs(j.SecondTableReference, l); break;
             case JoinParenthesisTableReference p: AddRefs(p.Join, l); break;
         }

@@ -35,11 +35,11 @@ Public Class Part006_AdminTests
 End Class
 
 ''' <summary>
-''' 006 field editor over the SQL Server stand-in: a new number field on a form's head table adds
-''' the column (ALTER TABLE) and its BsTemplate row.
+''' 006 over the SQL Server stand-in: a new number field on a form's head table adds the column
+''' (ALTER TABLE) and its BsTemplate row; the rights rows a menu item gets for its form.
 ''' </summary>
 <Collection("Database")>
-Public Class Part006_FieldEditorTests
+Public Class Part006_DatabaseTests
     Public Sub New(ByVal db As DatabaseFixture)
         PelbeNorEnum.g_ConnString = db.ConnString
     End Sub
@@ -82,5 +82,18 @@ Public Class Part006_FieldEditorTests
                      ds.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) r("FID").ToString).ToArray())
         Assert.Equal("物料查看", ds.Tables(0).Rows(0)("FName").ToString)
         Assert.All(ds.Tables(0).Rows.Cast(Of DataRow), Sub(r) Assert.Equal(1, CInt(r("FVisible"))))
+    End Sub
+    <Fact>
+    Public Sub Tool_ExportOneRow_ScriptRestoresTheField()
+        BaseFunction.ExecNoReturn("insert into BsTemplate(FType,FPage,MapName,HeadText,ColType,FDec) values(990603,0,'FHPrice','单价',2,4)")
+        Using tool As New CalsaVan.PingTai.SoftTools.tool With {.m_ExportOneRow = True, .m_MapName = "FHPrice", .m_TempID = 990603}
+            Dim script As String = tool.CreateExportScript()
+            BaseFunction.ExecNoReturn("delete from BsTemplate where FType=990603")
+            BaseFunction.ExecNoReturn(script.Replace(vbCrLf & "go", ""))
+        End Using
+        Dim ds As DataSet = BaseFunction.GetDataSet("select HeadText,ColType,FDec from BsTemplate where FType=990603 and MapName='FHPrice'")
+        Assert.Equal(1, ds.Tables(0).Rows.Count)
+        Assert.Equal("单价", ds.Tables(0).Rows(0)("HeadText").ToString)
+        Assert.Equal(4, CInt(ds.Tables(0).Rows(0)("FDec")))
     End Sub
 End Class

@@ -8,10 +8,15 @@ Imports WinAppMain
 ''' </summary>
 <Collection("Database")>
 Public Class Part025_LoginTests
+    Implements IDisposable
     Private ReadOnly m_Db As DatabaseFixture
+    Private ReadOnly m_Saved As Object()
 
     Public Sub New(db As DatabaseFixture)
         m_Db = db
+        ' The session as the other tests of the collection have it, put back afterwards.
+        m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_UserName, PelbeNorEnum.g_UserFID, PelbeNorEnum.g_JiaoSeID, PelbeNorEnum.g_FHZDNoID,
+                   PelbeNorEnum.g_BranchID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_CustName, PelbeNorEnum.g_AppPath}
         ' Account.ini as the README describes it, in a folder of its own, pointing at the stand-in.
         Dim dir As String = Path.Combine(Path.GetTempPath(), "Part025" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
@@ -40,6 +45,12 @@ Public Class Part025_LoginTests
         boxes = n
         Return f
     End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_UserName = m_Saved(1) : PelbeNorEnum.g_UserFID = m_Saved(2)
+        PelbeNorEnum.g_JiaoSeID = m_Saved(3) : PelbeNorEnum.g_FHZDNoID = m_Saved(4) : PelbeNorEnum.g_BranchID = m_Saved(5)
+        PelbeNorEnum.g_ZhanDianID = m_Saved(6) : PelbeNorEnum.g_CustName = m_Saved(7) : PelbeNorEnum.g_AppPath = m_Saved(8)
+    End Sub
 
     <Fact>
     Public Sub Login_sets_the_session_globals_and_opens_a_session_row()
