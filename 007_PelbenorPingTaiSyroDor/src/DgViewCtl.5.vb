@@ -34,7 +34,7 @@ Partial Public Class DgViewCtl
             sql = "select * from bsbutton where fhtype=" & m_TempID & " order by FHIndex,fid"
             sqlDs = GetDataSet(sql, )
             If Not sqlDs Is Nothing Then
-                If sqlDs.Tables(0).Rows.Count > 0 Then
+                If sqlDs.Tables(0).Rows.Count > FMaxButtonNum - 1 Then
                     ' The first eight rows, in FHIndex then fid order, only show or hide
                     ' buttons that already exist, matched by FHName. Reordering rows in
                     ' bsbutton changes which buttons are toggled and which are added.

@@ -62,8 +62,7 @@ Public Class Pubcls
                 Dim BsTransactionDs As DataSet = Pelbenor.PingTai.BaseFunction.GetBsTransaction(-116)
                 ' With no transaction row for -116, nothing opens.
                 If BsTransactionDs.Tables(0).Rows.Count > 0 Then
-                    ' 007's ClsPub is made from its assembly by name (late bound), so this part needs no compile-time reference to 007.
-                    Dim Fpub As Object = Activator.CreateInstance("Pelbenor.PingTai.SyroDor", "Pelbenor.PingTai.SyroDor.ClsPub").Unwrap()
+                    Dim Fpub As Pelbenor.PingTai.SyroDor.ClsPub = New Pelbenor.PingTai.SyroDor.ClsPub
                     ' The form name takes the transaction's FID, e.g. FID 5 gives "ShowSelf5".
                     Dim FrmName As String = "ShowSelf" & BsTransactionDs.Tables(0).Rows(0).Item("FID")
                     Dim Ftitle As String = BsTransactionDs.Tables(0).Rows(0).Item("FDescription")

@@ -1,0 +1,200 @@
+Imports Pelbenor.PingTai.SyroDor
+
+''' <summary>
+''' 007 forms opened as the program opens them (ClsPub.ShowFrom / ShowEdit) on template rows each
+''' test writes, against the SQL Server stand-in: what a user enters reaches the table and comes back.
+''' </summary>
+<Collection("Database")>
+Public Class Part007_FormTests
+    Implements IDisposable
+    Private ReadOnly m_Db As DatabaseFixture
+    Private ReadOnly m_Saved As Object()
+
+    Public Sub New(db As DatabaseFixture)
+        m_Db = db
+        ' The session clock as frmMain sets it at start, so the idle-time check lets buttons work.
+        PelbeNorEnum.g_SystemTime = Now
+        PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
+        ' Signed in as Admin with a session row, as the login leaves it (rights are checked against bsdenglu).
+        m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath}
+        ' The program's folder: the module classes and 040's event functions are loaded from it by name.
+        PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
+        BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
+        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
+        PelbeNorEnum.g_UserID = "Admin"
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_ZhanDianID = m_Saved(1) : PelbeNorEnum.g_AppPath = m_Saved(2)
+    End Sub
+
+    ' A template: its BsTransaction row and one BsTemplate row per "page|MapName|HeadText|ColType".
+    Private Shared Sub Template(id As Integer, fType As Integer, head As String, entry As String, fields As String())
+        Dim sql As String = "delete from BsTransaction where FID=" & id & vbCrLf & "delete from BsTemplate where FType=" & id & vbCrLf &
+            "insert into BsTransaction(FID,FNo,FType,FParentID,FFormName,FHeadTable,FEntryTable) values(" & id & ",'" & id & "'," & fType & ",1,'F" & id & "','" & head & "','" & entry & "')"
+        For i As Integer = 0 To fields.Length - 1
+            Dim p = fields(i).Split("|"c)
+            sql &= vbCrLf & "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,CtlTop,CtlLeft,CtlWidth,CtlHeight) values(" &
+                id & "," & p(0) & "," & i & ",'" & p(1) & "','" & p(2) & "'," & p(3) & "," & (i * 30 + 5) & ",80,120,21)"
+        Next
+        BaseFunction.ExecNoReturn(sql)
+    End Sub
+
+    ' Toolbar rows of a template: FHInQuery 1 for the list, 2 for the editor.
+    Private Shared Sub Buttons(id As Integer, inQuery As Integer, keys As String)
+        Dim sql As String = "delete from bsbutton where FHType=" & id & " and FHInQuery=" & inQuery
+        Dim k = keys.Split(","c)
+        For i As Integer = 0 To k.Length - 1
+            sql &= vbCrLf & "insert into bsbutton(FID,FHType,FHIndex,FHKey,FHName,FHInQuery) values(" & (id * 100 + inQuery * 10 + i) & "," & id & "," & i & ",'" & k(i) & "','" & k(i) & "'," & inQuery & ")"
+        Next
+        BaseFunction.ExecNoReturn(sql)
+    End Sub
+
+    ' A click on a toolbar item as the user makes it: the ToolStrip raises ItemClicked. A message box
+    ' other than the expected one fails the test.
+    Private Shared Sub Click(ts As ToolStrip, name As String, Optional box As String = Nothing)
+        Dim item As ToolStripItem = ts.Items(name)
+        Assert.NotNull(item)
+        Dim raise = GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim shown As String = Nothing
+        Try
+            ModalDriver.Watch(Sub() raise.Invoke(ts, {New ToolStripItemClickedEventArgs(item)}))
+        Catch ex As Exception When box IsNot Nothing
+            shown = ex.Message
+        End Try
+        If box IsNot Nothing Then Assert.Equal("message box: " & box, shown)
+    End Sub
+
+    <Fact>
+    Public Sub Card_NewRecordIsSavedAndShownWhenReopened()
+        BaseFunction.ExecNoReturn("if object_id('T7Card') is null create table T7Card(FID int primary key, FNo varchar(50), FName varchar(50))" & vbCrLf & "delete from T7Card")
+        Template(9760, -6, "T7Card", "", {"0|FID|内码|1", "0|FNo|编号|1", "0|FName|名称|1"})
+        Buttons(9760, 2, "Add,Save,Delete,Exits")
+        Dim f As BaseText = Nothing, fid As Integer
+        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(9760, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Try
+            Assert.True(f.m_IsNewRecord)
+            f.SetHeadCtlText("FNo", "C01")
+            f.SetHeadCtlText("FName", "卡片")
+            Click(f.TS, "Save", "保存成功")
+            Assert.Equal("卡片", BaseFunction.ExecReturnName("select FName from T7Card where FNo='C01'", "FName"))
+            fid = f.m_FID
+            Assert.NotEqual(0, fid)
+            Assert.False(f.m_IsNewRecord)
+            Click(f.TS, "Add")
+            Assert.Equal("", f.GetHeadText("FName"))
+        Finally
+            f.Close()
+        End Try
+        ' Opened again on the saved record, the card shows what was entered.
+        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(9760, fid, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Try
+            Assert.False(f.m_IsNewRecord)
+            Assert.Equal("C01", f.GetHeadText("FNo"))
+            Assert.Equal("卡片", f.GetHeadText("FName"))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+    <Fact>
+    Public Sub Bill_HeadAndLinesAreSavedAndReadBack()
+        BaseFunction.ExecNoReturn("if object_id('T7Bill') is null create table T7Bill(FID int primary key, FNo varchar(50), FName varchar(50))" & vbCrLf &
+            "if object_id('T7BillE') is null create table T7BillE(FEID int, FEIndex int, FEName varchar(50), FEQty decimal(18,2))" & vbCrLf & "delete from T7Bill delete from T7BillE")
+        Template(9770, -4, "T7Bill", "T7BillE", {"0|FID|内码|1", "0|FNo|单号|1", "0|FName|客户|1", "1|FEID|单据|1", "1|FEIndex|行|1", "1|FEName|品名|1", "1|FEQty|数量|2"})
+        Buttons(9770, 2, "Add,Save,Delete,Exits")
+        Dim f As BaseTextDG = Nothing, fid As Integer
+        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(9770, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Try
+            Assert.True(f.m_IsNewRecord)
+            f.SetHeadCtlText("FNo", "B01")
+            f.SetHeadCtlText("FName", "客户甲")
+            ' Two lines typed into the grid: the first blank row, then one more.
+            f.DG.Rows(0).Cells("FEName").Value = "苹果"
+            f.DG.Rows(0).Cells("FEQty").Value = 3
+            Dim r = f.DG.Rows(f.DG.Rows.Add())
+            r.Cells("FEName").Value = "梨"
+            r.Cells("FEQty").Value = 5
+            Click(f.TS, "Save", "保存成功")
+            fid = f.m_FID
+            Assert.NotEqual(0, fid)
+            Assert.Equal("客户甲", BaseFunction.ExecReturnName("select FName from T7Bill where FID=" & fid, "FName"))
+            Assert.Equal(2, BaseFunction.ExecReturnRowCount("select * from T7BillE where FEID=" & fid))
+        Finally
+            f.Close()
+        End Try
+        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(9770, fid, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Try
+            Assert.False(f.m_IsNewRecord)
+            Assert.Equal("B01", f.GetHeadText("FNo"))
+            Assert.Equal("苹果", f.DG.Rows(0).Cells("FEName").Value)
+            Assert.Equal(5D, CDec(f.DG.Rows(1).Cells("FEQty").Value))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+    <Fact>
+    Public Sub List_ModuleClassNamedInFTransNameGetsInitAndTheToolbarClicks()
+        BaseFunction.ExecNoReturn("if object_id('T7List') is null create table T7List(FID int primary key, FNo varchar(50), FName varchar(50))" & vbCrLf &
+            "delete from T7List insert into T7List(FID,FNo,FName) values(1,'L1','甲') insert into T7List(FID,FNo,FName) values(2,'L2','乙')")
+        Template(9790, -6, "T7List", "", {"0|FID|内码|1", "0|FNo|编号|1", "0|FName|名称|1"})
+        BaseFunction.ExecNoReturn("update BsTransaction set FTransPos='PingTai.Tests.dll', FTransName='PingTai.Tests.Part007_ListModule' where FID=9790")
+        Buttons(9790, 1, "Add,Delete,Reflesh,Exits")
+        Part007_ListModule.Calls.Clear()
+        Dim f As BaseDGView = Nothing
+        ModalDriver.Watch(Sub() f = New ClsPub().ShowFrom(Nothing, False, "ShowSelf9790", 9790))
+        Try
+            Assert.Equal({"L1", "L2"}, f.DgView.m_Ds.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("FNo"))).OrderBy(Function(x) x).ToArray())
+            BaseFunction.ExecNoReturn("insert into T7List(FID,FNo,FName) values(3,'L3','丙')")
+            Click(f.DgView.TS, "Reflesh")
+            Assert.Equal(3, f.DgView.m_Ds.Tables(0).Rows.Count)
+            ' The module cancels Delete: the rows stay.
+            Click(f.DgView.TS, "Delete")
+            Assert.Equal(3, BaseFunction.ExecReturnRowCount("select * from T7List"))
+            Assert.Equal({"Init 9790", "FormLoadEnd", "Click Reflesh", "Click Delete"}, Part007_ListModule.Calls.ToArray())
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub EventFunctionConfiguredForTheTemplateRunsFrom040AndCancelsTheSave()
+        BaseFunction.ExecNoReturn("if object_id('T7Ev') is null create table T7Ev(FID int primary key, FNo varchar(50), FName varchar(50))" & vbCrLf & "delete from T7Ev" & vbCrLf &
+            "delete from PTBaseFunction where FID in (9801,9802)" & vbCrLf & "delete from PTBaseFunctionExec where FHTempID=9800" & vbCrLf &
+            "insert into PTBaseFunction(FID,FNo,FName,FHFuncName) values(9801,'F9801','取单号','SetFNo')" & vbCrLf &
+            "insert into PTBaseFunction(FID,FNo,FName,FHFuncName) values(9802,'AEvButtonClick','按钮','')" & vbCrLf &
+            "insert into PTBaseFunctionExec(FID,FHTempID,FHFuncNoID,FHEventNoID,FHIndex) values(9811,9800,9801,9802,1)")
+        Template(9800, -6, "T7Ev", "", {"0|FID|内码|1", "0|FNo|编号|1", "0|FName|名称|1"})
+        Buttons(9800, 2, "Add,Save,Exits")
+        Dim f As BaseText = Nothing
+        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(9800, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Try
+            f.SetHeadCtlText("FName", "x")
+            ' 040's SetFNo writes the number and cancels the button: nothing is saved.
+            Click(f.TS, "Save")
+            Assert.Equal("abc", f.GetHeadText("FNo"))
+            Assert.Equal(0, BaseFunction.ExecReturnRowCount("select * from T7Ev"))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+End Class
+
+''' <summary>The module class a list names in FTransPos/FTransName (loaded by the framework from the DLL file).</summary>
+Public Class Part007_ListModule
+    Public Shared ReadOnly Calls As New List(Of String)
+    Private WithEvents m_Trans As BaseDGViewEvent
+
+    Public Sub Init(o As Object)
+        m_Trans = o
+        Calls.Add("Init " & m_Trans.m_Bill.m_TempID)
+    End Sub
+
+    Private Sub m_Trans_AEvFormLoadEnd() Handles m_Trans.AEvFormLoadEnd
+        Calls.Add("FormLoadEnd")
+    End Sub
+
+    Private Sub m_Trans_AEvButtonClick(sender As Object, e As ToolStripItemClickedEventArgs, ByRef bCancel As Boolean) Handles m_Trans.AEvButtonClick
+        Calls.Add("Click " & e.ClickedItem.Name)
+        If e.ClickedItem.Name = "Delete" Then bCancel = True
+    End Sub
+End Class
