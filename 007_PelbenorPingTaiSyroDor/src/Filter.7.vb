@@ -59,10 +59,15 @@ Partial Public Class Filter
     ''' <summary>Fills the filter and order grids from the templates and the saved settings.</summary>
     Public Sub Run()
         Try
+            ' The user's filter choices are kept in FilterSetting.ini of the program folder, as the modules keep theirs.
+            If m_Path = "" Then m_Path = GetAppPath() & "\FilterSetting.ini"
             If m_BsTemplateDs Is Nothing Then m_BsTemplateDs = GetBsTemplate(m_TempID)
             If m_BsTransactionDs Is Nothing Then m_BsTransactionDs = GetBsTransaction(m_TempID)
             If m_BsFilterDs Is Nothing Then m_BsFilterDs = GetDataSet("select a.*,a.HeadText FHeadText from bstemplate a where a.ftype=" & m_TempID & " and a.FIsFilter<>0 order by a.fpage,a.FIndex,a.FID", "DefaultTable")
             m_FType = m_BsTransactionDs.Tables(0).Rows(0)("FType")
+            ' The condition grid and the order grid take their columns from the system templates -104 and -107.
+            DG.m_TempID = -104 : DG.m_FPage = 0 : DG.InitRun()
+            DG1.m_TempID = -107 : DG1.m_FPage = 0 : DG1.InitRun()
             PackageFilter(0)
             PackageOrder(0)
             SetInitSetting()

@@ -55,6 +55,7 @@ Partial Public Class GalriFen
         Try
             If Me.ReadOnly Then Return
             If Me.m_lockbill Then Return
+            If e.Control Is Nothing Then Return
             Dim i As Integer
             ' Collection is 1-based. The first entry whose MapName matches sets the tooltip.
             For i = 1 To m_CalsaVan_ToolTipControls.Count

@@ -10,8 +10,8 @@
 -- 13 picture). A lookup field is <Field> (SelItemCls = template id, or -105 with SelParentID =
 -- bssubmessage list) plus rows <Field>_<Column> whose SelFieldName is the picked row's column.
 
-delete from BsTemplate where FType in (-105,-108,-109,-118,-123,1111,1114,1142,1143)
-delete from BsTransaction where FID in (-105,-108,-109,-118,-123,1111,1114,1142,1143)
+delete from BsTemplate where FType in (-105,-108,-109,-118,-123,1111,1114,1142,1143,10020)
+delete from BsTransaction where FID in (-105,-108,-109,-118,-123,1111,1114,1142,1143,10020)
 GO
 
 -- -105: auxiliary data (辅助资料): tree of tgroup FType -105 categories, grid of their
@@ -208,4 +208,22 @@ insert into bsrightlist(FID,FName,FGroupID,FParentID) select '1143_001','单据�
 insert into bsrightlist(FID,FName,FGroupID,FParentID) select '1143_002','单据事件函数新增',0,-44 where not exists(select * from bsrightlist where FID='1143_002')
 insert into bsrightlist(FID,FName,FGroupID,FParentID) select '1143_003','单据事件函数修改',0,-44 where not exists(select * from bsrightlist where FID='1143_003')
 insert into bsrightlist(FID,FName,FGroupID,FParentID) select '-123_001','权限列表',0,-13 where not exists(select * from bsrightlist where FID='-123_001')
+-- 10020: the formula grid of the formula editor (006 Formula: BsFormu rows of one trigger field,
+-- a row per number field of the form; FHHeadText comes from bstemplate, not saved).
+insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName,FHeadTable)
+  select 10020,'10020',-2,1,'计算公式','计算公式','BsFormu' where not exists(select * from BsTransaction where FID=10020)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(10020,0,1,'FHHeadText','字段名',1,1,1,1,0,'','',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(10020,0,2,'FHMapName','字段',1,1,1,1,1,'','',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(10020,0,3,'FHText','公式',1,1,1,0,1,'','',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(10020,0,4,'FHZXSX','执行顺序',7,1,1,0,1,'','',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(10020,0,5,'FHXSZXGC','显示执行过程',5,1,1,0,1,'','',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(10020,0,6,'FHFormu','公式(字段)',1,0,0,1,1,'','',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(10020,0,7,'FHValueField','相关字段',1,0,0,1,1,'','',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(10020,0,8,'FHName','触发字段',1,0,0,1,1,'','',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(10020,0,9,'FHTempID','模板ID',7,0,0,1,1,'','',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(10020,0,10,'FID','内码',7,0,0,1,0,'','',0)
+-- -100 (menu item editor) is a tree card (FType -1): its save also sets FHNamePingYin =
+-- dbo.f_GetPy(FHName) (CSGroupBox.SavePrivate), so sysmanu gets both (01_schema.sql lacks them).
+alter table sysmanu add FHName varchar(100) not null default('')
+alter table sysmanu add FHNamePingYin varchar(100) not null default('')
 GO

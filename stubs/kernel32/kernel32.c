@@ -111,7 +111,7 @@ static void read_lines(FILE *f, lines_t *l)
     free(buf);
 }
 
-int WritePrivateProfileStringA(const char *section, const char *key, const char *value, const char *file)
+static int write_profile(const char *section, const char *key, const char *value, const char *file)
 {
     if (section == NULL) return key == NULL;
     if (file == NULL || *file == 0) return 0;
@@ -189,4 +189,38 @@ int WritePrivateProfileStringA(const char *section, const char *key, const char 
     free(l.v);
     free(path);
     return ok;
+}
+
+/*
+ * A VB Declare passes its String arguments so that the callee may change them, and Mono copies each one
+ * back by reading as many bytes of the buffer as the string had characters; a UTF-8 buffer with Chinese
+ * text then ends inside a character and the copy-back throws. So that the call returns, each buffer is
+ * left holding whole characters (and blanks) within that many bytes. The ini file is written first.
+ */
+static void settle(char *s)
+{
+    if (s == NULL) return;
+    size_t chars = 0, i;
+    for (i = 0; s[i]; i++) if (((unsigned char)s[i] & 0xC0) != 0x80) chars++;
+    if (i == chars) return;
+    size_t keep = 0, at = 0;
+    while (at < chars) {
+        size_t len = 1;
+        while (((unsigned char)s[at + len] & 0xC0) == 0x80) len++;
+        if (at + len > chars) break;
+        at += len;
+        keep = at;
+    }
+    memset(s + keep, ' ', chars - keep);
+    s[chars] = 0;
+}
+
+int WritePrivateProfileStringA(char *section, char *key, char *value, char *file)
+{
+    int result = write_profile(section, key, value, file);
+    settle(section);
+    settle(key);
+    settle(value);
+    settle(file);
+    return result;
 }

@@ -15,10 +15,10 @@ Public Class Part007_FormTests
         ' The session clock as frmMain sets it at start, so the idle-time check lets buttons work.
         PelbeNorEnum.g_SystemTime = Now
         PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
-        ' Signed in as Admin with a session row, as the login leaves it (rights are checked against bsdenglu).
         m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath}
         ' The program's folder: the module classes and 040's event functions are loaded from it by name.
         PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
+        ' Signed in as Admin with a session row, as the login leaves it (rights are checked against bsdenglu).
         BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
         PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
         PelbeNorEnum.g_UserID = "Admin"
@@ -143,16 +143,75 @@ Public Class Part007_FormTests
         Dim f As BaseDGView = Nothing
         ModalDriver.Watch(Sub() f = New ClsPub().ShowFrom(Nothing, False, "ShowSelf9790", 9790))
         Try
+            ' No saved filter: the list stays empty until the user refreshes it.
+            Assert.Null(f.DgView.m_Ds)
+            Click(f.DgView.TS, "Reflesh")
             Assert.Equal({"L1", "L2"}, f.DgView.m_Ds.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("FNo"))).OrderBy(Function(x) x).ToArray())
+            Assert.Equal(2, f.DgView.DG.Rows.Count)
             BaseFunction.ExecNoReturn("insert into T7List(FID,FNo,FName) values(3,'L3','丙')")
             Click(f.DgView.TS, "Reflesh")
             Assert.Equal(3, f.DgView.m_Ds.Tables(0).Rows.Count)
             ' The module cancels Delete: the rows stay.
             Click(f.DgView.TS, "Delete")
             Assert.Equal(3, BaseFunction.ExecReturnRowCount("select * from T7List"))
-            Assert.Equal({"Init 9790", "FormLoadEnd", "Click Reflesh", "Click Delete"}, Part007_ListModule.Calls.ToArray())
+            Assert.Equal({"Init 9790", "FormLoadEnd", "Click Reflesh", "Click Reflesh", "Click Delete"}, Part007_ListModule.Calls.ToArray())
         Finally
             f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub List_FilterDialogConditionLimitsTheRows()
+        BaseFunction.ExecNoReturn("if object_id('T7Flt') is null create table T7Flt(FID int primary key, FNo varchar(50), FName varchar(50))" & vbCrLf &
+            "delete from T7Flt insert into T7Flt(FID,FNo,FName) values(1,'F1','甲') insert into T7Flt(FID,FNo,FName) values(2,'F2','乙')")
+        Template(9820, -6, "T7Flt", "", {"0|FID|内码|1", "0|FNo|编号|1", "0|FName|名称|1"})
+        BaseFunction.ExecNoReturn("update BsTemplate set FIsFilter=1 where FType=9820 and MapName='FName'")
+        Buttons(9820, 1, "Filter,Reflesh,Exits")
+        ' The relation and logic names of the filter grid, as frmMain loads them at start.
+        Dim saved = PelbeNorEnum.g_FilterDS_LuoJi
+        PelbeNorEnum.g_FilterDS_LuoJi = BaseFunction.GetDataSet("select * from bssubmessage where fParentid=-1000105 order by fno" & vbCrLf & "select * from bssubmessage where fParentid=-1000117 order by fno")
+        PelbeNorEnum.g_FilterDS_LuoJi.Tables(0).TableName = "-1000105"
+        PelbeNorEnum.g_FilterDS_LuoJi.Tables(1).TableName = "-1000117"
+        ' A program folder of its own: the dialog keeps the user's choices in FilterSetting.ini there.
+        PelbeNorEnum.g_AppPath = IO.Path.Combine(IO.Path.GetTempPath(), "pt007-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(PelbeNorEnum.g_AppPath)
+        Dim f As BaseDGView = Nothing
+        ModalDriver.Watch(Sub() f = New ClsPub().ShowFrom(Nothing, False, "ShowSelf9820", 9820))
+        Try
+            ' In the modal filter dialog the user writes 并且 名称 等于 乙 in the first line and confirms.
+            Dim failure As Exception = Nothing
+            Dim tick As New Timer With {.Interval = 50}
+            AddHandler tick.Tick, Sub()
+                                      Dim dlg = Application.OpenForms.OfType(Of Filter)().FirstOrDefault(Function(x) x.Visible)
+                                      If dlg Is Nothing Then Exit Sub
+                                      tick.Stop()
+                                      Try
+                                          Dim grid = CType(dlg.Controls.Find("DG", True)(0), DataGridEdit.GalriFen)
+                                          ' The logic and relation cells hold the name picked from their lists.
+                                          grid.Rows(0).Cells("FLuoJi").Value = "并且"
+                                          grid.Rows(0).Cells("FRe").Value = "等于"
+                                          grid.SetGridCellText(0, "HeadText", "名称")
+                                          grid.SetGridCellText(0, "FValue", "乙")
+                                          grid.SetGridCellText(0, "MapName", "FName")
+                                          grid.SetGridCellText(0, "ColType", "1")
+                                          dlg.PackageData()
+                                      Catch ex As Exception
+                                          failure = ex
+                                      End Try
+                                      If dlg.Visible Then dlg.Close()
+                                  End Sub
+            tick.Start()
+            Try
+                Click(f.DgView.TS, "Filter")
+            Finally
+                tick.Dispose()
+            End Try
+            If failure IsNot Nothing Then Throw New Exception("in the filter dialog", failure)
+            Assert.Equal({"F2"}, f.DgView.m_Ds.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("FNo"))).ToArray())
+        Finally
+            f.Close()
+            PelbeNorEnum.g_FilterDS_LuoJi = saved
+            IO.Directory.Delete(PelbeNorEnum.g_AppPath, True)
         End Try
     End Sub
 

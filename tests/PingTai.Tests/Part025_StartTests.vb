@@ -1,0 +1,76 @@
+Imports WinAppMain
+
+''' <summary>
+''' 025 after the login: the main window's menu built by AddManu from the seeded menu, a click on it
+''' opening its MDI child, the exit item removing the session's bsdenglu row, and the due reminders
+''' turned into messages (SenTiXingMsgEx) on the SQL Server stand-in.
+''' </summary>
+<Collection("Database")>
+Public Class Part025_StartTests
+    Implements IDisposable
+    Private ReadOnly m_Db As DatabaseFixture
+    Private ReadOnly m_Saved As Object()
+
+    Public Sub New(db As DatabaseFixture)
+        m_Db = db
+        m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_UserFID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_SystemTime, PelbeNorEnum.g_LoginType}
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_UserFID = m_Saved(1) : PelbeNorEnum.g_ZhanDianID = m_Saved(2)
+        PelbeNorEnum.g_SystemTime = m_Saved(3) : PelbeNorEnum.g_LoginType = m_Saved(4)
+    End Sub
+
+    Private Shared Function FindItem(items As Menu.MenuItemCollection, name As String) As MenuItem
+        For Each m As MenuItem In items
+            If m.Name = name Then Return m
+            Dim found = FindItem(m.MenuItems, name)
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+
+    <Fact>
+    Public Sub Menu_click_opens_its_MDI_child_and_exit_removes_the_session_row()
+        PelbeNorEnum.g_UserID = "Admin"
+        PelbeNorEnum.g_LoginType = "PingTai"
+        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("insert into bsdenglu(FHUserID,FHUserName) values(1,'Admin') select cast(scope_identity() as int) FID", "FID"))
+        Dim f As New frmMain With {.m_strCmd = "PingTai", .M_LoginText = ""}
+        Try
+            ModalDriver.Watch(Sub() f.AddManu())
+            Dim item = FindItem(f.Menu.MenuItems, "-19")
+            Assert.Equal("主界面", item.Text)
+            ModalDriver.Watch(Sub() item.PerformClick())
+            Assert.Equal({"CalsaVan.DortaTra.frmMainForm"}, f.MdiChildren.Select(Function(c) c.GetType().FullName).ToArray())
+            ModalDriver.Watch(Sub() FindItem(f.Menu.MenuItems, "Exits").PerformClick())
+            Assert.Equal(0, BaseFunction.ExecReturnRowCount("select * from bsdenglu where fid=" & PelbeNorEnum.g_ZhanDianID))
+        Finally
+            For Each c In f.MdiChildren : c.Close() : Next
+            f.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Due_daily_reminder_becomes_one_unread_message_for_its_user()
+        PelbeNorEnum.g_UserFID = 25101
+        PelbeNorEnum.g_SystemTime = Now
+        BaseFunction.ExecNoReturn("insert into PelbeNorDingQiTiXing(FID,FNo,FBiller,FHItem,FHPinLvID,FHGRJieshouID,FHClosedID) values(25101,'R1','Admin','交日报',10043,25101,54)")
+        Try
+            Dim send = GetType(frmMain).Assembly.GetType("WinAppMain.MainModule").GetMethod("SenTiXingMsgEx")
+            ModalDriver.Watch(Sub() send.Invoke(Nothing, Nothing))
+            ModalDriver.Watch(Sub() send.Invoke(Nothing, Nothing))
+            Dim t = BaseFunction.GetDataTable("select FNo,FHMsg,FBiller,FHBillID,FHTempID,FHTiXingID,FHadRead from BsMsg where FHAccManID=25101", "T")
+            Assert.Equal(1, t.Rows.Count)
+            Dim r = t.Rows(0)
+            Assert.Equal("DQTXR1", r("FNo"))
+            Assert.Equal("交日报", r("FHMsg"))
+            Assert.Equal("Admin", r("FBiller"))
+            Assert.Equal(25101, CInt(r("FHBillID")))
+            Assert.Equal(10084, CInt(r("FHTempID")))
+            Assert.Equal(25101, CInt(r("FHTiXingID")))
+            Assert.Equal(0, CInt(r("FHadRead")))
+        Finally
+            BaseFunction.ExecNoReturn("delete from BsMsg where FHAccManID=25101" & vbCrLf & "delete from PelbeNorDingQiTiXing where FID=25101")
+        End Try
+    End Sub
+End Class
