@@ -66,6 +66,7 @@ Public Class BaseTab
     End Sub
 
     Private Sub CsTab_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CsTab.SelectedIndexChanged
+        If m_Loading Then Exit Sub ' Run clears and adds the pages (Mono raises this then) and sets the title itself
         Me.Text = CsTab.GetControlCSGridView(CsTab.SelectedIndex).text
     End Sub
 End Class

@@ -266,6 +266,7 @@ Public Class BaseTreeDgTab
         End Try
     End Sub
     Private Sub CsTab_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CsTab.SelectedIndexChanged
+        If CsTab.m_Loading Then Exit Sub ' the pages are being cleared and added (Mono raises this then); no page to name yet
         Try
             '刷新标题
             Me.Text = Me.TreeDg.Text & " | " & CsTab.GetControlCSGridView(CsTab.SelectedIndex).text

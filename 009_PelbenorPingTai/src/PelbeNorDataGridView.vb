@@ -446,6 +446,7 @@ Partial Public Class PelbeNorDataGridView
                 Me.RowCount = m_DataGridRowCount
             ElseIf Me.ReadOnly = True Then
                 Me.RowCount = m_DT.Rows.Count  '行恰好覆盖,
+                If Me.Rows(Me.RowCount - 1).IsNewRow Then Me.AllowUserToAddRows = False : Me.RowCount = m_DT.Rows.Count ' Mono shows the new row of a read-only grid (.NET does not) and it took the last record's place
                 '只读只要行数恰好
             Else
                 Me.RowCount = m_DT.Rows.Count + 1  '行数加1

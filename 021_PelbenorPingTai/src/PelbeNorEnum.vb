@@ -88,10 +88,10 @@ Public Class PelbeNorEnum
         DgViewList = 2
         Dataview = 1
         ListGrid = 2
-        GridList = 2
+        GridList = 1 ' BaseTab (FType -12) wants DgViewCtl list pages: GetControlCSGridView finds only those
         BaseText = 3
         Seven = 4
-        TabControl = 5
+        TabControl = 1 ' BaseTreeDgTab (FType -11) fills DgViewCtl list pages from the tree's row
     End Enum
 
     Public Enum PelbeNorStripButton

@@ -13,7 +13,9 @@ create table bsuser (FID int not null primary key, FNo varchar(50) not null defa
 create table bsjiaose (FID int not null primary key, FNo varchar(50) not null default(''), FName varchar(100) not null default(''),
   FParentID int not null default(0), FDeleted int not null default(-150), FBiller varchar(50) not null default(''),
   FHCDate datetime not null default(getdate()), FHNamePingYin varchar(100) not null default(''))
-create table bsrightlist (FID varchar(100) not null primary key, FName varchar(100) not null default(''), FGroupID int not null default(0),
+-- no key on FID: 006 ManuEditTrans/PubMod.SetRightList insert a lookup template's rights under every
+-- menu whose form uses it, once per lookup field (CheckRight reads the first row)
+create table bsrightlist (FID varchar(100) not null, FName varchar(100) not null default(''), FGroupID int not null default(0),
   FParentID int not null default(0), FVisible int not null default(1))
 -- same columns in the same order: both are read together with union of select *
 create table bsrightgrant (FUserID varchar(50) not null default(''), FRightID varchar(100) not null default(''))

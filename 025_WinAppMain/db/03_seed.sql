@@ -148,6 +148,8 @@ insert into bsbutton(FID,FHType,FHIndex,FHKey,FHName,FHItemType,FHInQuery) value
 insert into bsbutton(FID,FHType,FHIndex,FHKey,FHName,FHItemType,FHInQuery,FHVisible) values(8,-110,8,'Use','启用',1,1,0)
 insert into bsbutton(FID,FHType,FHIndex,FHKey,FHName,FHItemType,FHInQuery,FHVisible) values(9,-110,9,'UnUse','禁用',1,1,0)
 insert into bsbutton(FID,FHType,FHIndex,FHKey,FHName,FHItemType,FHInQuery) values(10,-110,10,'Sep2','Sep2',2,1)
+insert into bsbutton(FID,FHType,FHIndex,FHKey,FHName,FHItemType,FHInQuery) values(19,-110,10,'Filter','过滤',1,1)
+insert into bsbutton(FID,FHType,FHIndex,FHKey,FHName,FHItemType,FHInQuery) values(20,-110,10,'Reflesh','刷新',1,1)
 insert into bsbutton(FID,FHType,FHIndex,FHKey,FHName,FHItemType,FHInQuery) values(11,-110,11,'Find','查找',1,1)
 insert into bsbutton(FID,FHType,FHIndex,FHKey,FHName,FHItemType,FHInQuery) values(12,-110,12,'Cut','剪切',1,1)
 insert into bsbutton(FID,FHType,FHIndex,FHKey,FHName,FHItemType,FHInQuery) values(13,-110,13,'Past','粘贴',1,1)

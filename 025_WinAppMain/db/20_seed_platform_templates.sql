@@ -11,7 +11,7 @@
 -- bssubmessage list) plus rows <Field>_<Column> whose SelFieldName is the picked row's column.
 
 delete from BsTemplate where FType in (-105,-108,-109,-118,-123,1111,1114,1142,1143,10020)
-delete from BsTransaction where FID in (-105,-108,-109,-118,-123,1111,1114,1142,1143,10020)
+delete from BsTransaction where FID in (-115,-105,-108,-109,-118,-123,1111,1114,1142,1143,10020)
 GO
 
 -- -105: auxiliary data (辅助资料): tree of tgroup FType -105 categories, grid of their
@@ -26,6 +26,10 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue,FDec) values(-105,0,6,'FBiller','制单人',1,0,0,1,1,'Biller',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue,FDec,FEditType) values(-105,0,7,'FID','内码',7,0,0,1,1,'0',0,1)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue,FDec,FEditType) values(-105,0,8,'FInDb','保存标志',7,0,0,1,0,'0',0,1)
+
+-- -115: group data (组别资料), the lookup of the FParent/FHBranch fields -103 gives every form;
+-- ManuEditTrans gives its rights under the menus of forms using it (PubMod.SetRightList reads this row).
+insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName,FHeadTable) values(-115,'-115',-9,0,'组别资料','组别资料','tgroup')
 
 -- the categories of the lists 03_seed.sql fills (bssubmessage.FParentID = tgroup.FID), so the
 -- auxiliary data form and the field editor ("-105 辅助资料", SelParentID) can pick them
