@@ -29,28 +29,6 @@ Public Class Part006_BillMenuTests
         PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_ZhanDianID = m_Saved(1) : PelbeNorEnum.g_AppPath = m_Saved(2)
     End Sub
 
-    ' A toolbar click; the texts of the message boxes (or titles of new modal dialogs) it raises, each closed.
-    Private Shared Function Click(ts As ToolStrip, name As String) As List(Of String)
-        Dim shown As New List(Of String)
-        Dim known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
-        Dim watchdog As New Timer With {.Interval = 50}
-        AddHandler watchdog.Tick, Sub()
-                                      For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso (x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox") OrElse (x.Modal AndAlso Not known.Contains(x)))).ToArray()
-                                          Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                                          shown.Add(If(fld Is Nothing, f.Text, CStr(fld.GetValue(f))))
-                                          f.Close()
-                                      Next
-                                  End Sub
-        watchdog.Start()
-        Try
-            Dim raise = GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            raise.Invoke(ts, {New ToolStripItemClickedEventArgs(ts.Items(name))})
-        Finally
-            watchdog.Dispose()
-        End Try
-        Return shown
-    End Function
-
     <Fact>
     Public Sub BillForm_PutOnMenu_GetsItsRightsAndOpens()
         ' The bill kind (单据, not 树形单据) picked in -103's FHType box, saved.

@@ -33,36 +33,6 @@ Public Class Part006_DesignerTests
         PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_ZhanDianID = m_Saved(1) : PelbeNorEnum.g_AppPath = m_Saved(2)
     End Sub
 
-    ' A toolbar click as the user makes it; the texts of the message boxes it raises (closed).
-    Private Shared Function Click(ts As ToolStrip, name As String) As List(Of String)
-        Dim item As ToolStripItem = ts.Items(name)
-        Assert.NotNull(item)
-        Dim raise = GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        Return Boxes(Sub() raise.Invoke(ts, {New ToolStripItemClickedEventArgs(item)}))
-    End Function
-
-    ' Runs work; the texts of the message boxes (or titles of other modal dialogs) it raises, each
-    ' closed so that nothing waits for a click.
-    Private Shared Function Boxes(work As Action) As List(Of String)
-        Dim shown As New List(Of String)
-        Dim known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
-        Dim watchdog As New Timer With {.Interval = 50}
-        AddHandler watchdog.Tick, Sub()
-                                      For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso (x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox") OrElse (x.Modal AndAlso Not known.Contains(x)))).ToArray()
-                                          Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                                          shown.Add(If(fld Is Nothing, f.Text, CStr(fld.GetValue(f))))
-                                          f.Close()
-                                      Next
-                                  End Sub
-        watchdog.Start()
-        Try
-            work()
-        Finally
-            watchdog.Dispose()
-        End Try
-        Return shown
-    End Function
-
     ' The form-definition editor as the designer's "Add" opens it (BrowerTrans.EditTransaction),
     ' a kind picked in its FHType box, then saved.
     Friend Shared Function DefineForm(kind As String, description As String, headTable As String) As Integer
