@@ -33,7 +33,7 @@ Public Class EditButton
     Private Sub EditButton_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             Me.Text = "按钮 " & m_FTempID
-            m_Dt = GetDataTableParam("select FID,FHIndex,FHKey,FHName,FHItemType,FHVisible,FHInQuery,FHInEdit,FHImageKey,FHFillData,FHBeforeSQL,FHAfterSql from bsbutton where FHType=@p0 order by FHIndex,FID", m_FTempID)
+            m_Dt = GetDataTableParam("select FID,FHIndex,FHKey,FHName,FHItemType,FHVisible,FHInQuery,FHInEdit,FHImageKey,FHFillData,FHBeforeSQL,FHAfterSql from bsbutton where FHType=@p0 order by FHIndex,FID", "@p0", m_FTempID)
             For Each C As DataColumn In m_Dt.Columns
                 C.AllowDBNull = True
             Next
@@ -50,17 +50,17 @@ Public Class EditButton
     Private Sub ButtonSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonSave.Click
         Try
             DG.EndEdit()
-            ExecParam("delete from bsbutton where FHType=@p0", m_FTempID)
+            ExecParam("delete from bsbutton where FHType=@p0", "@p0", m_FTempID)
             For Each DRow As DataRow In m_Dt.Rows
                 If DRow.RowState = DataRowState.Deleted Then Continue For
                 If DRow("FHKey").ToString.Trim = "" Then Continue For
                 If Val(DRow("FID").ToString) = 0 Then DRow("FID") = Val(GetID("bsbutton"))
                 ExecParam("insert into bsbutton(FID,FHType,FHIndex,FHKey,FHName,FHItemType,FHVisible,FHInQuery,FHInEdit,FHImageKey,FHFillData,FHBeforeSQL,FHAfterSql) " & _
                           "values(@p0,@p1,@p2,@p3,@p4,@p5,@p6,@p7,@p8,@p9,@p10,@p11,@p12)", _
-                          CInt(Val(DRow("FID").ToString)), m_FTempID, CInt(Val(DRow("FHIndex").ToString)), DRow("FHKey").ToString.Trim, DRow("FHName").ToString, _
-                          CInt(IIf(DRow("FHItemType").ToString = "", 1, Val(DRow("FHItemType").ToString))), CInt(IIf(DRow("FHVisible").ToString = "", 1, Val(DRow("FHVisible").ToString))), _
-                          CInt(IIf(DRow("FHInQuery").ToString = "", 1, Val(DRow("FHInQuery").ToString))), CInt(IIf(DRow("FHInEdit").ToString = "", 1, Val(DRow("FHInEdit").ToString))), _
-                          DRow("FHImageKey").ToString, CInt(Val(DRow("FHFillData").ToString)), DRow("FHBeforeSQL").ToString, DRow("FHAfterSql").ToString)
+                          "@p0", CInt(Val(DRow("FID").ToString)), "@p1", m_FTempID, "@p2", CInt(Val(DRow("FHIndex").ToString)), "@p3", DRow("FHKey").ToString.Trim, "@p4", DRow("FHName").ToString, _
+                          "@p5", CInt(IIf(DRow("FHItemType").ToString = "", 1, Val(DRow("FHItemType").ToString))), "@p6", CInt(IIf(DRow("FHVisible").ToString = "", 1, Val(DRow("FHVisible").ToString))), _
+                          "@p7", CInt(IIf(DRow("FHInQuery").ToString = "", 1, Val(DRow("FHInQuery").ToString))), "@p8", CInt(IIf(DRow("FHInEdit").ToString = "", 1, Val(DRow("FHInEdit").ToString))), _
+                          "@p9", DRow("FHImageKey").ToString, "@p10", CInt(Val(DRow("FHFillData").ToString)), "@p11", DRow("FHBeforeSQL").ToString, "@p12", DRow("FHAfterSql").ToString)
             Next
             m_Dt.AcceptChanges()
             ShowMsgSaveSuccess()

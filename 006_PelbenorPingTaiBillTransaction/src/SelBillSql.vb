@@ -27,7 +27,7 @@ Public Class SelBillSql
     Private Sub SelBillSql_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
             Me.Text = "数据关联 " & m_FTypeID & " " & m_FFieldName
-            Dim Dt As DataTable = GetDataTableParam("select FSQL from BsSQL where FID=@p0 and FFieldName=@p1", m_FTypeID, m_FFieldName)
+            Dim Dt As DataTable = GetDataTableParam("select FSQL from BsSQL where FID=@p0 and FFieldName=@p1", "@p0", m_FTypeID, "@p1", m_FFieldName)
             If Dt.Rows.Count > 0 Then TxtSQL.Text = Dt.Rows(0)("FSQL").ToString
         Catch ex As Exception
             ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
@@ -37,7 +37,7 @@ Public Class SelBillSql
     Private Sub ButtonSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButtonSave.Click
         Try
             ExecParam("delete from BsSQL where FID=@p0 and FFieldName=@p1" & vbCrLf & _
-                      "insert into BsSQL(FID,FKey,FFieldName,FSQL) values(@p0,'',@p1,@p2)", m_FTypeID, m_FFieldName, TxtSQL.Text)
+                      "insert into BsSQL(FID,FKey,FFieldName,FSQL) values(@p0,'',@p1,@p2)", "@p0", m_FTypeID, "@p1", m_FFieldName, "@p2", TxtSQL.Text)
             ShowMsgSaveSuccess()
         Catch ex As Exception
             ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)

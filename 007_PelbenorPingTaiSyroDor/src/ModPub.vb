@@ -76,21 +76,6 @@ Public Module ModPub
         Return Row(Col).ToString
     End Function
 
-    Private Function GetDataTableParam(ByVal SQL As String, ByVal ParamArray NameValue() As Object) As DataTable
-        Using Conn As New SqlConnection(g_ConnString)
-            Using Cmd As New SqlCommand(SQL, Conn)
-                Dim i As Integer
-                For i = 0 To NameValue.Length - 2 Step 2
-                    Cmd.Parameters.AddWithValue(CStr(NameValue(i)), NameValue(i + 1))
-                Next
-                Dim Dt As New DataTable("DefaultTable")
-                Using Da As New SqlDataAdapter(Cmd)
-                    Da.Fill(Dt)
-                End Using
-                Return Dt
-            End Using
-        End Using
-    End Function
 #End Region
 
 #Region "按钮SQL、打印模板、按钮集"

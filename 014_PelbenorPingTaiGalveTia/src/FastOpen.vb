@@ -78,7 +78,7 @@ Public Class FastOpen
         Try
             If TxtNo.Text.Trim = "" Then Exit Sub
             ' the menu rows as the main window builds them (025 MutiManuExpand): hidden menus are left out
-            Dim Dt As DataTable = ParTable("select b.FID,b.FNo,b.FName,isnull(c.FTypeID,0) FTransID from tgroup b left join sysmanu c on b.fid=c.fparentid " & _
+            Dim Dt As DataTable = GetDataTableParam("select b.FID,b.FNo,b.FName,isnull(c.FTypeID,0) FTransID from tgroup b left join sysmanu c on b.fid=c.fparentid " & _
                 "where b.FType=-100 and b.FNo=@FNo and b.fid not in (select fparentid from sysmanu where fvisible=0)", "@FNo", TxtNo.Text.Trim)
             If Dt.Rows.Count = 0 Then
                 ShowMsgBox("没有编号为 " & TxtNo.Text.Trim & " 的菜单", MsgBoxStyle.OkOnly)

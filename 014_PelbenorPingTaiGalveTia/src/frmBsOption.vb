@@ -61,7 +61,7 @@ Public Class frmBsOption
         m_Dt.Columns.Add("FKey", GetType(String))
         m_Dt.Columns.Add("FRemark", GetType(String))
         m_Dt.Columns.Add("FValue", GetType(String))
-        Dim Stored As DataTable = ParTable("select FKey,FValue,FRemark from BsSystemProfile")
+        Dim Stored As DataTable = GetDataTableParam("select FKey,FValue,FRemark from BsSystemProfile")
         For i As Integer = 0 To OptionKeys.GetLength(0) - 1
             Dim Key As String = OptionKeys(i, 0)
             Dim Remark As String = OptionKeys(i, 1)
@@ -94,7 +94,7 @@ Public Class frmBsOption
         Dim n As Integer = 0
         For Each r As DataRow In m_Dt.Rows
             If r.RowState = DataRowState.Modified Then
-                ParExec("delete from BsSystemProfile where FKey=@FKey" & vbCrLf & _
+                ExecParam("delete from BsSystemProfile where FKey=@FKey" & vbCrLf & _
                         "insert into BsSystemProfile(FKey,FValue,FRemark) values(@FKey,@FValue,@FRemark)", _
                         "@FKey", r("FKey") & "", "@FValue", r("FValue") & "", "@FRemark", r("FRemark") & "")
                 n += 1

@@ -51,7 +51,7 @@ Public Class frmClearDatabase
 
     Public Sub LoadTables()
         LstTable.Items.Clear()
-        Dim Dt As DataTable = ParTable("select FHeadTable FTable from BsTransaction where FID>0 and FHeadTable<>'' " & _
+        Dim Dt As DataTable = GetDataTableParam("select FHeadTable FTable from BsTransaction where FID>0 and FHeadTable<>'' " & _
             "union select FEntryTable from BsTransaction where FID>0 and FEntryTable<>'' order by FTable")
         For Each r As DataRow In Dt.Rows
             Dim t As String = (r("FTable") & "").Trim
@@ -64,8 +64,8 @@ Public Class frmClearDatabase
         Dim n As Integer = 0
         For Each t As String In Tables
             If Not IsTableName(t) Then Continue For
-            If ParTable("select 1 where object_id(@T) is not null", "@T", t).Rows.Count = 0 Then Continue For
-            ParExec("delete from [" & t & "]")
+            If GetDataTableParam("select 1 where object_id(@T) is not null", "@T", t).Rows.Count = 0 Then Continue For
+            ExecParam("delete from [" & t & "]")
             n += 1
         Next
         Return n

@@ -56,7 +56,7 @@ Public Class frmDataBackUp
     End Sub
 
     Public Sub BackUp(ByVal FileName As String)
-        ParExecOn(g_ConnString, 3600, "BACKUP DATABASE @DbName TO DISK = @FileName WITH INIT", _
+        ExecParamOn(g_ConnString, 3600, "BACKUP DATABASE @DbName TO DISK = @FileName WITH INIT", _
                   "@DbName", DataBaseName(), "@FileName", FileName)
     End Sub
 
@@ -70,7 +70,7 @@ Public Class frmDataBackUp
         Cs.InitialCatalog = "master"
         Cs.Pooling = False
         SqlConnection.ClearAllPools()
-        ParExecOn(Cs.ConnectionString, 3600, "RESTORE DATABASE @DbName FROM DISK = @FileName WITH REPLACE", _
+        ExecParamOn(Cs.ConnectionString, 3600, "RESTORE DATABASE @DbName FROM DISK = @FileName WITH REPLACE", _
                   "@DbName", Db, "@FileName", FileName)
     End Sub
 

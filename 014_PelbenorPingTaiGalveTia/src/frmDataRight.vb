@@ -63,7 +63,7 @@ Public Class frmDataRight
             Me.Text = If(m_FType = 1, "行授权", "列授权")
             CbTemp.DisplayMember = "FName"
             CbTemp.ValueMember = "FID"
-            CbTemp.DataSource = ParTable("select FID,cast(FID as varchar(20))+' '+FDescription FName from BsTransaction where FID in (select FType from BsTemplate) order by FID")
+            CbTemp.DataSource = GetDataTableParam("select FID,cast(FID as varchar(20))+' '+FDescription FName from BsTransaction where FID in (select FType from BsTemplate) order by FID")
             LoadUsers()
         Catch ex As Exception
             ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
@@ -76,9 +76,9 @@ Public Class frmDataRight
         CbUser.DisplayMember = "FName"
         CbUser.ValueMember = "FID"
         If RbJiaoSe.Checked Then
-            CbUser.DataSource = ParTable("select FID,FNo+'('+FName+')' FName from BsJiaoSe where FDeleted=-150 order by FNo")
+            CbUser.DataSource = GetDataTableParam("select FID,FNo+'('+FName+')' FName from BsJiaoSe where FDeleted=-150 order by FNo")
         Else
-            CbUser.DataSource = ParTable("select FID,FNo+'('+FName+')' FName from BsUser where FName<>'Admin' and FDeleted=-150 order by FNo")
+            CbUser.DataSource = GetDataTableParam("select FID,FNo+'('+FName+')' FName from BsUser where FName<>'Admin' and FDeleted=-150 order by FNo")
         End If
         LoadRights()
     End Sub
@@ -95,7 +95,7 @@ Public Class frmDataRight
         DG.DataSource = Nothing
         DG.Columns.Clear()
         If UserID = 0 Or TempID = 0 Then Exit Sub
-        Dim Stored As DataTable = ParTable("select * from " & RightTableName() & " where FHTempID=@TempID and FHUserID=@UserID", "@TempID", TempID, "@UserID", UserID)
+        Dim Stored As DataTable = GetDataTableParam("select * from " & RightTableName() & " where FHTempID=@TempID and FHUserID=@UserID", "@TempID", TempID, "@UserID", UserID)
         m_Dt = New DataTable("Right")
         If m_FType = 1 Then
             m_Dt.Columns.Add("FHMapName", GetType(String))
@@ -116,7 +116,7 @@ Public Class frmDataRight
             ColMap.DataPropertyName = "FHMapName"
             ColMap.HeaderText = "字段"
             ColMap.Items.Add("FBiller")
-            Dim Fields As DataTable = ParTable("select MapName from BsTemplate where FType=@TempID and SelFieldName='FID' order by FIndex", "@TempID", TempID)
+            Dim Fields As DataTable = GetDataTableParam("select MapName from BsTemplate where FType=@TempID and SelFieldName='FID' order by FIndex", "@TempID", TempID)
             For Each f As DataRow In Fields.Rows
                 Dim n As String = GetTextNo(f("MapName") & "", "_")
                 If Not ColMap.Items.Contains(n) Then ColMap.Items.Add(n)
@@ -136,7 +136,7 @@ Public Class frmDataRight
             m_Dt.Columns.Add("HeadText", GetType(String))
             m_Dt.Columns.Add("FView", GetType(Boolean))
             m_Dt.Columns.Add("FEdit", GetType(Boolean))
-            Dim Fields As DataTable = ParTable("select MapName,HeadText from BsTemplate where FType=@TempID order by FPage,FIndex", "@TempID", TempID)
+            Dim Fields As DataTable = GetDataTableParam("select MapName,HeadText from BsTemplate where FType=@TempID order by FPage,FIndex", "@TempID", TempID)
             For Each f As DataRow In Fields.Rows
                 Dim View As Boolean = True
                 Dim Edit As Boolean = True
@@ -179,12 +179,12 @@ Public Class frmDataRight
         DG.EndEdit()
         Me.BindingContext(m_Dt).EndCurrentEdit()
         Dim Table As String = RightTableName()
-        ParExec("delete from " & Table & " where FHTempID=@TempID and FHUserID=@UserID", "@TempID", TempID, "@UserID", UserID)
+        ExecParam("delete from " & Table & " where FHTempID=@TempID and FHUserID=@UserID", "@TempID", TempID, "@UserID", UserID)
         For Each r As DataRow In m_Dt.Rows
             If r.RowState = DataRowState.Deleted Then Continue For
             If m_FType = 1 Then
                 If (r("FHMapName") & "").Trim = "" Then Continue For
-                ParExec("insert into " & Table & "(FHTempID,FHUserID,FHMapName,FHValue,FHViewRight,FHEditRight) values(@TempID,@UserID,@MapName,@Value,@View,@Edit)", _
+                ExecParam("insert into " & Table & "(FHTempID,FHUserID,FHMapName,FHValue,FHViewRight,FHEditRight) values(@TempID,@UserID,@MapName,@Value,@View,@Edit)", _
                         "@TempID", TempID, "@UserID", UserID, "@MapName", (r("FHMapName") & "").Trim, "@Value", CInt(Val(r("FHValue") & "")), _
                         "@View", If(r("FNoView") Is DBNull.Value OrElse Not CBool(r("FNoView")), 3, 0), _
                         "@Edit", If(r("FNoEdit") Is DBNull.Value OrElse Not CBool(r("FNoEdit")), 3, 0))
@@ -192,7 +192,7 @@ Public Class frmDataRight
                 Dim View As Boolean = CBool(r("FView"))
                 Dim Edit As Boolean = CBool(r("FEdit"))
                 If View And Edit Then Continue For
-                ParExec("insert into " & Table & "(FHTempID,FHUserID,FHMapName,FHViewRight,FHEditRight) values(@TempID,@UserID,@MapName,@View,@Edit)", _
+                ExecParam("insert into " & Table & "(FHTempID,FHUserID,FHMapName,FHViewRight,FHEditRight) values(@TempID,@UserID,@MapName,@View,@Edit)", _
                         "@TempID", TempID, "@UserID", UserID, "@MapName", r("FHMapName") & "", "@View", If(View, 1, 0), "@Edit", If(Edit, 1, 0))
             End If
         Next

@@ -61,7 +61,7 @@ Public Class frmEditPwd
             TxtNew2.Focus()
             Return False
         End If
-        Dim Dt As DataTable = ParTable("select FPWD from bsuser where FID=@FID", "@FID", g_UserFID)
+        Dim Dt As DataTable = GetDataTableParam("select FPWD from bsuser where FID=@FID", "@FID", g_UserFID)
         If Dt.Rows.Count = 0 Then
             ShowMsgBox("当前用户不存在", MsgBoxStyle.OkOnly)
             Return False
@@ -71,7 +71,7 @@ Public Class frmEditPwd
             TxtOld.Focus()
             Return False
         End If
-        ParExec("update bsuser set FPWD=@FPWD where FID=@FID", "@FPWD", TxtNew.Text, "@FID", g_UserFID)
+        ExecParam("update bsuser set FPWD=@FPWD where FID=@FID", "@FPWD", TxtNew.Text, "@FID", g_UserFID)
         Return True
     End Function
 
