@@ -1,6 +1,5 @@
 using System.Windows.Forms;
 using System.Data ;
-using Pelbenor.PingTai.BaseFunction;
 
 namespace Pelbenor.PingTai.GarneVan
 {
@@ -12,18 +11,18 @@ namespace Pelbenor.PingTai.GarneVan
         public static void ShowMsgBox(string Msg)
         {
             // Every message shown through this wrapper has only an OK button.
-            BaseFunction.BaseFunction.ShowMsgBox(Msg, Microsoft.VisualBasic.MsgBoxStyle.OkOnly);
+            BaseFunction.ShowMsgBox(Msg, Microsoft.VisualBasic.MsgBoxStyle.OkOnly);
         }
 
         public static DataSet GetDataSet(string sql)
         {
             // The result always uses the table name DefaultTable.
-            return BaseFunction.BaseFunction.GetDataSet(sql, "DefaultTable");
+            return BaseFunction.GetDataSet(sql, "DefaultTable");
         }
 
         public static DataTable GetDataTable(string sql)
         {
-            return BaseFunction.BaseFunction.GetDataTable(sql, "DefaultTable");
+            return BaseFunction.GetDataTable(sql, "DefaultTable");
         }
     }
 }

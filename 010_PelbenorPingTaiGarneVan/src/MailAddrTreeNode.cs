@@ -31,18 +31,18 @@ namespace Pelbenor.PingTai.GarneVan
             m_row = row;
             // The node text and MailName come from the same column, so the tree label matches the
             // mailbox name stored on saved mails.
-            this.Text = Pelbenor.PingTai.BaseFunction.Util.ToC(row["FHMailName"]);
+            this.Text = Util.ToC(row["FHMailName"]);
 
             //邮件服务参数
-            m_mailSetting.MailName = Pelbenor.PingTai.BaseFunction.Util.ToC(m_row["FHMailName"]);
-            m_mailSetting.Pop3Server = Pelbenor.PingTai.BaseFunction.Util.ToC(m_row["FHPop"]);
+            m_mailSetting.MailName = Util.ToC(m_row["FHMailName"]);
+            m_mailSetting.Pop3Server = Util.ToC(m_row["FHPop"]);
             // Ports are read through ToInt, so the setting takes whatever ToInt returns when the
             // column is empty or not a number.
-            m_mailSetting.Pop3Port = Pelbenor.PingTai.BaseFunction.Util.ToInt(m_row["FHPopDK"]);
-            m_mailSetting.Password = Pelbenor.PingTai.BaseFunction.Util.ToC(m_row["FHPopMiMa"]);
-            m_mailSetting.UserName = Pelbenor.PingTai.BaseFunction.Util.ToC(m_row["FHPopAcc"]);
-            m_mailSetting.SMTPServer = Pelbenor.PingTai.BaseFunction.Util.ToC(m_row["FHSMTP"]);
-            m_mailSetting.SMTPPort = Pelbenor.PingTai.BaseFunction.Util.ToInt(m_row["FHSMTPDK"]);
+            m_mailSetting.Pop3Port = Util.ToInt(m_row["FHPopDK"]);
+            m_mailSetting.Password = Util.ToC(m_row["FHPopMiMa"]);
+            m_mailSetting.UserName = Util.ToC(m_row["FHPopAcc"]);
+            m_mailSetting.SMTPServer = Util.ToC(m_row["FHSMTP"]);
+            m_mailSetting.SMTPPort = Util.ToInt(m_row["FHSMTPDK"]);
         }
     }
 

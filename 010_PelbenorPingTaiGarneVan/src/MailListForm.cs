@@ -8,7 +8,6 @@ using System.Windows.Forms;
 using Pelbenor.PingTai.SyroDor;
 using Pelbenor.PingTai.PelbeNorPublicEnum;
 using Kingthy.Mail;
-using Pelbenor.PingTai.PelbeNorPublicData;
 using System.Text;
 
 namespace Pelbenor.PingTai.GarneVan
@@ -29,7 +28,7 @@ namespace Pelbenor.PingTai.GarneVan
 			tsMain.ImageList = imglstMain;
 			// The auto-send option is hidden by default and shown only for the user id "admin",
 			// compared case-insensitively.
-			if (PelbeNorPublicData.PelbeNorEnum.g_UserID.ToLower() == "admin"){
+			if (PelbeNorEnum.g_UserID.ToLower() == "admin"){
 				chkAutoSend.Visible = true;
 			}
 		}

@@ -143,7 +143,7 @@ namespace Pelbenor.PingTai.GarneVan
             sqlPara.Value = cc;
             cmd.Parameters.Add(sqlPara);
             sqlPara = new SqlParameter("@Fsubject", System.Data.SqlDbType.VarChar, 500);
-            sqlPara.Value = Pelbenor.PingTai.BaseFunction.Util.ToC(m_mailMessage.Subject);
+            sqlPara.Value = Util.ToC(m_mailMessage.Subject);
             cmd.Parameters.Add(sqlPara);
             sqlPara = new SqlParameter("@Fdate", System.Data.SqlDbType.DateTime);
             // The mail's own delivery date is stored, so this records when it was sent, not when

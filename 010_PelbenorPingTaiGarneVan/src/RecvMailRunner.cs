@@ -53,7 +53,7 @@ namespace Pelbenor.PingTai.GarneVan
                     // Mails already stored are found by UID; single quotes are doubled because the
                     // value is put straight into the SQL text.
                     string sql = String.Format("select 1 from t_MailBody where FUID ='{0}'", (mail.UID ?? string.Empty).Replace("'", "''"));
-                    int hadMail = Pelbenor.PingTai.BaseFunction.BaseFunction.ExecReturnRowCount(sql);
+                    int hadMail = Pelbenor.PingTai.BaseFunction.ExecReturnRowCount(sql);
                     if (hadMail == 0)
                     {
                         downloadMails.Add(mail);
@@ -79,7 +79,7 @@ namespace Pelbenor.PingTai.GarneVan
                                 MailMessage mailMessage = MimeParser.Parse(mailData, pop3.Charset);
                                 // The new id comes from GetMaxID before any insert, so the
                                 // attachment, raw data and header rows all share one FID.
-                                Int32 recvMailID = Pelbenor.PingTai.BaseFunction.BaseFunction.GetMaxID("t_MailBody", 1);
+                                Int32 recvMailID = Pelbenor.PingTai.BaseFunction.GetMaxID("t_MailBody", 1);
                                 using (MailSaverNew mailSaver = new MailSaverNew(mailMessage))
                                 {
                                     mailSaver.DoSaveAttatch(recvMailID, mailMessage.DeliveryDate);

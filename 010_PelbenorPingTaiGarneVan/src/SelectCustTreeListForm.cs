@@ -2,8 +2,6 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using Pelbenor.PingTai.SyroDor;
 using Pelbenor.PingTai.PelbeNorPublicEnum;
-using Pelbenor.PingTai.BaseFunction;
-using Pelbenor.PingTai.PelbeNorPublicClass;
 using System.Data;
 
 

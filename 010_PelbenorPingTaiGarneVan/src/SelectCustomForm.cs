@@ -1,7 +1,7 @@
 using System.Windows.Forms;
 using System.Data;
 using Pelbenor.PingTai.PelbeNorPublicEnum;
-using Pelbenor.PingTai.PelbeNorPublicEnum.PelbeNorEnum;
+using static Pelbenor.PingTai.PelbeNorEnum;
 using System;
 
 namespace Pelbenor.PingTai.GarneVan

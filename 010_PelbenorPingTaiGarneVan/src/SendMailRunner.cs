@@ -3,10 +3,8 @@ using System.Collections.Generic;
 using System.Text;
 using System.ComponentModel;
 using Kingthy.Mail;
-using Kingthy.Mail.SMTP;
 using System.Data;
 using System.Net.Mail;
-using Pelbenor.PingTai.BaseFunction;
 
 namespace Pelbenor.PingTai.GarneVan
 {

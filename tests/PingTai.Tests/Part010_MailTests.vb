@@ -1,0 +1,222 @@
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Reflection
+Imports Pelbenor.PingTai.GarneVan
+Imports WinAppMain
+
+''' <summary>
+''' The local mail server for 010's tests: smtp4dev (the dotnet tool of .config/dotnet-tools.json) with the program's
+''' mail accounts (025_WinAppMain/mail/appsettings.json: sales, kehu1, kehu2, password = name) on free ports.
+''' </summary>
+Public Class MailServerFixture
+    Implements IDisposable
+    Public ReadOnly SmtpPort, Pop3Port As Integer
+    Private ReadOnly m_Server As Process
+
+    Public Sub New()
+        Dim a As New TcpListener(IPAddress.Loopback, 0), b As New TcpListener(IPAddress.Loopback, 0)
+        a.Start() : b.Start()
+        SmtpPort = CType(a.LocalEndpoint, IPEndPoint).Port : Pop3Port = CType(b.LocalEndpoint, IPEndPoint).Port
+        a.Stop() : b.Stop()
+        Dim root As String = DatabaseFixture.RepoRoot()
+        Dim psi As New ProcessStartInfo("dotnet", String.Format("smtp4dev --baseappdatapath=""{0}"" --smtpport={1} --pop3port={2} --imapport= --bindaddress=127.0.0.1 --urls=http://127.0.0.1:0 --db= --locksettings",
+            Path.Combine(root, "025_WinAppMain", "mail"), SmtpPort, Pop3Port))
+        psi.WorkingDirectory = root
+        psi.UseShellExecute = False
+        psi.RedirectStandardOutput = True
+        m_Server = Process.Start(psi)
+        Do
+            Dim line As String = m_Server.StandardOutput.ReadLine()
+            If line Is Nothing Then Throw New InvalidOperationException("the mail server ended before listening")
+            If line.Contains("Now listening on") Then Exit Do
+        Loop
+        m_Server.StandardOutput.BaseStream.CopyToAsync(Stream.Null)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ' SIGTERM: the dotnet host passes it on to the server process it started.
+        If Not m_Server.HasExited Then Process.Start("kill", "-TERM " & m_Server.Id).WaitForExit()
+        m_Server.WaitForExit(10000)
+    End Sub
+End Class
+
+''' <summary>
+''' 010 the mail client over the SQL Server stand-in and the local mail server, driven as a user drives it: the mail
+''' screen opened from its menu (业务 > 邮件 > 邮件) in the main window, its toolbar and trees clicked; the seeded
+''' mailbox sales@pingtai.local and customers 客户甲/乙 (group 客户) point at the test server.
+''' </summary>
+<Collection("Database")>
+Public Class Part010_MailTests
+    Implements IClassFixture(Of MailServerFixture), IDisposable
+    Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
+    Private ReadOnly m_Saved As Object()
+    Private ReadOnly m_Mail As MailServerFixture
+    Private m_Main As frmMain
+
+    Public Sub New(db As DatabaseFixture, mail As MailServerFixture)
+        m_Mail = mail
+        PelbeNorEnum.g_SystemTime = Now
+        PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
+        m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_UserName, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath}
+        PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
+        BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
+        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
+        PelbeNorEnum.g_UserID = "Admin" : PelbeNorEnum.g_UserName = "Admin"
+        BaseFunction.ExecParam("update GarneVanAdd set FHPopDK=@pop, FHSMTPDK=@smtp where FID=1", "@pop", mail.Pop3Port, "@smtp", mail.SmtpPort)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If m_Main IsNot Nothing Then
+            For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x IsNot m_Main).ToArray() : f.Dispose() : Next
+            m_Main.Dispose()
+        End If
+        PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_UserName = m_Saved(1) : PelbeNorEnum.g_ZhanDianID = m_Saved(2) : PelbeNorEnum.g_AppPath = m_Saved(3)
+    End Sub
+
+    ' A mailbox of the test server set up in GarneVanAdd (as the settings form 1123 saves it).
+    Private Sub AddMailbox(fid As Integer, account As String, password As String)
+        BaseFunction.ExecParam("delete from GarneVanAdd where FID=@fid" & vbCrLf &
+            "insert into GarneVanAdd(FID,FHMailName,FHPop,FHPopDK,FHPopAcc,FHPopMiMa,FHSMTP,FHSMTPDK) values(@fid,@name,'127.0.0.1',@pop,@acc,@pwd,'127.0.0.1',@smtp)",
+            "@fid", fid, "@name", account & "@pingtai.local", "@pop", m_Mail.Pop3Port, "@acc", account, "@pwd", password, "@smtp", m_Mail.SmtpPort)
+    End Sub
+
+    Private Shared Function FindItem(items As Menu.MenuItemCollection, name As String) As MenuItem
+        For Each m As MenuItem In items
+            If m.Name = name Then Return m
+            Dim found = FindItem(m.MenuItems, name)
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+
+    ' The main window as a plain login builds it; its menu item 邮件 opens the mail screen.
+    Private Function OpenMailScreen() As MailListForm
+        m_Main = New frmMain With {.m_strCmd = "", .M_LoginText = ""}
+        ModalDriver.Watch(Sub() m_Main.AddManu())
+        Dim item = FindItem(m_Main.Menu.MenuItems, "920001")
+        Assert.Equal("邮件", item.Text)
+        ModalDriver.Watch(Sub() item.PerformClick())
+        Return m_Main.MdiChildren.OfType(Of MailListForm)().Single()
+    End Function
+
+    Private Shared Function Part(Of T As Control)(f As Control, name As String) As T
+        Return CType(f.Controls.Find(name, True).Single(), T)
+    End Function
+
+    ' A toolbar click as the user makes it (raised on the strip).
+    Private Shared Sub Press(ts As ToolStrip, name As String)
+        GetType(ToolStrip).GetMethod("OnItemClicked", Flags).Invoke(ts, {New ToolStripItemClickedEventArgs(ts.Items(name))})
+    End Sub
+
+    ' Runs work in the modal dialog of type T that open raises.
+    Private Shared Sub InDialog(Of T As Form)(open As Action, work As Action(Of T))
+        Dim failure As Exception = Nothing
+        Dim tick As New Timer With {.Interval = 50}
+        AddHandler tick.Tick, Sub()
+                                  Dim dlg = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible)
+                                  If dlg Is Nothing Then Exit Sub
+                                  tick.Stop()
+                                  Try
+                                      work(dlg)
+                                  Catch ex As Exception
+                                      failure = ex
+                                  End Try
+                                  If dlg.Visible Then dlg.Close()
+                              End Sub
+        tick.Start()
+        Try
+            ModalDriver.Watch(open)
+        Finally
+            tick.Dispose()
+        End Try
+        If failure IsNot Nothing Then Throw New Exception("in the dialog", failure)
+    End Sub
+
+    ' Picks the mailbox (or its folder) in the mail screen's tree.
+    Private Shared Sub Pick(screen As MailListForm, mailbox As String, Optional folder As String = Nothing)
+        Dim tv = Part(Of TreeView)(screen, "tvMailAddr")
+        Dim node = tv.Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text = mailbox)
+        tv.SelectedNode = If(folder Is Nothing, node, node.Nodes(folder))
+    End Sub
+
+    ' Clicks a mail job's button and waits until the task window reports its end; the window's lines.
+    Private Shared Function RunTask(ts As ToolStrip, name As String) As String()
+        Dim task As Form = Nothing
+        ModalDriver.Watch(Sub() Press(ts, name))
+        Dim until = Now.AddSeconds(60)
+        Do
+            Application.DoEvents()
+            task = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "TaskDisplayerForm")
+            If task IsNot Nothing AndAlso Not CType(task.GetType().GetField("worker").GetValue(task), ComponentModel.BackgroundWorker).IsBusy Then Exit Do
+            Assert.True(Now < until, "the mail job did not end")
+            Threading.Thread.Sleep(20)
+        Loop
+        Application.DoEvents()
+        Dim list = Part(Of ListBox)(task, "lstInfo")
+        Dim lines = list.Items.Cast(Of Object)().Select(Function(o) o.ToString()).ToArray()
+        list.Items.Clear()
+        Return lines
+    End Function
+
+    Private Shared Function MailRows(subject As String) As DataTable
+        Return BaseFunction.GetDataTableParam("select * from t_MailBody where FSubject=@s order by FID", "@s", subject)
+    End Function
+
+    <Fact>
+    Public Sub Mail_to_a_customer_group_with_an_attachment_is_sent_then_received_listed_and_its_attachment_saved()
+        AddMailbox(920101, "kehu1", "kehu1")
+        Dim subject = "报价 " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim file = Path.Combine(Path.GetTempPath(), "报价单.txt")
+        IO.File.WriteAllText(file, "单价 12.5 元")
+        Dim screen = OpenMailScreen()
+        Pick(screen, "sales@pingtai.local")
+        ' 新邮件: a mail to the customer group 客户 (客户甲 and 客户乙 as blind copies), with a file attached.
+        Dim tsMain = Part(Of ToolStrip)(screen, "tsMain")
+        ModalDriver.Watch(Sub() Press(tsMain, "newmail"))
+        Dim compose = Application.OpenForms.OfType(Of SendMailForm)().Single()
+        InDialog(Of SelectCustTreeListForm)(Sub() Press(Part(Of ToolStrip)(compose, "TS"), "CustList"),
+            Sub(dlg)
+                Dim group = Part(Of TreeView)(dlg, "tvwCust").Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text = "01(客户)")
+                group.Checked = True
+                Press(Part(Of ToolStrip)(dlg, "toolStrip1"), "select")
+            End Sub)
+        Assert.Equal("新邮件,选择2客户", compose.Text)
+        Part(Of CaptionTextBox)(compose, "txtMailSubject").Text = subject
+        Part(Of Control)(compose, "txtBody").Text = "<p>附件是报价单。</p>"
+        compose.GetType().GetMethod("AddAttachmentFile", Flags).Invoke(compose, {file})
+        ' 发送: saved as waiting with its group, then sent by the job that the send starts.
+        Dim lines = RunTask(Part(Of ToolStrip)(compose, "TS"), "Send")
+        Assert.Contains(lines, Function(l) l.StartsWith("发送邮件任务完成,邮箱sales@pingtai.local"))
+        Dim sent = MailRows(subject)
+        Assert.Equal(1, sent.Rows.Count)
+        Assert.Equal(2, CInt(sent.Rows(0)("FType")))
+        ' Both customers are recorded as sent for this mail.
+        Assert.Equal({920001, 920002}, BaseFunction.GetDataTableParam("select FCustID from t_MailBCCList where FID=@id and FSendFlag=1 order by FCustID", "@id", sent.Rows(0)("FID")).
+            Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("FCustID"))).ToArray())
+
+        ' 客户甲's mailbox, set up beside sales, receives it.
+        Pick(screen, "kehu1@pingtai.local")
+        lines = RunTask(tsMain, "sycmail")
+        Assert.Contains(lines, Function(l) l.StartsWith("收取邮件任务完成,邮箱kehu1@pingtai.local"))
+        Dim got = MailRows(subject).Select("FMailAddress='kehu1@pingtai.local'").Single()
+        Assert.Equal(1, CInt(got("FType")))
+        Assert.Equal("sales@pingtai.local", got("FFrom"))
+        ' Listed under its 收件箱 and shown when picked, with its attachment.
+        Pick(screen, "kehu1@pingtai.local", "接收")
+        Dim list = Part(Of DataGridView)(screen, "lvwMailHeader")
+        Dim row = list.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("FSubject").Value) = subject)
+        ModalDriver.Watch(Sub() list.CurrentCell = row.Cells("FSubject"))
+        Dim shown = Part(Of MailDisplayer)(screen, "mailDisplayer1").MailMessage
+        Assert.Equal(subject, shown.Subject)
+        Assert.Contains("附件是报价单", shown.GetBody("text/html"))
+        Dim attachment = BaseFunction.GetDataTableParam("select FIndex,FFileName,FSize from t_MailAttachment where FID=@id", "@id", got("FID")).Rows.Cast(Of DataRow)().Single()
+        Assert.Equal("报价单.txt", attachment("FFileName"))
+        Assert.Equal(CInt(New FileInfo(file).Length), CInt(attachment("FSize")))
+        Dim item = Part(Of ListView)(screen, "lstAttachment").Items.Cast(Of ListViewItem)().Single()
+        Dim copy = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".txt")
+        CType(item.Tag, Kingthy.Mail.MailAttachment).SaveToFile(copy)
+        Assert.Equal("单价 12.5 元", IO.File.ReadAllText(copy))
+    End Sub
+End Class
