@@ -183,9 +183,11 @@ namespace Pelbenor.PingTai.GarneVan
                 }
             }
             // The body is always sent as HTML, whatever type the stored mail had.
-            System.Net.Mail.AlternateView htmlBody = System.Net.Mail.AlternateView.CreateAlternateViewFromString(message.Body);
-            htmlBody.ContentType.MediaType = "text/html";
-            msMessage.AlternateViews.Add(htmlBody);
+            // Mono's SmtpClient writes a lone alternate view beside attachments without its boundary, which loses
+            // the body, so the HTML goes in as the message body (the same text/html part).
+            msMessage.Body = message.Body;
+            msMessage.IsBodyHtml = true;
+            msMessage.BodyEncoding = Encoding.UTF8;
             foreach (MailAttachment attach in message.Attachments)
             {
                 // The attachment reuses the parsed stream, so the message must be sent before that

@@ -137,6 +137,8 @@ Public Class Part010_MailTests
     ' Picks the mailbox (or its folder) in the mail screen's tree.
     Private Shared Sub Pick(screen As MailListForm, mailbox As String, Optional folder As String = Nothing)
         Dim tv = Part(Of TreeView)(screen, "tvMailAddr")
+        ' A tree selects (and raises AfterSelect) once it has its window, as it has on the shown screen.
+        tv.CreateControl() : Dim unused = tv.Handle
         Dim node = tv.Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text = mailbox)
         tv.SelectedNode = If(folder Is Nothing, node, node.Nodes(folder))
     End Sub
@@ -168,7 +170,7 @@ Public Class Part010_MailTests
     Public Sub Mail_to_a_customer_group_with_an_attachment_is_sent_then_received_listed_and_its_attachment_saved()
         AddMailbox(920101, "kehu1", "kehu1")
         Dim subject = "报价 " & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Dim file = Path.Combine(Path.GetTempPath(), "报价单.txt")
+        Dim file = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName, "报价单.txt")
         IO.File.WriteAllText(file, "单价 12.5 元")
         Dim screen = OpenMailScreen()
         Pick(screen, "sales@pingtai.local")
@@ -213,10 +215,56 @@ Public Class Part010_MailTests
         Assert.Contains("附件是报价单", shown.GetBody("text/html"))
         Dim attachment = BaseFunction.GetDataTableParam("select FIndex,FFileName,FSize from t_MailAttachment where FID=@id", "@id", got("FID")).Rows.Cast(Of DataRow)().Single()
         Assert.Equal("报价单.txt", attachment("FFileName"))
-        Assert.Equal(CInt(New FileInfo(file).Length), CInt(attachment("FSize")))
+        Assert.Equal(15, CInt(attachment("FSize")))
         Dim item = Part(Of ListView)(screen, "lstAttachment").Items.Cast(Of ListViewItem)().Single()
         Dim copy = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".txt")
         CType(item.Tag, Kingthy.Mail.MailAttachment).SaveToFile(copy)
         Assert.Equal("单价 12.5 元", IO.File.ReadAllText(copy))
+    End Sub
+
+    <Fact>
+    Public Sub Mail_already_received_is_skipped_by_its_UID()
+        AddMailbox(920101, "kehu1", "kehu1")
+        Dim subject = "对账 " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        ' A mail to 客户甲 from outside the program.
+        Dim smtp As New Net.Mail.SmtpClient("127.0.0.1", m_Mail.SmtpPort) With {.Credentials = New NetworkCredential("kehu2", "kehu2")}
+        smtp.Send("kehu2@pingtai.local", "kehu1@pingtai.local", subject, "请核对。")
+        Dim screen = OpenMailScreen()
+        Pick(screen, "kehu1@pingtai.local")
+        Dim tsMain = Part(Of ToolStrip)(screen, "tsMain")
+        RunTask(tsMain, "sycmail")
+        Assert.Equal(1, MailRows(subject).Rows.Count)
+        ' Still on the server, it is not fetched a second time.
+        Dim lines = RunTask(tsMain, "sycmail")
+        Assert.Contains(lines, Function(l) l = "收取邮件任务完成,邮箱kehu1@pingtai.local: 没有新邮件")
+        Assert.Equal(1, MailRows(subject).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub Send_refused_by_the_server_reports_the_error_and_leaves_the_mail_unsent()
+        AddMailbox(920102, "kehu2", "wrong")
+        Dim subject = "通知 " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim screen = OpenMailScreen()
+        Pick(screen, "kehu2@pingtai.local")
+        ModalDriver.Watch(Sub() Press(Part(Of ToolStrip)(screen, "tsMain"), "newmail"))
+        Dim compose = Application.OpenForms.OfType(Of SendMailForm)().Single()
+        Dim ts = Part(Of ToolStrip)(compose, "TS")
+        ' 客户: the customers named 客户… picked in the customer list.
+        InDialog(Of SelectCustomForm)(Sub() Press(ts, "MailTo"),
+            Sub(dlg)
+                Dim bar = Part(Of ToolStrip)(dlg, "toolStrip1")
+                Part(Of CaptionTextBox)(dlg, "txtCustName").Text = "客户"
+                Press(bar, "Search")
+                Press(bar, "SelAll")
+                Press(bar, "select")
+            End Sub)
+        Dim sendTo = Part(Of CaptionTextBox)(compose, "txtSendTo")
+        Assert.Equal("kehu1@pingtai.local;kehu2@pingtai.local", sendTo.Text)
+        Part(Of CaptionTextBox)(compose, "txtMailSubject").Text = subject
+        Part(Of Control)(compose, "txtBody").Text = "明天停电。"
+        ' The server refuses the login: the job reports it and the mail waits in 待发件箱.
+        Dim lines = RunTask(ts, "Send")
+        Assert.Contains(lines, Function(l) l.StartsWith("发送邮件任务失败,邮箱kehu2@pingtai.local: ") AndAlso l.Contains("535"))
+        Assert.Equal(3, CInt(MailRows(subject).Rows.Cast(Of DataRow)().Single()("FType")))
     End Sub
 End Class
