@@ -276,6 +276,8 @@ namespace Pelbenor.PingTai.GarneVan
             this.MailTaskManager.AddTask(runner);
             this.MailTaskManager.StartTask(true, null);
 
+            // Mono ignores Close on a disabled form (the window would stay open and greyed).
+            this.Enabled = true;
             this.Close();
         }
 

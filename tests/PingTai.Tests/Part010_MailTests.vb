@@ -54,6 +54,7 @@ Public Class Part010_MailTests
     Private ReadOnly m_Saved As Object()
     Private ReadOnly m_Mail As MailServerFixture
     Private m_Main As frmMain
+    Private ReadOnly m_Context As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
 
     Public Sub New(db As DatabaseFixture, mail As MailServerFixture)
         m_Mail = mail
@@ -72,6 +73,7 @@ Public Class Part010_MailTests
             For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x IsNot m_Main).ToArray() : f.Dispose() : Next
             m_Main.Dispose()
         End If
+        Threading.SynchronizationContext.SetSynchronizationContext(m_Context)
         PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_UserName = m_Saved(1) : PelbeNorEnum.g_ZhanDianID = m_Saved(2) : PelbeNorEnum.g_AppPath = m_Saved(3)
     End Sub
 
@@ -91,8 +93,10 @@ Public Class Part010_MailTests
         Return Nothing
     End Function
 
-    ' The main window as a plain login builds it; its menu item 邮件 opens the mail screen.
+    ' The main window as a plain login builds it; its menu item 邮件 opens the mail screen. As on the program's
+    ' UI thread, the mail jobs report back through this thread's message loop (not the test runner's threads).
     Private Function OpenMailScreen() As MailListForm
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         m_Main = New frmMain With {.m_strCmd = "", .M_LoginText = ""}
         ModalDriver.Watch(Sub() m_Main.AddManu())
         Dim item = FindItem(m_Main.Menu.MenuItems, "920001")
@@ -191,6 +195,7 @@ Public Class Part010_MailTests
         ' 发送: saved as waiting with its group, then sent by the job that the send starts.
         Dim lines = RunTask(Part(Of ToolStrip)(compose, "TS"), "Send")
         Assert.Contains(lines, Function(l) l.StartsWith("发送邮件任务完成,邮箱sales@pingtai.local"))
+        Assert.True(compose.IsDisposed, "the compose window stays open")
         Dim sent = MailRows(subject)
         Assert.Equal(1, sent.Rows.Count)
         Assert.Equal(2, CInt(sent.Rows(0)("FType")))
