@@ -5,7 +5,8 @@ Imports Pelbenor.PingTai.PelbeNorEnum
 Imports Pelbenor.PingTai.BaseFunction
 ''' <summary>
 ''' The login dialog: the accounts (帐套) and their connection strings come from Account.ini beside the
-''' program (section [Account]: Count, Name0.., ConnString0.., optional LoginText0..); BTClick checks the
+''' program (section [Account]: Count, Name0.., ConnString0.., optional LoginText0.., and HttpUrl0..: an
+''' address host:port there sends the SQL through the remoting server at that address); BTClick checks the
 ''' user against bsuser, opens a bsdenglu session row and sets the session globals.
 ''' </summary>
 Public Class frmLogin
@@ -31,6 +32,7 @@ Public Class frmLogin
 
     Private m_ConnStrings As New List(Of String)
     Private m_LoginTexts As New List(Of String)
+    Private m_HttpUrls As New List(Of String)
 
     Public Sub New()
         Me.Text = "登录"
@@ -64,10 +66,12 @@ Public Class frmLogin
         ComboBox1.Items.Clear()
         m_ConnStrings.Clear()
         m_LoginTexts.Clear()
+        m_HttpUrls.Clear()
         For i As Integer = 0 To Val(GetIniFileInfo(iniFile, "Account", "Count")) - 1
             ComboBox1.Items.Add(GetIniFileInfo(iniFile, "Account", "Name" & i))
             m_ConnStrings.Add(GetIniFileInfo(iniFile, "Account", "ConnString" & i))
             m_LoginTexts.Add(GetIniFileInfo(iniFile, "Account", "LoginText" & i))
+            m_HttpUrls.Add(GetIniFileInfo(iniFile, "Account", "HttpUrl" & i).Trim)
         Next
         If ComboBox1.Items.Count > 0 Then ComboBox1.SelectedIndex = 0
     End Sub
@@ -108,6 +112,8 @@ Public Class frmLogin
             g_BranchName = ""
             m_AccountName = ComboBox1.Text
             M_LoginText = m_LoginTexts(ComboBox1.SelectedIndex)
+            g_HttpUrl = m_HttpUrls(ComboBox1.SelectedIndex)
+            g_InternetServer = IIf(g_HttpUrl = "", 0, 1)
             g_CustName = GetSystemProfile("CustName")
             If g_CustName = "" Then g_CustName = m_AccountName
             Using cn As New SqlConnection(conn)

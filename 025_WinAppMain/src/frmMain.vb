@@ -131,7 +131,7 @@ Public Class frmMain
         Dim i As Integer
         For i = 0 To Me.MdiChildren.Length - 1
             If Me.MdiChildren(i).Name = name Then
-                Me.MdiChildren(i).Focus()
+                Me.MdiChildren(i).Activate()
                 Return True
             End If
         Next

@@ -5,7 +5,7 @@ Imports Pelbenor.PingTai.SyroDor
 ''' test writes, against the SQL Server stand-in: what a user enters reaches the table and comes back.
 ''' </summary>
 <Collection("Database")>
-Public Class Part007_FormTests
+Partial Public Class Part007_FormTests
     Implements IDisposable
     Private ReadOnly m_Db As DatabaseFixture
     Private ReadOnly m_Saved As Object()

@@ -150,17 +150,18 @@ Friend Module ModalDriver
         Return result
     End Function
 
-    ' A toolbar click as the user makes it; the texts of the message boxes it raises (closed).
-    Function Click(ts As ToolStrip, name As String) As List(Of String)
+    ' A toolbar click as the user makes it; the texts of the message boxes it raises (closed, or
+    ' answered with answer).
+    Function Click(ts As ToolStrip, name As String, Optional answer As DialogResult = DialogResult.None) As List(Of String)
         Dim item As ToolStripItem = ts.Items(name)
         Assert.NotNull(item)
         Dim raise = GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        Return Boxes(Sub() raise.Invoke(ts, {New ToolStripItemClickedEventArgs(item)}))
+        Return Boxes(Sub() raise.Invoke(ts, {New ToolStripItemClickedEventArgs(item)}), answer)
     End Function
 
     ' Runs work; the texts of the message boxes (or titles of other modal dialogs) it raises, each
-    ' closed so that nothing waits for a click.
-    Function Boxes(work As Action) As List(Of String)
+    ' closed so that nothing waits for a click (a message box is answered with answer when one is given).
+    Function Boxes(work As Action, Optional answer As DialogResult = DialogResult.None) As List(Of String)
         Dim shown As New List(Of String)
         Dim known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
         Dim watchdog As New Timer With {.Interval = 50}
@@ -168,7 +169,7 @@ Friend Module ModalDriver
                                       For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso (x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox") OrElse (x.Modal AndAlso Not known.Contains(x)))).ToArray()
                                           Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                                           shown.Add(If(fld Is Nothing, f.Text, CStr(fld.GetValue(f))))
-                                          f.Close()
+                                          If fld IsNot Nothing AndAlso answer <> DialogResult.None Then f.DialogResult = answer Else f.Close()
                                       Next
                                   End Sub
         watchdog.Start()
