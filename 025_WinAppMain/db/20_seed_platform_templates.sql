@@ -231,3 +231,8 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 alter table sysmanu add FHName varchar(100) not null default('')
 alter table sysmanu add FHNamePingYin varchar(100) not null default('')
 GO
+-- System menu item OA系统: 006's menu class PelbeNorOASys (CreateManuObj loads it by DLL and class, FHKey set);
+-- its ManuClick opens the OA site at the address in its code, http://oa.erp.example/SubModule/Login/Index.aspx.
+insert into tgroup(FID,FNo,FName,FType,FParentID) values(914001,'9903','OA系统',-100,-10)
+insert into sysmanu(FID,FNo,FParentID,FTypeID,FHIndex,FHTransName,FHTransType,FHKey,FHName)
+  values(914001,'9903',914001,0,914001,'Pelbenor.PingTai.BillTransaction.dll','Pelbenor.PingTai.BillTransaction.PelbeNorOASys','PelbeNorOASys','OA系统')

@@ -5,3 +5,10 @@ create table OutBox (id int identity(1,1) primary key, username varchar(100) not
 create table SendedOutBox (id int identity(1,1) primary key, username varchar(100) not null default(''),
   mbno varchar(50) not null default(''), Msg varchar(1000) not null default(''), SendTime datetime not null default(getdate()))
 go
+-- 914100: the SMS server screen, a card (BaseText) that 029's MsgSever drives: COM port FHCom (its last character
+-- is the port number), start button FHQiDong, status text FHZhuangTAi. Nothing is saved from it.
+insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName,FTransPosEdit,FTransNameEdit)
+  values(914100,'914100',-6,1,'短信服务','短信服务','CalsaVan.ZenleVia.dll','CalsaVan.ZenleVia.MsgSever')
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue,SelItemCls,SelFieldName,SelParentID) values(914100,0,1,'FHCom','COM口',1,1,1,0,0,'COM1','','',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue,SelItemCls,SelFieldName,SelParentID) values(914100,0,2,'FHQiDong','启动服务',12,1,1,0,0,'','','',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue,SelItemCls,SelFieldName,SelParentID) values(914100,0,3,'FHZhuangTAi','状态',1,1,1,1,0,'','','',0)

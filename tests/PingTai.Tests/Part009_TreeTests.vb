@@ -33,7 +33,7 @@ Public Class Part009_TreeTests
             tree.SelectedNode = root
             ModalDriver.Watch(Sub() tree.ExpandAndSelectTreeNode(-19))
             Assert.Equal("990101(主界面)", tree.SelectedNode.Text)
-            Assert.Equal({"9901(系统设置)", "9902(帮助)"}, root.Nodes(2).Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
+            Assert.Equal({"9901(系统设置)", "9902(帮助)", "9903(OA系统)"}, root.Nodes(2).Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
         End Using
     End Sub
 End Class

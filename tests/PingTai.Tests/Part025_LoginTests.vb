@@ -89,7 +89,7 @@ Public Class Part025_LoginTests
         Dim ds As DataSet = expand.Invoke(Nothing, New Object() {"PingTai", ""})
         ' Platform mode: roots -32 (platform) and -10 (system); -10 is pushed last, so it comes first.
         Dim fids = ds.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("FID"))).ToArray()
-        Assert.Equal(New Integer() {-10, -20, -19, -24, -23, -22, -17, -11, -14, -21, -18, -32, -33, -12, -13, -27, -15}, fids.Take(17).ToArray())
+        Assert.Equal(New Integer() {-10, -20, -19, -24, -23, -22, -17, -11, -14, -21, -18, 914001, -32, -33, -12, -13, -27, -15}, fids.Take(18).ToArray())
         ' Depth first: every row's parent came before it.
         For i As Integer = 0 To fids.Length - 1
             Dim parent As Integer = ds.Tables(0).Rows(i)("FParentID")
