@@ -89,7 +89,7 @@ Public Class PelbeNorEnum
         Dataview = 1
         ListGrid = 2
         GridList = 1 ' BaseTab (FType -12) wants DgViewCtl list pages: GetControlCSGridView finds only those
-        BaseText = 3
+        BaseText = 1 ' BaseTextTab (FType -10) links DgViewCtl list pages to its head (FillRelationData, 032 TextTabl)
         Seven = 4
         TabControl = 1 ' BaseTreeDgTab (FType -11) fills DgViewCtl list pages from the tree's row
     End Enum

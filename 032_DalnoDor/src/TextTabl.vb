@@ -96,7 +96,7 @@ Public Class TextTabl
                     Col("ParentTempid") = 10149
                     Col("FParentID") = m_Parentid
                     '客户 (10149)
-                    Dim editor As New Pelbenor.PingTai.SyroDor.BillEditor
+                    Dim editor As New BillEditor
                     Col("ShowDialog") = False
                     If ds.Tables(0).Rows.Count > 0 Then
                         ' The editor opens only when the first matching row has FHJGID 0.
