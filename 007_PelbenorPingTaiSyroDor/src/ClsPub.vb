@@ -258,7 +258,11 @@ Public Class ClsPub
 
             myForm.m_ParCol = ParCol
             If Not ParCol Is Nothing Then
-                If ParCol.Contains("BsTransactionDs") Then
+                If ParCol.Contains("BsTransactionDsParent") Then
+                    ' Opened from the list of ShowBaseTextTabView, which keeps this form's own set
+                    ' under BsTransactionDsParent and the list's under BsTransactionDs.
+                    myForm.m_BsTransactionDs = ParCol("BsTransactionDsParent")
+                ElseIf ParCol.Contains("BsTransactionDs") Then
                     myForm.m_BsTransactionDs = ParCol("BsTransactionDs")
                 End If
             End If
@@ -284,6 +288,8 @@ Public Class ClsPub
                     End If
                 End If
                 myForm.ShowDialog()
+                ' The list that opened it reads m_HadUpdateData afterwards (DgViewCtl.Edit).
+                Return myForm
             End If
         Catch ex As Exception
             BaseFunction.ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
