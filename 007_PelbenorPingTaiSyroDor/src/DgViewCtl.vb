@@ -227,7 +227,9 @@ Partial Public Class DgViewCtl
             End If
             ' When the parent transaction's first row has FType -10, editing goes to a tab form
             ' and all the bill-type branches are skipped.
-            If Not m_ParCol Is Nothing AndAlso m_ParCol.Contains("BsTransactionDsParent") Then
+            ' Only the list ShowBaseTextTabView opened (its set is ParCol's BsTransactionDs), not the
+            ' list pages of that tab form, which share its ParCol.
+            If Not m_ParCol Is Nothing AndAlso m_ParCol.Contains("BsTransactionDsParent") AndAlso m_ParCol("BsTransactionDs") Is m_BsTransactionDs Then
                 Dim FBsTransactionTmpDs As DataSet = m_ParCol.Item("BsTransactionDsParent")
                 If FBsTransactionTmpDs.Tables(0).Rows(0).Item("FType") = -10 Then
                     Dim objPub As New ClsPub

@@ -56,6 +56,8 @@ Partial Public Class CSGroupBox
             If Ds Is Nothing OrElse Ds.Tables.Count = 0 Then Exit Sub
             Dt = Ds.Tables(0)
             If Dt.Rows.Count <= FRow Then Exit Sub
+            ' The record shown is the head's data (BaseTextTab links its tabs and prints from m_Ds).
+            m_Ds = Ds
             m_BillLoading = True
             For i As Integer = 1 To m_Headcol.Count
                 MapName = m_Headcol(i)("MapName").ToString

@@ -3,7 +3,7 @@ Imports Pelbenor.PingTai.SyroDor
 
 ''' <summary>
 ''' Signed in as Admin (employee 1, extension 8001) as the login leaves it, with the toolbar sets and
-''' lookup tables frmMain loads at start; the telephony stand-in's log and the SMS gateway stand-in's
+''' lookup tables frmMain loads at start (toolbar sets, lookup tables, filter lists); the telephony stand-in's log and the SMS gateway stand-in's
 ''' outbox go to files of the test. The seed (46_callcentre_crm.sql) holds the templates, settings
 ''' (server 127.0.0.1, prefix 9, SMS account) and the customers C001-C003.
 ''' </summary>
@@ -16,7 +16,7 @@ Public MustInherit Class CallCentreTestBase
     Protected Sub New()
         PelbeNorEnum.g_SystemTime = Now
         PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
-        m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_UserName, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath, PelbeNorEnum.g_FHEmpNoID}
+        m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_UserName, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath, PelbeNorEnum.g_FHEmpNoID, PelbeNorEnum.g_FilterDS_LuoJi}
         PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
         BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
         PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
@@ -24,6 +24,10 @@ Public MustInherit Class CallCentreTestBase
         PelbeNorEnum.g_SelectedItemTableNameDs = BaseFunction.GetDataSet("select FID, FHeadTable from bstransaction where ftype=-1 order by fid")
         For Each t As Integer In {110, 111, 112, 113, 114}
             GetType(PelbeNorEnum).GetField("g_ButtonDs_" & t).SetValue(Nothing, BaseFunction.GetDataSet("select * from bsbutton where fhtype=-" & t & " order by FHIndex,fid"))
+        Next
+        PelbeNorEnum.g_FilterDS_LuoJi = BaseFunction.GetDataSet(String.Join(vbCrLf, {-1000117, -1000118, -1000105, -1000119}.Select(Function(p) "select * from bssubmessage where fParentid=" & p & " order by fno")))
+        For Each t As DataTable In PelbeNorEnum.g_FilterDS_LuoJi.Tables
+            t.TableName = t.Rows(0)("FParentID").ToString
         Next
         Environment.SetEnvironmentVariable("PINGTAI_PHONE_LOG", PhoneLog)
         Environment.SetEnvironmentVariable("PINGTAI_SMS_OUTBOX", SmsOutbox)
@@ -34,7 +38,7 @@ Public MustInherit Class CallCentreTestBase
             f.Close()
         Next
         PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_UserName = m_Saved(1) : PelbeNorEnum.g_ZhanDianID = m_Saved(2)
-        PelbeNorEnum.g_AppPath = m_Saved(3) : PelbeNorEnum.g_FHEmpNoID = m_Saved(4)
+        PelbeNorEnum.g_AppPath = m_Saved(3) : PelbeNorEnum.g_FHEmpNoID = m_Saved(4) : PelbeNorEnum.g_FilterDS_LuoJi = m_Saved(5)
         File.Delete(PhoneLog) : File.Delete(SmsOutbox)
     End Sub
 
@@ -149,15 +153,7 @@ Public Class Part032_CallCentreTests
         BaseFunction.ExecNoReturn(sql)
         Dim list = OpenList(921003)
         ' 过滤 confirmed with no condition, as the user does; the report then reruns the list's query.
-        Dim saved = PelbeNorEnum.g_FilterDS_LuoJi
-        PelbeNorEnum.g_FilterDS_LuoJi = BaseFunction.GetDataSet("select * from bssubmessage where fParentid=-1000105 order by fno" & vbCrLf & "select * from bssubmessage where fParentid=-1000117 order by fno")
-        PelbeNorEnum.g_FilterDS_LuoJi.Tables(0).TableName = "-1000105"
-        PelbeNorEnum.g_FilterDS_LuoJi.Tables(1).TableName = "-1000117"
-        Try
-            ModalDriver.RunModal(Of Filter, List(Of String))(Sub(dlg) dlg.PackageData(), Function() ModalDriver.Click(list.DgView.TS, "Filter"))
-        Finally
-            PelbeNorEnum.g_FilterDS_LuoJi = saved
-        End Try
+        ModalDriver.RunModal(Of Filter, List(Of String))(Sub(dlg) dlg.PackageData(), Function() ModalDriver.Click(list.DgView.TS, "Filter"))
         Dim rows = list.DgView.m_Ds.Tables(0).Rows.Cast(Of DataRow)().ToArray()
         Assert.Equal(9, rows.Length)
         Assert.All(rows.Take(8), Sub(r) Assert.Equal(8, CInt(r("FHZS"))))
