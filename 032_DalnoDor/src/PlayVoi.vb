@@ -28,15 +28,25 @@ Public Class PlayVoi
     End Function
 
     Private Sub PlayVoi_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown, btnPlay.Click
-        Try
-            lblFile.Text = FileLocation()
-            If m_Player IsNot Nothing Then m_Player.Stop()
-            m_Player = New Media.SoundPlayer(FileLocation())
-            m_Player.Play()
-            lblState.Text = "正在播放"
-        Catch ex As Exception
-            lblState.Text = ex.Message
-        End Try
+        lblFile.Text = FileLocation()
+        If m_Player IsNot Nothing Then m_Player.Stop()
+        Dim player As New Media.SoundPlayer(FileLocation())
+        m_Player = player
+        lblState.Text = "正在播放"
+        ' Played off the window's thread: a file or sound device that cannot be had is shown here
+        ' instead of ending the program.
+        Threading.ThreadPool.QueueUserWorkItem(Sub()
+                                                   Dim state As String = "播放结束"
+                                                   Try
+                                                       player.PlaySync()
+                                                   Catch ex As Exception
+                                                       state = ex.Message
+                                                   End Try
+                                                   Try
+                                                       BeginInvoke(Sub() lblState.Text = state)
+                                                   Catch ex As Exception
+                                                   End Try
+                                               End Sub)
     End Sub
 
     Private Sub btnStop_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnStop.Click, Me.FormClosed

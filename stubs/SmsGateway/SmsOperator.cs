@@ -49,7 +49,7 @@ namespace SmsGateway
             string text = content.Replace("\r", " ").Replace("\n", " ").Replace("\t", " ");
             var lines = new StringBuilder();
             foreach (string n in numbers) lines.Append(string.Join("\t", now, serial, when, n, text)).Append(Environment.NewLine);
-            File.AppendAllText(Outbox, lines.ToString(), Encoding.UTF8);
+            File.AppendAllText(Outbox, lines.ToString(), new UTF8Encoding(false));
             return new Res(0, "已写入发件箱 " + numbers.Length + " 条");
         }
     }
