@@ -2,9 +2,9 @@ Imports System.IO
 Imports Pelbenor.PingTai.SyroDor
 
 ''' <summary>
-''' Signed in as Admin (employee 1, extension 8001) as the login leaves it, with the toolbar sets and
-''' lookup tables frmMain loads at start (toolbar sets, lookup tables, filter lists); the telephony stand-in's log and the SMS gateway stand-in's
-''' outbox go to files of the test. The seed (46_callcentre_crm.sql) holds the templates, settings
+''' Signed in as Admin (employee 1, extension 8001) as the login leaves it, with the toolbar sets,
+''' lookup tables and filter lists frmMain loads at start; the telephony stand-in's log and the SMS
+''' gateway stand-in's outbox go to files of the test. The seed (46_callcentre_crm.sql) holds the templates, settings
 ''' (server 127.0.0.1, prefix 9, SMS account) and the customers C001-C003.
 ''' </summary>
 Public MustInherit Class CallCentreTestBase
