@@ -51,6 +51,6 @@ GO
 insert into GarneVanAdd(FID,FHMailName,FHPop,FHPopDK,FHPopAcc,FHPopMiMa,FHSMTP,FHSMTPDK)
   values(1,'sales@pingtai.local','127.0.0.1',2526,'sales','sales','127.0.0.1',2525)
 insert into tgroup(FID,FNo,FName,FType,FParentID) values(920010,'01','客户',1001,0)
-insert into bscust(FID,FNo,FHName,FParentID,FHMail) values(920001,'C001','客户甲',920010,'kehu1@pingtai.local')
-insert into bscust(FID,FNo,FHName,FParentID,FHMail) values(920002,'C002','客户乙',920010,'kehu2@pingtai.local')
+insert into bscust(FID,FNo,FHName,FParentID,FHMail) values(920001,'M001','客户甲',920010,'kehu1@pingtai.local')
+insert into bscust(FID,FNo,FHName,FParentID,FHMail) values(920002,'M002','客户乙',920010,'kehu2@pingtai.local')
 GO

@@ -109,7 +109,7 @@ Public Class Part032_CallCentreTests
         ' The list of 10151 is the customer list 1001; editing a row opens the tabbed card (TextTabl) on it.
         Dim list = OpenList(10151)
         Assert.Equal(1001, list.DgView.m_TempID)
-        list.DgView.DG.CurrentCell = list.DgView.DG.Rows(0).Cells("FNo")
+        list.DgView.DG.CurrentCell = list.DgView.DG.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells("FNo").Value) = "C001").Cells("FNo")
         ModalDriver.RunModal(Of BaseTextTab, List(Of String))(
             Sub(card)
                 Assert.Equal("华东贸易公司", card.GetHeadText("FHName"))
