@@ -301,7 +301,8 @@ Public Class BaseEditTrans
                     CType(m_Trans.m_Bill.DG, PelbeNorDataGridView).SetGridCellText(i, "FNo", CType(m_Trans.m_Bill.DG, PelbeNorDataGridView).GetGridCellValue(i, "FHEmpNo"))
 
                 End If
-                If CType(m_Trans.m_Bill.DG, PelbeNorDataGridView).GetGridCellValue(i, "FID") = "" Then
+                ' FID is an integer column: an empty cell reads "0".
+                If Val(CType(m_Trans.m_Bill.DG, PelbeNorDataGridView).GetGridCellValue(i, "FID")) = 0 Then
                     CType(m_Trans.m_Bill.DG, PelbeNorDataGridView).SetGridCellText(i, "FID", CType(m_Trans.m_Bill.DG, PelbeNorDataGridView).GetGridCellValue(i, "FHEmpNo_FHEmpNoID"))
 
                 End If

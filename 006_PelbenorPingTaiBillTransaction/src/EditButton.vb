@@ -34,10 +34,14 @@ Public Class EditButton
         Try
             Me.Text = "按钮 " & m_FTempID
             m_Dt = GetDataTableParam("select FID,FHIndex,FHKey,FHName,FHItemType,FHVisible,FHInQuery,FHInEdit,FHImageKey,FHFillData,FHBeforeSQL,FHAfterSql from bsbutton where FHType=@p0 order by FHIndex,FID", "@p0", m_FTempID)
+            ' Unbound rows: under Mono a grid bound to the table puts what is typed into its new row
+            ' into another row and cell, and that row never reaches the table.
             For Each C As DataColumn In m_Dt.Columns
-                C.AllowDBNull = True
+                DG.Columns.Add(C.ColumnName, C.ColumnName)
             Next
-            DG.DataSource = m_Dt
+            For Each R As DataRow In m_Dt.Rows
+                DG.Rows.Add(R.ItemArray)
+            Next
             DG.Columns("FID").Visible = False
             For Each Col() As String In m_Cols
                 DG.Columns(Col(0)).HeaderText = Col(1)
@@ -51,10 +55,11 @@ Public Class EditButton
         Try
             DG.EndEdit()
             ExecParam("delete from bsbutton where FHType=@p0", "@p0", m_FTempID)
-            For Each DRow As DataRow In m_Dt.Rows
-                If DRow.RowState = DataRowState.Deleted Then Continue For
+            For Each GRow As DataGridViewRow In DG.Rows
+                If GRow.IsNewRow Then Continue For
+                Dim DRow As Func(Of String, String) = Function(Key) Convert.ToString(GRow.Cells(Key).Value)
                 If DRow("FHKey").ToString.Trim = "" Then Continue For
-                If Val(DRow("FID").ToString) = 0 Then DRow("FID") = Val(GetID("bsbutton"))
+                If Val(DRow("FID").ToString) = 0 Then GRow.Cells("FID").Value = GetMaxID("bsbutton", 1)
                 ExecParam("insert into bsbutton(FID,FHType,FHIndex,FHKey,FHName,FHItemType,FHVisible,FHInQuery,FHInEdit,FHImageKey,FHFillData,FHBeforeSQL,FHAfterSql) " & _
                           "values(@p0,@p1,@p2,@p3,@p4,@p5,@p6,@p7,@p8,@p9,@p10,@p11,@p12)", _
                           "@p0", CInt(Val(DRow("FID").ToString)), "@p1", m_FTempID, "@p2", CInt(Val(DRow("FHIndex").ToString)), "@p3", DRow("FHKey").ToString.Trim, "@p4", DRow("FHName").ToString, _
@@ -62,7 +67,6 @@ Public Class EditButton
                           "@p7", CInt(IIf(DRow("FHInQuery").ToString = "", 1, Val(DRow("FHInQuery").ToString))), "@p8", CInt(IIf(DRow("FHInEdit").ToString = "", 1, Val(DRow("FHInEdit").ToString))), _
                           "@p9", DRow("FHImageKey").ToString, "@p10", CInt(Val(DRow("FHFillData").ToString)), "@p11", DRow("FHBeforeSQL").ToString, "@p12", DRow("FHAfterSql").ToString)
             Next
-            m_Dt.AcceptChanges()
             ShowMsgSaveSuccess()
         Catch ex As Exception
             ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)

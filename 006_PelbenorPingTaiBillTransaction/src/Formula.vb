@@ -116,6 +116,7 @@ Public Class Formula
             ' Assigning TextBox1.Text raises TextChanged, which sets m_FormulaChanged to True.
             ' Keeping the old value stops simply loading a formula from counting as an edit.
             Dim bChanged As Boolean = m_FormulaChanged
+            m_Row = 0
             Me.TextBox1.Text = DG.Rows(0).Cells("FHText").Value
             m_FormulaChanged = bChanged
 
@@ -168,14 +169,16 @@ Public Class Formula
     Private Sub DG_CellEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs, ByRef bCancel As Boolean) Handles DG.AEvDGRowEnter
         If m_Loading Then Exit Sub
         If DG.CurrentCell Is Nothing Then Exit Sub '第一次加载到就是这个第一个节点
-        ' Re-entering the row already shown has nothing to save or reload.
-        If DG.CurrentRow.Index = e.RowIndex Then Exit Sub
+        ' Re-entering the row already shown has nothing to save or reload. m_Row is the row the
+        ' box shows (under Mono RowEnter comes after CurrentRow has already moved).
+        If m_Row = e.RowIndex Then Exit Sub
 
         ' The edited text belongs to the row being left, so it is written back to that row before
         ' the new row's formula replaces the box.
-        DG.Rows(DG.CurrentRow.Index).Cells("FHText").Value = Me.TextBox1.Text '把最后一行保存下来                                    
-        DG.Rows(DG.CurrentRow.Index).Cells("FHFormu").Value = ReplaceFieldName(Me.TextBox1.Text.Trim()) '在往数据库存储的时候，强制把fhText写到FHFormu 中的isnull的会出错，先处理下
-        DG.Rows(DG.CurrentRow.Index).Cells("FHValueField").Value = GetValueFieldName(Me.TextBox1.Text.Trim()) '计算与哪些字段有关
+        DG.Rows(m_Row).Cells("FHText").Value = Me.TextBox1.Text '把最后一行保存下来                                    
+        DG.Rows(m_Row).Cells("FHFormu").Value = ReplaceFieldName(Me.TextBox1.Text.Trim()) '在往数据库存储的时候，强制把fhText写到FHFormu 中的isnull的会出错，先处理下
+        DG.Rows(m_Row).Cells("FHValueField").Value = GetValueFieldName(Me.TextBox1.Text.Trim()) '计算与哪些字段有关
+        m_Row = e.RowIndex
 
         '把计算公式显示到第二个表格中去
         Dim bChanged As Boolean = m_FormulaChanged

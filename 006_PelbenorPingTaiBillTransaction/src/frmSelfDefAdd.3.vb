@@ -91,7 +91,8 @@ Partial Public Class frmSelfDefAdd
             End If
 
 
-            If FType = 0 Then
+            ' A looked-up name that is to be saved (需要保存) gets its own column beside the ID column.
+            If FType = 0 Or CheckBoxSave.Checked Then
                 ' The column name is bracket-quoted with "]" doubled. The table name is inserted
                 ' as given.
                 StrSQL = "Alter Table " + FTableName + " Add  [" + Replace(strColName, "]", "]]") + "]"
@@ -111,10 +112,13 @@ Partial Public Class frmSelfDefAdd
                     StrSQL = StrSQL + " int not null default(0)"
                 End If
 
-            ElseIf FType = 1 Then
+            Else
+                StrSQL = ""
+            End If
+            If FType = 1 Then
                 ' Here the physical column gets an "ID" suffix, but the function returns the name
                 ' without it. The returned name therefore differs from the column that is added.
-                StrSQL = "Alter Table " + FTableName + " Add  [" + Replace(strColName, "]", "]]") + "ID]" + vbCrLf
+                StrSQL = StrSQL + vbCrLf + "Alter Table " + FTableName + " Add  [" + Replace(strColName, "]", "]]") + "ID]" + vbCrLf
                 If strColName = "FHZuoFei" Then
                     StrSQL = StrSQL + " int not null default(56)" + vbCrLf
                 ElseIf strColName = "FHClosed" Then

@@ -259,6 +259,8 @@ Public Class BaseDG
         Try
             SQL = ""
             If m_FHHeadTextFromBaseItemTempID = 0 Then
+                ' New rows (FID 0) take their ids from bsmaxid before the SQL is built.
+                If GetCtlIndex(DG.m_HeadCol, "FID") <> -1 Then DG.SetFIDRollUp()
                 SQL = DG.GetInsertUpdateSQL()
             End If
             ' When m_FHHeadTextFromBaseItemTempID is nonzero, or the grid has no changes, this

@@ -245,6 +245,8 @@ Partial Public Class BaseTextDG
             ' under the grid columns.
             DataGridViewSumRow.RowHeadersWidth = DG.RowHeadersWidth
             DataGridViewSumRow.ReadOnly = True
+            ' One real row for the totals (Mono keeps the new-row placeholder of a read-only grid).
+            DataGridViewSumRow.AllowUserToAddRows = False : DataGridViewSumRow.RowCount = 1
             DataGridViewSumRow.SetGDColIndex(Me.Name & DG.m_TempID)
             DataGridViewSumRow.SetDGColVisible(Me.Name & DG.m_TempID)
             DataGridViewSumRow.SetColWidth(Me.Name & DG.m_TempID, "ColWidth")

@@ -997,6 +997,9 @@ Public Class TreeDgCtl
                 m_Ds = GetDataSet(SQL)
             End If
 
+            ' An empty group keeps its new row, where Edit starts a record (009 drops the row of a
+            ' read-only grid under Mono once records were shown).
+            DG.AllowUserToAddRows = True
             If m_Ds Is Nothing Then
                 Me.Text = m_BsTransactionDs.Tables(0).Rows(0).Item("FFormName")
                 DG.m_DataTable = Nothing

@@ -362,6 +362,8 @@ Partial Public Class GalriFen
             ' FEID is stamped on every row, the last included, before validation. An FID of 0 or
             ' less leaves existing FEID values as they are.
             If FID > 0 Then SetFID(FID)
+            ' New lines (FEIndex 0) are numbered after the highest line number already used.
+            If GetCtlIndex(m_HeadCol, "FEIndex") <> -1 Then SetFIndex(Enumerable.Range(0, Me.Rows.Count).Max(Function(r) CInt(Val(GetGridCellValue(r, "FEIndex")))) + 1)
 
             Dim i As Int32
             i = CheckMustInput(True)

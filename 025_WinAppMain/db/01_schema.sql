@@ -9,7 +9,7 @@ create table bsuser (FID int not null primary key, FNo varchar(50) not null defa
   FPWD varchar(100) not null default(''), FNumber varchar(50) not null default(''), FParentID int not null default(0),
   FHJiaoSeID int not null default(0), FHZDNoID int not null default(0), FHEmpNoID int not null default(0), FHBranchID int not null default(0),
   FDeleted int not null default(-150), FBiller varchar(50) not null default(''), FHCDate datetime not null default(getdate()),
-  FHNamePingYin varchar(100) not null default(''))
+  FHName varchar(100) not null default(''), FHNamePingYin varchar(100) not null default(''))
 create table bsjiaose (FID int not null primary key, FNo varchar(50) not null default(''), FName varchar(100) not null default(''),
   FParentID int not null default(0), FDeleted int not null default(-150), FBiller varchar(50) not null default(''),
   FHCDate datetime not null default(getdate()), FHNamePingYin varchar(100) not null default(''))

@@ -1,6 +1,6 @@
 -- System templates of the platform administration classes (006, Pelbenor.PingTai.BillTransaction.dll)
 -- that 03_seed.sql does not define: -105 auxiliary data, -108/-109 multi-level approvers,
--- -118 display-column editor, -123 rights-list editor, 1111 merged column titles, 1114 log,
+-- -117 attachments, -118 display-column editor, -123 rights-list editor, 1111 merged column titles, 1114 log,
 -- 1142/1143 event functions; fields the 006 classes name on -103 and 9 that 03_seed.sql lacks;
 -- the menu items of these forms under the platform menu -32 (group -33); the tgroup categories
 -- (FType -105) of the bssubmessage lists. Runs after 01..1x on a new database.
@@ -10,8 +10,8 @@
 -- 13 picture). A lookup field is <Field> (SelItemCls = template id, or -105 with SelParentID =
 -- bssubmessage list) plus rows <Field>_<Column> whose SelFieldName is the picked row's column.
 
-delete from BsTemplate where FType in (-105,-108,-109,-118,-123,1111,1114,1142,1143,10020)
-delete from BsTransaction where FID in (-115,-105,-108,-109,-118,-123,1111,1114,1142,1143,10020)
+delete from BsTemplate where FType in (-105,-108,-109,-117,-118,-123,1111,1114,1142,1143,10020)
+delete from BsTransaction where FID in (-115,-105,-108,-109,-117,-118,-123,1111,1114,1142,1143,10020)
 GO
 
 -- -105: auxiliary data (辅助资料): tree of tgroup FType -105 categories, grid of their
@@ -77,6 +77,8 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,DValue) values(-109,0,5,'FType','单据ID',7,0,0,1,1,'','','0')
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,DValue,FEditType) values(-109,0,6,'FID','内码',7,0,0,1,1,'','','0',1)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,DValue,FEditType) values(-109,0,7,'FInDb','保存标志',7,0,0,1,0,'','','0',1)
+-- the grid editor numbers its new rows from bsmaxid (GalriFen.SetFIDRollUp)
+insert into BsMaxID(FTable,FID) select 'BsMutiCheck',0 where not exists(select * from BsMaxID where FTable='BsMutiCheck')
 GO
 
 -- -118: display-column editor (TextEditTrans Save_118 replaces the BsTemplate row FType+MapName)
@@ -116,6 +118,7 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue) values(1111,0,4,'FHTempID','模板',7,0,0,1,1,'0')
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue,FEditType) values(1111,0,5,'FID','内码',7,0,0,1,1,'0',1)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue,FEditType) values(1111,0,6,'FInDb','保存标志',7,0,0,1,0,'0',1)
+insert into BsMaxID(FTable,FID) select 'PelbeNorDbTitle',0 where not exists(select * from BsMaxID where FTable='PelbeNorDbTitle')
 
 -- 1114: the log (BsLog) as a list; BaseQueryTrans adds "删除日志" (Filter1114).
 insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName,FHeadTable,FTransPos,FTransName)
@@ -125,6 +128,18 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(1114,0,3,'FRithtID','权限',1,1,1,1,1)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(1114,0,4,'FText','内容',1,1,1,1,1)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,FEditType) values(1114,0,5,'FID','内码',7,0,0,1,1,1)
+
+-- -117: the attachment manager (附件) that the editors open through ClsPub.ShowFrom with the
+-- bill's FHTempID/FHBillID: a list of BsFuJianGuanLi (the file itself, FHFile, is not listed).
+insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName,FHeadTable)
+  values(-117,'-117',-2,1,'附件','附件管理','BsFuJianGuanLi')
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,1,'FHName','文件名',1,1,1,1,1)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,2,'FHDescription','说明',1,1,1,0,1)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,3,'FHSize','大小',1,1,1,1,1)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,4,'FHDate','日期',6,1,1,1,1)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,5,'FHTempID','单据模板',7,0,0,1,1)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,6,'FHBillID','单据ID',7,0,0,1,1)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,FEditType) values(-117,0,7,'FID','内码',7,0,0,1,1,1)
 GO
 
 -- 1142: catalogue of event functions (PTBaseFunction; BaseManage: "导出" script of one row,
@@ -145,7 +160,7 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName,FHeadTable,FHBillTypeID,FTransPos,FTransName,FTransPosEdit,FTransNameEdit)
   values(1143,'1143',-6,1,'事件函数设置','单据事件函数','PTBaseFunctionExec',-141,'Pelbenor.PingTai.BillTransaction.dll','Pelbenor.PingTai.BillTransaction.BaseQueryTrans','Pelbenor.PingTai.BillTransaction.dll','Pelbenor.PingTai.BillTransaction.TextEdit1143')
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,DValue) values(1143,0,1,'FNo','编号',1,1,1,0,1,'','','')
-insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,DValue) values(1143,0,2,'FHTempID','单据ID',7,1,1,0,1,'','','0')
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,DValue) values(1143,0,2,'FHTempID','单据ID',7,1,1,0,1,'','','')
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,DValue) values(1143,0,3,'FHFuncNo','函数',1,1,1,0,0,'1142','FNo','')
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,DValue) values(1143,0,4,'FHFuncNo_FName','函数名称',1,1,1,1,0,'','FName','')
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,DValue) values(1143,0,5,'FHFuncNo_FHFuncNoID','函数ID',7,0,0,1,1,'','FID','0')
@@ -177,13 +192,14 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 
 -- 9 (users, BaseEditTrans): the employee a user account stands for (FHEmpNo, its name
 -- FHEmpNo_FHname and id FHEmpNo_FHEmpNoID = bsuser.FHEmpNoID); a saved account keeps FID =
--- its employee id, so the administrator's row carries its own id.
+-- its employee id, so the administrator's row carries its own id. The id row's SelFieldName
+-- FID saves it into FHEmpNoID; with no employee list on the platform it is typed in the editor.
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,DValue)
   select 9,0,20,'FHEmpNo','职员编号',1,1,1,0,0,'','','' where not exists(select * from BsTemplate where FType=9 and MapName='FHEmpNo')
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,DValue)
   select 9,0,21,'FHEmpNo_FHname','职员名称',1,1,1,0,0,'','','' where not exists(select * from BsTemplate where FType=9 and MapName='FHEmpNo_FHname')
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,DValue)
-  select 9,0,22,'FHEmpNo_FHEmpNoID','职员ID',7,0,0,0,1,'','','0' where not exists(select * from BsTemplate where FType=9 and MapName='FHEmpNo_FHEmpNoID')
+  select 9,0,22,'FHEmpNo_FHEmpNoID','职员ID',7,0,1,0,1,'','FID','0' where not exists(select * from BsTemplate where FType=9 and MapName='FHEmpNo_FHEmpNoID')
 update bsuser set FHEmpNoID=FID where FHEmpNoID=0
 GO
 

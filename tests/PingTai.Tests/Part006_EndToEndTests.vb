@@ -33,48 +33,6 @@ Public Class Part006_EndToEndTests
         PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_ZhanDianID = m_Saved(1) : PelbeNorEnum.g_AppPath = m_Saved(2) : PelbeNorEnum.g_LoginType = m_Saved(3)
     End Sub
 
-    ' A click on a list's toolbar item that opens a modal card: work runs in the card while it is
-    ' shown (its message boxes are closed and collected), then the card is closed.
-    Private Shared Function ClickIntoCard(ts As ToolStrip, name As String, work As Action(Of BaseText)) As List(Of String)
-        Dim shown As New List(Of String)
-        Dim known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
-        Dim busy As Boolean, failure As Exception = Nothing
-        Dim tick As New Timer With {.Interval = 50}
-        AddHandler tick.Tick, Sub()
-                                  For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox")).ToArray()
-                                      Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                                      shown.Add(If(fld Is Nothing, f.Text, CStr(fld.GetValue(f))))
-                                      f.Close()
-                                  Next
-                                  If busy Then Exit Sub
-                                  Dim card = Application.OpenForms.OfType(Of BaseText)().FirstOrDefault(Function(x) x.Visible AndAlso Not known.Contains(x))
-                                  If card Is Nothing Then
-                                      ' Any other dialog is closed so that nothing waits.
-                                      For Each other As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.Modal AndAlso Not known.Contains(x)).ToArray()
-                                          shown.Add(other.Text) : other.Close()
-                                      Next
-                                      Exit Sub
-                                  End If
-                                  busy = True
-                                  Try
-                                      work(card)
-                                  Catch ex As Exception
-                                      failure = ex
-                                  End Try
-                                  card.Close()
-                              End Sub
-        tick.Start()
-        Try
-            Dim raise = GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            raise.Invoke(ts, {New ToolStripItemClickedEventArgs(ts.Items(name))})
-        Finally
-            tick.Dispose()
-        End Try
-        If failure IsNot Nothing Then Throw New Exception("in the card", failure)
-        Assert.True(busy, "no card opened")
-        Return shown
-    End Function
-
     ' The field editor (frmSelfDefAdd) as the designer opens it for a new number field, saved.
     Private Shared Sub AddNumberField(id As Integer, headText As String, mapName As String)
         Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
@@ -145,7 +103,7 @@ Public Class Part006_EndToEndTests
             Assert.Equal(id, list.m_TempID)
             ' Add opens a card: a record entered and saved with its Save button.
             Dim saved As List(Of String) = Nothing
-            Dim boxes = ClickIntoCard(list.DgView.TS, "Add", Sub(card)
+            Dim boxes = ClickInto(Of BaseText)(list.DgView.TS, "Add", Sub(card)
                                                                  Assert.True(card.m_IsNewRecord)
                                                                  card.SetHeadCtlText("FHQty", "4")
                                                                  card.SetHeadCtlText("FHPrice", "2.5")

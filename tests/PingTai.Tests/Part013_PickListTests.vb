@@ -179,4 +179,46 @@ Friend Module ModalDriver
         End Try
         Return shown
     End Function
+
+    ' A click on a toolbar item that opens a modal form of type T (a card, a grid editor): work runs
+    ' in it while it is shown (its message boxes are closed and collected), then it is closed.
+    Function ClickInto(Of T As Form)(ts As ToolStrip, name As String, work As Action(Of T)) As List(Of String)
+        Dim shown As New List(Of String)
+        Dim known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
+        Dim busy As Boolean, failure As Exception = Nothing
+        Dim tick As New Timer With {.Interval = 50}
+        AddHandler tick.Tick, Sub()
+                                  For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox")).ToArray()
+                                      Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                      shown.Add(If(fld Is Nothing, f.Text, CStr(fld.GetValue(f))))
+                                      f.Close()
+                                  Next
+                                  If busy Then Exit Sub
+                                  Dim card = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible AndAlso Not known.Contains(x))
+                                  If card Is Nothing Then
+                                      ' Any other dialog is closed so that nothing waits.
+                                      For Each other As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.Modal AndAlso Not known.Contains(x)).ToArray()
+                                          shown.Add(other.Text) : other.Close()
+                                      Next
+                                      Exit Sub
+                                  End If
+                                  busy = True
+                                  Try
+                                      work(card)
+                                  Catch ex As Exception
+                                      failure = ex
+                                  End Try
+                                  card.Close()
+                              End Sub
+        tick.Start()
+        Try
+            Dim raise = GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            raise.Invoke(ts, {New ToolStripItemClickedEventArgs(ts.Items(name))})
+        Finally
+            tick.Dispose()
+        End Try
+        If failure IsNot Nothing Then Throw New Exception("in the card", failure)
+        Assert.True(busy, "nothing opened")
+        Return shown
+    End Function
 End Module

@@ -26,7 +26,7 @@ Public Class Part025_LoginTests
     End Sub
 
     ' Logs in as the command line "autologin;user=..;pwd=.." does; message boxes are closed and counted.
-    Private Shared Function Login(user As String, pwd As String, ByRef boxes As Integer) As frmLogin
+    Friend Shared Function Login(user As String, pwd As String, ByRef boxes As Integer) As frmLogin
         Dim f As New frmLogin
         f.m_strCmd = "autologin;user=" & user & ";pwd=" & pwd
         f.Run()

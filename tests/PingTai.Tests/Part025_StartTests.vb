@@ -21,7 +21,7 @@ Public Class Part025_StartTests
         PelbeNorEnum.g_SystemTime = m_Saved(3) : PelbeNorEnum.g_LoginType = m_Saved(4)
     End Sub
 
-    Private Shared Function FindItem(items As Menu.MenuItemCollection, name As String) As MenuItem
+    Friend Shared Function FindItem(items As Menu.MenuItemCollection, name As String) As MenuItem
         For Each m As MenuItem In items
             If m.Name = name Then Return m
             Dim found = FindItem(m.MenuItems, name)

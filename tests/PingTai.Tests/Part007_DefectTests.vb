@@ -1,0 +1,67 @@
+Imports Pelbenor.PingTai.SyroDor
+
+''' <summary>
+''' 007's editors opened as the program opens them (ClsPub.ShowEdit), over the SQL Server stand-in:
+''' a bill's sum row shows the totals of its lines; 附件 on a saved card opens the attachment
+''' manager (template -117).
+''' </summary>
+<Collection("Database")>
+Public Class Part007_DefectTests
+    Implements IDisposable
+    Private ReadOnly m_Saved As Object()
+
+    Public Sub New(db As DatabaseFixture)
+        ' Signed in as Admin with a session row, as the login leaves it.
+        PelbeNorEnum.g_SystemTime = Now
+        PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
+        m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath}
+        PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
+        BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
+        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
+        PelbeNorEnum.g_UserID = "Admin"
+        For Each t As Integer In {110, 111, 112, 113, 114}
+            GetType(PelbeNorEnum).GetField("g_ButtonDs_" & t).SetValue(Nothing, BaseFunction.GetDataSet("select * from bsbutton where fhtype=-" & t & " order by FHIndex,fid"))
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_ZhanDianID = m_Saved(1) : PelbeNorEnum.g_AppPath = m_Saved(2)
+    End Sub
+
+    <Fact>
+    Public Sub Bill_SumRowShowsTheTotalOfTheLines()
+        BaseFunction.ExecNoReturn("create table T13Sum(FID int primary key, FNo varchar(50))" & vbCrLf & "create table T13SumE(FEID int, FEIndex int, FEQty decimal(18,2))" & vbCrLf &
+            "insert into BsTransaction(FID,FNo,FType,FParentID,FFormName,FHeadTable,FEntryTable) values(991311,'991311',-4,1,'合计','T13Sum','T13SumE')" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,FIsSum) values(991311,0,1,'FNo','单号',1,0)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,FIsSum) values(991311,1,1,'FEQty','数量',2,2)")
+        Dim f As BaseTextDG = Nothing
+        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(991311, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Try
+            f.DG.CurrentCell = Nothing
+            f.DG.Rows(0).Cells("FEQty").Value = 3
+            f.DG.Rows(f.DG.Rows.Add()).Cells("FEQty").Value = 5
+            Dim sum As DataGridViewRow = f.DataGridViewSumRow.Rows(0)
+            Assert.False(sum.IsNewRow)
+            Assert.Equal(8D, CDec(sum.Cells("FEQty").Value))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Card_FuJianOpensTheAttachmentManagerOfTheRecord()
+        BaseFunction.ExecNoReturn("create table T13Card(FID int primary key, FNo varchar(50), FName varchar(50))" & vbCrLf & "insert into T13Card(FID,FNo,FName) values(7,'C7','卡片')" & vbCrLf &
+            "insert into BsTransaction(FID,FNo,FType,FParentID,FFormName,FHeadTable) values(991312,'991312',-6,1,'卡片','T13Card')" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991312,0,1,'FID','内码',7)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991312,0,2,'FNo','编号',1)")
+        Dim f As BaseText = Nothing
+        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(991312, 7, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Try
+            Dim opened As Integer
+            Assert.Empty(ClickInto(Of BaseDGView)(f.TS, "FuJian", Sub(list) opened = list.m_TempID))
+            Assert.Equal(-117, opened)
+        Finally
+            f.Close()
+        End Try
+    End Sub
+End Class
