@@ -293,6 +293,8 @@ Public Class BaseEditTrans
     Private Sub FillUserNo()
         Try
             Dim i As Integer
+            ' The cell still being typed in is ended first, as in SaveRightList.
+            CType(m_Trans.m_Bill.DG, PelbeNorDataGridView).EndDGEdit()
             For i = 0 To CType(m_Trans.m_Bill.DG, DataGridView).RowCount - 2
                 If CType(m_Trans.m_Bill.DG, PelbeNorDataGridView).GetGridCellValue(i, "FName") = "" Then
                     CType(m_Trans.m_Bill.DG, PelbeNorDataGridView).SetGridCellText(i, "FName", CType(m_Trans.m_Bill.DG, PelbeNorDataGridView).GetGridCellValue(i, "FHEmpNo_FHname"))

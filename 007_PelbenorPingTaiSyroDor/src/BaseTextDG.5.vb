@@ -215,6 +215,11 @@ Partial Public Class BaseTextDG
             ShowMsgBox(ex.ToString)
         End Try
     End Sub
+    ' Under Mono a line typed into the new row gets its value only as the next new row is added,
+    ' after the value-changed events, so the totals are computed again then.
+    Private Sub DG_UserAddedRow(ByVal sender As Object, ByVal e As DataGridViewRowEventArgs) Handles DG.UserAddedRow
+        If Not m_BillLoading Then CalculateSumRowS()
+    End Sub
     Public Sub CalculateSumRowOneColumn(ByVal ColName As String)
         Try
             DataGridViewSumRow.SetGridCellText(0, ColName, DG.SumOneColumnData(ColName).ToString)

@@ -65,12 +65,14 @@ Public Class Part006_DefectTests
             Dim shown As List(Of String) = Nothing
             Assert.Empty(ClickInto(Of BaseDG)(f.TS, "Add",
                 Sub(d)
-                    ' The editor's first cell holds an open text box; the user starts in another one.
-                    d.DG.CurrentCell = d.DG.Rows(0).Cells("FNumber")
+                    d.DG.CurrentCell = Nothing
                     d.DG.SetGridCellText(0, "FNo", "u913")
                     d.DG.SetGridCellText(0, "FHEmpNo_FHname", "孙七")
-                    d.DG.SetGridCellText(0, "FHEmpNo_FHEmpNoID", "913")
                     d.DG.SetGridCellText(0, "FPWD", "pw913")
+                    ' The employee id is typed last: its cell is still being edited when Save is clicked.
+                    d.DG.CurrentCell = d.DG.Rows(0).Cells("FHEmpNo_FHEmpNoID")
+                    d.DG.BeginEdit(True)
+                    d.DG.EditingControl.Text = "913"
                     shown = Click(d.TS, "Save")
                 End Sub))
             Assert.Equal({"保存成功"}, shown)

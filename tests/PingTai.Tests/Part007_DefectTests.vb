@@ -39,7 +39,11 @@ Public Class Part007_DefectTests
         Try
             f.DG.CurrentCell = Nothing
             f.DG.Rows(0).Cells("FEQty").Value = 3
-            f.DG.Rows(f.DG.Rows.Add()).Cells("FEQty").Value = 5
+            ' The second line typed into the new row as a user does.
+            f.DG.CurrentCell = f.DG.Rows(f.DG.Rows.Count - 1).Cells("FEQty")
+            f.DG.BeginEdit(True)
+            f.DG.EditingControl.Text = "5"
+            f.DG.EndEdit()
             Dim sum As DataGridViewRow = f.DataGridViewSumRow.Rows(0)
             Assert.False(sum.IsNewRow)
             Assert.Equal(8D, CDec(sum.Cells("FEQty").Value))
