@@ -37,7 +37,7 @@ Partial Public Class BaseFunction
     ''' <summary>
     ''' 舍小数 double型
     ''' </summary>
-    Public Shared Function RoundDec(ByVal d As Double, ByVal i As Integer) As Double
+    Public Shared Function RoundDec(ByVal d As Double, Optional ByVal i As Integer = 2) As Double
         Dim str As String = ""
         For j As Integer = 1 To i
             str = str + "#"

@@ -293,4 +293,13 @@ Public Class PublicFunction
             Return -1
         End Try
     End Function
+    ''' <summary>
+    ''' The stock price of an item in a store: its stock amount over its stock quantity in ststoreqty
+    ''' (all batches), 0 when the store holds none of it.
+    ''' </summary>
+    Public Shared Function GetItemStorePrice(ByVal ItemID As Integer, ByVal StoreID As Integer) As Double
+        Dim Dt As DataTable = GetDataTableParam("select sum(FQty) FQty,sum(FAmount) FAmount from ststoreqty where FID=@FID and FStID=@FStID", "@FID", ItemID, "@FStID", StoreID)
+        If Dt.Rows.Count = 0 OrElse IsDBNull(Dt.Rows(0)("FQty")) OrElse CDbl(Dt.Rows(0)("FQty")) = 0 Then Return 0
+        Return CDbl(Dt.Rows(0)("FAmount")) / CDbl(Dt.Rows(0)("FQty"))
+    End Function
 End Class
