@@ -1,0 +1,144 @@
+-- Business tables that more than one module reads (one create table per table, one column a line:
+-- a module that needs another column adds it to the statement here). Base data has the shape the
+-- form definition (006 TextEditTrans) gives it: FID, FNo, FHName, FBiller, FParentID (tree group),
+-- FHBranchID, FDeleted (-150 in use, -151 stopped), FHCDate, FHNamePingYin (pinyin initials).
+
+-- items: 002, 016, 024, 027, 033
+create table bsitem (
+  FID int not null primary key,
+  FNo varchar(100) not null default(''),
+  FHName varchar(200) not null default(''),
+  FBiller varchar(50) not null default(''),
+  FParentID int not null default(0),
+  FHBranchID int not null default(0),
+  FDeleted int not null default(-150),
+  FHCDate datetime not null default(getdate()),
+  FHNamePingYin varchar(200) not null default(''),
+  FHMoudle varchar(100) not null default(''),
+  FHUnit varchar(50) not null default(''),
+  FHPrice decimal(28,14) not null default(0),
+  FHFenLeiID int not null default(0),
+  FHShengChanTime varchar(200) not null default(''),
+  FHSHSJ varchar(200) not null default(''),
+  FHStGz decimal(28,14) not null default(0),
+  FHStTime decimal(28,14) not null default(0),
+  FHBianDong decimal(28,14) not null default(0),
+  FHGongDing decimal(28,14) not null default(0)
+)
+-- stores: 001, 002, 003, 016, 045
+create table bsstore (
+  FID int not null primary key,
+  FNo varchar(100) not null default(''),
+  FHName varchar(200) not null default(''),
+  FBiller varchar(50) not null default(''),
+  FParentID int not null default(0),
+  FHBranchID int not null default(0),
+  FDeleted int not null default(-150),
+  FHCDate datetime not null default(getdate()),
+  FHNamePingYin varchar(200) not null default(''),
+  FHBuMenID int not null default(0),
+  FHDJBHQZ varchar(20) not null default('')
+)
+-- customers: 002, 010, 029, 032, 034, 039, 041, 047
+create table bscust (
+  FID int not null primary key,
+  FNo varchar(100) not null default(''),
+  FHName varchar(200) not null default(''),
+  FBiller varchar(50) not null default(''),
+  FParentID int not null default(0),
+  FHBranchID int not null default(0),
+  FDeleted int not null default(-150),
+  FHCDate datetime not null default(getdate()),
+  FHNamePingYin varchar(200) not null default('')
+)
+-- suppliers: 016 (purchase order, receipt), 034
+create table BsSupp (
+  FID int not null primary key,
+  FNo varchar(100) not null default(''),
+  FHName varchar(200) not null default(''),
+  FBiller varchar(50) not null default(''),
+  FParentID int not null default(0),
+  FHBranchID int not null default(0),
+  FDeleted int not null default(-150),
+  FHCDate datetime not null default(getdate()),
+  FHNamePingYin varchar(200) not null default('')
+)
+-- bills of material: 002, 016, 024, 027 (FHZhuangTaiID 7 = in force; FHQty = the quantity the lines make)
+create table bsbom (
+  FID int not null primary key,
+  FNo varchar(100) not null default(''),
+  FBiller varchar(50) not null default(''),
+  FParentID int not null default(0),
+  FHBranchID int not null default(0),
+  FHCDate datetime not null default(getdate()),
+  FHItemNoID int not null default(0),
+  FHQty decimal(28,14) not null default(1),
+  FHZhuangTaiID int not null default(0),
+  FHDeptID int not null default(0)
+)
+create table BsBomEntry (
+  FEID int not null default(0),
+  FEIndex int not null default(0),
+  FEItemNoID int not null default(0),
+  FEQty decimal(28,14) not null default(0)
+)
+-- sales and purchase orders: 016 (barcode source orders, 1023 purchase order), 027
+create table SaOrder (
+  FID int not null primary key,
+  FNo varchar(100) not null default(''),
+  FBiller varchar(50) not null default(''),
+  FParentID int not null default(0),
+  FHBranchID int not null default(0),
+  FHCDate datetime not null default(getdate())
+)
+create table PuOrder (
+  FID int not null primary key,
+  FNo varchar(100) not null default(''),
+  FBiller varchar(50) not null default(''),
+  FParentID int not null default(0),
+  FHBranchID int not null default(0),
+  FHCDate datetime not null default(getdate()),
+  FHcaigoutt datetime null,
+  FHBsSuppnoID int not null default(0)
+)
+create table PuOrderEntry (
+  FEID int not null default(0),
+  FEIndex int not null default(0),
+  FEitemNoID int not null default(0),
+  FEqty decimal(28,14) not null default(0),
+  FEprice decimal(28,14) not null default(0),
+  FEamount decimal(28,14) not null default(0),
+  FEJHDate datetime null,
+  FESourTypeID int not null default(0),
+  FESourID int not null default(0),
+  FESourIndex int not null default(0),
+  FESourNo varchar(100) not null default('')
+)
+-- stock issue (1043) and receipt (1006) bills: 002, 016, 034
+create table StStoreOut (
+  FID int not null primary key,
+  FNo varchar(100) not null default(''),
+  FBiller varchar(50) not null default(''),
+  FParentID int not null default(0),
+  FHBranchID int not null default(0),
+  FHCDate datetime not null default(getdate()),
+  FHDate datetime null,
+  FHCustNoID int not null default(0),
+  FHDeptNoID int not null default(0),
+  FHWeiShou decimal(28,14) not null default(0),
+  FHRemark varchar(500) not null default('')
+)
+create table StInStore (
+  FID int not null primary key,
+  FNo varchar(100) not null default(''),
+  FBiller varchar(50) not null default(''),
+  FParentID int not null default(0),
+  FHBranchID int not null default(0),
+  FHCDate datetime not null default(getdate()),
+  FHDate datetime null,
+  FHSupID int not null default(0),
+  FHSelStNoID int not null default(0),
+  FHWeiFu decimal(28,14) not null default(0),
+  FHRemark varchar(500) not null default('')
+)
+GO

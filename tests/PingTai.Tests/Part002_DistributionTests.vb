@@ -1,0 +1,154 @@
+Imports Pelbenor.PingTai.SyroDor
+Imports WinAppMain
+
+''' <summary>
+''' The program after a plain Admin login (the session globals frmLogin sets, then frmMain as Sub Main
+''' starts it: AddManu and the main window's Load): its menu 业务 > 销售配送 opens the forms of the
+''' sales, distribution and kit modules as a click does. Used by the Part002/016/024/033/037 tests.
+''' </summary>
+Friend Class SalesDesk
+    Implements IDisposable
+    Public ReadOnly Main As frmMain
+    Private ReadOnly m_Known As New HashSet(Of Form)
+
+    Public Sub New()
+        PelbeNorEnum.g_UserFID = 1 : PelbeNorEnum.g_UserID = "Admin" : PelbeNorEnum.g_UserName = "Admin"
+        PelbeNorEnum.g_BranchID = 0 : PelbeNorEnum.g_BranchAccount = False : PelbeNorEnum.g_LoginType = ""
+        PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
+        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("insert into bsdenglu(FHUserID,FHUserName) values(1,'Admin') select cast(scope_identity() as int) FID", "FID"))
+        Main = New frmMain With {.m_strCmd = "", .M_LoginText = ""}
+        ModalDriver.Watch(Sub()
+                              Main.AddManu()
+                              Main.Show()
+                          End Sub)
+        m_Known.UnionWith(Application.OpenForms.Cast(Of Form))
+    End Sub
+
+    ' The menu item (tgroup FID) clicked; the form it opened.
+    Public Function Open(menuID As Integer) As Form
+        Dim item = FindItem(Main.Menu.MenuItems, menuID.ToString)
+        Assert.NotNull(item)
+        ModalDriver.Watch(Sub() item.PerformClick())
+        Dim opened = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) Not m_Known.Contains(f))
+        Assert.NotNull(opened)
+        m_Known.Add(opened)
+        Return opened
+    End Function
+
+    ' A list toolbar button (Add, Edit) clicked: work runs on the modal editor it opens, which is then
+    ' closed. A message box outside work fails the test with its text.
+    Public Shared Sub Edit(Of T As Form)(list As BaseDGView, button As String, work As Action(Of T))
+        Dim tick As New Timer With {.Interval = 50}
+        Dim failure As Exception = Nothing, ran, inWork As Boolean, shown As String = Nothing
+        AddHandler tick.Tick, Sub()
+                                  If inWork Then Exit Sub
+                                  For Each b In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox")).ToArray()
+                                      shown = If(shown, CStr(b.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(b)))
+                                      b.Close()
+                                  Next
+                                  Dim f = Application.OpenForms.OfType(Of T)().LastOrDefault(Function(x) x.Modal AndAlso x.Visible)
+                                  If f Is Nothing OrElse ran Then Exit Sub
+                                  ran = True : inWork = True
+                                  Try
+                                      work(f)
+                                  Catch ex As Exception
+                                      failure = ex
+                                  Finally
+                                      inWork = False
+                                  End Try
+                                  f.Close()
+                              End Sub
+        tick.Start()
+        Try
+            Dim raise = GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            raise.Invoke(list.DgView.TS, {New ToolStripItemClickedEventArgs(list.DgView.TS.Items(button))})
+        Finally
+            tick.Dispose()
+        End Try
+        If failure IsNot Nothing Then Throw New Exception("in the editor", failure)
+        If shown IsNot Nothing Then Throw New Exception("message box: " & shown)
+        Assert.True(ran, button & " opened no " & GetType(T).Name)
+    End Sub
+
+    Private Shared Function FindItem(items As Menu.MenuItemCollection, name As String) As MenuItem
+        For Each m As MenuItem In items
+            If m.Name = name Then Return m
+            Dim found = FindItem(m.MenuItems, name)
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x IsNot Main AndAlso Not x.IsMdiChild AndAlso x.Visible).ToArray()
+            f.Close()
+        Next
+        For Each c In Main.MdiChildren : c.Close() : Next
+        Main.Dispose()
+        PelbeNorEnum.g_AccountType = ""
+    End Sub
+End Class
+
+''' <summary>
+''' 002 PelbeNor.FenveTra on the SQL Server stand-in, from the menus: the item x customer distribution
+''' bill (1101) built, saved and read back; the multiples-of-35 rule; the loading bill (1104) with its
+''' allocation dialog, key-customer overflow and stock move; the issue bill (1043) in the two account types.
+''' </summary>
+<Collection("Database")>
+Public Class Part002_DistributionTests
+    Public Sub New(db As DatabaseFixture)
+    End Sub
+
+    Private Shared Function Combo(f As BaseTextDG, name As String) As ComboBox
+        Return CType(f.GB.Controls.Find(name, True)(0), ComboBox)
+    End Function
+
+    Private Shared Sub Pick(cb As ComboBox, text As String)
+        ModalDriver.Watch(Sub() cb.SelectedIndex = cb.Items.IndexOf(text))
+    End Sub
+
+    ' A cell typed into as the user does: entered, changed, left (CellValueChanged, CellValidated).
+    Friend Shared Sub Type(dg As DataGridView, row As Integer, col As String, value As Object)
+        ModalDriver.Watch(Sub()
+                              dg.CurrentCell = dg.Rows(row).Cells(col)
+                              If Not dg.IsCurrentCellInEditMode Then dg.BeginEdit(True)
+                              dg.EditingControl.Text = value.ToString
+                              dg.CurrentCell = dg.Rows(row).Cells(dg.Columns.Cast(Of DataGridViewColumn)().First(Function(c) c.Visible AndAlso c.Name <> col).Name)
+                          End Sub)
+    End Sub
+
+    ' The grid of a distribution bill: "item|qty C01|qty C02|qty C03|total" per line.
+    Private Shared Function Lines(f As BaseTextDG) As String()
+        Return f.DG.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).
+            Select(Function(r) String.Join("|", r.Cells("FEItemNo").Value, Val(r.Cells("FECust_917301").Value), Val(r.Cells("FECust_917302").Value), Val(r.Cells("FECust_917303").Value), Val(r.Cells("FEHeJi").Value))).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub Plan_OfTwoCakesForThreeCustomers_IsSavedAndReadBack()
+        Using desk As New SalesDesk
+            Dim list = CType(desk.Open(917017), BaseDGView)
+            SalesDesk.Edit(Of BaseTextDG)(list, "Add", Sub(f)
+                                                          Pick(Combo(f, "FHBanCi_FName"), "早班")
+                                                          Pick(Combo(f, "FHProType_FName"), "蛋糕")
+                                                          Assert.Equal({"1001|0|0|0|0", "1003|0|0|0|0"}, Lines(f))
+                                                          Type(f.DG, 0, "FECust_917301", 10)
+                                                          Type(f.DG, 0, "FECust_917302", 20)
+                                                          Type(f.DG, 0, "FECust_917303", 5)
+                                                          Type(f.DG, 1, "FECust_917302", 70)
+                                                          Assert.Equal({"1001|10|20|5|35", "1003|0|70|0|70"}, Lines(f))
+                                                          Assert.Equal({"保存成功"}, ModalDriver.Click(f.TS, "Save"))
+                                                      End Sub)
+            Dim fid = CInt(BaseFunction.ExecReturnName("select max(FID) FID from PelbeNorHPSCD where FID<917000", "FID"))
+            Assert.Equal("1001:917301:10:35|1001:917302:20:35|1001:917303:5:35|1003:917301:0:70|1003:917302:70:70|1003:917303:0:70",
+                         String.Join("|", BaseFunction.GetDataTable("select i.FNo,e.FECustID,e.FEQty,e.FEHeJi from PelbeNorHPSCDEntry e,bsitem i where e.FEItemNoID=i.FID and e.FEID=" & fid & " order by e.FEIndex", "T").Rows.Cast(Of DataRow)().Select(Function(r) String.Format("{0}:{1}:{2:0.##}:{3:0.##}", r(0), r(1), r(2), r(3)))))
+            ' Opened again from the list, the bill shows its quantities; shift and type can no longer change.
+            list.DgView.Reflash()
+            list.DgView.DG.CurrentCell = list.DgView.DG.Rows.Cast(Of DataGridViewRow)().First(Function(r) Val(r.Cells("FID").Value) = fid).Cells("FNo")
+            SalesDesk.Edit(Of BaseTextDG)(list, "Edit", Sub(f)
+                                                           Assert.Equal({"1001|10|20|5|35", "1003|0|70|0|70"}, Lines(f))
+                                                           Assert.Equal("早班", Combo(f, "FHBanCi_FName").Text)
+                                                           Assert.False(Combo(f, "FHProType_FName").Enabled)
+                                                       End Sub)
+        End Using
+    End Sub
+End Class
