@@ -518,6 +518,12 @@ insert into bsbom(FID,FNo,FHItemNoID,FHQty,FHZhuangTaiID,FHDeptID) values(917701
 insert into BsBomEntry(FEID,FEIndex,FEItemNoID,FEQty) values(917701,1,917203,2),(917701,2,917204,1),(917701,3,917206,0.5),(917702,1,917205,2)
 insert into ststoreqty(FID,FStID,FBatchNo,FQty,FAmount) values(917203,917401,'',100,400),(917204,917401,'',5,150),(917205,917401,'',20,160),(917206,917401,'',10,60)
 insert into SaOrder(FID,FNo) values(917741,'XS0001')
+-- a production plan of today's early shift with the bakery's material requirement for it, and the
+-- bakery department's own flour (the requisition pre-fill of 1043 in the FenveTra account)
+insert into PelbeNorHPSCD(FID,FNo,FBiller,FHDate,FHBanCiID,FHProTypeID) values(917751,'SC0001','Admin',dbo.formatdate(getdate()),917931,26)
+insert into PelbeNorHPSCDEntry(FEID,FEIndex,FEItemNoID,FECustID,FEQty,FEHeJi) values(917751,1,917201,917301,35,35),(917751,2,917201,917302,0,35),(917751,3,917201,917303,0,35)
+insert into FenveTraMrpMaoXuQiu(FHBillID,FHItemID,FHBomID,FHQty) values(917751,917203,917701,7),(917751,917204,917701,3.5),(917751,917206,917701,1.75)
+insert into PelbeNorDeptStore(FBiller,FHDeptNoID,FHItemNoID,FHQty) values('Admin',917601,917203,2)
 insert into PuOrder(FID,FNo,FHcaigoutt,FHBsSuppnoID) values(917742,'CG0001','2026-01-05',917511)
 GO
 

@@ -70,6 +70,23 @@ Friend Class SalesDesk
         Assert.True(ran, button & " opened no " & GetType(T).Name)
     End Sub
 
+    ' The user leaves a head field (after typing into it): the form's Leave handlers run.
+    Public Shared Sub Leave(f As Control, name As String)
+        Dim c = f.Controls.Find(name, True)(0)
+        ModalDriver.Watch(Sub() GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty}))
+    End Sub
+
+    ' The list's current row is the record with this FID (as a click on it selects it).
+    Public Shared Sub SelectRow(list As BaseDGView, fid As Integer)
+        list.DgView.Reflash()
+        list.DgView.DG.CurrentCell = list.DgView.DG.Rows.Cast(Of DataGridViewRow)().First(Function(r) Val(r.Cells("FID").Value) = fid).Cells.Cast(Of DataGridViewCell)().First(Function(c) c.Visible)
+    End Sub
+
+    ' The account type of the data file (BsSystemProfile AccountType, which frmMain reads at start).
+    Public Shared Sub SetAccountType(value As String)
+        BaseFunction.ExecNoReturn("update BsSystemProfile set FValue='" & value & "' where FKey='AccountType'")
+    End Sub
+
     Private Shared Function FindItem(items As Menu.MenuItemCollection, name As String) As MenuItem
         For Each m As MenuItem In items
             If m.Name = name Then Return m
@@ -85,6 +102,7 @@ Friend Class SalesDesk
         Next
         For Each c In Main.MdiChildren : c.Close() : Next
         Main.Dispose()
+        SetAccountType("")
         PelbeNorEnum.g_AccountType = ""
     End Sub
 End Class
@@ -142,13 +160,87 @@ Public Class Part002_DistributionTests
             Assert.Equal("1001:917301:10:35|1001:917302:20:35|1001:917303:5:35|1003:917301:0:70|1003:917302:70:70|1003:917303:0:70",
                          String.Join("|", BaseFunction.GetDataTable("select i.FNo,e.FECustID,e.FEQty,e.FEHeJi from PelbeNorHPSCDEntry e,bsitem i where e.FEItemNoID=i.FID and e.FEID=" & fid & " order by e.FEIndex", "T").Rows.Cast(Of DataRow)().Select(Function(r) String.Format("{0}:{1}:{2:0.##}:{3:0.##}", r(0), r(1), r(2), r(3)))))
             ' Opened again from the list, the bill shows its quantities; shift and type can no longer change.
-            list.DgView.Reflash()
-            list.DgView.DG.CurrentCell = list.DgView.DG.Rows.Cast(Of DataGridViewRow)().First(Function(r) Val(r.Cells("FID").Value) = fid).Cells("FNo")
+            SalesDesk.SelectRow(list, fid)
             SalesDesk.Edit(Of BaseTextDG)(list, "Edit", Sub(f)
                                                            Assert.Equal({"1001|10|20|5|35", "1003|0|70|0|70"}, Lines(f))
                                                            Assert.Equal("早班", Combo(f, "FHBanCi_FName").Text)
                                                            Assert.False(Combo(f, "FHProType_FName").Enabled)
                                                        End Sub)
         End Using
+    End Sub
+    <Fact>
+    Public Sub Plan_CakeNotInMultiplesOf35_IsRefused()
+        Using desk As New SalesDesk
+            Dim list = CType(desk.Open(917017), BaseDGView)
+            Dim before = BaseFunction.ExecReturnRowCount("select * from PelbeNorHPSCD")
+            SalesDesk.Edit(Of BaseTextDG)(list, "Add", Sub(f)
+                                                          Pick(Combo(f, "FHBanCi_FName"), "早班")
+                                                          Pick(Combo(f, "FHProType_FName"), "蛋糕")
+                                                          Type(f.DG, 0, "FECust_917301", 35)
+                                                          Type(f.DG, 1, "FECust_917302", 36)
+                                                          Assert.Equal({"水果蛋糕的数量不是35的倍数,不能保存，建议生产数量70或35"}, ModalDriver.Click(f.TS, "Save"))
+                                                      End Sub)
+            Assert.Equal(before, BaseFunction.ExecReturnRowCount("select * from PelbeNorHPSCD"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Loading_KeyCustomerOfTheAllocationSchemeGetsTheOverflow_AndTheLoadLeavesTheStock()
+        BaseFunction.ExecNoReturn("insert into ststoreqty(FID,FStID,FBatchNo,FQty,FAmount) values(917201,917401,'',100,0)")
+        Using desk As New SalesDesk
+            Dim list = CType(desk.Open(917018), BaseDGView)
+            ' The allocation button of the loading bill: C01 is the key customer, overflow goes to it (会批).
+            SalesDesk.SelectRow(list, 917751)
+            SalesDesk.Edit(Of BaseTextDG)(list, "Edit", Sub(f) ModalDriver.RunModal(Of PelbeNor.FenveTra.frmFenPeiFangAn, Object)(
+                Sub(d)
+                    Dim cust = CType(d.Controls("cbCust"), ComboBox)
+                    cust.SelectedIndex = cust.Items.IndexOf("C01 一店")
+                    CType(d.Controls("ckHuiPi"), CheckBox).Checked = True
+                    CType(d.Controls("btnOK"), Button).PerformClick()
+                End Sub, Function() ModalDriver.Click(f.TS, "FenPei")))
+            Assert.Equal("917301|2", BaseFunction.GetSystemProfile("FenveTraPengFenPeiCustID") & "|" & BaseFunction.GetSystemProfile("FenveTraPengJunFenPei"))
+            ' 40 loaded where 35 were planned: the 5 over the plan go to C01; the load is saved and leaves the stock.
+            SalesDesk.SelectRow(list, 917751)
+            SalesDesk.Edit(Of BaseTextDG)(list, "Edit", Sub(f)
+                                                           Assert.Equal({"1001|35|0|0|35"}, Lines(f))
+                                                           Type(f.DG, 0, "FERuKu", 40)
+                                                           Assert.Equal({"1001|40|0|0|40"}, Lines(f))
+                                                           Assert.Equal({"保存成功"}, ModalDriver.Click(f.TS, "Save"))
+                                                       End Sub)
+            Assert.Equal(60D, CDec(BaseFunction.ExecReturnName("select FQty from ststoreqty where FID=917201 and FStID=917401", "FQty")))
+            Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from PelbeNorHPSCDEntry where FEID=917751 and FECustID=917301 and FSESended=1 and FESendQty=40 and FERuKu=40"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Issue_ClinicAccount_TakesTheOutletPriceAndItsStore()
+        SalesDesk.SetAccountType("LianShuoMenZhen")
+        BaseFunction.ExecNoReturn("delete from PelbeNorFDYPPrice where FID=917799 insert into PelbeNorFDYPPrice(FID,FHMenZenID,FHItemNoID,FHPrice) values(917799,917801,917201,48)")
+        Using desk As New SalesDesk
+            PelbeNorEnum.g_BranchID = 917801
+            Dim list = CType(desk.Open(917019), BaseDGView)
+            SalesDesk.Edit(Of BaseTextDG)(list, "Add", Sub(f)
+                                                          Type(f.DG, 0, "FEItemNo", "1001")
+                                                          Dim r = f.DG.Rows(0)
+                                                          Assert.Equal("48|02|门诊仓|917402", String.Join("|", Val(r.Cells("FEPrice").Value), r.Cells("FEStNo").Value, r.Cells("FEStNo_FEStName").Value, r.Cells("FEStNo_FEStNoID").Value))
+                                                      End Sub)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Issue_BakeryAccount_DepartmentRequisitionIsPrefilledAndItsDifferenceGoesToTheDepartmentStock()
+        SalesDesk.SetAccountType("FenveTra")
+        Using desk As New SalesDesk
+            Dim list = CType(desk.Open(917019), BaseDGView)
+            SalesDesk.Edit(Of BaseTextDG)(list, "Add", Sub(f)
+                                                          f.SetHeadCtlText("FHDeptNo", "01")
+                                                          SalesDesk.Leave(f, "FHDeptNo")
+                                                          Assert.Equal({"2001|7|7|2", "2002|3.5|3.5|0", "2004|1.75|1.75|0"}, f.DG.Rows.Cast(Of DataGridViewRow)().Where(Function(x) Not x.IsNewRow).
+                                                              Select(Function(x) String.Join("|", x.Cells("FEItemNo").Value, Val(x.Cells("FEYingLing").Value), Val(x.Cells("FEQty").Value), Val(x.Cells("FEYue").Value))).ToArray())
+                                                          Type(f.DG, 0, "FEQty", 10)
+                                                          Assert.Equal({"保存成功"}, ModalDriver.Click(f.TS, "Save"))
+                                                      End Sub)
+        End Using
+        Assert.Equal(5D, CDec(BaseFunction.ExecReturnName("select FHQty from PelbeNorDeptStore where FHDeptNoID=917601 and FHItemNoID=917203", "FHQty")))
     End Sub
 End Class
