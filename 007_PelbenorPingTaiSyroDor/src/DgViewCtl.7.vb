@@ -39,6 +39,7 @@ Partial Public Class DgViewCtl
     ''' </summary>
     Public Sub Run()
         Try
+            m_DeleteRight = m_TempID.ToString & "_004"
             m_CheckBillRight = m_TempID.ToString & "_005"
             m_UnCheckBillRight = m_TempID.ToString & "_006"
             m_CloseBillRight = m_TempID.ToString & "_007"
@@ -52,17 +53,21 @@ Partial Public Class DgViewCtl
             If m_BsTransactionDs Is Nothing Then m_BsTransactionDs = GetBsTransaction(m_TempID)
             If m_BsTemplateDs Is Nothing Then m_BsTemplateDs = SetDataRight(GetBsTemplate(m_TempID))
             m_FType = m_BsTransactionDs.Tables(0).Rows(0)("FType")
+            ' The tables Delete and the close/void commands work on (as TreeDgCtl takes them at load).
+            m_TableName = m_BsTransactionDs.Tables(0).Rows(0)("FHeadTable").ToString
+            m_TableNameEntry = m_BsTransactionDs.Tables(0).Rows(0)("FEntryTable").ToString
             m_FHSQLInDb = ExecReturnRowCount("select * from BsSQL where fid=" & CStr(m_TempID) & " and FSQL<>''") > 0
             m_Trans.m_Bill = Me
             m_Trans.m_EventDt = GetEventDatable(m_TempID)
 
             TS.Items.Clear()
-            m_BsButtonDs = GetDataSet("select * from bsbutton where FHInQuery=1 and fhtype=" & CStr(m_TempID) & " order by FHIndex,fid", "DefaultTable")
-            m_BsButtonDt = m_BsButtonDs.Tables(0)
+            ' The list's own toolbar rows (FHInQuery 1); m_BsButtonDs keeps the editor's (FHInQuery 2, Edit).
+            Dim ToolDs As DataSet = GetDataSet("select * from bsbutton where FHInQuery=1 and fhtype=" & CStr(m_TempID) & " order by FHIndex,fid", "DefaultTable")
+            m_BsButtonDt = ToolDs.Tables(0)
             If m_BsButtonDt.Rows.Count = 0 Then
                 AddButton(g_ButtonDs_110)
             Else
-                AddButton(m_BsButtonDs)
+                AddButton(ToolDs)
             End If
             Dim Lb As New ToolStripLabel
             Lb.Name = "QuitFindText"

@@ -845,9 +845,20 @@ Partial Public Class PelbeNorDataGridView
         Catch ex As Exception
         End Try
     End Sub
+    ''' <summary>
+    ''' The name of the column that a field name means, found regardless of case as on Windows (Mono
+    ''' compares column names case-sensitively); the name itself when no column has it.
+    ''' </summary>
+    Private Function ColumnName(ByVal FField As String) As String
+        For Each Col As DataGridViewColumn In Columns
+            If String.Equals(Col.Name, FField, StringComparison.OrdinalIgnoreCase) Then Return Col.Name
+        Next
+        Return FField
+    End Function
     Public Sub SetGridCellText(ByVal FRow As Integer, ByVal FField As String, ByVal FText As String)
         '根据列名设置单元格文本
         Dim FRowIndex As Integer
+        FField = ColumnName(FField)
         Try
             '参数具体值可不赋值，默认即早列名查询行，此处为功能增强
             If Me.Columns.Contains(FField) Then
@@ -892,6 +903,7 @@ Partial Public Class PelbeNorDataGridView
     Public Function GetGridCellValueAsString(ByVal FRow As Integer, ByVal FFieldName As String) As String
         '根据列名获取单元格文本，已知columns.name
         '复选框值在单击选中时自动为true,如果是0则原先false,数据库中保存字符串类型1或0，但显示时可能需要转化
+        FFieldName = ColumnName(FFieldName)
         Try
             If Me.Columns.Contains(FFieldName) = False Then
                 ShowMsgBox("无此列名：" + FFieldName)
@@ -923,6 +935,7 @@ Partial Public Class PelbeNorDataGridView
     Public Function GetGridCellValue(ByVal FRow As Integer, ByVal FFieldName As String) As String
         '根据列名获取单元格文本，已知columns.name
         '复选框值在单击选中时自动为true,如果是0则原先false,数据库中保存字符串类型1或0，但显示时可能需要转化
+        FFieldName = ColumnName(FFieldName)
         Try
             If Me.Columns.Contains(FFieldName) = False Then
                 Return ""
@@ -1067,7 +1080,7 @@ Partial Public Class PelbeNorDataGridView
             Else
                 ' Columns(FFieldName) throws for an unknown name, which shows the message and
                 ' returns "".
-                Return GetGridCellValue(CurrentCell.RowIndex, Columns(FFieldName).Index)
+                Return GetGridCellValue(CurrentCell.RowIndex, Columns(ColumnName(FFieldName)).Index)
             End If
         Catch ex As Exception
             ShowMsgBox(ex.ToString)
@@ -1298,6 +1311,7 @@ Partial Public Class PelbeNorDataGridView
     ''' Unknown field names are ignored.
     ''' </summary>
     Public Sub SetCellReadOnly(ByVal FRow As Integer, ByVal FField As String, ByVal FReadOnly As Boolean)
+        FField = ColumnName(FField)
         Try
             If Me.Columns.Contains(FField) Then
                 Rows(FRow).Cells(FField).ReadOnly = FReadOnly

@@ -263,6 +263,9 @@ Public Class StoreSnTrans
                 SqlBh = SqlBh & vbCrLf & "update ststoreqty set fqty=fqty+1,FAmount=FAmount+" & m_FHPrice.ToString & " where fid=" & m_FItemID & " and fstid= " & Val(m_Trans.m_Bill.GetHeadText("FHStNo_FHStNoID"))
             End If
             ExecNoReturn(SqlBh)
+            ' The next scan is a record of its own: without this CreateSaveSQL would reuse the id
+            ' and replace this scan's row.
+            m_Trans.m_Bill.GB.m_FID = 0
             ' Clears the scan box so the next serial starts empty. The counter advances only here,
             ' after the batch ran.
             m_Trans.m_Bill.SetHeadCtlText("FNo", "")

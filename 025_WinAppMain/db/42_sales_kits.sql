@@ -144,9 +144,10 @@ insert into tgroup(FID,FNo,FName,FType,FParentID,FVisible) values(917911,'01','�
 GO
 
 -- forms (BsTransaction.FType: -1 tree grid, -2 grid, -4 bill, -5 report, -6 card; FHBillTypeID -141 card editor)
-delete from BsTransaction where FID in (11,917101,917102,917103,917104,917105,1101,1104,1043,1006,1023,1085,10087,10101,1001089,10085,1001112)
+delete from BsTransaction where FID in (11,1042,917101,917102,917103,917104,917105,1101,1104,1043,1006,1023,1085,10087,10101,1001089,10085,1001112)
 insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName,FHeadTable,FEntryTable,FGroupType,FTreeText,FHBillTypeID,FTransPos,FTransName,FTransPosEdit,FTransNameEdit) values
   (11,'11',-1,917900,'物料','物料','bsitem','',11,'全部物料',-141,'','','',''),
+  (1042,'1042',-5,917900,'物料库存','物料库存','ststoreqty','',0,'',0,'','','',''),
   (917101,'917101',-1,917900,'仓库','仓库','bsstore','',917101,'全部仓库',-141,'','','',''),
   (917102,'917102',-1,917900,'客户','客户','bscust','',917102,'全部客户',-141,'','','',''),
   (917103,'917103',-1,917900,'供应商','供应商','BsSupp','',917103,'全部供应商',-141,'','','',''),
@@ -165,11 +166,15 @@ insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName,FHeadTa
   (1001112,'1001112',-6,917900,'记录','记录','SSSZSSCCD','',0,'',0,'CalsaVanTrans_1001112.dll','CalsaVanTrans_1001112.QueryTransaction','CalsaVanTrans_1001112.dll','CalsaVanTrans_1001112.EditTransaction')
 GO
 
+-- the stock pick of 1042 (016's pinyin entry appends " and b.FHNamePingYIn like '<initials>%'")
+delete from bssql where FID=1042
+insert into bssql(FID,FKey,FFieldName,FSQL) values(1042,'','','select b.FNo FHItemNo,b.FHName FHItemName,b.FID FHItemID,b.FHMoudle,b.FHUnit,c.FNo FHStNo,c.FHName FHStName,c.FID FHStockID,a.FBatchNo FHBatchNo,a.FQty FHQty,case when a.FQty=0 then 0 else a.FAmount/a.FQty end FHPrice from ststoreqty a inner join bsitem b on a.FID=b.FID inner join bsstore c on a.FStID=c.FID where 1=1')
+
 -- fields (BsTemplate.ColType: 1 text, 2 number, 3 drop-down, 5 check box, 6 date, 7 integer). A lookup is
 -- <Field> (SelItemCls = template, or -105 with SelParentID = the list) with <Field>_<Name> rows naming the
 -- picked row's columns; <Field>_<Column>ID (SelFieldName FID) is the saved column. 1101/1104 have one
 -- FECust_<bscust.FID> column per customer, which 002 fills and saves itself.
-delete from BsTemplate where FType in (11,917101,917102,917103,917104,917105,1101,1104,1043,1006,-1006,1023,1085,10087,10101,1001089,10085,1001112)
+delete from BsTemplate where FType in (11,917101,917102,917103,917104,917105,1101,1104,1043,1006,-1006,1023,1085,10087,10101,1001089,1042,10085,1001112)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID,FDec,DValue,FIsFilter,FUsedPinYin,FAction,FMutiLine) values
   (11,0,1,'FNo','编号',1,1,1,0,1,'','',0,0,'',1,0,'',0),
   (11,0,2,'FHName','名称',1,1,1,0,1,'','',0,0,'',1,0,'',0),
@@ -330,11 +335,11 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
   (1006,0,10,'FHRemark','备注',1,1,1,0,1,'','',0,0,'',0,0,'',0),
   (1006,0,11,'FBiller','制单人',1,1,1,1,1,'','',0,0,'Biller',0,0,'',0),
   (1006,0,12,'FID','内码',7,0,0,1,1,'','',0,0,'',0,0,'',0),
-  (1006,1,13,'FHNo','送货单号',1,1,1,0,1,'','',0,0,'',0,0,'',0),
-  (1006,1,14,'FEItemNo','物料',1,1,1,0,0,'11','FNo',0,0,'',0,1,'',0),
-  (1006,1,15,'FEItemNo_FEItemName','物料名称',1,1,1,1,0,'','FHName',0,0,'',0,0,'',0),
-  (1006,1,16,'FEItemNo_FEMoudle','规格',1,1,1,1,0,'','FHMoudle',0,0,'',0,0,'',0),
-  (1006,1,17,'FEItemNo_FEItemNoID','物料ID',7,0,0,1,1,'','FID',0,0,'',0,0,'',0),
+  (1006,1,13,'FEItemNo','物料',1,1,1,0,0,'11','FNo',0,0,'',0,1,'',0),
+  (1006,1,14,'FEItemNo_FEItemName','物料名称',1,1,1,1,0,'','FHName',0,0,'',0,0,'',0),
+  (1006,1,15,'FEItemNo_FEMoudle','规格',1,1,1,1,0,'','FHMoudle',0,0,'',0,0,'',0),
+  (1006,1,16,'FEItemNo_FEItemNoID','物料ID',7,0,0,1,1,'','FID',0,0,'',0,0,'',0),
+  (1006,1,17,'FHNo','送货单号',1,1,1,0,1,'','',0,0,'',0,0,'',0),
   (1006,1,18,'FEStNo','仓库',1,1,1,0,0,'917101','FNo',0,0,'',0,0,'',0),
   (1006,1,19,'FEStNo_FEStName','仓库名称',1,1,1,1,0,'','FHName',0,0,'',0,0,'',0),
   (1006,1,20,'FEStNo_FEStNoID','仓库ID',7,0,0,1,1,'','FID',0,0,'',0,0,'',0),
@@ -355,13 +360,13 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
   (1023,0,5,'FHBsSuppno_FHBsSuppnoID','供应商ID',7,0,0,1,1,'','FID',0,0,'',0,0,'',0),
   (1023,0,6,'FBiller','制单人',1,1,1,1,1,'','',0,0,'Biller',0,0,'',0),
   (1023,0,7,'FID','内码',7,0,0,1,1,'','',0,0,'',0,0,'',0),
-  (1023,1,8,'FEitemNo','物料',1,1,1,0,0,'11','FNo',0,0,'',0,0,'',0),
-  (1023,1,9,'FEitemNo_FEItemName','物料名称',1,1,1,1,0,'','FHName',0,0,'',0,0,'',0),
-  (1023,1,10,'FEitemNo_FEMoudle','规格',1,1,1,1,0,'','FHMoudle',0,0,'',0,0,'',0),
-  (1023,1,11,'FEitemNo_FEitemNoID','物料ID',7,0,0,1,1,'','FID',0,0,'',0,0,'',0),
-  (1023,1,12,'FEqty','数量',2,1,1,0,1,'','',0,2,'',0,0,'FEamount,FEqty,*,FEprice',0),
-  (1023,1,13,'FEprice','单价',2,1,1,0,1,'','',0,2,'',0,0,'FEamount,FEqty,*,FEprice',0),
-  (1023,1,14,'FEamount','金额',2,1,1,0,1,'','',0,2,'',0,0,'',0),
+  (1023,1,8,'FEItemNo','物料',1,1,1,0,0,'11','FNo',0,0,'',0,0,'',0),
+  (1023,1,9,'FEItemNo_FEItemName','物料名称',1,1,1,1,0,'','FHName',0,0,'',0,0,'',0),
+  (1023,1,10,'FEItemNo_FEMoudle','规格',1,1,1,1,0,'','FHMoudle',0,0,'',0,0,'',0),
+  (1023,1,11,'FEItemNo_FEItemNoID','物料ID',7,0,0,1,1,'','FID',0,0,'',0,0,'',0),
+  (1023,1,12,'FEQty','数量',2,1,1,0,1,'','',0,2,'',0,0,'FEAmount,FEQty,*,FEPrice',0),
+  (1023,1,13,'FEPrice','单价',2,1,1,0,1,'','',0,2,'',0,0,'FEAmount,FEQty,*,FEPrice',0),
+  (1023,1,14,'FEAmount','金额',2,1,1,0,1,'','',0,2,'',0,0,'',0),
   (1023,1,15,'FEID','单据',7,0,0,1,1,'','',0,0,'',0,0,'',0),
   (1023,1,16,'FEIndex','行号',7,0,0,1,1,'','',0,0,'',0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID,FDec,DValue,FIsFilter,FUsedPinYin,FAction,FMutiLine) values
@@ -424,7 +429,7 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
   (10101,0,15,'FHPuOrder','采购订单',1,1,1,0,1,'','',0,0,'',0,0,'',0),
   (10101,0,16,'FHWorkNo','工单',1,1,1,0,1,'','',0,0,'',0,0,'',0),
   (10101,0,17,'FHSourTypeName','来源类型',1,1,1,1,0,'','',0,0,'',0,0,'',0),
-  (10101,0,18,'FHSourTypeName_FHSourTypeID','来源类型ID',7,0,0,1,1,'','',0,0,'',0,0,'',0),
+  (10101,0,18,'FHSourTypeName_FHSourTypeID','来源类型ID',7,0,0,1,1,'','FID',0,0,'',0,0,'',0),
   (10101,0,19,'FHSourNo','来源单号',1,1,1,1,1,'','',0,0,'',0,0,'',0),
   (10101,0,20,'FHSourID','来源ID',7,0,0,1,1,'','',0,0,'',0,0,'',0),
   (10101,0,21,'FHYiChuKu','已出库',5,1,1,1,1,'','',0,0,'0',0,0,'',0),
@@ -440,6 +445,18 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
   (1001089,0,7,'FEStQty','库存数量',2,1,1,1,0,'','',0,2,'',0,0,'',0),
   (1001089,0,8,'FEQueQty','缺料数量',2,1,1,1,0,'','',0,2,'',0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID,FDec,DValue,FIsFilter,FUsedPinYin,FAction,FMutiLine) values
+  (1042,0,1,'FHItemNo','物料编号',1,1,1,1,0,'','',0,0,'',0,0,'',0),
+  (1042,0,2,'FHItemName','物料名称',1,1,1,1,0,'','',0,0,'',0,0,'',0),
+  (1042,0,3,'FHMoudle','规格',1,1,1,1,0,'','',0,0,'',0,0,'',0),
+  (1042,0,4,'FHUnit','单位',1,1,1,1,0,'','',0,0,'',0,0,'',0),
+  (1042,0,5,'FHStNo','仓库',1,1,1,1,0,'','',0,0,'',0,0,'',0),
+  (1042,0,6,'FHStName','仓库名称',1,1,1,1,0,'','',0,0,'',0,0,'',0),
+  (1042,0,7,'FHBatchNo','批号',1,1,1,1,0,'','',0,0,'',0,0,'',0),
+  (1042,0,8,'FHQty','库存',2,1,1,1,0,'','',0,2,'',0,0,'',0),
+  (1042,0,9,'FHPrice','单价',2,1,1,1,0,'','',0,2,'',0,0,'',0),
+  (1042,0,10,'FHItemID','物料ID',7,0,0,1,0,'','',0,0,'',0,0,'',0),
+  (1042,0,11,'FHStockID','仓库ID',7,0,0,1,0,'','',0,0,'',0,0,'',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID,FDec,DValue,FIsFilter,FUsedPinYin,FAction,FMutiLine) values
   (10085,0,1,'FHMenZen','门诊',1,1,1,0,0,'-115','FNo',0,0,'',1,0,'',0),
   (10085,0,2,'FHMenZen_FName','门诊名称',1,1,1,1,0,'','FName',0,0,'',0,0,'',0),
   (10085,0,3,'FHMenZen_FHMenZenID','门诊ID',7,0,0,1,1,'','FID',0,0,'',0,0,'',0),
@@ -447,7 +464,7 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
   (10085,0,5,'FHItemNo_FHItemName','物料名称',1,1,1,1,0,'','FHName',0,0,'',0,0,'',0),
   (10085,0,6,'FHItemNo_FHItemNoID','物料ID',7,0,0,1,1,'','FID',0,0,'',0,0,'',0),
   (10085,0,7,'FHPrice','价格',2,1,1,0,1,'','',0,2,'',0,0,'',0),
-  (10085,0,8,'FHBranch_FHBranchID','机构',7,0,0,1,1,'','',0,0,'',0,0,'',0),
+  (10085,0,8,'FHBranch_FHBranchID','机构',7,0,0,1,1,'','FID',0,0,'',0,0,'',0),
   (10085,0,9,'FID','内码',7,0,0,1,1,'','',0,0,'',0,0,'',0),
   (10085,0,10,'FInDb','保存标志',7,0,0,1,0,'','',0,0,'0',0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID,FDec,DValue,FIsFilter,FUsedPinYin,FAction,FMutiLine) values

@@ -79,7 +79,10 @@ Friend Class SalesDesk
     ' The list's current row is the record with this FID (as a click on it selects it).
     Public Shared Sub SelectRow(list As BaseDGView, fid As Integer)
         list.DgView.Reflash()
-        list.DgView.DG.CurrentCell = list.DgView.DG.Rows.Cast(Of DataGridViewRow)().First(Function(r) Val(r.Cells("FID").Value) = fid).Cells.Cast(Of DataGridViewCell)().First(Function(c) c.Visible)
+        Dim row = list.DgView.DG.Rows.Cast(Of DataGridViewRow)().First(Function(r) Val(r.Cells("FID").Value) = fid)
+        list.DgView.DG.CurrentCell = row.Cells.Cast(Of DataGridViewCell)().First(Function(c) c.Visible)
+        list.DgView.DG.ClearSelection()
+        row.Selected = True
     End Sub
 
     ' The account type of the data file (BsSystemProfile AccountType, which frmMain reads at start).
