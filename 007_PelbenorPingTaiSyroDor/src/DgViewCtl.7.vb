@@ -17,6 +17,9 @@ Partial Public Class DgViewCtl
         Controls.Add(TS)
         m_Trans = New BaseDGViewEvent
         AddHandler Me.Load, AddressOf BaseQuery_Load
+        ' The saved query runs once the module class named in the row has its events (after
+        ' BaseQuery_Load), so that its AEvShowFilterEnd sees it.
+        AddHandler Me.Load, Sub() ShowFilter(1)
     End Sub
 
     Private Sub TS_ItemClicked(ByVal sender As Object, ByVal e As ToolStripItemClickedEventArgs) Handles TS.ItemClicked
@@ -35,7 +38,7 @@ Partial Public Class DgViewCtl
     ''' <summary>
     ''' Builds the list from its template: rights codes, event object, toolbar (bsbutton rows with
     ''' FHInQuery=1, else the -110 set), columns, quick find, default filters; then shows the
-    ''' saved query (ShowFilter(1)).
+    ''' saved query (ShowFilter(1)) when the control loads.
     ''' </summary>
     Public Sub Run()
         Try
@@ -56,6 +59,8 @@ Partial Public Class DgViewCtl
             ' The tables Delete and the close/void commands work on (as TreeDgCtl takes them at load).
             m_TableName = m_BsTransactionDs.Tables(0).Rows(0)("FHeadTable").ToString
             m_TableNameEntry = m_BsTransactionDs.Tables(0).Rows(0)("FEntryTable").ToString
+            ' 1: the grid editor gets all rows of the query, not just the current record (as TreeDgCtl reads it).
+            m_BaseEditEditAllData = Val(GetSysItem("BaseEditEditAllData", m_TempID))
             m_FHSQLInDb = ExecReturnRowCount("select * from BsSQL where fid=" & CStr(m_TempID) & " and FSQL<>''") > 0
             m_Trans.m_Bill = Me
             m_Trans.m_EventDt = GetEventDatable(m_TempID)
@@ -108,7 +113,6 @@ Partial Public Class DgViewCtl
                 End If
             Next
             SetFormHeadText(m_BsTransactionDs.Tables(0).Rows(0)("FFormName").ToString)
-            ShowFilter(1)
         Catch ex As Exception
             ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try

@@ -491,7 +491,8 @@ insert into SysItem(FID,FNo,FParentID,FHeadText,FHValue,FHRealValue,FBillID,FHKe
   (917961,'917961',2,'按机构默认仓库','1','1',1006,'UserStoreManage','按机构默认仓库','1 新单的仓库取本机构(bsstore.FHBuMenID)的第一个仓库'),
   (917962,'917962',2,'条码扫描间隔(秒)','1','1',0,'TiaoMaQiangPinLv','条码扫描间隔','条码窗口每隔几秒检查一次扫入的条码'),
   (917963,'917963',2,'物料编号在条码中的位置','2,6','2,6',0,'ItemNoInSn','物料编号位置','开始,结束(从0起,不含结束)'),
-  (917964,'917964',2,'条码长度','10','10',0,'SnLenth','条码长度','扫入这么多字符后保存')
+  (917964,'917964',2,'条码长度','10','10',0,'SnLenth','条码长度','扫入这么多字符后保存'),
+  (917965,'917965',2,'表格编辑全部数据','1','1',10085,'BaseEditEditAllData','表格编辑全部数据','1 修改时表格编辑窗口载入当前查询的全部行(门诊的全部物料)')
 -- the allocation scheme of the loading bill (frmFenPeiFangAn)
 insert into BsSystemProfile(FKey,FValue,FRemark) select 'FenveTraPengFenPeiCustID','0','分配方案:重点客户' where not exists(select * from BsSystemProfile where FKey='FenveTraPengFenPeiCustID')
 insert into BsSystemProfile(FKey,FValue,FRemark) select 'FenveTraPengJunFenPei','0','分配方案:2 会批' where not exists(select * from BsSystemProfile where FKey='FenveTraPengJunFenPei')

@@ -70,6 +70,32 @@ Friend Class SalesDesk
         Assert.True(ran, button & " opened no " & GetType(T).Name)
     End Sub
 
+    ' A modal dialog of type T that open shows: work runs on it, then it is closed if still open.
+    Public Shared Sub Dialog(Of T As Form)(work As Action(Of T), open As Action)
+        Dim tick As New Timer With {.Interval = 50}
+        Dim failure As Exception = Nothing, ran As Boolean
+        AddHandler tick.Tick, Sub()
+                                  Dim d = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible)
+                                  If d Is Nothing Then Exit Sub
+                                  tick.Stop()
+                                  ran = True
+                                  Try
+                                      work(d)
+                                  Catch ex As Exception
+                                      failure = ex
+                                  End Try
+                                  If d.Visible Then d.Close()
+                              End Sub
+        tick.Start()
+        Try
+            ModalDriver.Watch(open)
+        Finally
+            tick.Dispose()
+        End Try
+        If failure IsNot Nothing Then Throw New Exception("in the dialog", failure)
+        Assert.True(ran, "no " & GetType(T).Name)
+    End Sub
+
     ' The user leaves a head field (after typing into it): the form's Leave handlers run.
     Public Shared Sub Leave(f As Control, name As String)
         Dim c = f.Controls.Find(name, True)(0)
@@ -194,13 +220,13 @@ Public Class Part002_DistributionTests
             Dim list = CType(desk.Open(917018), BaseDGView)
             ' The allocation button of the loading bill: C01 is the key customer, overflow goes to it (会批).
             SalesDesk.SelectRow(list, 917751)
-            SalesDesk.Edit(Of BaseTextDG)(list, "Edit", Sub(f) ModalDriver.RunModal(Of PelbeNor.FenveTra.frmFenPeiFangAn, Object)(
+            SalesDesk.Edit(Of BaseTextDG)(list, "Edit", Sub(f) SalesDesk.Dialog(Of PelbeNor.FenveTra.frmFenPeiFangAn)(
                 Sub(d)
                     Dim cust = CType(d.Controls("cbCust"), ComboBox)
                     cust.SelectedIndex = cust.Items.IndexOf("C01 一店")
                     CType(d.Controls("ckHuiPi"), CheckBox).Checked = True
                     CType(d.Controls("btnOK"), Button).PerformClick()
-                End Sub, Function() ModalDriver.Click(f.TS, "FenPei")))
+                End Sub, Sub() ModalDriver.Click(f.TS, "FenPei")))
             Assert.Equal("917301|2", BaseFunction.GetSystemProfile("FenveTraPengFenPeiCustID") & "|" & BaseFunction.GetSystemProfile("FenveTraPengJunFenPei"))
             ' 40 loaded where 35 were planned: the 5 over the plan go to C01; the load is saved and leaves the stock.
             SalesDesk.SelectRow(list, 917751)

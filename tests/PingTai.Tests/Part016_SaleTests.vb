@@ -122,13 +122,13 @@ Public Class Part016_SaleTests
                                                           Dim box = f.DG.EditingControl
                                                           box.Text = "b"
                                                           ' "t" typed after "b": the stock pick lists 白糖 (BT) in store 01, the user takes it.
-                                                          ModalDriver.RunModal(Of Pelbenor.PingTai.ElsaNix.ItemSelect, Object)(
+                                                          SalesDesk.Dialog(Of Pelbenor.PingTai.ElsaNix.ItemSelect)(
                                                               Sub(d)
                                                                   Dim g = CType(d.Controls.Find("DG", True)(0), DataGridView)
                                                                   Assert.Equal(1, g.Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow))
                                                                   GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {EventArgs.Empty})
                                                               End Sub,
-                                                              Function() GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {New KeyPressEventArgs("t"c)}))
+                                                              Sub() GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {New KeyPressEventArgs("t"c)}))
                                                           Assert.Equal("2004|白糖|917206|10|6|60", Cells(f.DG, 0, "FEItemNo", "FEItemNo_FEItemName", "FEItemNo_FEItemNoID", "FEQty", "FEPrice", "FEAmount"))
                                                           Assert.Equal("01|917401", Head(f, "FHStDiaoChu", "FHStDiaoChu_FHStDiaoChuID"))
                                                       End Sub)
