@@ -194,9 +194,25 @@ Public Class Part002_DistributionTests
                                                            Assert.Equal({"1001|10|20|5|35", "1003|0|70|0|70"}, Lines(f))
                                                            Assert.Equal("早班", Combo(f, "FHBanCi_FName").Text)
                                                            Assert.False(Combo(f, "FHProType_FName").Enabled)
+                                                           ' Changed and saved again: the lines are updated in place.
+                                                           Type(f.DG, 0, "FECust_917301", 45)
+                                                           Assert.Equal({"保存成功"}, ModalDriver.Click(f.TS, "Save"))
                                                        End Sub)
+            Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from PelbeNorHPSCDEntry where FEID=" & fid & " and FEItemNoID=917201 and FECustID=917301 and FEQty=45 and FEHeJi=70"))
+            Assert.Equal(6, BaseFunction.ExecReturnRowCount("select * from PelbeNorHPSCDEntry where FEID=" & fid))
         End Using
     End Sub
+    <Fact>
+    Public Sub SalesMenu_EveryItemOpensItsForm()
+        Using desk As New SalesDesk
+            For Each menu In BaseFunction.GetDataTable("select a.FID,b.FTypeID from tgroup a,sysmanu b where a.FID=b.FParentID and a.FParentID=917001 order by a.FNo", "T").Rows.Cast(Of DataRow)()
+                Dim f = desk.Open(CInt(menu("FID")))
+                Assert.Equal(CInt(menu("FTypeID")), CInt(CallByName(f, "m_TempID", CallType.Get)))
+                f.Close()
+            Next
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Plan_CakeNotInMultiplesOf35_IsRefused()
         Using desk As New SalesDesk
