@@ -189,10 +189,14 @@ Public Class Part016_SaleTests
     Public Sub BomExplosion_ProductAndQuantityGiveTheLinesOfItsBom()
         Using desk As New SalesDesk
             Dim f = CType(desk.Open(917023), BaseTextDG)
+            ModalDriver.Watch(Sub() f.DG.CurrentCell = f.DG.Rows(0).Cells("FEItemNo"))
             f.SetHeadCtlText("FHItem", "1001") : SalesDesk.Leave(f, "FHItem")
             f.SetHeadCtlText("FHQty", "25") : SalesDesk.Leave(f, "FHQty")
             Dim lines = f.DG.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).Select(Function(r) Cells(f.DG, r.Index, "FEItemNo", "FEQty", "FEPrice", "FEAmount")).ToArray()
             Assert.Equal({"2001|5|4|20", "2002|2.5|30|75", "2004|1.25|6|7.5"}, lines)
+            ' The user moves on in the grid: the first line keeps its item.
+            ModalDriver.Watch(Sub() f.DG.CurrentCell = f.DG.Rows(2).Cells("FEQty"))
+            Assert.Equal("2001", f.DG.Rows(0).Cells("FEItemNo").Value)
         End Using
     End Sub
 
