@@ -186,8 +186,9 @@ Public Class Part002_DistributionTests
                                                           Assert.Equal({"保存成功"}, ModalDriver.Click(f.TS, "Save"))
                                                       End Sub)
             Dim fid = CInt(BaseFunction.ExecReturnName("select max(FID) FID from PelbeNorHPSCD where FID<917000", "FID"))
+            ' Lines go to every customer of bscust; the other modules' sample customers get zero.
             Assert.Equal("1001:917301:10:35|1001:917302:20:35|1001:917303:5:35|1003:917301:0:70|1003:917302:70:70|1003:917303:0:70",
-                         String.Join("|", BaseFunction.GetDataTable("select i.FNo,e.FECustID,e.FEQty,e.FEHeJi from PelbeNorHPSCDEntry e,bsitem i where e.FEItemNoID=i.FID and e.FEID=" & fid & " order by e.FEIndex", "T").Rows.Cast(Of DataRow)().Select(Function(r) String.Format("{0}:{1}:{2:0.##}:{3:0.##}", r(0), r(1), r(2), r(3)))))
+                         String.Join("|", BaseFunction.GetDataTable("select i.FNo,e.FECustID,e.FEQty,e.FEHeJi from PelbeNorHPSCDEntry e,bsitem i where e.FEItemNoID=i.FID and e.FECustID between 917300 and 917399 and e.FEID=" & fid & " order by e.FEIndex", "T").Rows.Cast(Of DataRow)().Select(Function(r) String.Format("{0}:{1}:{2:0.##}:{3:0.##}", r(0), r(1), r(2), r(3)))))
             ' Opened again from the list, the bill shows its quantities; shift and type can no longer change.
             SalesDesk.SelectRow(list, fid)
             SalesDesk.Edit(Of BaseTextDG)(list, "Edit", Sub(f)
@@ -199,7 +200,7 @@ Public Class Part002_DistributionTests
                                                            Assert.Equal({"保存成功"}, ModalDriver.Click(f.TS, "Save"))
                                                        End Sub)
             Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from PelbeNorHPSCDEntry where FEID=" & fid & " and FEItemNoID=917201 and FECustID=917301 and FEQty=45 and FEHeJi=70"))
-            Assert.Equal(6, BaseFunction.ExecReturnRowCount("select * from PelbeNorHPSCDEntry where FEID=" & fid))
+            Assert.Equal(6, BaseFunction.ExecReturnRowCount("select * from PelbeNorHPSCDEntry where FECustID between 917300 and 917399 and FEID=" & fid))
         End Using
     End Sub
     <Fact>
