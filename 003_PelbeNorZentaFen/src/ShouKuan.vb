@@ -49,7 +49,7 @@ Public Class ShouKuan
     End Sub
 
     Private Sub Recalc(ByVal sender As Object, ByVal e As EventArgs)
-        TextBox10.Text = IIf(Val(TextBox9.Text) = 0, 0, RoundDec(Val(TextBox8.Text) / Val(TextBox9.Text), 2)).ToString
+        TextBox10.Text = If(Val(TextBox9.Text) = 0, 0, RoundDec(Val(TextBox8.Text) / Val(TextBox9.Text), 2)).ToString
         TextBox3.Text = RoundDec(Val(TextBox4.Text) + Val(TextBox6.Text) + Val(TextBox7.Text) + Val(TextBox10.Text) - Val(TextBox1.Text), 2).ToString
     End Sub
 

@@ -47,7 +47,7 @@ Public Class frmSizeColor
             DG.Rows(r).HeaderCell.Value = Color("FEColor_FECName").ToString
             For c As Integer = 0 To m_DtSize.Rows.Count - 1
                 Dim Found() As DataRow = Qty.Select("FColorID=" & CInt(Color("FID")) & " and FSizeID=" & CInt(m_DtSize.Rows(c)("FID")))
-                DG.Rows(r).Cells(c).Value = IIf(Found.Length = 0, 0, RoundDec(Val(Found(0)("FQty").ToString), 2))
+                DG.Rows(r).Cells(c).Value = If(Found.Length = 0, 0, RoundDec(Val(Found(0)("FQty").ToString), 2))
             Next
         Next
     End Sub

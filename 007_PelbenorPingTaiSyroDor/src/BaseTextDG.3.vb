@@ -241,6 +241,9 @@ Partial Public Class BaseTextDG
                 DataGridViewSumRow.m_HeadCol = PackageHeadTextEx(m_BsTemplateDs, 1, 0)
             End If
             DataGridViewSumRow.InitRun()
+            ' One real row for the totals: Mono keeps no value set on a grid's new-row placeholder.
+            DataGridViewSumRow.AllowUserToAddRows = False
+            If DataGridViewSumRow.Rows.Count = 0 Then DataGridViewSumRow.Rows.Add()
             ' A matching row header width and a left offset of 2 keep the sum row columns
             ' under the grid columns.
             DataGridViewSumRow.RowHeadersWidth = DG.RowHeadersWidth

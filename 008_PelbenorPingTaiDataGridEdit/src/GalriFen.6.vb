@@ -60,7 +60,7 @@ Partial Public Class GalriFen
 
             Dim J As Integer = 1
             For J = 1 To Me.m_HeadCol.Count
-                If ((Me.m_HeadCol(J)("MapName").ToString.IndexOf(FHHeadTextFromBaseItemMapName & "_") = -1) And (Me.m_HeadCol(J)("MapName") <> "FEIndex")) Then
+                If ((Me.m_HeadCol(J)("MapName").ToString.IndexOf(FHHeadTextFromBaseItemMapName & "_") = -1) And (Me.m_HeadCol(J)("MapName") <> "FEIndex") And (Me.m_HeadCol(J)("MapName") <> "FEQty")) Then
                     '1）在设置到单据头中的引入表中的前面加上：FHHeadTextFromBaseItem必需的前缀
                     If (Me.m_HeadCol(J)("NeedSave") = 1) Then
 
