@@ -117,6 +117,7 @@ Public Class BillEdit
 
             End If
             If m_Trans.m_Bill.m_TempID = 1096 Then
+                m_Connstring = g_ConnString
                 If m_Trans.m_Bill.m_FID > 0 Then
                     m_Trans.m_Bill.SetHeadCtlEnable("FHKaNO", False)
                 End If

@@ -25,8 +25,9 @@ Public Class CardMana
         StartPosition = FormStartPosition.CenterScreen
         MaximizeBox = False : MinimizeBox = False
         ClientSize = New Size(300, 120)
-        Dim Lb1 As New Label With {.Text = "卡号"}, Lb2 As New Label With {.Text = "新卡号"}
+        Dim Lb1 As New Label With {.Text = "卡号"}, Lb2 As New Label With {.Text = "新卡号", .Name = "Label2"}
         Lb1.SetBounds(20, 15, 80, 20) : Lb2.SetBounds(20, 45, 80, 20)
+        TextBox1.Name = "TextBox1" : TextBox2.Name = "TextBox2" : Button1.Name = "Button1" : Button2.Name = "Button2"
         TextBox1.SetBounds(110, 12, 170, 20) : TextBox1.ReadOnly = True
         TextBox2.SetBounds(110, 42, 170, 20)
         Button1.Text = "确定" : Button1.SetBounds(110, 80, 80, 28)
@@ -40,7 +41,7 @@ Public Class CardMana
         Text = IIf(m_FType = KaGuanLiFlag.HuanKa, "换卡", "挂失")
         TextBox1.Text = m_FKaNo
         TextBox2.Visible = m_FType = KaGuanLiFlag.HuanKa
-        Controls(1).Visible = TextBox2.Visible
+        Controls("Label2").Visible = TextBox2.Visible
     End Sub
 
     Private Sub Button1_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Button1.Click

@@ -18,6 +18,7 @@ Public Class HuiYuan
         Text = "会员"
         StartPosition = FormStartPosition.CenterScreen
         ClientSize = New Size(560, 380)
+        TextBox1.Name = "TextBox1" : DG.Name = "DG" : Button1.Name = "Button1" : Button2.Name = "Button2"
         TextBox1.SetBounds(10, 10, 360, 20)
         DG.SetBounds(10, 40, 540, 290)
         DG.ReadOnly = True : DG.AllowUserToAddRows = False : DG.MultiSelect = False

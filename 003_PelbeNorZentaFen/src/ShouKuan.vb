@@ -26,12 +26,14 @@ Public Class ShouKuan
             Dim Lb As New Label With {.Text = Names(i)}
             Lb.SetBounds(20, 15 + i * 30, 90, 20)
             Dim Tb As TextBox = Boxes(i)
+            Tb.Name = "TextBox" & {1, 11, 12, 9, 8, 10, 7, 6, 4, 3}(i)
             Tb.Text = "0" : Tb.TextAlign = HorizontalAlignment.Right
             Tb.SetBounds(120, 12 + i * 30, 180, 20)
             Tb.ReadOnly = Not {TextBox4, TextBox6, TextBox7, TextBox8}.Contains(Tb)
             If Not Tb.ReadOnly Then AddHandler Tb.TextChanged, AddressOf Recalc
             Controls.AddRange(New Control() {Lb, Tb})
         Next
+        Button1.Name = "Button1" : Button2.Name = "Button2" : Button3.Name = "Button3"
         Button1.Text = "确定" : Button1.SetBounds(20, 320, 85, 28)
         Button3.Text = "确定并打印" : Button3.SetBounds(115, 320, 95, 28)
         Button2.Text = "取消" : Button2.SetBounds(220, 320, 80, 28)

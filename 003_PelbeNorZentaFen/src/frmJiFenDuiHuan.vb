@@ -26,10 +26,12 @@ Public Class frmJiFenDuiHuan
         For i As Integer = 0 To Boxes.Length - 1
             Dim Lb As New Label With {.Text = Names(i)}
             Lb.SetBounds(20, 15 + i * 30, 80, 20)
+            Boxes(i).Name = "TextBox" & (i + 1)
             Boxes(i).SetBounds(110, 12 + i * 30, 170, 20)
             Boxes(i).ReadOnly = Boxes(i) IsNot TextBox4
             Controls.AddRange(New Control() {Lb, Boxes(i)})
         Next
+        Button1.Name = "Button1" : Button2.Name = "Button2"
         Button1.Text = "确定" : Button1.SetBounds(110, 170, 80, 28)
         Button2.Text = "取消" : Button2.SetBounds(200, 170, 80, 28)
         Controls.AddRange(New Control() {Button1, Button2})

@@ -22,6 +22,7 @@ Public Class frmSizeColor
         Text = "颜色尺码"
         StartPosition = FormStartPosition.CenterScreen
         ClientSize = New Size(600, 360)
+        DG.Name = "DG" : Button1.Name = "Button1" : Button2.Name = "Button2"
         DG.SetBounds(10, 10, 580, 300)
         DG.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
         DG.ReadOnly = True : DG.AllowUserToAddRows = False : DG.MultiSelect = False

@@ -107,6 +107,8 @@ create table PelbeNorXiaoFei (FID int not null primary key, FNo varchar(50) not 
   FHBranchID int not null default(0), FTransSourID int not null default(0), FHChecker1 varchar(50) not null default(''),
   FHStatus varchar(20) not null default(''))
 create table PelbeNorXiaoFeiEntry (FEID int not null default(0), FEIndex int not null default(0), FEItemNoID int not null default(0),
+  FEItemNo varchar(50) not null default(''), FEItenName varchar(100) not null default(''), FEColorNo varchar(50) not null default(''),
+  FESize varchar(50) not null default(''),
   FEColorNoID int not null default(0), FESizeID int not null default(0), FEQty decimal(28,10) not null default(0),
   FEPrice decimal(28,10) not null default(0), FEDPZK decimal(28,10) not null default(1), FEAmount decimal(28,10) not null default(0),
   FEZP varchar(20) not null default(''), FEStNoID int not null default(0), FEItemType int not null default(0),
@@ -505,7 +507,7 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,5,'FHKaNO','会员卡',1,1,1,0,'1094','FNo',0,'',0,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,6,'FHKaNO_FHKaNOID','会员卡内码',7,0,0,1,'','FID',0,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,7,'FHKaNO_FHName','会员',1,1,1,0,'','FHName',0,'',1,0,0,0,'',0)
-insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,8,'FHKaNO_FHKaType','卡类型',1,1,1,0,'','',0,'',1,0,0,0,'',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,8,'FHKaNO_FHKaType','卡类型',1,1,1,0,'','FHKaType_FName',0,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,9,'FHKaJieBie','级别',1,1,1,0,'','',0,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,10,'FHZheKou','会员折扣',2,1,1,1,'','',0,'1',1,2,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,11,'FHSCJF','原积分',2,1,1,0,'','',0,'',1,2,0,0,'',0)
@@ -529,31 +531,31 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,29,'FHKaHao','卡号',1,0,0,0,'','',0,'',0,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,30,'FHYWY','业务员',1,1,1,0,'','',0,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,31,'FHYWY_FHname','业务员名称',1,1,1,0,'','',0,'',1,0,0,0,'',0)
-insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,32,'FHYWY_FHYWYID','业务员内码',7,0,0,1,'','',0,'0',0,0,0,0,'',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,32,'FHYWY_FHYWYID','业务员内码',7,0,0,1,'','FID',0,'0',0,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,33,'FHZuoFei','作废',1,1,1,0,'-105','FNo',387,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,34,'FHZuoFei_FHZuoFeiID','作废内码',7,0,0,1,'','FID',0,'56',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,35,'FHZuoFei_FName','作废状态',1,1,1,0,'','FName',0,'',1,0,0,0,'',0)
-insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,36,'FHBranch_FHBranchID','分店',7,0,0,1,'','',0,'0',0,0,0,0,'',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,36,'FHBranch_FHBranchID','分店',7,0,0,1,'','FID',0,'',0,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,0,37,'FBiller','收银员',1,1,1,1,'','',0,'Biller',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,1,'FEID','单据',7,0,0,1,'','',0,'',0,0,1,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,2,'FEIndex','序号',7,0,0,1,'','',0,'',0,0,1,0,'',0)
-insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,3,'FEItemNo','编号',1,1,1,0,'','',0,'',1,0,0,0,'',0)
-insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,4,'FEItemNo_FEItemNoID','商品内码',7,0,0,1,'','',0,'',1,0,0,0,'',0)
-insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,5,'FEItemNo_FEItenName','品名',1,1,1,0,'','',0,'',1,0,0,0,'',0)
-insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,6,'FEColorNo','颜色',1,1,1,0,'','',0,'',1,0,0,0,'',0)
-insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,7,'FEColorNo_FEColorNoID','颜色内码',7,0,0,1,'','',0,'',1,0,0,0,'',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,3,'FEItemNo','编号',1,1,1,1,'','',0,'',1,0,0,0,'',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,4,'FEItemNo_FEItemNoID','商品内码',7,0,0,1,'','FID',0,'',1,0,0,0,'',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,5,'FEItemNo_FEItenName','品名',1,1,1,1,'','FID',0,'',1,0,0,0,'',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,6,'FEColorNo','颜色',1,1,1,1,'','',0,'',1,0,0,0,'',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,7,'FEColorNo_FEColorNoID','颜色内码',7,0,0,1,'','FID',0,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,8,'FEColorNo_FHName','颜色名称',1,1,1,0,'','',0,'',1,0,0,0,'',0)
-insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,9,'FESize','尺码',1,1,1,0,'','',0,'',1,0,0,0,'',0)
-insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,10,'FESize_FESizeID','尺码内码',7,0,0,1,'','',0,'',1,0,0,0,'',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,9,'FESize','尺码',1,1,1,1,'','',0,'',1,0,0,0,'',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,10,'FESize_FESizeID','尺码内码',7,0,0,1,'','FID',0,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,11,'FESize_FHName','尺码名称',1,1,1,0,'','',0,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,12,'FEQty','数量',2,1,1,1,'','',0,'',1,2,0,2,'',0)
-insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,13,'FEItemNo_FEPrice','单价',2,1,1,1,'','',0,'',1,2,0,0,'',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,13,'FEItemNo_FEPrice','单价',2,1,1,1,'','FID',0,'',1,2,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,14,'FEDPZK','折扣',2,1,1,1,'','',0,'',1,2,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,15,'FEAmount','金额',2,1,1,1,'','',0,'',1,2,0,2,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,16,'FEZP','备注',1,1,1,1,'','',0,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,17,'FEStNo','仓库',1,0,0,0,'','',0,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,18,'FEStNo_FECKMC','仓库名称',1,0,0,0,'','',0,'',1,0,0,0,'',0)
-insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,19,'FEStNo_FEStNoID','仓库内码',7,0,0,1,'','',0,'',1,0,0,0,'',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,19,'FEStNo_FEStNoID','仓库内码',7,0,0,1,'','FID',0,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,20,'FEItemType','类型',7,0,0,1,'','',0,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,21,'FEKBWLID','捆绑商品',7,0,0,1,'','',0,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1110,1,22,'FEStPrice','成本价',2,0,0,1,'','',0,'',1,2,0,0,'',0)
@@ -561,7 +563,7 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1096,0,2,'FNo','单号',1,1,1,1,'','',0,'',0,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1096,0,3,'FHDate','日期',6,1,1,1,'','',0,'getdate',0,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1096,0,4,'FHKaNo','会员卡',1,1,1,0,'','',0,'',0,0,0,0,'',0)
-insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1096,0,5,'FHKaNO_FHKaNOID','会员内码',7,0,0,1,'','',0,'0',0,0,0,0,'',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1096,0,5,'FHKaNO_FHKaNOID','会员内码',7,0,0,1,'','FID',0,'0',0,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1096,0,6,'FHKaNO_FHName','会员',1,1,1,0,'','',0,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1096,0,7,'FHKaHao','卡号',1,1,1,0,'','',0,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(1096,0,8,'FHName','姓名',1,1,1,0,'','',0,'',1,0,0,0,'',0)
@@ -627,7 +629,9 @@ insert into BsSQL(FID,FKey,FFieldName,FSQL) values(10223,'1','','select a.FNo,s.
 insert into BsSQL(FID,FKey,FFieldName,FSQL) values(10206,'','','select a.FNo,a.FHDate,isnull(i.FNo,g.FNo) FEItemNo,isnull(i.FHName,g.FHName) FEItemName,b.FEQty,b.FEPrice,b.FEAmount from PelbeNorXiaoFei a inner join PelbeNorXiaoFeiEntry b on a.FID=b.FEID left join FZItem i on b.FEItemType=2 and b.FEItemNoID=i.FID left join BsItem g on b.FEItemType=1 and b.FEItemNoID=g.FID where a.FHZuoFeiID<>57 and a.FHKaNOID=#a.FHKaNOID# order by a.FHDate desc,a.FNo')
 
 -- toolbars (FHInQuery 1 list, 2 editor). The cashier's Save books the sale on the member card
--- (count, total, the points the bill worked out) and takes the goods out of stock: clothing
+-- (count, total, the points the bill worked out; a stored-value card (储值卡) pays the total from
+-- its balance, kept in the bill's FHYue; the bill is its own head-office record, FTransSourID, which the
+-- cashier's void reverses on the card) and takes the goods out of stock: clothing
 -- (FESizeID>0) from fzstoreqty, other goods from ststoreqty, a bundle by its parts; the void
 -- (BillEdit.ZuoFei) puts the same back. A top-up (1097) adds its amount to the card's balance.
 delete from bsbutton where FHType in (10073,10077,10083,10090,10100,10222,10076,10223,1110,1097)
@@ -642,7 +646,9 @@ insert into bsbutton(FID,FHType,FHIndex,FHKey,FHName,FHItemType,FHInQuery)
   (select 1 i,'Reflesh' FHKey,'刷新' FHName union all select 2,'Export','导出' union all select 3,'Exits','退出') k
 insert into bsbutton(FID,FHType,FHIndex,FHKey,FHName,FHItemType,FHInQuery) values(916761,1110,1,'Add','新增',1,2)
 insert into bsbutton(FID,FHType,FHIndex,FHKey,FHName,FHItemType,FHInQuery,FHAfterSql) values(916762,1110,2,'Save','保存',1,2,
-'update a set a.FHXiaoFeiTimes=a.FHXiaoFeiTimes+1,a.FHLeiJiAmount=a.FHLeiJiAmount+b.FHHeji,a.FHJIFen=b.FHJIFen from PelbeNorHuiYuan a,PelbeNorXiaoFei b where a.FID=b.FHKaNOID and b.FID=#FID#
+'update b set b.FHYue=b.FHHeji from PelbeNorXiaoFei b,PelbeNorHuiYuan a,bssubmessage t where a.FID=b.FHKaNOID and t.FID=a.FHKaTypeID and t.FName=''储值卡'' and b.FID=#FID#
+update a set a.FHXiaoFeiTimes=a.FHXiaoFeiTimes+1,a.FHLeiJiAmount=a.FHLeiJiAmount+b.FHHeji,a.FHJIFen=b.FHJIFen,a.FHYue=a.FHYue-b.FHYue from PelbeNorHuiYuan a,PelbeNorXiaoFei b where a.FID=b.FHKaNOID and b.FID=#FID#
+update PelbeNorXiaoFei set FTransSourID=FID where FID=#FID#
 update a set a.FQty=a.FQty-b.FEQty,a.FAmount=a.FAmount-b.FAmout from fzstoreqty a,(select FEStNoID,FEItemNoID,FESizeID,FEColorNoID,sum(FEQty) FEQty,sum(FEQty*FEPrice) FAmout from PelbeNorXiaoFeiEntry where FESizeID>0 and FEKBWLID<>FEItemNoID and FEID=#FID# group by FEStNoID,FEItemNoID,FESizeID,FEColorNoID) b where a.FID=b.FEItemNoID and a.FStID=b.FEStNoID and a.FSizeID=b.FESizeID and a.FColorID=b.FEColorNoID
 update a set a.FQty=a.FQty-b.FEQty,a.FAmount=a.FAmount-b.FEAmount from ststoreqty a,(select FEItemNoID,FEStNoID,sum(FEQty) FEQty,sum(FEAmount) FEAmount from PelbeNorXiaoFeiEntry where FESizeID=0 and FEKBWLID<>FEItemNoID and FEID=#FID# group by FEItemNoID,FEStNoID) b where a.FID=b.FEItemNoID and a.FStID=b.FEStNoID and a.FBatchNo=''''')
 insert into bsbutton(FID,FHType,FHIndex,FHKey,FHName,FHItemType,FHInQuery) values(916763,1110,3,'Exits','退出',1,2)
@@ -728,8 +734,13 @@ update BsSystemProfile set FValue='916121' where FKey='FastOpenManu' and FValue=
 GO
 
 -- samples: a shop (branch 916010, Admin's) with two stores; sizes S M L XL (size group 上衣码 has
--- S M L), three colours, two clothing items with stock, goods with a bundle, two members, a work order
+-- S M L), three colours, two clothing items with stock, goods with a bundle, three members, a work order
 insert into tgroup(FID,FNo,FName,FType,FParentID) values(916010,'916010','总店',9,0)
+-- the group each base-data list shows its records under (tgroup FType = the template)
+insert into tgroup(FID,FNo,FName,FType,FParentID)
+  select g.FID,cast(g.FID as varchar(20)),g.FName,g.FType,0 from (select 916201 FID,'仓库' FName,916001 FType union all select 916202,'服装',916002
+  union all select 916203,'颜色',916003 union all select 916204,'尺码',916004 union all select 916205,'会员级别',916005
+  union all select 916206,'商品',916006 union all select 916207,'工单',10055 union all select 916208,'会员',1094) g
 update bsuser set FHBranchID=916010 where FNo='Admin' and FHBranchID=0
 insert into BsStore(FID,FNo,FHName,FHBuMenID,FHLevel) values(916021,'S01','总店仓库',916010,'A')
 insert into BsStore(FID,FNo,FHName,FHBuMenID,FHLevel) values(916022,'S02','分店仓库',916010,'A')
@@ -770,8 +781,17 @@ insert into HuiYuanJiBie(FID,FNo,FHName,FHZheKouLv,FHJifenXiaXian) values(916085
 insert into HuiYuanJiBie(FID,FNo,FHName,FHZheKouLv,FHJifenXiaXian) values(916086,'02','普通卡',1,0)
 insert into PelbeNorHuiYuan(FID,FNo,FHName,FHKaNo,FHKaTypeID,FHKaJiBieID,FHSexID,FHMobi,FHDate,FHJIFen,FHYue) values(916091,'8001','张三','8001',916301,916085,916311,'13800000001','2020-01-01',500,0)
 insert into PelbeNorHuiYuan(FID,FNo,FHName,FHKaNo,FHKaTypeID,FHKaJiBieID,FHSexID,FHMobi,FHDate,FHJIFen,FHYue) values(916092,'8002','李四','8002',916302,916086,916312,'13800000002','2020-01-01',0,1000)
+insert into PelbeNorHuiYuan(FID,FNo,FHName,FHKaNo,FHKaTypeID,FHKaJiBieID,FHSexID,FHMobi,FHDate,FHJIFen,FHYue) values(916093,'8003','王芳','8003',916301,916086,916312,'13800000003','2020-01-01',100,0)
 insert into bszhiyuan(FID,FNo,FHName) values(916095,'Y01','王五')
 insert into GongDan(FID,FNo,FHName,FHGTWO,FHJizhong,FHSN,FHEndSN,FHQty) values(916097,'GD001','GD001','GD001','X1','10000001','10000100',100)
+update BsStore set FParentID=916201 where FID in (916021,916022)
+update FZItem set FParentID=916202 where FID in (916061,916062)
+update FZColor set FParentID=916203 where FID in (916051,916052,916053)
+update fzsize set FParentID=916204 where FID in (916031,916032,916033,916034)
+update HuiYuanJiBie set FParentID=916205 where FID in (916085,916086)
+update BsItem set FParentID=916206 where FID in (916071,916072)
+update GongDan set FParentID=916207 where FID=916097
+update PelbeNorHuiYuan set FParentID=916208 where FID in (916091,916092,916093)
 -- numbering of new records after the samples
 insert into BsMaxID(FTable,FID) select t.n,0 from (select 'BsStore' n union all select 'BsItem' union all select 'bszhiyuan' union all select 'FZItem'
   union all select 'FZColor' union all select 'fzsize' union all select 'PelbeNorCMFZ' union all select 'HuiYuanJiBie' union all select 'PelbeNorHuiYuan'
