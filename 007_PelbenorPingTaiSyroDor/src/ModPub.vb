@@ -253,6 +253,7 @@ Public Module ModPub
             NewRow("HeadText") = Row(NameField).ToString
             If Dt.Columns.Contains("NeedSave") Then NewRow("NeedSave") = 0
             If Dt.Columns.Contains("Visible") Then NewRow("Visible") = 1
+            If Dt.Columns.Contains("FVisibleEdit") Then NewRow("FVisibleEdit") = 1
             Dt.Rows.Add(NewRow)
         Next
         For Each Row In Spread

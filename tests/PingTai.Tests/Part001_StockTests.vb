@@ -125,18 +125,24 @@ Public Class Part001_StockTests
         SignIn()
     End Sub
 
-    ' A saved transfer of 4 red M FZ001 from S01 to S02.
+    ' A transfer of 4 red M FZ001 from S01 to S02, entered as its menu opens it: the list's 新增
+    ' opens the bill, which is saved with its own toolbar's 保存.
     Private Shared Function SavedTransfer() As Integer
-        Dim f = NewBill(10100)
+        Dim l = OpenList(10100), fid As Integer
         Try
-            SetStore(f, "FHStNoChu", "FHStNoIDChu", S01)
-            SetStore(f, "FHStNo", "FHStNoID", S02)
-            Line(f, 0, FZ001, Red, SizeM, 4)
-            Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
-            Return f.m_FID
+            Assert.Equal({"保存成功"}, InDialog(Of BaseTextDG)(Sub(f)
+                                                               SetStore(f, "FHStNoChu", "FHStNoIDChu", S01)
+                                                               SetStore(f, "FHStNo", "FHStNoID", S02)
+                                                               Line(f, 0, FZ001, Red, SizeM, 4)
+                                                               f.BeginInvoke(New Action(Sub()
+                                                                                            Press(f.TS, "Save")
+                                                                                            fid = f.m_FID
+                                                                                        End Sub))
+                                                           End Sub, Sub() Press(l.DgView.TS, "Add")))
         Finally
-            f.Close()
+            l.Close()
         End Try
+        Return fid
     End Function
 
     <Fact>
@@ -205,18 +211,29 @@ Public Class Part001_StockTests
         End Try
     End Sub
 
+    ' Text typed into a cell of the first line, then the next cell entered.
+    Private Shared Sub TypeCell(f As BaseTextDG, column As String, text As String, nextColumn As String)
+        f.DG.CurrentCell = f.DG.Rows(0).Cells(column)
+        f.DG.BeginEdit(True)
+        f.DG.EditingControl.Text = text
+        ModalDriver.Watch(Sub() f.DG.CurrentCell = f.DG.Rows(0).Cells(nextColumn))
+    End Sub
+
     <Fact>
     Public Sub TransferLine_SizesGivePiecesAmountsStockPriceAndSizeList()
         Dim f = NewBill(10100)
         Try
             SetStore(f, "FHStNoChu", "FHStNoIDChu", S01)
+            ' The item and colour codes typed into their cells are looked up when the cell is left.
+            ' The item as its pick writes it (id, then code): XL, not in FZ001's size group, is closed.
             f.DG.CurrentCell = f.DG.Rows(0).Cells("FEXSDJ")
             f.DG.Rows(0).Cells("FEItemNo_FEItemNoID").Value = FZ001
             f.DG.Rows(0).Cells("FEItemNo").Value = "FZ001"
-            ' XL is not in FZ001's size group: its cell is closed.
             Assert.True(f.DG.Rows(0).Cells("FESize_916034").ReadOnly)
             Assert.False(f.DG.Rows(0).Cells("FESize_916032").ReadOnly)
-            f.DG.Rows(0).Cells("FEColorNo_FEColorNoID").Value = Red
+            ' The colour code typed into its cell is looked up when the cell is left.
+            TypeCell(f, "FEColorNo", "C01", "FEXSDJ")
+            Assert.Equal(Red.ToString, f.DG.GetGridCellValue(0, "FEColorNo_FEColorNoID"))
             ' The stock price of S01's red FZ001 (amount over quantity).
             Dim price = BaseFunction.RoundDec(Val(BaseFunction.ExecReturnName("select sum(FAmount)/sum(FQty) p from fzstoreqty where FID=916061 and FStID=916021 and FColorID=916051", "p")), 2)
             Assert.Equal(price, Val(f.DG.Rows(0).Cells("FEStPrice").Value))
