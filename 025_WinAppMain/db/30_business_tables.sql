@@ -3,7 +3,7 @@
 -- form definition (006 TextEditTrans) gives it: FID, FNo, FHName, FBiller, FParentID (tree group),
 -- FHBranchID, FDeleted (-150 in use, -151 stopped), FHCDate, FHNamePingYin (pinyin initials).
 
--- items: 002, 016, 024, 027, 033
+-- items: 002, 003 (FHDanJia price, FHZheKou discount), 016, 024, 027, 033
 create table bsitem (
   FID int not null primary key,
   FNo varchar(100) not null default(''),
@@ -23,9 +23,11 @@ create table bsitem (
   FHStGz decimal(28,14) not null default(0),
   FHStTime decimal(28,14) not null default(0),
   FHBianDong decimal(28,14) not null default(0),
-  FHGongDing decimal(28,14) not null default(0)
+  FHGongDing decimal(28,14) not null default(0),
+  FHDanJia decimal(28,10) not null default(0),
+  FHZheKou decimal(28,10) not null default(1)
 )
--- stores: 001, 002, 003, 016, 045
+-- stores: 001, 002, 003, 016, 045 (FHBuMenID = the branch that keeps the store, FHLevel = price level A-D of a shop)
 create table bsstore (
   FID int not null primary key,
   FNo varchar(100) not null default(''),
@@ -37,7 +39,8 @@ create table bsstore (
   FHCDate datetime not null default(getdate()),
   FHNamePingYin varchar(200) not null default(''),
   FHBuMenID int not null default(0),
-  FHDJBHQZ varchar(20) not null default('')
+  FHDJBHQZ varchar(20) not null default(''),
+  FHLevel varchar(10) not null default('A')
 )
 -- customers: 002, 010, 029, 034, 039, 047 (FNo, FHName, FHPh, FHMail, FParentID); 032 call centre
 -- (contact FHZJS, phones FHGSDH/FHKHDH3, FHJGID 0 = a contact person, entry, reception and
