@@ -81,12 +81,6 @@ Partial Public Class GalriFen
             MsgBox(ex.ToString)
         End Try
     End Sub
-    ' Mono commits a cell's edited text after CellValidated: the typed code is looked up once the
-    ' edit has ended (SetCellValidatedValue skips text it has already seen).
-    Private Sub DG_CellEndEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles Me.CellEndEdit
-        If GetGridCellValue(e.RowIndex, e.ColumnIndex).Trim = m_PreCellValue Then Exit Sub
-        DG_CellValidated(sender, e)
-    End Sub
     Private Sub DG_CellEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles Me.CellEnter
 
 
