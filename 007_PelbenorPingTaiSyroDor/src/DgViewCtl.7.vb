@@ -39,6 +39,7 @@ Partial Public Class DgViewCtl
     ''' </summary>
     Public Sub Run()
         Try
+            m_DeleteRight = m_TempID.ToString & "_004"
             m_CheckBillRight = m_TempID.ToString & "_005"
             m_UnCheckBillRight = m_TempID.ToString & "_006"
             m_CloseBillRight = m_TempID.ToString & "_007"
@@ -52,6 +53,9 @@ Partial Public Class DgViewCtl
             If m_BsTransactionDs Is Nothing Then m_BsTransactionDs = GetBsTransaction(m_TempID)
             If m_BsTemplateDs Is Nothing Then m_BsTemplateDs = SetDataRight(GetBsTemplate(m_TempID))
             m_FType = m_BsTransactionDs.Tables(0).Rows(0)("FType")
+            ' The tables Delete, Closed and ZuoFei write to.
+            m_TableName = m_BsTransactionDs.Tables(0).Rows(0)("FHeadTable").ToString
+            m_TableNameEntry = m_BsTransactionDs.Tables(0).Rows(0)("FEntryTable").ToString
             m_FHSQLInDb = ExecReturnRowCount("select * from BsSQL where fid=" & CStr(m_TempID) & " and FSQL<>''") > 0
             m_Trans.m_Bill = Me
             m_Trans.m_EventDt = GetEventDatable(m_TempID)

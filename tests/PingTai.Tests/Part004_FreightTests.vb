@@ -148,7 +148,7 @@ End Class
 Friend Module BizDriver
     ' Signed in as Admin (user 1) with a session row and the toolbar sets, as the login and frmMain leave it.
     Function SignIn() As Object()
-        Dim saved As Object() = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_UserFID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath}
+        Dim saved As Object() = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_UserFID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath, PelbeNorEnum.g_LoginType, PelbeNorEnum.g_UserName}
         PelbeNorEnum.g_SystemTime = Now
         PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
         PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
@@ -156,6 +156,8 @@ Friend Module BizDriver
         PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
         PelbeNorEnum.g_UserID = "Admin"
         PelbeNorEnum.g_UserFID = 1
+        PelbeNorEnum.g_UserName = "Admin"
+        PelbeNorEnum.g_LoginType = ""
         PelbeNorEnum.g_SelectedItemTableNameDs = BaseFunction.GetDataSet("select FID, FHeadTable from bstransaction where ftype=-1 order by fid")
         For Each t As Integer In {110, 111, 112, 113, 114}
             GetType(PelbeNorEnum).GetField("g_ButtonDs_" & t).SetValue(Nothing, BaseFunction.GetDataSet("select * from bsbutton where fhtype=-" & t & " order by FHIndex,fid"))
@@ -164,7 +166,7 @@ Friend Module BizDriver
     End Function
 
     Sub SignOut(saved As Object())
-        PelbeNorEnum.g_UserID = saved(0) : PelbeNorEnum.g_UserFID = saved(1) : PelbeNorEnum.g_ZhanDianID = saved(2) : PelbeNorEnum.g_AppPath = saved(3)
+        PelbeNorEnum.g_UserID = saved(0) : PelbeNorEnum.g_UserFID = saved(1) : PelbeNorEnum.g_ZhanDianID = saved(2) : PelbeNorEnum.g_AppPath = saved(3) : PelbeNorEnum.g_LoginType = saved(4) : PelbeNorEnum.g_UserName = saved(5)
     End Sub
 
     Private Function FindItem(items As Menu.MenuItemCollection, name As String) As MenuItem
@@ -182,6 +184,8 @@ Friend Module BizDriver
         Dim main As New frmMain With {.m_strCmd = "", .M_LoginText = ""}
         Try
             ModalDriver.Watch(Sub() main.AddManu())
+            ' Shown, so that the lists opened in it load (the list control's Load hooks the module in).
+            ModalDriver.Watch(Sub() main.Show())
             Dim item = FindItem(main.Menu.MenuItems, menuFID.ToString)
             Assert.NotNull(item)
             If GetType(T) Is GetType(frmMain) Then
@@ -189,7 +193,7 @@ Friend Module BizDriver
                 Exit Sub
             End If
             ModalDriver.Watch(Sub() item.PerformClick())
-            Dim child As T = main.MdiChildren.OfType(Of T)().Single()
+            Dim child As T = main.MdiChildren.OfType(Of T)().Last()
             work(child)
         Finally
             For Each c In main.MdiChildren : c.Close() : Next
@@ -217,9 +221,17 @@ Friend Module BizDriver
         Dim shown As New List(Of String)
         Dim known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
         Dim busy As Boolean, done As Boolean, failure As Exception = Nothing
+        Dim giveUp As Date = Now.AddSeconds(30)
         Dim tick As New Timer With {.Interval = 50}
         AddHandler tick.Tick, Sub()
                                   If busy Then Exit Sub
+                                  If Now > giveUp Then
+                                      ' Whatever else came up instead is closed, so that the test fails rather than waits.
+                                      For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.Modal AndAlso Not known.Contains(x)).ToArray()
+                                          shown.Add(f.Text) : f.Close()
+                                      Next
+                                      Exit Sub
+                                  End If
                                   For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox")).ToArray()
                                       Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                                       shown.Add(If(fld Is Nothing, f.Text, CStr(fld.GetValue(f))))
@@ -245,6 +257,26 @@ Friend Module BizDriver
         End Try
         If failure IsNot Nothing Then Throw New Exception("in the " & GetType(T).Name, failure)
         Assert.True(done, "no " & GetType(T).Name & " was shown")
+        Return shown
+    End Function
+
+    ' Runs work, answering each message box it raises with answer; their texts.
+    Function Answering(answer As MsgBoxResult, work As Action) As List(Of String)
+        Dim shown As New List(Of String)
+        Dim tick As New Timer With {.Interval = 50}
+        AddHandler tick.Tick, Sub()
+                                  For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox")).ToArray()
+                                      Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                      shown.Add(If(fld Is Nothing, f.Text, CStr(fld.GetValue(f))))
+                                      f.DialogResult = CType(answer, DialogResult)
+                                  Next
+                              End Sub
+        tick.Start()
+        Try
+            work()
+        Finally
+            tick.Dispose()
+        End Try
         Return shown
     End Function
 
