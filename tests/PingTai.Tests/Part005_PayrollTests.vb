@@ -129,7 +129,8 @@ Public Class Part005_PayrollTests
             Dim fmt As New DataFormatter(Globalization.CultureInfo.InvariantCulture)
             Dim lines As New List(Of String)
             For r As Integer = 2 To sh.LastRowNum
-                lines.Add(String.Join("|", Enumerable.Range(0, 7).Select(Function(c) fmt.FormatCellValue(sh.GetRow(r).GetCell(c)))))
+                Dim row = sh.GetRow(r)
+                lines.Add(String.Join("|", Enumerable.Range(0, 7).Select(Function(c) fmt.FormatCellValue(row.GetCell(c)))))
             Next
             Assert.Equal("工资条", sh.GetRow(0).GetCell(0).StringCellValue)
             ' One line per listed row (the marker row grows); a number-like code is stored as a number, as Excel does.
