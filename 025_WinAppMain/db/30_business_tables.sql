@@ -145,12 +145,12 @@ create table StInStore (
   FHWeiFu decimal(28,14) not null default(0),
   FHRemark varchar(500) not null default('')
 )
--- employees: 003 (FNo, FHName), 005 (FHGongShi), 044 (FHSX); 032: extension FHFenji and the mail
+-- employees: 003 (FNo, FHName), 005 (FHGongShi formula, FHJiBenGongZi base pay), 044 (FHSX); 032: extension FHFenji and the mail
 -- account of the employee (FHYXZH, FHYXMM, FHSMTP). bsuser.FHEmpNoID points here (g_FHEmpNoID).
 create table bszhiyuan (FID int not null primary key, FNo varchar(100) not null default(''), FHName varchar(100) not null default(''),
   FParentID int not null default(0), FDeleted int not null default(-150), FBiller varchar(50) not null default(''),
   FHCDate datetime not null default(getdate()), FHNamePingYin varchar(100) not null default(''), FHBranchID int not null default(0),
   FHGongShi varchar(2000) not null default(''), FHSX decimal(28,10) not null default(0),
   FHFenji varchar(50) not null default(''), FHYXZH varchar(200) not null default(''), FHYXMM varchar(100) not null default(''),
-  FHSMTP varchar(200) not null default(''))
+  FHSMTP varchar(200) not null default(''), FHJiBenGongZi decimal(18,2) not null default(0))
 GO

@@ -707,7 +707,7 @@ insert into SSMLYSB(FID,FHNo,FHJianPan,FHName,FHGeShi) values(40,23,'F40','退�
 
 -- designer group of these forms and their menus under 业务 (the cashier start opens 收银台 by FastOpenManu)
 insert into tgroup(FID,FNo,FName,FType,FParentID) values(916020,'916020','服装收银',-102,0)
-insert into tgroup(FID,FNo,FName,FType,FParentID) select 100,'01','业务',-100,0 where not exists(select * from tgroup where FID=100)
+insert into tgroup(FID,FNo,FName,FType,FParentID) select 100,'10','业务',-100,0 where not exists(select * from tgroup where FID=100)
 insert into tgroup(FID,FNo,FName,FType,FParentID) values(916100,'916100','服装库存',-100,100)
 insert into tgroup(FID,FNo,FName,FType,FParentID) values(916120,'916120','收银',-100,100)
 insert into tgroup(FID,FNo,FName,FType,FParentID) values(916130,'916130','序列号',-100,100)
