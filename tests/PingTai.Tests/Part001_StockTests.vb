@@ -122,7 +122,7 @@ End Module
 <Collection("Database")>
 Public Class Part001_StockTests
     Public Sub New(db As DatabaseFixture)
-        SignIn()
+        ShopSession.SignIn()
     End Sub
 
     ' A transfer of 4 red M FZ001 from S01 to S02, entered as its menu opens it: the list's 新增

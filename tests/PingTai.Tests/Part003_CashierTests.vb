@@ -11,7 +11,7 @@ Public Class Part003_CashierTests
     Private Const P001 As Integer = 916071, P002 As Integer = 916072
 
     Public Sub New(db As DatabaseFixture)
-        SignIn()
+        ShopSession.SignIn()
     End Sub
 
     Private Shared Function Member(card As String, field As String) As Decimal

@@ -98,12 +98,13 @@ Public Class Part005_PayrollTests
                                                boxes = ModalDriver.Boxes(Sub() Ctl(Of Button)(f, "Button1").PerformClick())
                                            End Sub)
                                        Assert.Equal({"计算成功"}, boxes)
-                                       Dim pay = BizDriver.Rows(list).Where(Function(r) CInt(r("FHYear")) = 2026 AndAlso CInt(r("FHMonth")) = 1).
+                                       ' Every employee gets a row; the other modules' sample staff have no formula.
+                                       Dim pay = BizDriver.Rows(list).Where(Function(r) CInt(r("FHYear")) = 2026 AndAlso CInt(r("FHMonth")) = 1 AndAlso {"张三", "李四"}.Contains(CStr(r("FHEmpNo_FHName")))).
                                            Select(Function(r) String.Format("{0}|{1:0.00}|{2:0.00}|{3:0.00}", r("FHEmpNo_FHName"), r("FHJiBen"), r("FHJiaBan"), r("FHShiFa"))).OrderBy(Function(s) s).ToArray()
                                        Assert.Equal({"张三|3000.00|240.00|3240.00", "李四|2500.00|100.00|2600.00"}.OrderBy(Function(s) s).ToArray(), pay)
                                    End Sub)
         ' Run again for the same month: the month's rows are replaced, not added to.
-        Assert.Equal(2, BaseFunction.ExecReturnRowCount("select * from BsGongZi where FHYear=2026 and FHMonth=1"))
+        Assert.Equal(2, BaseFunction.ExecReturnRowCount("select * from BsGongZi where FHYear=2026 and FHMonth=1 and FHEmpNoID between 918000 and 918999"))
     End Sub
 
     <Fact>

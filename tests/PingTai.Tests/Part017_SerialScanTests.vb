@@ -13,7 +13,7 @@ Public Class Part017_SerialScanTests
     Private ReadOnly m_Login As String
 
     Public Sub New(db As DatabaseFixture)
-        SignIn()
+        ShopSession.SignIn()
         ' The main window of a plain login, shown, then the menu item.
         m_Login = PelbeNorEnum.g_LoginType
         PelbeNorEnum.g_LoginType = ""
