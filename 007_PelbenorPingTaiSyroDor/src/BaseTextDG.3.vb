@@ -245,6 +245,9 @@ Partial Public Class BaseTextDG
             ' under the grid columns.
             DataGridViewSumRow.RowHeadersWidth = DG.RowHeadersWidth
             DataGridViewSumRow.ReadOnly = True
+            ' One committed row holds the totals (Mono keeps no values in the row for new records).
+            DataGridViewSumRow.AllowUserToAddRows = False
+            If DataGridViewSumRow.Rows.Count = 0 Then DataGridViewSumRow.Rows.Add()
             DataGridViewSumRow.SetGDColIndex(Me.Name & DG.m_TempID)
             DataGridViewSumRow.SetDGColVisible(Me.Name & DG.m_TempID)
             DataGridViewSumRow.SetColWidth(Me.Name & DG.m_TempID, "ColWidth")

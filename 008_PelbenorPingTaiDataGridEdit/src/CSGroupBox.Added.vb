@@ -88,9 +88,14 @@ Partial Public Class CSGroupBox
         End Try
     End Sub
 
+    ''' <summary>Locks or frees a head field the way AddNewCtl locks it: a text box goes read-only, others disabled.</summary>
     Public Sub SetHeadCtlEnable(ByVal Fkey As String, ByVal FEnable As Boolean)
         Dim Ctl As Control = GetHeadControl(Fkey)
-        If Ctl IsNot Nothing Then Ctl.Enabled = FEnable
+        If TypeOf Ctl Is TextBox Then
+            CType(Ctl, TextBox).ReadOnly = Not FEnable
+        ElseIf Ctl IsNot Nothing Then
+            Ctl.Enabled = FEnable
+        End If
     End Sub
 #End Region
 

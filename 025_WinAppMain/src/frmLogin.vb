@@ -82,7 +82,7 @@ Public Class frmLogin
         Dim conn As String = m_ConnStrings(ComboBox1.SelectedIndex)
         Try
             Dim user As New DataTable
-            Using da As New SqlDataAdapter("select FID, FNo, FName, FPWD, FHJiaoSeID, FHZDNoID, FHBranchID from bsuser where FNo=@FNo", conn)
+            Using da As New SqlDataAdapter("select FID, FNo, FName, FPWD, FHJiaoSeID, FHZDNoID, FHEmpNoID, FHBranchID from bsuser where FNo=@FNo", conn)
                 da.SelectCommand.Parameters.AddWithValue("@FNo", TextBox3.Text.Trim)
                 da.Fill(user)
             End Using
@@ -103,6 +103,7 @@ Public Class frmLogin
             g_UserName = row("FName").ToString
             g_JiaoSeID = row("FHJiaoSeID")
             g_FHZDNoID = row("FHZDNoID")
+            g_FHEmpNoID = row("FHEmpNoID")
             g_BranchID = row("FHBranchID")
             g_BranchAccount = False
             g_BranchName = ""
