@@ -219,4 +219,18 @@ Partial Public Class BaseTextDG
     End Sub
 #End Region
 
+#Region "合计行"
+    ''' <summary>
+    ''' The sum row follows every change of a summed column, also the changes a handler makes while
+    ''' another change is handled (GalriFen raises its own events only for the outer one), so that
+    ''' handlers reading the totals see them.
+    ''' </summary>
+    Private Sub DG_CellValueChanged(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles DG.CellValueChanged
+        If m_BillLoading OrElse DG.m_BillLoading OrElse e.ColumnIndex < 0 Then Exit Sub
+        If DG.m_HeadCol(e.ColumnIndex + 1)("FVisibleEdit") = 1 And DG.m_HeadCol(e.ColumnIndex + 1)("FIsSum") = 2 Then
+            CalculateSumRowOneColumn(DG.m_HeadCol(e.ColumnIndex + 1)("MapName"))
+        End If
+    End Sub
+#End Region
+
 End Class

@@ -280,7 +280,7 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,NeedSave,Visi
 update BsTemplate set FIsSum=2 where (FType=10120 and MapName='FEJHGS') or (FType=10121 and MapName in ('FEGZYS','FEJBSJ','FEAmount'))
 GO
 
--- 045: receipts 10159/10167 (lengths of the pieces, totals; FEQty follows FERowQty), 10164 re-measured
+-- 045: receipts 10159/10167 (lengths of the pieces, totals; FEQty = the pieces' sum by field action), 10164 re-measured
 -- receipt lines of picked stock lines, issues 10163, stock-count issues 10168, transfers 10166 (the
 -- receipt it rebuilds is FHFInStorBillID), locks 10183; the store by branch (UserStoreManage).
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,NeedSave,Visible,FReadOnly,SelItemCls,SelFieldName,SelParentID,DValue)
@@ -294,9 +294,9 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,NeedSave,Visi
  select t.FID,h.FPage,h.FIndex,h.MapName,h.HeadText,h.ColType,h.NeedSave,h.Visible,h.FReadOnly,'',h.SelFieldName,0,'0'
  from BsTransaction t, (select 0 FPage,10 FIndex,'FHQty' MapName,'条数' HeadText,2 ColType,1 NeedSave,1 Visible,1 FReadOnly,'' SelFieldName
   union all select 0,11,'FHAmount','金额',2,1,1,1,'' union all select 0,12,'FHInType','入库类型',7,1,0,1,''
-  union all select 1,20,'FEQtyEx_1','码1',2,1,1,0,'' union all select 1,21,'FEQtyEx_2','码2',2,1,1,0,''
-  union all select 1,22,'FEQtyEx_3','码3',2,1,1,0,'' union all select 1,23,'FEQtyEx_4','码4',2,1,1,0,''
-  union all select 1,24,'FEQtyEx_5','码5',2,1,1,0,'' union all select 1,25,'FERowQty','数量',2,1,1,1,''
+  union all select 1,20,'FEQtyEx_1','码1',2,0,1,0,'' union all select 1,21,'FEQtyEx_2','码2',2,0,1,0,''
+  union all select 1,22,'FEQtyEx_3','码3',2,0,1,0,'' union all select 1,23,'FEQtyEx_4','码4',2,0,1,0,''
+  union all select 1,24,'FEQtyEx_5','码5',2,0,1,0,'' union all select 1,25,'FERowQty','数量',2,1,1,1,''
   union all select 1,26,'FERowTiaoShu','条数',7,1,1,1,'' union all select 1,28,'FEAmount','金额',2,1,1,1,''
   union all select 1,40,'FEID','单据',7,1,0,1,'' union all select 1,41,'FEIndex','行',7,1,0,1,'') h
  where t.FID in (10159,10167,10164)
@@ -320,7 +320,10 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,NeedSave,Visi
  (10166,0,6,'FHStNoIn','调入仓库',1,0,1,0,'919015','FNo',0,''),(10166,0,7,'FHStNoIn_FHName','调入仓库名称',1,0,1,1,'','FHName',0,''),
  (10166,0,8,'FHStNoIn_FHStNoInID','调入仓库ID',7,1,0,1,'','FID',0,'0'),(10166,0,9,'FHFInStorBillID','入库单ID',7,1,1,1,'','',0,'')
 update BsTemplate set FIsSum=2 where FType in (10159,10167,10164,10163,10168,10166,10183) and MapName in ('FERowQty','FERowTiaoShu','FEAmount','FEKCXZ_FEQty')
-update BsTemplate set FAction='FEQty,FERowQty,+,0' where FType in (10159,10167) and MapName='FERowQty'
+update BsTemplate set FAction='FEQty,FEQtyEx_1,+,FEQtyEx_2|FEQty,FEQty,+,FEQtyEx_3|FEQty,FEQty,+,FEQtyEx_4|FEQty,FEQty,+,FEQtyEx_5'
+ where FType in (10159,10167) and MapName like 'FEQtyEx%'
+-- the stock pick is the pick list 919016 (a typed dye lot is not looked up)
+update BsTemplate set FHProperty='FHSelbillFromRpt^919016' where MapName='FEKCXZ'
 insert into SysItem(FID,FNo,FParentID,FHeadText,FHValue,FHRealValue,FBillID,FHKey,FHName,FHRemark)
  select t.FID-10159+919530,'UserStoreManage',2,'仓库按分支机构','1','1',t.FID,'UserStoreManage','仓库按分支机构','1 新单默认本分支机构的第一个仓库'
  from BsTransaction t where t.FID in (10159,10163,10167,10168,10183)
@@ -367,6 +370,7 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,NeedSave,Visi
  (919003,0,1,'FID','内码',7,1,0,1,'','',0,'0')
 -- hidden fields stay hidden in the editors; head layout of the bills and cards: three fields a row
 update BsTemplate set FVisibleEdit=Visible where FType in (select FID from BsTransaction where FParentID=919500)
+update BsTemplate set FDec=2 where ColType=2 and FType in (select FID from BsTransaction where FParentID=919500)
 update BsTemplate set CtlWidth=130,CtlHeight=21,CtlTop=8+((FIndex-1)/3)*30,CtlLeft=85+((FIndex-1)%3)*230,
   LabelTop=11+((FIndex-1)/3)*30,LabelLeft=8+((FIndex-1)%3)*230,LabelWidth=75,LabelHeight=16
  where FPage=0 and FType in (10120,10121,10125,10129,10159,10167,10164,10163,10168,10166,10183,919003)

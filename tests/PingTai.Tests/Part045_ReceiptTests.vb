@@ -1,0 +1,129 @@
+Imports Pelbenor.PingTai.SyroDor
+
+''' <summary>
+''' 045 on the SQL Server stand-in: the fabric bills (10159 receipts, 10163 issues, 10166 transfers)
+''' opened by ClsPub.ShowEdit from their rows, CalsaVan.RalveVik.BillTrans loaded by name; the
+''' sample receipt RK001 (lines 1 and 2 of 55 m at 3.00) of 44_projects_receipts_help.sql is the stock.
+''' </summary>
+<Collection("Database")>
+Public Class Part045_ReceiptTests
+    Implements IDisposable
+    Private ReadOnly m_SignOut As Action
+
+    Public Sub New(db As DatabaseFixture)
+        m_SignOut = BusinessSession.SignIn()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        BaseFunction.ExecNoReturn("delete from BPOutStore delete from BPOutStoreEntry delete from BPDiaoBoStore delete from BPDiaoBoStoreEntry" & vbCrLf &
+            "delete from BPInStoreEntry where FEID<>1 delete from BPInStore where FID<>1 update BPInStoreEntry set FEIsOutStore=0,FESuoKu=0 delete from bsstore where FID=2")
+        m_SignOut()
+    End Sub
+
+    ' An issue-type bill (10163, 10166, ...) with one line per receipt line (FEIndex) of RK001.
+    Private Shared Function Issue(tempID As Integer, ParamArray sourceLines As Integer()) As BaseTextDG
+        Dim f As BaseTextDG = BusinessSession.OpenEdit(tempID, 0)
+        f.SetHeadCtlText("FHStNo", "S01") : f.SetHeadCtlText("FHStNo_FHStNoID", "1")
+        For i As Integer = 0 To sourceLines.Length - 1
+            If i >= f.DG.Rows.Count - 1 Then f.DG.Rows.Add()
+            f.DG.Rows(i).Cells("FEKCXZ").Value = "G00" & sourceLines(i)
+            f.DG.Rows(i).Cells("FEKCXZ_FESourBillID").Value = 1
+            f.DG.Rows(i).Cells("FEKCXZ_FESourBillIndex").Value = sourceLines(i)
+            f.DG.Rows(i).Cells("FEKCXZ_FEQty").Value = 55
+            f.DG.Rows(i).Cells("FEKCXZ_FEPrice").Value = 3
+        Next
+        Return f
+    End Function
+
+    <Fact>
+    Public Sub Receipt_LineAndHeadTotalsFollowThePieces()
+        Dim f As BaseTextDG = BusinessSession.OpenEdit(10159, 0)
+        Try
+            f.DG.Rows(0).Cells("FEQtyEx_1").Value = 12.3
+            f.DG.Rows(0).Cells("FEQtyEx_2").Value = 0
+            f.DG.Rows(0).Cells("FEQtyEx_3").Value = 8.25
+            f.DG.Rows(0).Cells("FEPrice").Value = 2
+            Assert.Equal({20.55, 2, 41.1, 20.55}, {"FERowQty", "FERowTiaoShu", "FEAmount", "FEQty"}.Select(Function(c) Val(f.DG.GetGridCellValue(0, c))).ToArray())
+            Assert.Equal(2, Val(f.GetHeadText("FHQty")))
+            Assert.Equal(41.1, Val(f.GetHeadText("FHAmount")))
+        Finally
+            ModalDriver.Boxes(Sub() f.Close())
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Receipt_NewBillTakesTheFirstStoreOfTheBranch()
+        Dim f As BaseTextDG = BusinessSession.OpenEdit(10159, 0)
+        Try
+            Assert.Equal({"S01", "总部仓", "1"}, {f.GetHeadText("FHStNo"), f.GetHeadText("FHStNo_FHName"), f.GetHeadText("FHStNo_FHStNoID")})
+        Finally
+            ModalDriver.Boxes(Sub() f.Close())
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Receipt_WithAnIssuedLineOpensLocked()
+        BaseFunction.ExecNoReturn("update BPInStoreEntry set FEIsOutStore=1 where FEID=1 and FEIndex=2")
+        Dim f As BaseTextDG = BusinessSession.OpenEdit(10159, 1)
+        Try
+            Assert.True(f.m_LockBill)
+            Assert.Equal({"不能进行操作"}, Click(f.TS, "Save"))
+        Finally
+            ModalDriver.Boxes(Sub() f.Close())
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Issue_TwoLinesOfOneReceiptLineAreRefused()
+        Dim f = Issue(10163, 1, 1)
+        Try
+            Assert.Equal({"第0行和第1行物料重复"}, Click(f.TS, "Save"))
+            Assert.Equal(0, BaseFunction.ExecReturnRowCount("select * from BPOutStore"))
+        Finally
+            ModalDriver.Boxes(Sub() f.Close())
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Issue_FlagsItsReceiptLines_AndAReceiptLineAlreadyIssuedIsRefused()
+        Dim f = Issue(10163, 1), g As BaseTextDG = Nothing
+        Try
+            Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
+            Assert.Equal("1", BaseFunction.ExecReturnName("select FEIsOutStore from BPInStoreEntry where FEID=1 and FEIndex=1", "FEIsOutStore"))
+            ' Saved again, the bill does not trip over its own flags.
+            Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
+            g = Issue(10163, 1)
+            Dim shown = Click(g.TS, "Save")
+            Assert.Contains("有重复出库的物料，保存失败", Assert.Single(shown))
+            Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from BPOutStore"))
+        Finally
+            ModalDriver.Boxes(Sub() f.Close())
+            If g IsNot Nothing Then ModalDriver.Boxes(Sub() g.Close())
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Transfer_RebuildsTheReceiptInTheOtherStore()
+        BaseFunction.ExecNoReturn("insert into bsstore(FID,FNo,FHName,FHBuMenID,FParentID) values(2,'S02','分仓',0,919115)")
+        Dim f = Issue(10166, 2)
+        Try
+            f.SetHeadCtlText("FHStNoIn", "S01") : f.SetHeadCtlText("FHStNoIn_FHStNoInID", "1")
+            Assert.Equal({"调出仓库和调入仓库不能相同"}, Click(f.TS, "Save"))
+            f.SetHeadCtlText("FHStNoIn", "S02") : f.SetHeadCtlText("FHStNoIn_FHStNoInID", "2")
+            f.DG.Rows(0).Cells("FEKCXZ_FEPrice").Value = 4
+            Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
+            Dim inFID = CInt(f.GetHeadText("FHFInStorBillID"))
+            Dim head = BaseFunction.GetDataTable("select FNo,FHStNoID,FHInType from BPInStore where FID=" & inFID, "T").Rows(0)
+            Assert.Equal({"DB_" & f.GetHeadText("FNo"), "2", "3"}, {head(0).ToString, head(1).ToString, head(2).ToString})
+            Dim line = BaseFunction.GetDataTable("select FEGangHao,FEQty,FEPrice,FEAmount,FEIsOutStore from BPInStoreEntry where FEID=" & inFID, "T").Rows.Cast(Of DataRow).Single()
+            Assert.Equal("G002", line("FEGangHao"))
+            Assert.Equal({55D, 4D, 220D, 0D}, {CDec(line("FEQty")), CDec(line("FEPrice")), CDec(line("FEAmount")), CDec(line("FEIsOutStore"))})
+            Assert.Equal("1", BaseFunction.ExecReturnName("select FEIsOutStore from BPInStoreEntry where FEID=1 and FEIndex=2", "FEIsOutStore"))
+            ' Saved again, the receipt is rebuilt, not doubled.
+            Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
+            Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from BPInStoreEntry where FEID=" & inFID))
+        Finally
+            ModalDriver.Boxes(Sub() f.Close())
+        End Try
+    End Sub
+End Class
