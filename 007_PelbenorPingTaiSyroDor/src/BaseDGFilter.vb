@@ -91,6 +91,8 @@ Public Class BaseDG
                 ' rights check, the name check and the SQL.
                 DG.EndDGEdit()
                 DG.SetFNoRollUp(m_ParentFNo)
+                ' New rows take their ids from BsMaxID unless the table numbers them itself.
+                If m_PrimaryKeyIsIdentity = 0 Then DG.SetFIDRollUp()
                 If CheckRightEx(m_ModifyRight, m_RightListDs, m_RightGrandDs) = False Then Exit Sub
                 If CheckFNameUnique() = False Then Exit Sub
                 m_Trans.SaveBefor(sender, e, bCancel)

@@ -13,6 +13,7 @@ Partial Public Class PelbeNorDataGridView
     '起作用，因为m_HeadCol没有设置
     Public m_HeadCol As Collection  '存储表头信息,不含双层表头
     Private m_DT As DataTable   '存储数据
+    Private m_NewRowHidden As Boolean ' the Mono row-count fix below turned the new row off for a read-only fill
     Private m_DTView As DataView
     Public WithEvents m_CMenu As New ContextMenuStrip   '右键菜单
     Public m_ColorRow As Integer = 1 '=1行颜色交叠，=2只使用一种颜色
@@ -446,7 +447,7 @@ Partial Public Class PelbeNorDataGridView
                 Me.RowCount = m_DataGridRowCount
             ElseIf Me.ReadOnly = True Then
                 Me.RowCount = m_DT.Rows.Count  '行恰好覆盖,
-                If Me.Rows(Me.RowCount - 1).IsNewRow Then Me.AllowUserToAddRows = False : Me.RowCount = m_DT.Rows.Count ' Mono shows the new row of a read-only grid (.NET does not) and it took the last record's place
+                If Me.Rows(Me.RowCount - 1).IsNewRow Then Me.AllowUserToAddRows = False : Me.RowCount = m_DT.Rows.Count : m_NewRowHidden = True ' Mono shows the new row of a read-only grid (.NET does not) and it took the last record's place
                 '只读只要行数恰好
             Else
                 Me.RowCount = m_DT.Rows.Count + 1  '行数加1
@@ -1978,6 +1979,13 @@ Partial Public Class PelbeNorDataGridView
 
     Private Sub PelbeNorDataGridView_RowsRemoved(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowsRemovedEventArgs) Handles Me.RowsRemoved
         SetRowHeader()
+    End Sub
+    ''' <summary>A grid made editable again gets back the row for new records that the read-only fill hid (as .NET shows it).</summary>
+    Private Sub PelbeNorDataGridView_ReadOnlyChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.ReadOnlyChanged
+        If Not Me.ReadOnly AndAlso m_NewRowHidden Then
+            m_NewRowHidden = False
+            Me.AllowUserToAddRows = True
+        End If
     End Sub
 End Class
 End Namespace

@@ -13,9 +13,9 @@
 create table SSXMGL (FID int not null primary key, FNo varchar(50) not null default(''), FHName varchar(200) not null default(''),
   FHKHBHID int not null default(0), FHKSSJ datetime null, FHJSSJ datetime null, FHSJXDSJ datetime null, FHSJZSTASJ datetime null,
   FHYJGZL decimal(18,2) not null default(0), FHYJGZLS decimal(18,2) not null default(0), FBiller varchar(50) not null default(''),
-  FParentID int not null default(0))
+  FParentID int not null default(0), FHNamePingYin varchar(100) not null default(''))
 create table SSXMRWDY (FID int not null primary key, FNo varchar(50) not null default(''), FHName varchar(200) not null default(''),
-  FParentID int not null default(0))
+  FParentID int not null default(0), FHNamePingYin varchar(100) not null default(''))
 create table SSXMRWFP (FID int not null primary key, FNo varchar(50) not null default(''), FHDate datetime null,
   FHXMBHID int not null default(0), FHRWBHID int not null default(0), FHJHKSSJ datetime null, FHJHJSSJ datetime null,
   FHJHGZL decimal(18,2) not null default(0), FBiller varchar(50) not null default(''))
@@ -72,19 +72,19 @@ create table BPSuoKuStoreEntry (FEID int not null default(0), FEIndex int not nu
   FESourBillID int not null default(0), FESourBillIndex int not null default(0), FEQty decimal(18,2) not null default(0),
   FEPrice decimal(18,4) not null default(0))
 
--- 047: containers, coils, rebar bundles, scrap (FID identity: the grid editor inserts rows without it)
-create table HuoGui (FID int identity(1,1) primary key, FHNO varchar(50) not null default(''), FHRuStatusID int not null default(0),
+-- 047: containers, coils, rebar bundles, scrap
+create table HuoGui (FID int not null primary key, FHNO varchar(50) not null default(''), FHRuStatusID int not null default(0),
   FHXiuRen varchar(50) not null default(''), FHXiuDate varchar(20) not null default(''), FBiller varchar(50) not null default(''))
-create table juanban (FID int identity(1,1) primary key, FJuanHao varchar(50) not null default(''), FCustID int not null default(0),
+create table juanban (FID int not null primary key, FJuanHao varchar(50) not null default(''), FCustID int not null default(0),
   FYSID int not null default(0), FMYID int not null default(0), FBiller varchar(50) not null default(''))
-create table luowen (FID int identity(1,1) primary key, FJuanHao varchar(50) not null default(''), FCustID int not null default(0),
+create table luowen (FID int not null primary key, FJuanHao varchar(50) not null default(''), FCustID int not null default(0),
   FShouHuoID int not null default(0), FYSID int not null default(0), FMYID int not null default(0), FBiller varchar(50) not null default(''))
-create table FeiGang (FID int identity(1,1) primary key, FNo varchar(50) not null default(''), FHName varchar(100) not null default(''),
+create table FeiGang (FID int not null primary key, FNo varchar(50) not null default(''), FHName varchar(100) not null default(''),
   FHQty decimal(18,3) not null default(0), FBiller varchar(50) not null default(''))
 
 -- 018: the help entries whose RTF text PelbeNorECKFCont keeps under the same FID
 create table PelbeNorECKF (FID int not null primary key, FNo varchar(50) not null default(''), FHName varchar(200) not null default(''),
-  FParentID int not null default(0))
+  FParentID int not null default(0), FHNamePingYin varchar(100) not null default(''))
 
 insert into BsMaxID(FTable,FID) values('SSXMGL',2)
 insert into BsMaxID(FTable,FID) values('SSXMRWDY',3)
@@ -98,6 +98,10 @@ insert into BsMaxID(FTable,FID) values('BPOutStorePanDian',0)
 insert into BsMaxID(FTable,FID) values('BPSuoKuStore',0)
 insert into BsMaxID(FTable,FID) values('BPDiaoBoStore',0)
 insert into BsMaxID(FTable,FID) values('PelbeNorECKF',1)
+insert into BsMaxID(FTable,FID) values('HuoGui',0)
+insert into BsMaxID(FTable,FID) values('juanban',0)
+insert into BsMaxID(FTable,FID) values('luowen',0)
+insert into BsMaxID(FTable,FID) values('FeiGang',0)
 GO
 
 -- Pro_CalsaVanMutiTaskExpand @MaxLevel, @FID (project), @Type: the task tree of a project as the
@@ -277,6 +281,8 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,NeedSave,Visi
  (1001107,0,7,'FHCBF','成本费',2,0,1,1,'','',0,''),(1001107,0,8,'FHCLF','材料费',2,0,1,1,'','',0,''),
  (1001107,0,9,'FHGZ','工资',2,0,1,1,'','',0,''),(1001107,0,10,'FHZGZSJ','总工时',2,0,1,1,'','',0,''),
  (1001107,0,11,'FHXMZFY','项目总费用',2,0,1,1,'','',0,''),(1001107,0,12,'FHXMSYKS','项目盈亏',2,0,1,1,'','',0,'')
+-- the report's own list (Refresh): the projects; its quick find fills the figures
+insert into BsSQL(FID,FKey,FFieldName,FSQL) values(1001107,'','','select a.FNo FHXMBH,a.FHName FHXMMC,b.FHName FHKHMC,a.FHKSSJ,a.FHJSSJ,a.FID from SSXMGL a left join bscust b on a.FHKHBHID=b.FID where 1=1')
 update BsTemplate set FIsSum=2 where (FType=10120 and MapName='FEJHGS') or (FType=10121 and MapName in ('FEGZYS','FEJBSJ','FEAmount'))
 GO
 
@@ -436,6 +442,6 @@ insert into BPInStore(FID,FNo,FHDate,FHStNoID,FHQty,FHAmount,FBiller) values(1,'
 insert into BPInStoreEntry(FEID,FEIndex,FEGangHao,FEFuKuan,FEQtyEx_1,FEQtyEx_2,FERowQty,FERowTiaoShu,FEQty,FEPrice,FEAmount) values
  (1,1,'G001','150',30,25,55,2,55,3,165),(1,2,'G002','150',30,25,55,2,55,3,165)
 insert into PelbeNorECKF(FID,FNo,FHName,FParentID) values(1,'001','入门',919102)
-insert into PelbeNorECKFCont(FID,FNo,FHFile) values(1,'1','{\rtf1\ansi 在左侧选择一个主题，点击“编辑内容”修改它的说明。\par}')
+insert into PelbeNorECKFCont(FID,FNo,FHFile) values(1,'1','{\rtf1\ansi \u22312?\u24038?\u20391?\u-28663?\u25321?\u19968?\u20010?\u20027?\u-26472?\u-244?\u28857?\u20987?\u8220?\u32534?\u-28783?\u20869?\u23481?\u8221?\u20462?\u25913?\u23427?\u30340?\u-29708?\u26126?\u12290?\par}')
 insert into BsMsg(FNo,FHMsg,FHAccManID,FBiller) values('1','新上传装卸预报表，请查看',0,'Admin')
 GO

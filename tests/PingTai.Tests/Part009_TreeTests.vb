@@ -25,15 +25,15 @@ Public Class Part009_TreeTests
 
             Dim root = tree.TV.Nodes(0)
             Assert.Equal("菜单", root.Text)
-            Assert.Equal({"97(平台)", "98(常用菜单)", "99(系统)"}, root.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
-            Assert.Equal(0, root.Nodes(2).Nodes.Count)
+            Assert.Equal({"10(业务)", "97(平台)", "98(常用菜单)", "99(系统)"}, root.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
+            Assert.Equal(0, root.Nodes(3).Nodes.Count)
 
             ' -19 主界面 lies under 9901 系统设置 under 99 系统: each level is loaded as it is opened,
             ' from the root the tree forms select first.
             tree.SelectedNode = root
             ModalDriver.Watch(Sub() tree.ExpandAndSelectTreeNode(-19))
             Assert.Equal("990101(主界面)", tree.SelectedNode.Text)
-            Assert.Equal({"9901(系统设置)", "9902(帮助)"}, root.Nodes(2).Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
+            Assert.Equal({"9901(系统设置)", "9902(帮助)"}, root.Nodes(3).Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
         End Using
     End Sub
 End Class

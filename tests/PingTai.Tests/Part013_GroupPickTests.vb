@@ -18,8 +18,8 @@ Public Class Part013_GroupPickTests
         Dim groups = ModalDriver.RunModal(Of MutiGroupSelect, Collection)(
             Sub(f)
                 Dim root = CType(f.Controls.Find("TV", True)(0), TreeView).Nodes(0)
-                Assert.Equal({"97(平台)", "98(常用菜单)", "99(系统)"}, root.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
-                root.Nodes(0).Checked = True
+                Assert.Equal({"10(业务)", "97(平台)", "98(常用菜单)", "99(系统)"}, root.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text).ToArray())
+                root.Nodes(1).Checked = True
                 CType(f.Controls.Find("Button1", True)(0), Button).PerformClick()
             End Sub,
             Function() ClsSelectItem.MutiSelectTGroup(-100, selected))

@@ -106,7 +106,7 @@ Public Class Part044_ProjectTests
         Dim f As BaseText = Nothing
         ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(10125, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
         Try
-            BusinessSession.AnswerFileDialog(file, Sub() CType(f.GB.GetHeadControl("FHXZWJ"), Button).PerformClick())
+            Assert.Empty(BusinessSession.AnswerFileDialog(file, Sub() CType(f.GB.GetHeadControl("FHXZWJ"), Button).PerformClick()))
             Assert.Equal(New IO.FileInfo(file).Length & "byte", f.GetHeadText("FHWJDX"))
             Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
             Dim bytes = CType(BaseFunction.GetDataTable("select FHFile from SSWenDangBody where FID=" & f.m_FID, "T").Rows(0)(0), Byte())
@@ -128,13 +128,14 @@ End Class
 Friend Module BusinessSession
     ''' <summary>Admin's session row, the program folder and the caches frmMain loads; returns the undo.</summary>
     Function SignIn() As Action
-        Dim saved As Object() = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath, PelbeNorEnum.g_FHEmpNoID, PelbeNorEnum.g_LoginType}
+        Dim saved As Object() = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath, PelbeNorEnum.g_FHEmpNoID, PelbeNorEnum.g_LoginType, PelbeNorEnum.g_UserName}
         PelbeNorEnum.g_SystemTime = Now
         PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
         PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
         BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
         PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
         PelbeNorEnum.g_UserID = "Admin"
+        PelbeNorEnum.g_UserName = "Admin"
         PelbeNorEnum.g_SelectedItemTableNameDs = BaseFunction.GetDataSet("select FID, FHeadTable from bstransaction where ftype=-1 order by fid")
         For Each t As Integer In {110, 111, 112, 113, 114}
             GetType(PelbeNorEnum).GetField("g_ButtonDs_" & t).SetValue(Nothing, BaseFunction.GetDataSet("select * from bsbutton where fhtype=-" & t & " order by FHIndex,fid"))
@@ -144,7 +145,7 @@ Friend Module BusinessSession
         PelbeNorEnum.g_FilterDS_LuoJi.Tables(1).TableName = "-1000117"
         Return Sub()
                    PelbeNorEnum.g_UserID = saved(0) : PelbeNorEnum.g_ZhanDianID = saved(1) : PelbeNorEnum.g_AppPath = saved(2)
-                   PelbeNorEnum.g_FHEmpNoID = saved(3) : PelbeNorEnum.g_LoginType = saved(4)
+                   PelbeNorEnum.g_FHEmpNoID = saved(3) : PelbeNorEnum.g_LoginType = saved(4) : PelbeNorEnum.g_UserName = saved(5)
                End Sub
     End Function
 
@@ -161,29 +162,52 @@ Friend Module BusinessSession
         GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
     End Sub
 
-    ''' <summary>Runs open() and answers the file dialog it shows with this file (types the name, presses Open).</summary>
-    Sub AnswerFileDialog(file As String, open As Action)
-        Dim answered As Boolean
-        Dim tick As New Timer With {.Interval = 50}
-        AddHandler tick.Tick, Sub()
-                                  Dim dlg = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Visible AndAlso x.GetType().FullName.Contains("DialogForm"))
-                                  If dlg Is Nothing Then Exit Sub
-                                  tick.Stop()
-                                  Dim all = Descendants(dlg).ToList()
-                                  ' the file name box is the upper of the two plain combo boxes
-                                  all.Where(Function(c) c.GetType() Is GetType(ComboBox)).OrderBy(Function(c) c.Top).First().Text = file
-                                  CType(all.First(Function(c) TypeOf c Is Button AndAlso c.Text = "Open"), Button).PerformClick()
-                                  answered = True
-                                  If dlg.Visible Then dlg.Close()
-                              End Sub
-        tick.Start()
+    ''' <summary>
+    ''' Runs open(); the first dialog it shows that match() accepts gets work() done in it and is
+    ''' closed, the message boxes shown meanwhile are closed; returns their texts.
+    ''' </summary>
+    Function DriveDialog(match As Func(Of Form, Boolean), work As Action(Of Form), open As Action) As List(Of String)
+        Dim done As Boolean, failure As Exception = Nothing, shown As New List(Of String)
+        Dim boxes As New Timer With {.Interval = 50}, drive As New Timer With {.Interval = 50}
+        AddHandler boxes.Tick, Sub()
+                                   For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox")).ToArray()
+                                       shown.Add(CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box)))
+                                       box.Close()
+                                   Next
+                               End Sub
+        AddHandler drive.Tick, Sub()
+                                   Dim dlg = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Visible AndAlso match(x))
+                                   If dlg Is Nothing OrElse done Then Exit Sub
+                                   done = True
+                                   drive.Stop()
+                                   Try
+                                       work(dlg)
+                                   Catch ex As Exception
+                                       failure = ex
+                                   End Try
+                                   If dlg.Visible Then dlg.Close()
+                               End Sub
+        boxes.Start() : drive.Start()
         Try
-            ModalDriver.Watch(open)
+            open()
         Finally
-            tick.Dispose()
+            boxes.Dispose() : drive.Dispose()
         End Try
-        Assert.True(answered, "no file dialog")
-    End Sub
+        If failure IsNot Nothing Then Throw New Exception("in the dialog", failure)
+        Assert.True(done, "no dialog")
+        Return shown
+    End Function
+
+    ''' <summary>open() with its file dialog answered with this file (name typed, Open pressed).</summary>
+    Function AnswerFileDialog(file As String, open As Action) As List(Of String)
+        Return DriveDialog(Function(x) x.GetType().FullName.Contains("DialogForm"),
+                           Sub(dlg)
+                               Dim all = Descendants(dlg).ToList()
+                               ' the file name box is the upper of the two plain combo boxes
+                               all.Where(Function(c) c.GetType() Is GetType(ComboBox)).OrderBy(Function(c) c.Top).First().Text = file
+                               CType(all.First(Function(c) TypeOf c Is Button AndAlso c.Text = "Open"), Button).PerformClick()
+                           End Sub, open)
+    End Function
 
     Function Descendants(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Descendants(x)))

@@ -1,0 +1,86 @@
+Imports Pelbenor.PingTai.SyroDor
+
+''' <summary>
+''' 039 on the SQL Server stand-in: the project profit report 1001107 opened by ClsPub.ShowFrom with
+''' TalveLio.QueryTrans loaded by name, its quick find used as a user does; the Gantt chart form of a
+''' project drawn from Pro_CalsaVanMutiTaskExpand (44_projects_receipts_help.sql).
+''' </summary>
+<Collection("Database")>
+Public Class Part039_ProfitGanttTests
+    Implements IDisposable
+    Private ReadOnly m_SignOut As Action
+
+    Public Sub New(db As DatabaseFixture)
+        m_SignOut = BusinessSession.SignIn()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        BaseFunction.ExecNoReturn("delete from SSGZRZEntry delete from SSGZRZ")
+        m_SignOut()
+    End Sub
+
+    ' A day's log of project P001: hours on a task.
+    Private Shared Sub Log(task As Integer, hours As Integer, rate As Integer)
+        BaseFunction.ExecNoReturn("insert into SSGZRZ(FID,FNo,FHGZRQ,FHUserID) select isnull(max(FID),0)+1,'L',getdate(),1 from SSGZRZ" & vbCrLf &
+            "insert into SSGZRZEntry(FEID,FEIndex,FEXMBHID,FERWBHID,FEGZYS,FEJBSJ,FESX,FEAmount) select max(FID),1,1," & task & "," & hours & ",0," & rate & "," & hours * rate & " from SSGZRZ")
+    End Sub
+
+    <Fact>
+    Public Sub ProfitQuery_QuickFindOnAProjectNumberShowsItsIncomeCostsAndWages()
+        Log(1, 6, 50)
+        Dim f As BaseDGView = Nothing
+        ModalDriver.Watch(Sub() f = New ClsPub().ShowFrom(Nothing, False, "ShowSelf1001107", 1001107))
+        Try
+            ' The quick-find field chosen in the list settings (042 writes these keys).
+            Dim ini = BaseFunction.GetAppPath() & "\ColVisibleSetting.ini", key = f.DgView.Name & "1001107"
+            BaseFunction.SaveSettingIniFile(ini, key, "ShowQuitFind", "True")
+            BaseFunction.SaveSettingIniFile(ini, key, "ShowQuitFindItem", "项目编号")
+            BaseFunction.SaveSettingIniFile(ini, key, "ShowQuitFindLuoJi", "等于")
+            f.DgView.SetQuitFind()
+            Dim box = CType(f.DgView.TS.Items("QuitFindItem"), ToolStripTextBox)
+            box.Text = "P001"
+            Dim keyDown = GetType(ToolStripControlHost).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            ModalDriver.Watch(Sub() keyDown.Invoke(box, {New KeyEventArgs(Keys.Enter)}))
+            Dim r = f.DgView.DG.Rows(0)
+            ' income 20000; material 3000 and other costs 1500 (two expense bills); 6 h logged, wages FESX+FEAmount = 350
+            Assert.Equal({"P001", "码头扩建", "华东船务"}, {r.Cells("FHXMBH").Value, r.Cells("FHXMMC").Value, r.Cells("FHKHMC").Value})
+            Assert.Equal({20000D, 3000D, 1500D, 6D, 350D, 4850D, 14800D}, {"FHSRZE", "FHCLF", "FHCBF", "FHZGZSJ", "FHGZ", "FHXMZFY", "FHXMSYKS"}.Select(Function(c) CDec(r.Cells(c).Value)).ToArray())
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Gantt_AProjectWithTwoTasksDrawsItsOwnRowAndOneRowOfBarsATask()
+        ' 设计 is over and all its 40 h are logged: one bar, done. 施工 is half way through its
+        ' plan with 20 of its 80 h logged: planned and actual bars.
+        Dim n = Now.Date
+        BaseFunction.ExecNoReturn("update SSXMGL set FHKSSJ='" & n.AddDays(-60).ToString("yyyy-MM-dd") & "',FHJSSJ='" & n.AddDays(60).ToString("yyyy-MM-dd") & "' where FID=1" & vbCrLf &
+            "update SSXMRWFPEntry set FEKSSJ='" & n.AddDays(-60).ToString("yyyy-MM-dd") & "',FEJSSJ='" & n.AddDays(-30).ToString("yyyy-MM-dd") & "' where FEID=1 and FEIndex=1" & vbCrLf &
+            "update SSXMRWFPEntry set FEKSSJ='" & n.AddDays(-20).ToString("yyyy-MM-dd") & "',FEJSSJ='" & n.AddDays(20).ToString("yyyy-MM-dd") & "' where FEID=1 and FEIndex=2")
+        Log(1, 40, 50)
+        Log(2, 20, 40)
+        Try
+            Using g As New TalveLio.Gantt, bmp = g.SaveAsBitmap_Detail(1)
+                Dim bars As New Dictionary(Of Integer, String) From {{Color.Blue.ToArgb, "planned"}, {Color.Aqua.ToArgb, "actual"}, {Color.GreenYellow.ToArgb, "done"}}
+                ' The drawn rows, top down: the kinds of bar each band of pixel rows holds.
+                Dim bands As New List(Of SortedSet(Of String)), inBand As Boolean
+                For y As Integer = 0 To bmp.Height - 1
+                    Dim kinds As New SortedSet(Of String)
+                    For x As Integer = 0 To bmp.Width - 1 Step 2
+                        Dim k As String = Nothing
+                        If bars.TryGetValue(bmp.GetPixel(x, y).ToArgb, k) Then kinds.Add(k)
+                    Next
+                    If kinds.Count = 0 Then inBand = False : Continue For
+                    If Not inBand Then bands.Add(New SortedSet(Of String)) : inBand = True
+                    bands.Last().UnionWith(kinds)
+                Next
+                Assert.Equal({"planned", "done", "actual planned"}, bands.Select(Function(b) String.Join(" ", b)).ToArray())
+            End Using
+        Finally
+            BaseFunction.ExecNoReturn("update SSXMGL set FHKSSJ='2026-01-05',FHJSSJ='2026-03-31' where FID=1" & vbCrLf &
+                "update SSXMRWFPEntry set FEKSSJ='2026-01-05',FEJSSJ='2026-01-31' where FEID=1 and FEIndex=1" & vbCrLf &
+                "update SSXMRWFPEntry set FEKSSJ='2026-02-01',FEJSSJ='2026-03-31' where FEID=1 and FEIndex=2")
+        End Try
+    End Sub
+End Class
