@@ -28,7 +28,9 @@ Namespace DataGridViewDateTime
 
         Public Overrides Sub InitializeEditingControl(ByVal rowIndex As Integer, ByVal initialFormattedValue As Object, ByVal dataGridViewCellStyle As DataGridViewCellStyle)
             MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
-            Dim ctl As DataGridViewDateTimeEditingControl = CType(DataGridView.EditingControl, DataGridViewDateTimeEditingControl)
+            ' Mono can still hand the previous cell's editor here: the cell is then edited as text.
+            Dim ctl As DataGridViewDateTimeEditingControl = TryCast(DataGridView.EditingControl, DataGridViewDateTimeEditingControl)
+            If ctl Is Nothing Then Exit Sub
             If Not String.IsNullOrEmpty(dataGridViewCellStyle.Format) Then
                 ctl.Format = DateTimePickerFormat.Custom
                 ctl.CustomFormat = dataGridViewCellStyle.Format

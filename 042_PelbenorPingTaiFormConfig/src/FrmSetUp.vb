@@ -102,7 +102,8 @@ Public Class FrmSetUp
             Dim ColSort As String
 
             ColFKey = ""
-            ' When m_FType is 1, only columns with a nonzero FVisibleEdit are listed.
+            ' When m_FType is 1, only columns with a nonzero FVisibleEdit are listed; with 0 (an
+            ' empty key) all of them.
             If m_FType = 0 Then
                 ColFKey = ColFKey
             Else
@@ -117,7 +118,7 @@ Public Class FrmSetUp
                 With lvHead
                     .Items.Clear()
                     For I As Integer = 1 To HeadCol.Count
-                        If HeadCol.Item(I).Item(ColFKey) = 0 Then
+                        If ColFKey <> "" AndAlso HeadCol.Item(I).Item(ColFKey) = 0 Then
                         Else
                             li = .Items.Add(HeadCol.Item(I).Item("HeadText"))
                             li.Tag = HeadCol.Item(I).Item("MapName")
@@ -132,7 +133,7 @@ Public Class FrmSetUp
                 For Idx = 0 To UBound(ArrCol)
                     ColIdx = BaseFunction.GetCtlIndex(HeadCol, ArrCol(Idx))
                     If ColIdx >= 0 Then
-                        If HeadCol.Item(ColIdx)(ColFKey) <> 0 Then
+                        If ColFKey = "" OrElse HeadCol.Item(ColIdx)(ColFKey) <> 0 Then
                             If StrCols = "" Then
                                 StrCols = HeadCol.Item(ColIdx)("MapName") & "," & HeadCol.Item(ColIdx)("HeadText")
                             Else
@@ -147,7 +148,7 @@ Public Class FrmSetUp
                     End If
                 Next
                 For Idx = 1 To HeadCol.Count
-                    If HeadCol.Item(Idx)(ColFKey) <> 0 Then
+                    If ColFKey = "" OrElse HeadCol.Item(Idx)(ColFKey) <> 0 Then
                         If HeadCol.Item(Idx).Contains("SetColIndex") Then
                             If HeadCol.Item(Idx)("SetColIndex") = 1 Then
                                 Continue For

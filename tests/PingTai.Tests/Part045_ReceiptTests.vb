@@ -46,6 +46,10 @@ Public Class Part045_ReceiptTests
             Assert.Equal({20.55, 2, 41.1, 20.55}, {"FERowQty", "FERowTiaoShu", "FEAmount", "FEQty"}.Select(Function(c) Val(f.DG.GetGridCellValue(0, c))).ToArray())
             Assert.Equal(2, Val(f.GetHeadText("FHQty")))
             Assert.Equal(41.1, Val(f.GetHeadText("FHAmount")))
+            ' Saved, the line is numbered: issues point at it by bill and line number.
+            Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
+            Dim line = BaseFunction.GetDataTable("select FEIndex,FEQty from BPInStoreEntry where FEID=" & f.m_FID, "T").Rows.Cast(Of DataRow).Single()
+            Assert.Equal({1D, 20.55D}, {CDec(line(0)), CDec(line(1))})
         Finally
             ModalDriver.Boxes(Sub() f.Close())
         End Try
