@@ -97,7 +97,7 @@ insert into BsMaxID(FTable,FID) values('BPOutStore',0)
 insert into BsMaxID(FTable,FID) values('BPOutStorePanDian',0)
 insert into BsMaxID(FTable,FID) values('BPSuoKuStore',0)
 insert into BsMaxID(FTable,FID) values('BPDiaoBoStore',0)
-insert into BsMaxID(FTable,FID) values('PelbeNorECKF',1)
+insert into BsMaxID(FTable,FID) values('PelbeNorECKF',2)
 insert into BsMaxID(FTable,FID) values('HuoGui',0)
 insert into BsMaxID(FTable,FID) values('juanban',0)
 insert into BsMaxID(FTable,FID) values('luowen',0)
@@ -441,7 +441,8 @@ insert into SSJYLSXMFYD(FID,FNo,FHDate,FHXMBHID,FHFYLXID,FHInQty,FHOutQty,FBille
 insert into BPInStore(FID,FNo,FHDate,FHStNoID,FHQty,FHAmount,FBiller) values(1,'RK001','2026-01-10',1,2,330,'Admin')
 insert into BPInStoreEntry(FEID,FEIndex,FEGangHao,FEFuKuan,FEQtyEx_1,FEQtyEx_2,FERowQty,FERowTiaoShu,FEQty,FEPrice,FEAmount) values
  (1,1,'G001','150',30,25,55,2,55,3,165),(1,2,'G002','150',30,25,55,2,55,3,165)
-insert into PelbeNorECKF(FID,FNo,FHName,FParentID) values(1,'001','入门',919102)
+insert into PelbeNorECKF(FID,FNo,FHName,FParentID) values(1,'001','入门',919102),(2,'002','项目',919102)
 insert into PelbeNorECKFCont(FID,FNo,FHFile) values(1,'1','{\rtf1\ansi \u22312?\u24038?\u20391?\u-28663?\u25321?\u19968?\u20010?\u20027?\u-26472?\u-244?\u28857?\u20987?\u8220?\u32534?\u-28783?\u20869?\u23481?\u8221?\u20462?\u25913?\u23427?\u30340?\u-29708?\u26126?\u12290?\par}')
+insert into PelbeNorECKFCont(FID,FNo,FHFile) values(2,'2','{\rtf1\ansi \u-26503?\u30446?\u31649?\u29702?\u-230?\u-26503?\u30446?\u12289?\u20219?\u21153?\u12289?\u20219?\u21153?\u20998?\u-28339?\u12289?\u24037?\u20316?\u26085?\u24535?\u12289?\u-26503?\u30446?\u-29383?\u29992?\u21644?\u25991?\u26723?\u12290?\par}')
 insert into BsMsg(FNo,FHMsg,FHAccManID,FBiller) values('1','新上传装卸预报表，请查看',0,'Admin')
 GO
