@@ -14,6 +14,24 @@ Partial Public Class BaseTextDG
         SaveBill(False)
     End Sub
 
+    ''' <summary>
+    ''' Lines without a line number (FEIndex) get the next ones after the highest in the bill, so
+    ''' that saved lines keep theirs and each line of a bill has its own.
+    ''' </summary>
+    Private Sub NumberLines()
+        If Not DG.Columns.Contains("FEIndex") Then Exit Sub
+        Dim Last As Integer = 0, i As Integer
+        For i = 0 To DG.Rows.Count - 1
+            If Not DG.Rows(i).IsNewRow Then Last = Math.Max(Last, CInt(Val(DG.GetGridCellValue(i, "FEIndex"))))
+        Next
+        For i = 0 To DG.Rows.Count - 1
+            If Not DG.Rows(i).IsNewRow AndAlso Val(DG.GetGridCellValue(i, "FEIndex")) = 0 Then
+                Last += 1
+                DG.Rows(i).Cells("FEIndex").Value = Last
+            End If
+        Next
+    End Sub
+
     ''' <summary>Save for a bill whose lines are spread over base-item columns.</summary>
     Public Sub SaveForFHHeadTextFromBaseItem()
         SaveBill(True)
@@ -28,6 +46,7 @@ Partial Public Class BaseTextDG
             m_FID = GB.m_FID
             m_FNo = GB.m_FNo
             DG.m_TableName = m_TableNameEntry
+            NumberLines()
             Dim EntrySQL As String
             If FromBaseItem Then
                 EntrySQL = DG.GetEntrySqlForHeadTextFromBaseItem(m_FID, m_FHHeadTextFromBaseItemMapName)
@@ -215,6 +234,20 @@ Partial Public Class BaseTextDG
             GB.SetHeadCtlText(Target, RoundDec(Value, Dec).ToString)
         ElseIf RowIndex >= 0 Then
             DG.SetGridCellText(RowIndex, Target, RoundDec(Value, Dec).ToString)
+        End If
+    End Sub
+#End Region
+
+#Region "合计行"
+    ''' <summary>
+    ''' The sum row follows every change of a summed column, also the changes a handler makes while
+    ''' another change is handled (GalriFen raises its own events only for the outer one), so that
+    ''' handlers reading the totals see them.
+    ''' </summary>
+    Private Sub DG_CellValueChanged(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles DG.CellValueChanged
+        If m_BillLoading OrElse DG.m_BillLoading OrElse e.ColumnIndex < 0 Then Exit Sub
+        If DG.m_HeadCol(e.ColumnIndex + 1)("FVisibleEdit") = 1 And DG.m_HeadCol(e.ColumnIndex + 1)("FIsSum") = 2 Then
+            CalculateSumRowOneColumn(DG.m_HeadCol(e.ColumnIndex + 1)("MapName"))
         End If
     End Sub
 #End Region
