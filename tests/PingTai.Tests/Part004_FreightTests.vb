@@ -84,13 +84,13 @@ Public Class Part004_FreightTests
                                        BizDriver.InModal(Of BaseText)(BizDriver.Clicking(list.DgView.TS, "Add"),
                                            Sub(card)
                                                Dim method = CType(card.GB.GetHeadControl("FHFKFS"), ComboBox)
-                                               Dim received = card.GB.GetHeadControl("FHYiShouKuan")
+                                               Dim received = CType(card.GB.GetHeadControl("FHYiShouKuan"), TextBox)
                                                received.Text = "50"
                                                method.SelectedIndex = method.Items.IndexOf("到付")
-                                               Assert.False(received.Enabled)
+                                               Assert.True(received.ReadOnly)
                                                Assert.Equal(0.0, Val(received.Text))
                                                method.SelectedIndex = method.Items.IndexOf("现金")
-                                               Assert.True(received.Enabled)
+                                               Assert.False(received.ReadOnly)
                                            End Sub)
                                    End Sub)
     End Sub

@@ -78,8 +78,8 @@ Public Class Part034_CashTests
                                        BizDriver.InModal(Of BaseText)(BizDriver.Clicking(list.DgView.TS, "Add"),
                                            Sub(card)
                                                Choose(card, "FHShouZhiType_FName", "转账")
-                                               Assert.True(card.GB.GetHeadControl("FHZHChu").Enabled)
-                                               Assert.False(card.GB.GetHeadControl("FHShouRu").Enabled)
+                                               Assert.False(CType(card.GB.GetHeadControl("FHZHChu"), TextBox).ReadOnly)
+                                               Assert.True(CType(card.GB.GetHeadControl("FHShouRu"), TextBox).ReadOnly)
                                                card.SetHeadCtlText("FNo", "ZZ034")
                                                card.SetHeadCtlText("FHRemark", "034-4 transfer")
                                                Enter(card, "FHZhanDianNo", "1001")

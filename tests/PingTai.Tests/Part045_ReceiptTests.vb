@@ -57,11 +57,17 @@ Public Class Part045_ReceiptTests
 
     <Fact>
     Public Sub Receipt_NewBillTakesTheFirstStoreOfTheBranch()
+        ' A branch of its own with one store (other modules keep stores in branch 0 too).
+        BaseFunction.ExecNoReturn("insert into bsstore(FID,FNo,FHName,FHBuMenID,FParentID) values(919223,'K03','分部仓',919230,919115)")
+        Dim branch = PelbeNorEnum.g_BranchID
+        PelbeNorEnum.g_BranchID = 919230
         Dim f As BaseTextDG = BusinessSession.OpenEdit(10159, 0)
         Try
-            Assert.Equal({"K01", "总部仓", "919221"}, {f.GetHeadText("FHStNo"), f.GetHeadText("FHStNo_FHName"), f.GetHeadText("FHStNo_FHStNoID")})
+            Assert.Equal({"K03", "分部仓", "919223"}, {f.GetHeadText("FHStNo"), f.GetHeadText("FHStNo_FHName"), f.GetHeadText("FHStNo_FHStNoID")})
         Finally
             ModalDriver.Boxes(Sub() f.Close())
+            PelbeNorEnum.g_BranchID = branch
+            BaseFunction.ExecNoReturn("delete from bsstore where FID=919223")
         End Try
     End Sub
 
