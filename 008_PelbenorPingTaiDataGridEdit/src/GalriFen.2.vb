@@ -69,6 +69,12 @@ Partial Public Class GalriFen
     Private Sub DG_CellValidated(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles Me.CellValidated
         Try
             Dim bCancel As Boolean
+            ' Mono raises CellValidated from CommitEdit before it stores the text being edited: store
+            ' it first, so that the handlers see the typed value and do not refill the editor with the old one.
+            If IsCurrentCellInEditMode AndAlso CurrentCell.RowIndex = e.RowIndex AndAlso CurrentCell.ColumnIndex = e.ColumnIndex AndAlso TypeOf EditingControl Is IDataGridViewEditingControl Then
+                Dim Typed As Object = CType(EditingControl, IDataGridViewEditingControl).GetEditingControlFormattedValue(DataGridViewDataErrorContexts.Commit)
+                If Not Object.Equals(Typed, CurrentCell.FormattedValue) Then CurrentCell.Value = CurrentCell.ParseFormattedValue(Typed, CurrentCell.InheritedStyle, Nothing, Nothing)
+            End If
             ' bCancel is discarded here, because CellValidated cannot be cancelled.
             SetCellValidated(e.RowIndex, e.ColumnIndex, bCancel)
         Catch ex As Exception
