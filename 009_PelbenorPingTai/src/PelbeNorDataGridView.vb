@@ -63,6 +63,9 @@ Partial Public Class PelbeNorDataGridView
             m_DT = value
             m_DTView = Nothing
             FillGridDataEx()
+            ' Mono keeps the cell being edited (EditOnEnter) through the refill: give its editor the
+            ' new value, or leaving the cell writes the old text over it.
+            If IsCurrentCellInEditMode Then RefreshEdit()
         End Set
         Get
             Return m_DT

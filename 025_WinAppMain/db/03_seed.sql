@@ -242,9 +242,9 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(9,0,6,'FParentID','FParentID',7,0,0,1,1,'','',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(9,0,7,'FDeleted','FDeleted',7,0,0,1,1,'','',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(9,0,8,'FID','FID',7,0,0,1,1,'','',0)
--- -100: menu items (sysmanu) of the menu tree; FHManuNo picks the form to open
+-- -100: menu items (sysmanu) of the menu tree; FHManuNo picks the form to open (its number, which leaving the field looks up again)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(-100,0,1,'FNo','编号',1,1,1,0,1,'','',0)
-insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(-100,0,2,'FHManuNo','关联单据',1,1,1,0,0,'-103','FDescription',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(-100,0,2,'FHManuNo','关联单据',1,1,1,0,0,'-103','FNo',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(-100,0,3,'FHManuNo_FTypeID','单据ID',7,0,0,1,1,'','FID',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(-100,0,4,'FHTransName','程序集',1,1,1,0,1,'','',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(-100,0,5,'FHTransType','类名',1,1,1,0,1,'','',0)

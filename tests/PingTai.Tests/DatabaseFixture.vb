@@ -5,7 +5,7 @@ Imports System.Net.Sockets
 
 ''' <summary>
 ''' Starts the SQL Server stand-in (stubs/SqlServer) on a fresh data file made from the program's scripts
-''' (025_WinAppMain/db) and points the program's connection globals at it, as the login does.
+''' (025_WinAppMain/db) and points the program's connection globals at it, as the login does (g_LoginType as Sub Main sets it).
 ''' </summary>
 Public Class DatabaseFixture
     Implements IDisposable
@@ -40,6 +40,8 @@ Public Class DatabaseFixture
         PelbeNorEnum.g_Connectionstring = New String() {ConnString}
         PelbeNorEnum.g_DbType = 0
         PelbeNorEnum.g_InternetServer = 0
+        ' The command line (none: a plain login); frmMain's Load reads it.
+        PelbeNorEnum.g_LoginType = ""
     End Sub
 
     Public Shared Function RepoRoot() As String
