@@ -47,7 +47,7 @@ Public Class Part006_DefectTests
     End Function
 
     ' A tree list (ShowFrom of an FType -1 template) with the group of that tag selected by the user.
-    Private Shared Function OpenTreeAt(tempID As Integer, ParamArray path() As Integer) As BaseTreeDG
+    Friend Shared Function OpenTreeAt(tempID As Integer, ParamArray path() As Integer) As BaseTreeDG
         Dim f As BaseTreeDG = Nothing
         ModalDriver.Watch(Sub() f = New ClsPub().ShowFrom(Nothing, False, "ShowSelf" & tempID, tempID))
         Dim tv As TreeView = CType(f.Controls.Find("TV", True)(0), PelbeNorDataView.PelbeNorTreeView).TV

@@ -2,8 +2,8 @@ Imports Pelbenor.PingTai.SyroDor
 
 ''' <summary>
 ''' 007's editors opened as the program opens them (ClsPub.ShowEdit), over the SQL Server stand-in:
-''' a bill's sum row shows the totals of its lines; 附件 on a saved card opens the attachment
-''' manager (template -117).
+''' a bill's sum row shows the totals of its lines; a saved bill refilled keeps the line being edited;
+''' 附件 on a saved card opens the attachment manager (template -117).
 ''' </summary>
 <Collection("Database")>
 Public Class Part007_DefectTests
@@ -47,6 +47,31 @@ Public Class Part007_DefectTests
             Dim sum As DataGridViewRow = f.DataGridViewSumRow.Rows(0)
             Assert.False(sum.IsNewRow)
             Assert.Equal(8D, CDec(sum.Cells("FEQty").Value))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Bill_SavedAndRefilled_KeepsTheTextOfTheCellBeingEdited()
+        BaseFunction.ExecNoReturn("create table T13bBill(FID int primary key, FNo varchar(50))" & vbCrLf & "create table T13bBillE(FEID int, FEIndex int, FEItem varchar(50))" & vbCrLf &
+            "insert into BsTransaction(FID,FNo,FType,FParentID,FFormName,FHeadTable,FEntryTable) values(991313,'991313',-4,1,'单据','T13bBill','T13bBillE')" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991313,0,1,'FNo','单号',1)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(991313,0,2,'FID','内码',7,0)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991313,1,1,'FEItem','货品',1)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(991313,1,2,'FEID','单据',7,0)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(991313,1,3,'FEIndex','行号',7,0)")
+        Dim f As BaseTextDG = Nothing
+        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(991313, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Try
+            f.SetHeadCtlText("FNo", "B1")
+            f.DG.CurrentCell = f.DG.Rows(0).Cells("FEItem")
+            f.DG.BeginEdit(True)
+            f.DG.EditingControl.Text = "A01"   ' typed; Save refills the grid while the cell is edited
+            Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
+            Assert.Equal("A01", f.DG.EditingControl.Text)
+            f.DG.CurrentCell = f.DG.Rows(1).Cells("FEItem")   ' the user moves on
+            Assert.Equal("A01", f.DG.GetGridCellValue(0, "FEItem"))
         Finally
             f.Close()
         End Try

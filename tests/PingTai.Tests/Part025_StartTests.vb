@@ -2,7 +2,8 @@ Imports WinAppMain
 
 ''' <summary>
 ''' 025 after the login: the main window's menu built by AddManu from the seeded menu, a click on it
-''' opening its MDI child, the exit item removing the session's bsdenglu row, and the due reminders
+''' opening its MDI child, the exit item removing the session's bsdenglu row, the window shown after a
+''' plain login (frmMain_Load: status bar and main screen), and the due reminders
 ''' turned into messages (SenTiXingMsgEx) on the SQL Server stand-in.
 ''' </summary>
 <Collection("Database")>
@@ -44,6 +45,22 @@ Public Class Part025_StartTests
             Assert.Equal({"CalsaVan.DortaTra.frmMainForm"}, f.MdiChildren.Select(Function(c) c.GetType().FullName).ToArray())
             ModalDriver.Watch(Sub() FindItem(f.Menu.MenuItems, "Exits").PerformClick())
             Assert.Equal(0, BaseFunction.ExecReturnRowCount("select * from bsdenglu where fid=" & PelbeNorEnum.g_ZhanDianID))
+        Finally
+            For Each c In f.MdiChildren : c.Close() : Next
+            f.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MainWindow_ShownAfterAPlainLogin_LoadsItsStatusBarAndMainScreen()
+        PelbeNorEnum.g_UserID = "Admin"
+        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("insert into bsdenglu(FHUserID,FHUserName) values(1,'Admin') select cast(scope_identity() as int) FID", "FID"))
+        Dim f As New frmMain With {.m_strCmd = "", .M_LoginText = ""}
+        Try
+            ModalDriver.Watch(Sub() f.AddManu())
+            ModalDriver.Watch(Sub() f.Show())   ' frmMain_Load shows any error in a message box
+            Assert.StartsWith("用户:Admin", CType(f.Controls.Find("StsBar", True)(0), StatusBar).Panels("User").Text)
+            Assert.Equal({"CalsaVan.DortaTra.frmMainForm"}, f.MdiChildren.Select(Function(c) c.GetType().FullName).ToArray())
         Finally
             For Each c In f.MdiChildren : c.Close() : Next
             f.Dispose()

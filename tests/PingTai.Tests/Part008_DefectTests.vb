@@ -1,0 +1,106 @@
+Imports Pelbenor.PingTai.SyroDor
+Imports Pelbenor.PingTai.ElsaNix
+
+''' <summary>
+''' 008's grid editor and head panel as users run them, over the SQL Server stand-in: approvers typed
+''' into 多级审核's grid (-109) belong to their form's field; a salesperson's code typed into 041's grid
+''' (10150) is looked up when the user moves on; a form picked for a menu item (-100) stays when the
+''' user leaves the field.
+''' </summary>
+<Collection("Database")>
+Public Class Part008_DefectTests
+    Implements IDisposable
+    Private ReadOnly m_Saved As Object()
+
+    Public Sub New(db As DatabaseFixture)
+        ' Signed in as Admin with a session row, as the login leaves it.
+        PelbeNorEnum.g_SystemTime = Now
+        PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
+        m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath, PelbeNorEnum.g_LoginType}
+        PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
+        BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
+        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
+        PelbeNorEnum.g_UserID = "Admin"
+        PelbeNorEnum.g_SelectedTemplateCol = New Collection
+        PelbeNorEnum.g_SelectedItemTableNameDs = BaseFunction.GetDataSet("select FID, FHeadTable from bstransaction where ftype=-1 order by fid")
+        For Each t As Integer In {110, 111, 112, 113, 114}
+            GetType(PelbeNorEnum).GetField("g_ButtonDs_" & t).SetValue(Nothing, BaseFunction.GetDataSet("select * from bsbutton where fhtype=-" & t & " order by FHIndex,fid"))
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_ZhanDianID = m_Saved(1) : PelbeNorEnum.g_AppPath = m_Saved(2) : PelbeNorEnum.g_LoginType = m_Saved(3)
+    End Sub
+
+    ' Text typed into a grid cell as a user does; the cell stays in edit until the user moves on.
+    Friend Shared Sub TypeInto(dg As DataGridView, row As Integer, col As String, text As String)
+        dg.CurrentCell = dg.Rows(row).Cells(col)
+        dg.BeginEdit(True)
+        dg.EditingControl.Text = text
+    End Sub
+
+    <Fact>
+    Public Sub Approvers_TypedInto109_BelongToTheFieldOfTheirForm()
+        ' As 多级审核 (-108) opens the approvers of form 9's field FHChecker1 (BrowerTrans.EditMutichecker).
+        Dim ds As DataSet = BaseFunction.GetDataSet("select *,fname FNo_FName,1 FInDb from BsMutiCheck where ftype=9 and fmapname='FHChecker1'")
+        ModalDriver.Watch(Sub() Call New ClsPub().ShowBaseDG("EditMutichecker", -109, 0, ds, New Hashtable From {{"FType", 9}, {"MapName", "FHChecker1"}, {"ShowDialog", False}}))
+        Dim d As BaseDG = Application.OpenForms.OfType(Of BaseDG)().Single()
+        Try
+            TypeInto(d.DG, 0, "FNo", "Admin")
+            TypeInto(d.DG, d.DG.RowCount - 1, "FNo", "Admin")   ' the second line in the new row
+            Assert.Equal({"保存成功"}, Click(d.TS, "Save"))
+        Finally
+            d.Close()
+        End Try
+        Assert.Equal({"Admin|9|FHChecker1", "Admin|9|FHChecker1"}, BaseFunction.GetDataSet("select FNo,FType,FMapName from BsMutiCheck where FType=9 order by FID").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub SalespersonCodeTypedInto10150_IsLookedUpWhenTheUserMovesOn()
+        ' As 041's 分配业务员 opens it (QueryTrans: ShowEdit(10150, ...)).
+        ModalDriver.Watch(Sub() Call New ClsPub().ShowEdit(10150, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Dim d As BaseDG = Application.OpenForms.OfType(Of BaseDG)().Single()
+        Try
+            TypeInto(d.DG, 0, "FHYWYBH", "E002")
+            d.DG.CurrentCell = d.DG.Rows(0).Cells("FHYWYBH_FHName")
+            Assert.Equal("王芳", d.DG.GetGridCellValue(0, "FHYWYBH_FHName"))
+            Assert.Equal("2", d.DG.GetGridCellValue(0, "FHYWYBH_FHYWYBHID"))
+        Finally
+            d.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub MenuCard_FormPickedFromTheListStaysWhenTheUserMovesOn()
+        BaseFunction.ExecNoReturn("insert into tgroup(FID,FNo,FName,FType,FParentID) values(991306,'991306','新菜单',-100,-33)")
+        ' 菜单管理 (platform mode): 关联单据 on a menu item without a form opens a new card.
+        PelbeNorEnum.g_LoginType = "PingTai"
+        Dim f As BaseTreeDG = Part006_DefectTests.OpenTreeAt(-100, -32, -33, 991306)
+        Try
+            Dim dg As DataGridView = CType(f.Controls.Find("DG", True)(0), DataGridView)
+            dg.CurrentCell = dg.Rows(0).Cells("FNo")
+            Assert.Empty(ClickInto(Of BaseText)(f.TS, "Edit", Sub(c)
+                Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+                Dim field As Control = c.GB.GetHeadControl("FHManuNo")
+                ' A double click opens the list of forms; the user double-clicks 客户资料 (1001).
+                ModalDriver.RunModal(Of frmGroupSelectItem, Object)(
+                    Sub(list)
+                        Dim grid = CType(list.Controls.Find("DG", True)(0), DataGridView)
+                        Dim row = grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells("FID").Value) = "1001")
+                        grid.CurrentCell = row.Cells("FID")
+                        GetType(DataGridView).GetMethod("OnCellDoubleClick", Flags).Invoke(grid, {New DataGridViewCellEventArgs(0, row.Index)})
+                    End Sub,
+                    Function()
+                        GetType(Control).GetMethod("OnDoubleClick", Flags).Invoke(field, {EventArgs.Empty})
+                        Return Nothing
+                    End Function)
+                GetType(Control).GetMethod("OnLeave", Flags).Invoke(field, {EventArgs.Empty})   ' the user moves on
+                c.SetHeadCtlText("FNo", "991306")
+                Assert.Equal({"保存成功"}, Click(c.TS, "Save"))
+            End Sub))
+        Finally
+            f.Close()
+        End Try
+        Assert.Equal(1001, CInt(BaseFunction.ExecReturnName("select FTypeID from sysmanu where FParentID=991306", "FTypeID")))
+    End Sub
+End Class
