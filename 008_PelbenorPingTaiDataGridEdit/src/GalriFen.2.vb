@@ -66,9 +66,20 @@ Partial Public Class GalriFen
     End Sub
 
 #End Region
+    ' A cell of the row being added, validated once Mono has added the row: until then its cells read
+    ' as empty (.NET adds the row as soon as the user types into it).
+    Private m_NewRowCell As DataGridViewCellEventArgs
+    Private Sub DG_CellLeaveAfterNewRow(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles Me.CellLeave
+        If m_NewRowCell Is Nothing OrElse Rows(m_NewRowCell.RowIndex).IsNewRow Then Exit Sub
+        Dim Cell As DataGridViewCellEventArgs = m_NewRowCell
+        m_NewRowCell = Nothing
+        SetCellValidated(Cell.RowIndex, Cell.ColumnIndex, False)
+    End Sub
     Private Sub DG_CellValidated(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles Me.CellValidated
         Try
             Dim bCancel As Boolean
+            m_NewRowCell = Nothing
+            If Rows(e.RowIndex).IsNewRow Then m_NewRowCell = e : Exit Sub
             ' Mono raises CellValidated from CommitEdit before it stores the text being edited: store
             ' it first, so that the handlers see the typed value and do not refill the editor with the old one.
             If IsCurrentCellInEditMode AndAlso CurrentCell.RowIndex = e.RowIndex AndAlso CurrentCell.ColumnIndex = e.ColumnIndex AndAlso TypeOf EditingControl Is IDataGridViewEditingControl Then

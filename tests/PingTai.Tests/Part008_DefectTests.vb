@@ -62,9 +62,9 @@ Public Class Part008_DefectTests
         Dim d As BaseDG = Application.OpenForms.OfType(Of BaseDG)().Single()
         Try
             TypeInto(d.DG, 0, "FHYWYBH", "E002")
+            TypeInto(d.DG, d.DG.RowCount - 1, "FHYWYBH", "E003")   ' the second one in the new row
             d.DG.CurrentCell = d.DG.Rows(0).Cells("FHYWYBH_FHName")
-            Assert.Equal("王芳", d.DG.GetGridCellValue(0, "FHYWYBH_FHName"))
-            Assert.Equal("2", d.DG.GetGridCellValue(0, "FHYWYBH_FHYWYBHID"))
+            Assert.Equal({"王芳|2", "刘强|3"}, {0, 1}.Select(Function(r) d.DG.GetGridCellValue(r, "FHYWYBH_FHName") & "|" & d.DG.GetGridCellValue(r, "FHYWYBH_FHYWYBHID")).ToArray())
         Finally
             d.Close()
         End Try
