@@ -42,6 +42,7 @@ Public Class DatabaseFixture
         PelbeNorEnum.g_InternetServer = 0
         ' The command line (none: a plain login); frmMain's Load reads it.
         PelbeNorEnum.g_LoginType = ""
+        PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
     End Sub
 
     Public Shared Function RepoRoot() As String

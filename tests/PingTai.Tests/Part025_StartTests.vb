@@ -60,7 +60,8 @@ Public Class Part025_StartTests
             ModalDriver.Watch(Sub() f.AddManu())
             ModalDriver.Watch(Sub() f.Show())   ' frmMain_Load shows any error in a message box
             Assert.StartsWith("用户:Admin", CType(f.Controls.Find("StsBar", True)(0), StatusBar).Panels("User").Text)
-            Assert.Equal({"CalsaVan.DortaTra.frmMainForm"}, f.MdiChildren.Select(Function(c) c.GetType().FullName).ToArray())
+            ' The main screen, then the FastOpenManu menus (the seed names 003's cashier bill).
+            Assert.Equal("CalsaVan.DortaTra.frmMainForm", f.MdiChildren(0).GetType().FullName)
         Finally
             For Each c In f.MdiChildren : c.Close() : Next
             f.Dispose()
