@@ -399,8 +399,8 @@ insert into tgroup(FID,FNo,FName,FType,FParentID) select 100,'10','业务',-100,
 insert into tgroup(FID,FNo,FName,FType,FParentID) values
  (919100,'9191','项目管理',-100,100),(919101,'9192','面料仓库',-100,100),(919103,'9193','港口单证',-100,100),
  (919104,'9194','帮助中心',-100,100),(919105,'9195','模板样例',-100,100)
-insert into tgroup(FID,FNo,FName,FType,FParentID)
- select 919200+m.i,m.FNo,t.FDescription,-100,m.P from BsTransaction t, (
+-- one leaf a form: i = its tgroup id - 919200, FNo, parent group, template
+select * into #Menu919 from (
   select 1 i,'919101' FNo,919100 P,919011 T union all select 2,'919102',919100,919012 union all select 3,'919103',919100,919013
   union all select 4,'919104',919100,919014 union all select 5,'919105',919100,10120 union all select 6,'919106',919100,10121
   union all select 7,'919107',919100,10125 union all select 8,'919108',919100,10129 union all select 9,'919109',919100,1001107
@@ -412,15 +412,16 @@ insert into tgroup(FID,FNo,FName,FType,FParentID)
   union all select 27,'919307',919103,1010061 union all select 28,'919308',919103,1010071
   union all select 31,'919401',919104,919001 union all select 32,'919402',919104,919002
   union all select 41,'919501',919105,919026 union all select 42,'919502',919105,919030) m
- where t.FID=m.T
+insert into tgroup(FID,FNo,FName,FType,FParentID)
+ select 919200+m.i,m.FNo,t.FDescription,-100,m.P from BsTransaction t, #Menu919 m where t.FID=m.T
 insert into sysmanu(FID,FNo,FParentID,FTypeID,FHIndex,FHTransName,FHTransType,FHKey)
  select g.FID,g.FNo,g.FID,case when t.FID between 1010041 and 1010071 then 0 else t.FID end,g.FID-919200,
   case when t.FID between 1010041 and 1010071 then 'ElneRio.dll' else '' end,
   case when t.FID between 1010041 and 1010071 then 'ElneRio.MainManuClick' else '' end,
   case when t.FID between 1010041 and 1010071 then convert(varchar(20),t.FID) else '' end
- from tgroup g, BsTransaction t where g.FID between 919201 and 919299 and g.FName=t.FDescription
+ from #Menu919 m, tgroup g, BsTransaction t where g.FID=919200+m.i and t.FID=m.T
 insert into bsrightlist(FID,FName,FGroupID,FParentID)
- select convert(varchar(20),t.FID)+'_001',t.FDescription+'查看',0,g.FID from tgroup g, BsTransaction t where g.FID between 919201 and 919299 and g.FName=t.FDescription
+ select convert(varchar(20),t.FID)+'_001',t.FDescription+'查看',0,g.FID from #Menu919 m, tgroup g, BsTransaction t where g.FID=919200+m.i and t.FID=m.T
 GO
 
 -- sample records: two customers, staff, a store of the head office (branch 0), two projects with

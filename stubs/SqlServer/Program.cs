@@ -55,7 +55,7 @@ public static class Program
                 n++;
                 if (!s.RunBatch(batch)) { failed++; Console.Error.WriteLine($"{Path.GetFileName(file)}: batch {n} failed: {batch.Trim().Split('\n')[0]}"); }
             }
-            Console.Error.WriteLine($"{Path.GetFileName(file)}: {n} batches, {failed} failed");
+            Console.WriteLine($"{Path.GetFileName(file)}: {n} batches, {failed} failed");
         }
     }
 }

@@ -28,11 +28,15 @@ Public Class DatabaseFixture
         psi.UseShellExecute = False
         psi.RedirectStandardOutput = True
         m_Server = Process.Start(psi)
+        Dim failed As New List(Of String)
         Do
             Dim line As String = m_Server.StandardOutput.ReadLine()
             If line Is Nothing Then Throw New InvalidOperationException("the SQL Server stand-in ended before listening")
             If line.Contains("listening") Then Exit Do
+            If line.Contains(" batches, ") AndAlso Not line.EndsWith(" 0 failed") Then failed.Add(line)
         Loop
+        ' Every batch of the program's scripts must run on the new data file.
+        If failed.Count > 0 Then Throw New InvalidOperationException("seed scripts failed: " & String.Join(vbLf, failed))
         ' Keep draining its output so the server never blocks on a full pipe.
         m_Server.StandardOutput.BaseStream.CopyToAsync(Stream.Null)
         ConnString = String.Format("Data Source=127.0.0.1,{0};Initial Catalog=PingTai;User ID=sa;Password=sa", port)
