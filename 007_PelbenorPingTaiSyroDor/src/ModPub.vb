@@ -46,6 +46,9 @@ Public Module ModPub
         Dim Row As DataRow
         For Each Row In EventDt.Rows
             If String.Compare(RowStr(Row, "FHEventName"), EventName, True) <> 0 Then Continue For
+            ' A row that names a field (FHMapName) runs only for the field or button raising the event.
+            Dim Field As String = EventField(Sender, e)
+            If RowStr(Row, "FHMapName") <> "" AndAlso Field IsNot Nothing AndAlso String.Compare(RowStr(Row, "FHMapName"), Field, True) <> 0 Then Continue For
             Dim Canshu As New PelbeNorEnum.EventFunctionEventArgs
             Canshu.FunctionName = RowStr(Row, "FHFunctionName")
             Canshu.CanShu = RowStr(Row, "FHCanShu")
@@ -69,6 +72,20 @@ Public Module ModPub
             If bCancel Then Exit For
         Next
     End Sub
+
+    ''' <summary>
+    ''' The field an event comes from: the clicked button, the grid's (current) column, or the head
+    ''' control; Nothing when the event has no such sender (the form itself, a save).
+    ''' </summary>
+    Private Function EventField(ByVal Sender As Object, ByVal e As Object) As String
+        If TypeOf e Is ToolStripItemClickedEventArgs Then Return CType(e, ToolStripItemClickedEventArgs).ClickedItem.Name
+        Dim Grid As DataGridView = TryCast(Sender, DataGridView)
+        If TypeOf Sender Is IDataGridViewEditingControl Then Grid = CType(Sender, IDataGridViewEditingControl).EditingControlDataGridView
+        If Grid IsNot Nothing AndAlso TypeOf e Is DataGridViewCellEventArgs AndAlso CType(e, DataGridViewCellEventArgs).ColumnIndex >= 0 Then Return Grid.Columns(CType(e, DataGridViewCellEventArgs).ColumnIndex).Name
+        If Grid IsNot Nothing Then Return If(Grid.CurrentCell Is Nothing, Nothing, Grid.CurrentCell.OwningColumn.Name)
+        If TypeOf Sender Is Control AndAlso Not TypeOf Sender Is Form Then Return CType(Sender, Control).Name
+        Return Nothing
+    End Function
 
     Private Function RowStr(ByVal Row As DataRow, ByVal Col As String) As String
         If Not Row.Table.Columns.Contains(Col) Then Return ""

@@ -69,6 +69,10 @@ Partial Public Class GalriFen
     Private Sub DG_CellValidated(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles Me.CellValidated
         Try
             Dim bCancel As Boolean
+            ' Mono raises CellValidated before it stores the edited text in the cell: store it first.
+            If IsCurrentCellInEditMode AndAlso CurrentCell.RowIndex = e.RowIndex AndAlso CurrentCell.ColumnIndex = e.ColumnIndex Then
+                CurrentCell.Value = CurrentCell.ParseFormattedValue(CurrentCell.EditedFormattedValue, CurrentCell.InheritedStyle, Nothing, Nothing)
+            End If
             ' bCancel is discarded here, because CellValidated cannot be cancelled.
             SetCellValidated(e.RowIndex, e.ColumnIndex, bCancel)
         Catch ex As Exception

@@ -13,10 +13,18 @@ Public Class Part006_DesignerTests
     Private ReadOnly m_Saved As Object()
 
     Public Sub New(db As DatabaseFixture)
-        ' Signed in as Admin with a session row, as the login leaves it.
+        m_Saved = SignIn()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        SignOut(m_Saved)
+    End Sub
+
+    ' Signed in as Admin with a session row, as the login leaves it; the globals it replaces.
+    Friend Shared Function SignIn() As Object()
         PelbeNorEnum.g_SystemTime = Now
         PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
-        m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath}
+        Dim saved As Object() = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath}
         ' The program folder, where the 006 classes named by the template rows are loaded from.
         PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
         BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
@@ -27,10 +35,11 @@ Public Class Part006_DesignerTests
         For Each t As Integer In {110, 111, 112, 113, 114}
             GetType(PelbeNorEnum).GetField("g_ButtonDs_" & t).SetValue(Nothing, BaseFunction.GetDataSet("select * from bsbutton where fhtype=-" & t & " order by FHIndex,fid"))
         Next
-    End Sub
+        Return saved
+    End Function
 
-    Public Sub Dispose() Implements IDisposable.Dispose
-        PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_ZhanDianID = m_Saved(1) : PelbeNorEnum.g_AppPath = m_Saved(2)
+    Friend Shared Sub SignOut(saved As Object())
+        PelbeNorEnum.g_UserID = saved(0) : PelbeNorEnum.g_ZhanDianID = saved(1) : PelbeNorEnum.g_AppPath = saved(2)
     End Sub
 
     ' The form-definition editor as the designer's "Add" opens it (BrowerTrans.EditTransaction),
@@ -40,7 +49,9 @@ Public Class Part006_DesignerTests
         ModalDriver.Watch(Sub() f = New ClsPub().ShowBaseText(Nothing, False, "BaseEdit-103", -103, New Hashtable From {{"FType", 0}, {"FParentID", 1}}))
         Try
             Dim kindBox As ComboBox = CType(f.Controls.Find("FHType", True)(0), ComboBox)
-            ModalDriver.Watch(Sub() kindBox.SelectedIndex = kindBox.Items.Cast(Of Object).ToList().FindIndex(Function(o) kindBox.GetItemText(o).Contains(kind)))
+            ' The kind of that name, else the first whose name holds it.
+            Dim kinds = kindBox.Items.Cast(Of Object).Select(Function(o) kindBox.GetItemText(o)).ToList()
+            ModalDriver.Watch(Sub() kindBox.SelectedIndex = If(kinds.Contains(kind), kinds.IndexOf(kind), kinds.FindIndex(Function(k) k.Contains(kind))))
             f.SetHeadCtlText("FDescription", description)
             f.SetHeadCtlText("FHeadTable", headTable)
             Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
@@ -64,7 +75,7 @@ Public Class Part006_DesignerTests
     End Sub
 
     ' The field editor (frmSelfDefAdd) as the designer opens it for a new number field, saved.
-    Private Shared Sub AddNumberField(id As Integer, page As Integer, headText As String, mapName As String)
+    Friend Shared Sub AddNumberField(id As Integer, page As Integer, headText As String, mapName As String)
         Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Using f As New Pelbenor.PingTai.BillTransaction.frmSelfDefAdd With {.m_FTempID = id, .m_FPage = page, .m_FID = 0}
             Dim t As Type = f.GetType()

@@ -29,7 +29,7 @@ Partial Public Class Part007_FormTests
     End Sub
 
     ' A template: its BsTransaction row and one BsTemplate row per "page|MapName|HeadText|ColType".
-    Private Shared Sub Template(id As Integer, fType As Integer, head As String, entry As String, fields As String())
+    Friend Shared Sub Template(id As Integer, fType As Integer, head As String, entry As String, fields As String())
         Dim sql As String = "delete from BsTransaction where FID=" & id & vbCrLf & "delete from BsTemplate where FType=" & id & vbCrLf &
             "insert into BsTransaction(FID,FNo,FType,FParentID,FFormName,FHeadTable,FEntryTable) values(" & id & ",'" & id & "'," & fType & ",1,'F" & id & "','" & head & "','" & entry & "')"
         For i As Integer = 0 To fields.Length - 1
@@ -41,7 +41,7 @@ Partial Public Class Part007_FormTests
     End Sub
 
     ' Toolbar rows of a template: FHInQuery 1 for the list, 2 for the editor.
-    Private Shared Sub Buttons(id As Integer, inQuery As Integer, keys As String)
+    Friend Shared Sub Buttons(id As Integer, inQuery As Integer, keys As String)
         Dim sql As String = "delete from bsbutton where FHType=" & id & " and FHInQuery=" & inQuery
         Dim k = keys.Split(","c)
         For i As Integer = 0 To k.Length - 1

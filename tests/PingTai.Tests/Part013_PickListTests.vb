@@ -102,11 +102,16 @@ Friend Module ModalDriver
         Return f.Visible AndAlso f.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox")
     End Function
 
+    ' How many Boxes calls are running: only the innermost collects (a click made inside a dialog
+    ' that another click or Watch opened).
+    Private m_Collecting As Integer
+
     ' Runs action while closing any message box it raises; throws with the box's text.
     Sub Watch(action As Action)
         Dim shown As String = Nothing
         Dim watchdog As New Timer With {.Interval = 100}
         AddHandler watchdog.Tick, Sub()
+                                      If m_Collecting > 0 Then Exit Sub
                                       For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(AddressOf IsMessageBox).ToArray()
                                           Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                                           shown = If(shown, If(fld Is Nothing, f.Text, CStr(fld.GetValue(f))))
@@ -165,7 +170,9 @@ Friend Module ModalDriver
         Dim shown As New List(Of String)
         Dim known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
         Dim watchdog As New Timer With {.Interval = 50}
+        Dim level As Integer = m_Collecting + 1
         AddHandler watchdog.Tick, Sub()
+                                      If m_Collecting <> level Then Exit Sub
                                       For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso (x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox") OrElse (x.Modal AndAlso Not known.Contains(x)))).ToArray()
                                           Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                                           shown.Add(If(fld Is Nothing, f.Text, CStr(fld.GetValue(f))))
@@ -173,9 +180,11 @@ Friend Module ModalDriver
                                       Next
                                   End Sub
         watchdog.Start()
+        m_Collecting += 1
         Try
             work()
         Finally
+            m_Collecting -= 1
             watchdog.Dispose()
         End Try
         Return shown

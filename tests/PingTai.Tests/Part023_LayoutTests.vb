@@ -1,0 +1,101 @@
+Imports Pelbenor.PingTai.SyroDor
+
+
+''' <summary>
+''' 023 RalteZa, the bill layout editor, as the form designer (-102, BrowerTrans) opens it from its
+''' 格式 button for a bill made in the designer, over the SQL Server stand-in.
+''' </summary>
+<Collection("Database")>
+Public Class Part023_LayoutTests
+    Implements IDisposable
+    Private ReadOnly m_Saved As Object()
+
+    Public Sub New(db As DatabaseFixture)
+        m_Saved = Part006_DesignerTests.SignIn()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Part006_DesignerTests.SignOut(m_Saved)
+    End Sub
+
+    ' The designer opened as its menu opens it, with the form's node picked under its group 01.
+    Friend Shared Function OpenDesignerOn(id As Integer) As BaseTreeBill
+        Dim d As BaseTreeBill = Nothing
+        ModalDriver.Watch(Sub() d = CType(New ClsPub().ShowFrom(Nothing, False, "ShowSelf-102", -102), BaseTreeBill))
+        Dim root = d.TV.TV.Nodes(0)
+        ModalDriver.Watch(Sub() d.TV.SelectedNode = root)
+        Dim group = root.Nodes.Cast(Of TreeNode)().First(Function(n) CStr(n.Tag) = "1")
+        ModalDriver.Watch(Sub() d.TV.SelectedNode = group)
+        Dim node = group.Nodes.Cast(Of TreeNode)().First(Function(n) CStr(n.Tag) = id.ToString)
+        ModalDriver.Watch(Sub() d.TV.SelectedNode = node)
+        Return d
+    End Function
+
+    ' The layout editor as the designer's 格式 button opens it for form id; work runs in it.
+    Private Shared Sub InLayoutEditor(id As Integer, work As Action(Of RalteZa.BillFormFormat))
+        Dim d = OpenDesignerOn(id)
+        Try
+            ModalDriver.RunModal(Of RalteZa.BillFormFormat, Object)(work, Function() Click(d.TS, "Format"))
+        Finally
+            d.Close()
+        End Try
+    End Sub
+
+    ' The head control of a field where a new record of the bill shows it.
+    Private Shared Function PlaceInBill(id As Integer, mapName As String) As Drawing.Point
+        Dim bill As BaseTextDG = Nothing
+        ModalDriver.Watch(Sub() bill = New ClsPub().ShowEdit(id, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Try
+            Return bill.GB.Controls(mapName).Location
+        Finally
+            bill.Close()
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub LayoutSaved_IsWhatTheBillShowsWhenItOpensAgain_AndResetGivesTheDefault()
+        Dim id As Integer = Part006_DesignerTests.DefineForm("单据", "布局", "PT23Bill")
+        Dim original = PlaceInBill(id, "FNo")
+        InLayoutEditor(id, Sub(f)
+                               Dim fno = f.GB.Controls("FNo")
+                               fno.Left = 300 : fno.Top = 40
+                               Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
+                           End Sub)
+        Assert.Equal(New Drawing.Point(300, 40), PlaceInBill(id, "FNo"))
+        InLayoutEditor(id, Sub(f) Assert.Equal({"还原将造成全部的格式信息丢失，是否确定进行?", "还原成功"}, Click(f.TS, "HuanYuan", DialogResult.Yes)))
+        Assert.Equal(original, PlaceInBill(id, "FNo"))
+    End Sub
+
+    <Fact>
+    Public Sub BodyButton_ListsTheColumnsOfTheBillsLines()
+        Dim id As Integer = Part006_DesignerTests.DefineForm("单据", "表体", "PT23Body")
+        Part006_DesignerTests.AddNumberField(id, 1, "数量", "FEQty")
+        InLayoutEditor(id, Sub(f)
+                               Dim heads As String() = Nothing
+                               ModalDriver.RunModal(Of SelvaBex.frmPrintSetup, Object)(
+                                   Sub(p)
+                                       heads = CType(p.Controls.Find("lvHead", True)(0), ListView).Items.Cast(Of ListViewItem).Select(Function(x) x.Text).ToArray()
+                                       CType(p.Controls.Find("Button3", True)(0), Button).PerformClick()
+                                   End Sub,
+                                   Function() Click(f.TS, "BiaoTi"))
+                               Assert.Contains("数量", heads)
+                           End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SetupButton_MakesTheFocusedHeadFieldMultiLine()
+        Dim id As Integer = Part006_DesignerTests.DefineForm("单据", "多行", "PT23Multi")
+        InLayoutEditor(id, Sub(f)
+                               Dim box = CType(f.GB.Controls("FNo"), TextBox)
+                               box.Focus()
+                               ModalDriver.RunModal(Of RalteZa.Profile, Object)(
+                                   Sub(p)
+                                       CType(p.Controls.Find("CheckBox1", True)(0), CheckBox).Checked = True
+                                       CType(p.Controls.Find("Button1", True)(0), Button).PerformClick()
+                                   End Sub,
+                                   Function() Click(f.TS, "Setup"))
+                               Assert.True(box.Multiline)
+                           End Sub)
+        Assert.Equal(1, CInt(BaseFunction.ExecReturnName("select FMutiLine from bstemplate where ftype=" & id & " and mapname='FNo'", "FMutiLine")))
+    End Sub
+End Class
