@@ -11,7 +11,7 @@ Imports Pelbenor.PingTai.SelectItem
 Public Class Part013_PickListTests
 
     ' The "选择" button of frmSelectItem's tool bar, pressed as a click would.
-    Private Shared Sub PressSelect(f As frmSelectItem)
+    Friend Shared Sub PressSelect(f As frmSelectItem)
         Dim tb = CType(f.Controls.Find("TB", True)(0), ToolBar)
         Dim btn = tb.Buttons.Cast(Of ToolBarButton)().First(Function(b) b.Text = "选择")
         GetType(ToolBar).GetMethod("OnButtonClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(tb, New Object() {New ToolBarButtonClickEventArgs(btn)})
@@ -105,6 +105,8 @@ Friend Module ModalDriver
     ' How many Boxes calls are running: only the innermost collects (a click made inside a dialog
     ' that another click or Watch opened).
     Private m_Collecting As Integer
+    ' The dialog types RunModal waits for: Boxes leaves them open.
+    Private ReadOnly m_Awaited As New List(Of Type)
 
     ' Runs action while closing any message box it raises; throws with the box's text.
     Sub Watch(action As Action)
@@ -128,12 +130,20 @@ Friend Module ModalDriver
     End Sub
 
     ' Runs work on the first shown form of type T while open() is in its modal loop, then closes
-    ' what is left open.
+    ' what it left open.
     Function RunModal(Of T As Form, R)(work As Action(Of T), open As Func(Of R)) As R
-        Dim failure As Exception = Nothing, result As R
+        Dim result As R
+        RunModal(GetType(T), Sub(f) work(CType(f, T)), Sub() result = open())
+        Return result
+    End Function
+
+    ' The same for a dialog whose class can't be named (Mono's own file dialog form).
+    Sub RunModal(dialogType As Type, work As Action(Of Form), open As Action)
+        Dim failure As Exception = Nothing
+        Dim known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
         Dim tick As New Timer With {.Interval = 50}
         AddHandler tick.Tick, Sub()
-                                  Dim target = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible)
+                                  Dim target = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Visible AndAlso dialogType.IsInstanceOfType(x))
                                   If target Is Nothing Then Exit Sub
                                   tick.Stop()
                                   Try
@@ -141,19 +151,20 @@ Friend Module ModalDriver
                                   Catch ex As Exception
                                       failure = ex
                                   End Try
-                                  For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible).ToArray()
+                                  For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso Not known.Contains(x)).ToArray()
                                       f.Close()
                                   Next
                               End Sub
         tick.Start()
+        m_Awaited.Add(dialogType)
         Try
-            Watch(Sub() result = open())
+            Watch(open)
         Finally
+            m_Awaited.Remove(dialogType)
             tick.Dispose()
         End Try
         If failure IsNot Nothing Then Throw New Exception("in the dialog", failure)
-        Return result
-    End Function
+    End Sub
 
     ' A toolbar click as the user makes it; the texts of the message boxes it raises (closed, or
     ' answered with answer).
@@ -173,7 +184,7 @@ Friend Module ModalDriver
         Dim level As Integer = m_Collecting + 1
         AddHandler watchdog.Tick, Sub()
                                       If m_Collecting <> level Then Exit Sub
-                                      For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso (x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox") OrElse (x.Modal AndAlso Not known.Contains(x)))).ToArray()
+                                      For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso (x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox") OrElse (x.Modal AndAlso Not known.Contains(x) AndAlso Not m_Awaited.Any(Function(t) t.IsInstanceOfType(x))))).ToArray()
                                           Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                                           shown.Add(If(fld Is Nothing, f.Text, CStr(fld.GetValue(f))))
                                           If fld IsNot Nothing AndAlso answer <> DialogResult.None Then f.DialogResult = answer Else f.Close()
