@@ -32,6 +32,8 @@ Public Class BillFormFormat
             Case "BiaoTi"
                 Dim m_frmPrintSetup As New frmPrintSetup
                 m_frmPrintSetup.HeadCol = PackageHeadTextEx(m_TempID, enum_TemplateType.Body, 0)
+                ' The key under which the bill, opened from its list as BillEdit<id>, reads its lines' columns.
+                m_frmPrintSetup.m_FSaveKey = "BillEdit" & m_TempID & m_TempID
                 m_frmPrintSetup.ShowDialog()
             Case "HuanYuan"
                 Try

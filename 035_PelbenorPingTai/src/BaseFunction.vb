@@ -116,8 +116,9 @@ Partial Public Class BaseFunction
 
     Public Shared Function SaveSettingIniFile(ByVal Path As String, ByVal Section As String, ByVal Key As String, ByVal Values As String) As Boolean
         ' This writes through the Windows ANSI profile API, while GetIniFileInfo parses the file
-        ' itself.
-        WritePrivateProfileString(Section, Key, Values, Path)
+        ' itself. Mono cannot pass a null string to it: no value is written as an empty one,
+        ' which reads back as the missing key does.
+        WritePrivateProfileString(Section, Key, Values & "", Path)
     End Function
 
     ''' <summary>

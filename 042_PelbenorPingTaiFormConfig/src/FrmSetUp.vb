@@ -102,9 +102,10 @@ Public Class FrmSetUp
             Dim ColSort As String
 
             ColFKey = ""
-            ' When m_FType is 1, only columns with a nonzero FVisibleEdit are listed.
+            ' When m_FType is 1, only columns with a nonzero FVisibleEdit are listed; a list's
+            ' display settings (0) list its visible columns.
             If m_FType = 0 Then
-                ColFKey = ColFKey
+                ColFKey = "Visible"
             Else
                 ColFKey = "FVisibleEdit"
             End If

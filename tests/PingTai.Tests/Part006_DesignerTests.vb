@@ -76,6 +76,12 @@ Public Class Part006_DesignerTests
 
     ' The field editor (frmSelfDefAdd) as the designer opens it for a new number field, saved.
     Friend Shared Sub AddNumberField(id As Integer, page As Integer, headText As String, mapName As String)
+        AddField(id, page, headText, mapName, 1)
+    End Sub
+
+    ' A new field of the data type at index dataType (字符, 数字, 日期, 整数, ...), with what more
+    ' sets in the editor before it is saved.
+    Friend Shared Sub AddField(id As Integer, page As Integer, headText As String, mapName As String, dataType As Integer, Optional more As Action(Of Form) = Nothing)
         Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Using f As New Pelbenor.PingTai.BillTransaction.frmSelfDefAdd With {.m_FTempID = id, .m_FPage = page, .m_FID = 0}
             Dim t As Type = f.GetType()
@@ -84,7 +90,8 @@ Public Class Part006_DesignerTests
                     t.GetMethod("frmSelfDefAdd_Load", Flags).Invoke(f, New Object() {f, EventArgs.Empty})
                     CType(f.Controls.Find("TxtHeadText", True)(0), TextBox).Text = headText
                     CType(f.Controls.Find("TxtColName", True)(0), TextBox).Text = mapName
-                    CType(f.Controls.Find("ComboColDataType", True)(0), ComboBox).SelectedIndex = 1
+                    CType(f.Controls.Find("ComboColDataType", True)(0), ComboBox).SelectedIndex = dataType
+                    If more IsNot Nothing Then more(f)
                     Dim tb As ToolBar = CType(f.Controls.Find("TB", True)(0), ToolBar)
                     Dim save As ToolBarButton = tb.Buttons.Cast(Of ToolBarButton).First(Function(b) b.Text = "保存")
                     t.GetMethod("TB_ButtonClick", Flags).Invoke(f, New Object() {tb, New ToolBarButtonClickEventArgs(save)})

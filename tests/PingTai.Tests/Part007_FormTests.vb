@@ -160,6 +160,36 @@ Partial Public Class Part007_FormTests
         End Try
     End Sub
 
+    ' The relation and logic names of the filter grid, as frmMain loads them at start; the ones replaced.
+    Friend Shared Function LoadFilterNames() As DataSet
+        Dim saved = PelbeNorEnum.g_FilterDS_LuoJi
+        PelbeNorEnum.g_FilterDS_LuoJi = BaseFunction.GetDataSet("select * from bssubmessage where fParentid=-1000105 order by fno" & vbCrLf & "select * from bssubmessage where fParentid=-1000117 order by fno")
+        PelbeNorEnum.g_FilterDS_LuoJi.Tables(0).TableName = "-1000105"
+        PelbeNorEnum.g_FilterDS_LuoJi.Tables(1).TableName = "-1000117"
+        Return saved
+    End Function
+
+    ' In the list's modal filter dialog the user writes 并且 <headText> 等于 <value> in the first
+    ' line (the field picked from its list) and confirms.
+    Friend Shared Sub FilterBy(list As BaseDGView, headText As String, mapName As String, colType As Integer, value As String)
+        ModalDriver.RunModal(Of Filter, Object)(
+            Sub(dlg)
+                Dim grid = CType(dlg.Controls.Find("DG", True)(0), DataGridEdit.GalriFen)
+                ' The logic and relation cells hold the name picked from their lists.
+                grid.Rows(0).Cells("FLuoJi").Value = "并且"
+                grid.Rows(0).Cells("FRe").Value = "等于"
+                grid.SetGridCellText(0, "HeadText", headText)
+                grid.SetGridCellText(0, "FValue", value)
+                grid.SetGridCellText(0, "MapName", mapName)
+                grid.SetGridCellText(0, "ColType", colType.ToString)
+                dlg.PackageData()
+            End Sub,
+            Function()
+                Click(list.DgView.TS, "Filter")
+                Return Nothing
+            End Function)
+    End Sub
+
     <Fact>
     Public Sub List_FilterDialogConditionLimitsTheRows()
         BaseFunction.ExecNoReturn("if object_id('T7Flt') is null create table T7Flt(FID int primary key, FNo varchar(50), FName varchar(50))" & vbCrLf &
@@ -167,46 +197,14 @@ Partial Public Class Part007_FormTests
         Template(9820, -6, "T7Flt", "", {"0|FID|内码|1", "0|FNo|编号|1", "0|FName|名称|1"})
         BaseFunction.ExecNoReturn("update BsTemplate set FIsFilter=1 where FType=9820 and MapName='FName'")
         Buttons(9820, 1, "Filter,Reflesh,Exits")
-        ' The relation and logic names of the filter grid, as frmMain loads them at start.
-        Dim saved = PelbeNorEnum.g_FilterDS_LuoJi
-        PelbeNorEnum.g_FilterDS_LuoJi = BaseFunction.GetDataSet("select * from bssubmessage where fParentid=-1000105 order by fno" & vbCrLf & "select * from bssubmessage where fParentid=-1000117 order by fno")
-        PelbeNorEnum.g_FilterDS_LuoJi.Tables(0).TableName = "-1000105"
-        PelbeNorEnum.g_FilterDS_LuoJi.Tables(1).TableName = "-1000117"
+        Dim saved = LoadFilterNames()
         ' A program folder of its own: the dialog keeps the user's choices in FilterSetting.ini there.
         PelbeNorEnum.g_AppPath = IO.Path.Combine(IO.Path.GetTempPath(), "pt007-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(PelbeNorEnum.g_AppPath)
         Dim f As BaseDGView = Nothing
         ModalDriver.Watch(Sub() f = New ClsPub().ShowFrom(Nothing, False, "ShowSelf9820", 9820))
         Try
-            ' In the modal filter dialog the user writes 并且 名称 等于 乙 in the first line and confirms.
-            Dim failure As Exception = Nothing
-            Dim tick As New Timer With {.Interval = 50}
-            AddHandler tick.Tick, Sub()
-                                      Dim dlg = Application.OpenForms.OfType(Of Filter)().FirstOrDefault(Function(x) x.Visible)
-                                      If dlg Is Nothing Then Exit Sub
-                                      tick.Stop()
-                                      Try
-                                          Dim grid = CType(dlg.Controls.Find("DG", True)(0), DataGridEdit.GalriFen)
-                                          ' The logic and relation cells hold the name picked from their lists.
-                                          grid.Rows(0).Cells("FLuoJi").Value = "并且"
-                                          grid.Rows(0).Cells("FRe").Value = "等于"
-                                          grid.SetGridCellText(0, "HeadText", "名称")
-                                          grid.SetGridCellText(0, "FValue", "乙")
-                                          grid.SetGridCellText(0, "MapName", "FName")
-                                          grid.SetGridCellText(0, "ColType", "1")
-                                          dlg.PackageData()
-                                      Catch ex As Exception
-                                          failure = ex
-                                      End Try
-                                      If dlg.Visible Then dlg.Close()
-                                  End Sub
-            tick.Start()
-            Try
-                Click(f.DgView.TS, "Filter")
-            Finally
-                tick.Dispose()
-            End Try
-            If failure IsNot Nothing Then Throw New Exception("in the filter dialog", failure)
+            FilterBy(f, "名称", "FName", 1, "乙")
             Assert.Equal({"F2"}, f.DgView.m_Ds.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("FNo"))).ToArray())
         Finally
             f.Close()

@@ -139,13 +139,14 @@ Friend Module ModalDriver
 
     ' The same for a dialog whose class can't be named (Mono's own file dialog form).
     Sub RunModal(dialogType As Type, work As Action(Of Form), open As Action)
-        Dim failure As Exception = Nothing
+        Dim failure As Exception = Nothing, seen As Boolean
         Dim known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
         Dim tick As New Timer With {.Interval = 50}
         AddHandler tick.Tick, Sub()
                                   Dim target = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Visible AndAlso dialogType.IsInstanceOfType(x))
                                   If target Is Nothing Then Exit Sub
                                   tick.Stop()
+                                  seen = True
                                   Try
                                       work(target)
                                   Catch ex As Exception
@@ -164,6 +165,7 @@ Friend Module ModalDriver
             tick.Dispose()
         End Try
         If failure IsNot Nothing Then Throw New Exception("in the dialog", failure)
+        If Not seen Then Throw New Exception("no " & dialogType.Name & " was shown")
     End Sub
 
     ' A toolbar click as the user makes it; the texts of the message boxes it raises (closed, or

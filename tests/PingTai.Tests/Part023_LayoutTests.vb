@@ -67,19 +67,33 @@ Public Class Part023_LayoutTests
     End Sub
 
     <Fact>
-    Public Sub BodyButton_ListsTheColumnsOfTheBillsLines()
+    Public Sub BodyButton_ColumnHiddenThereIsHiddenInTheBillOpenedFromItsList()
         Dim id As Integer = Part006_DesignerTests.DefineForm("单据", "表体", "PT23Body")
         Part006_DesignerTests.AddNumberField(id, 1, "数量", "FEQty")
+        Part006_DesignerTests.AddNumberField(id, 1, "单价", "FEPrice")
         InLayoutEditor(id, Sub(f)
-                               Dim heads As String() = Nothing
-                               ModalDriver.RunModal(Of SelvaBex.frmPrintSetup, Object)(
+                               Assert.Empty(ModalDriver.RunModal(Of SelvaBex.frmPrintSetup, List(Of String))(
                                    Sub(p)
-                                       heads = CType(p.Controls.Find("lvHead", True)(0), ListView).Items.Cast(Of ListViewItem).Select(Function(x) x.Text).ToArray()
+                                       Dim columns = CType(p.Controls.Find("lvHead", True)(0), ListView).Items.Cast(Of ListViewItem)
+                                       Assert.Equal({"数量", "单价"}, columns.Select(Function(c) c.Text).ToArray())
+                                       columns.First().Checked = False
+                                       columns.Last().Checked = True
                                        CType(p.Controls.Find("Button3", True)(0), Button).PerformClick()
                                    End Sub,
-                                   Function() Click(f.TS, "BiaoTi"))
-                               Assert.Contains("数量", heads)
+                                   Function() Click(f.TS, "BiaoTi")))
                            End Sub)
+        Dim list As BaseDGView = Nothing
+        ModalDriver.Watch(Sub() list = CType(New ClsPub().ShowFrom(Nothing, False, "ShowSelf" & id, id), BaseDGView))
+        Try
+            ModalDriver.RunModal(Of BaseTextDG, List(Of String))(
+                Sub(bill)
+                    Assert.False(bill.DG.Columns("FEQty").Visible)
+                    Assert.True(bill.DG.Columns("FEPrice").Visible)
+                End Sub,
+                Function() Click(list.DgView.TS, "Add"))
+        Finally
+            list.Close()
+        End Try
     End Sub
 
     <Fact>

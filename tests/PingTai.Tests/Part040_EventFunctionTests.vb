@@ -170,7 +170,7 @@ Public Class Part040_EventFunctionTests
     End Sub
 
     ' The file named in the open-file dialog that open() shows (Mono's own dialog form).
-    Private Shared Sub PickFile(path As String, open As Action)
+    Friend Shared Sub PickFile(path As String, open As Action)
         Const Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         ModalDriver.RunModal(GetType(CommonDialog).GetNestedType("DialogForm", Flags),
             Sub(dlg)

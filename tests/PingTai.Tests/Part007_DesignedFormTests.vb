@@ -1,0 +1,113 @@
+Imports System.IO
+Imports NPOI.SS.UserModel
+Imports Pelbenor.PingTai.SyroDor
+
+''' <summary>
+''' Forms made in the designer (-103 and the field editor) used as the program opens them, over the
+''' SQL Server stand-in: a list's filter, settings (042) and quick find; its print, preview and
+''' export through the Excel stand-in, the written files read back.
+''' </summary>
+<Collection("Database")>
+Public Class Part007_DesignedFormTests
+    Implements IDisposable
+    Private ReadOnly m_Saved As Object()
+    Private ReadOnly m_LuoJi As DataSet
+    Private ReadOnly m_Dir As String
+
+    Public Sub New(db As DatabaseFixture)
+        m_Saved = Part006_DesignerTests.SignIn()
+        m_LuoJi = Part007_FormTests.LoadFilterNames()
+        ' A program folder of its own for the settings files; prints land in its print folder.
+        m_Dir = Path.Combine(Path.GetTempPath(), "pt007d-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(m_Dir)
+        File.Copy(Path.Combine(PelbeNorEnum.g_AppPath, "book1.xls"), Path.Combine(m_Dir, "book1.xls"))
+        Environment.SetEnvironmentVariable("PINGTAI_PRINT_DIR", Path.Combine(m_Dir, "print"))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Part006_DesignerTests.SignOut(m_Saved)
+        PelbeNorEnum.g_FilterDS_LuoJi = m_LuoJi
+        Directory.Delete(m_Dir, True)
+    End Sub
+
+    ' A card form (list + card) defined in the designer with a number field, and three goods.
+    Private Function GoodsList(table As String) As BaseDGView
+        Dim id As Integer = Part006_DesignerTests.DefineForm("卡片", "货品", table)
+        Part006_DesignerTests.AddNumberField(id, 0, "数量", "FHQty")
+        BaseFunction.ExecNoReturn("insert into " & table & "(FID,FNo,FHName,FHQty) values(1,'G1','甲',3) insert into " & table & "(FID,FNo,FHName,FHQty) values(2,'G2','乙',5)" &
+                                  " insert into " & table & "(FID,FNo,FHName,FHQty) values(3,'G3','丙',7)")
+        PelbeNorEnum.g_AppPath = m_Dir
+        Dim list As BaseDGView = Nothing
+        ModalDriver.Watch(Sub() list = CType(New ClsPub().ShowFrom(Nothing, False, "ShowSelf" & id, id), BaseDGView))
+        Assert.Empty(Click(list.DgView.TS, "Reflesh"))
+        Return list
+    End Function
+
+    Private Shared Function FNos(list As BaseDGView) As String()
+        Return list.DgView.m_Ds.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("FNo"))).OrderBy(Function(x) x).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub List_FilterAndTheQuickFindSetInItsSettings()
+        Dim list = GoodsList("PT7Find")
+        Try
+            Assert.Equal({"G1", "G2", "G3"}, FNos(list))
+            Part007_FormTests.FilterBy(list, "名称", "FHName", 1, "乙")
+            Assert.Equal({"G2"}, FNos(list))
+            ' 设置: 数量 hidden, quick find on 名称.
+            Assert.Empty(ModalDriver.RunModal(Of FormConfig.FrmSetUp, List(Of String))(
+                Sub(f)
+                    Dim columns = CType(f.Controls.Find("lvHead", True)(0), ListView).Items.Cast(Of ListViewItem)
+                    columns.Single(Function(c) c.Text = "数量").Checked = False
+                    CType(f.Controls.Find("CheckBox1", True)(0), CheckBox).Checked = True
+                    Dim field = CType(f.Controls.Find("CoboQuitFind", True)(0), ComboBox)
+                    field.SelectedIndex = field.Items.Cast(Of Object).ToList().FindIndex(Function(o) field.GetItemText(o) = "名称")
+                    CType(f.Controls.Find("Button3", True)(0), Button).PerformClick()
+                End Sub,
+                Function() Click(list.DgView.TS, "Setup")))
+            Assert.False(list.DgView.DG.Columns("FHQty").Visible)
+            Dim find = CType(list.DgView.TS.Items("QuitFindItem"), ToolStripTextBox)
+            Assert.True(find.Visible)
+            Assert.Equal("名称", list.DgView.TS.Items("QuitFindText").Text)
+            find.Text = "丙"
+            Assert.Empty(ModalDriver.Boxes(Sub() GetType(ToolStripTextBox).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(find, {New KeyEventArgs(Keys.Enter)})))
+            Assert.Equal({"G3"}, FNos(list))
+        Finally
+            list.Close()
+        End Try
+    End Sub
+
+    Private Shared Function Cells(file As String) As String()
+        Using fs As New FileStream(file, FileMode.Open, FileAccess.Read)
+            Dim sh = WorkbookFactory.Create(fs).GetSheetAt(0)
+            Dim fmt As New DataFormatter(Globalization.CultureInfo.InvariantCulture)
+            Return Enumerable.Range(0, sh.LastRowNum + 1).Select(Function(r) If(sh.GetRow(r) Is Nothing, "", String.Join("|", sh.GetRow(r).Cells.Select(Function(c) fmt.FormatCellValue(c))))).ToArray()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub List_PrintPreviewAndExportWriteTheRows()
+        Dim list = GoodsList("PT7Print")
+        Try
+            Assert.Empty(Click(list.DgView.TS, "Print"))
+            Assert.Empty(Click(list.DgView.TS, "PrintPreView"))
+            Dim pages = Directory.GetFiles(Path.Combine(m_Dir, "print")).OrderBy(Function(x) x).ToArray()
+            Assert.Equal(2, pages.Length)
+            Assert.EndsWith("_preview.xls", pages(1))
+            For Each page In pages
+                Dim rows = Cells(page)
+                Assert.Contains("编号", rows(0))
+                Assert.Contains("数量", rows(0))
+                Assert.Equal(4, rows.Count(Function(r) r <> ""))
+                Assert.Contains(rows, Function(r) r.Contains("G2") AndAlso r.Contains("乙") AndAlso r.Contains("5"))
+            Next
+            Dim target = Path.Combine(m_Dir, "goods.xls")
+            Part040_EventFunctionTests.PickFile(target, Sub() Assert.Empty(Click(list.DgView.TS, "Export")))
+            Dim exported = Cells(target)
+            Assert.Contains("编号", exported(0))
+            Assert.Contains(exported, Function(r) r.Contains("G3") AndAlso r.Contains("丙") AndAlso r.Contains("7"))
+        Finally
+            list.Close()
+        End Try
+    End Sub
+End Class
