@@ -44,13 +44,13 @@ create table SysItem (FID int not null default(0), FNo varchar(50) not null defa
   FHValue varchar(500) not null default(''), FHRemark varchar(500) not null default(''), FHRealValue varchar(500) not null default(''),
   FHColTypeID int not null default(0), FHListValue varchar(500) not null default(''), FBillID int not null default(0),
   FHKey varchar(100) not null default(''), FDeleted int not null default(-150), FHNamePingYin varchar(100) not null default(''),
-  FHName varchar(100) not null default(''), FHQTKJ int not null default(0), FHAffectType int not null default(0))
+  FHName varchar(100) not null default(''), FHQTKJ int not null default(0), FHAffectType varchar(20) not null default(''))
 create table SysItemBase (FID int not null default(0), FNo varchar(50) not null default(''), FBiller varchar(50) not null default(''),
   FParentID int not null default(0), FHCDate datetime not null default(getdate()), FHeadText varchar(100) not null default(''),
   FHValue varchar(500) not null default(''), FHRemark varchar(500) not null default(''), FHRealValue varchar(500) not null default(''),
   FHColTypeID int not null default(0), FHListValue varchar(500) not null default(''), FBillID int not null default(0),
   FHKey varchar(100) not null default(''), FDeleted int not null default(-150), FHNamePingYin varchar(100) not null default(''),
-  FHName varchar(100) not null default(''), FHQTKJ int not null default(0), FHAffectType int not null default(0))
+  FHName varchar(100) not null default(''), FHQTKJ int not null default(0), FHAffectType varchar(20) not null default(''))
 create table BsMaxID (FTable varchar(100) not null primary key, FID int not null default(0))
 
 -- menus (tgroup FType -100), tree groups of every kind, menu items, favourites, toolbars, lists

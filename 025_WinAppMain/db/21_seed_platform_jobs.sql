@@ -86,3 +86,26 @@ insert into PTBaseFunction(FID,FNo,FName,FParentID) values(915168,'AEvheadTextbo
 insert into PTBaseFunction(FID,FNo,FName,FParentID) values(915169,'AEvheadTextboxDoubleClick','AEvheadTextboxDoubleClick',915002)
 insert into PTBaseFunction(FID,FNo,FName,FParentID) values(915170,'ImportDataShowEnd','ImportDataShowEnd',915002)
 GO
+
+-- -103 (form definition): the BsTransaction columns a designed bill needs for print and
+-- approval: its print templates (a file in the program or PrintFileTemplate folder) and the
+-- multi-level approval switches that -108 lists (FMutiCheck) and CheckFunction reads.
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue)
+  select -103,0,24,'FTaoDa','单据打印模板',1,1,1,0,1,'' where not exists(select * from BsTemplate where FType=-103 and MapName='FTaoDa')
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue)
+  select -103,0,25,'FTaoDaQuery','列表打印模板',1,1,1,0,1,'' where not exists(select * from BsTemplate where FType=-103 and MapName='FTaoDaQuery')
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue)
+  select -103,0,26,'FMutiCheck','多级审核',5,1,1,0,1,'0' where not exists(select * from BsTemplate where FType=-103 and MapName='FMutiCheck')
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue)
+  select -103,0,27,'FMutiCheckByOrder','逐级审核',5,1,1,0,1,'0' where not exists(select * from BsTemplate where FType=-103 and MapName='FMutiCheckByOrder')
+GO
+
+-- The options every form can have (SysItemBase, the list -116 sets per form and the settings
+-- dialog 042 shows under 其他设置, FHQTKJ 1): the per-form SysItem keys 007 reads with
+-- GetSysItem(key, template); 'overall' rows are saved into SysItem (042 FrmSetUp.Save).
+insert into SysItemBase(FID,FNo,FParentID,FHeadText,FHValue,FHRealValue,FHColTypeID,FHKey,FHName,FHQTKJ,FHAffectType,FHRemark) values(915201,'915201',2,'列表打印模板','','',-100,'QueryPrintFile','列表打印模板',1,'overall','列表打印所用的Excel模板文件')
+insert into SysItemBase(FID,FNo,FParentID,FHeadText,FHValue,FHRealValue,FHColTypeID,FHKey,FHName,FHQTKJ,FHAffectType,FHRemark) values(915202,'915202',2,'列表打印标题行数','0','0',-100,'QueryPrintTitle','列表打印标题行数',1,'overall','模板中每页重复的标题行数')
+insert into SysItemBase(FID,FNo,FParentID,FHeadText,FHValue,FHRealValue,FHColTypeID,FHKey,FHName,FHQTKJ,FHAffectType,FHRemark) values(915203,'915203',2,'列表打印每页行数','0','0',-100,'QueryPrintRows','列表打印每页行数',1,'overall','0 不分页')
+insert into SysItemBase(FID,FNo,FParentID,FHeadText,FHValue,FHRealValue,FHColTypeID,FHKey,FHName,FHQTKJ,FHAffectType,FHRemark) values(915204,'915204',2,'单据打印每页行数','0','0',-100,'PrintRowCount','单据打印每页行数',1,'overall','0 不分页')
+insert into SysItemBase(FID,FNo,FParentID,FHeadText,FHValue,FHRealValue,FHColTypeID,FHKey,FHName,FHQTKJ,FHAffectType,FHRemark) values(915205,'915205',2,'编辑全部数据','否','0',-102,'BaseEditEditAllData','编辑全部数据',1,'overall','是:表格编辑打开列表的全部记录')
+GO

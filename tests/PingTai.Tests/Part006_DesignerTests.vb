@@ -24,12 +24,13 @@ Public Class Part006_DesignerTests
     Friend Shared Function SignIn() As Object()
         PelbeNorEnum.g_SystemTime = Now
         PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
-        Dim saved As Object() = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath}
+        Dim saved As Object() = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath, PelbeNorEnum.g_UserName}
         ' The program folder, where the 006 classes named by the template rows are loaded from.
         PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
         BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
         PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
         PelbeNorEnum.g_UserID = "Admin"
+        PelbeNorEnum.g_UserName = "管理员"
         ' The toolbar sets and lookup tables frmMain loads at start.
         PelbeNorEnum.g_SelectedItemTableNameDs = BaseFunction.GetDataSet("select FID, FHeadTable from bstransaction where ftype=-1 order by fid")
         For Each t As Integer In {110, 111, 112, 113, 114}
@@ -39,12 +40,12 @@ Public Class Part006_DesignerTests
     End Function
 
     Friend Shared Sub SignOut(saved As Object())
-        PelbeNorEnum.g_UserID = saved(0) : PelbeNorEnum.g_ZhanDianID = saved(1) : PelbeNorEnum.g_AppPath = saved(2)
+        PelbeNorEnum.g_UserID = saved(0) : PelbeNorEnum.g_ZhanDianID = saved(1) : PelbeNorEnum.g_AppPath = saved(2) : PelbeNorEnum.g_UserName = saved(3)
     End Sub
 
     ' The form-definition editor as the designer's "Add" opens it (BrowerTrans.EditTransaction),
     ' a kind picked in its FHType box, then saved.
-    Friend Shared Function DefineForm(kind As String, description As String, headTable As String) As Integer
+    Friend Shared Function DefineForm(kind As String, description As String, headTable As String, Optional more As Action(Of BaseText) = Nothing) As Integer
         Dim f As BaseText = Nothing
         ModalDriver.Watch(Sub() f = New ClsPub().ShowBaseText(Nothing, False, "BaseEdit-103", -103, New Hashtable From {{"FType", 0}, {"FParentID", 1}}))
         Try
@@ -54,6 +55,7 @@ Public Class Part006_DesignerTests
             ModalDriver.Watch(Sub() kindBox.SelectedIndex = If(kinds.Contains(kind), kinds.IndexOf(kind), kinds.FindIndex(Function(k) k.Contains(kind))))
             f.SetHeadCtlText("FDescription", description)
             f.SetHeadCtlText("FHeadTable", headTable)
+            If more IsNot Nothing Then more(f)
             Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
             Return CInt(f.GetHeadText("FID"))
         Finally

@@ -110,4 +110,69 @@ Public Class Part007_DesignedFormTests
             list.Close()
         End Try
     End Sub
+
+    ' A reserved approval field (保留字段 审核人一/二, the column name fixed by the editor).
+    Friend Shared Sub AddChecker(id As Integer, kind As String)
+        Part006_DesignerTests.AddField(id, 0, kind, "", 0,
+            Sub(f)
+                Dim reserved = CType(f.Controls.Find("ComboFieldType", True)(0), ComboBox)
+                reserved.SelectedIndex = reserved.Items.IndexOf(kind)
+            End Sub)
+    End Sub
+
+    ' A bill defined in the designer: head field 审核人一 (its status comes with it), lines 品名 and 数量.
+    Friend Shared Function DesignedBill(table As String, Optional more As Action(Of BaseText) = Nothing) As Integer
+        Dim id As Integer = Part006_DesignerTests.DefineForm("单据", "出库", table, more)
+        AddChecker(id, "审核人一")
+        Part006_DesignerTests.AddField(id, 1, "品名", "FEPm", 0)
+        Part006_DesignerTests.AddNumberField(id, 1, "数量", "FEQty")
+        Return id
+    End Function
+
+    ' The bill's list as its menu opens it; work runs in the bill that its 新增 opens.
+    Friend Shared Sub InNewBill(id As Integer, work As Action(Of BaseTextDG))
+        Dim list As BaseDGView = Nothing
+        ModalDriver.Watch(Sub() list = CType(New ClsPub().ShowFrom(Nothing, False, "ShowSelf" & id, id), BaseDGView))
+        Try
+            Assert.Empty(ModalDriver.RunModal(Of BaseTextDG, List(Of String))(work, Function() Click(list.DgView.TS, "Add")))
+        Finally
+            list.Close()
+        End Try
+    End Sub
+
+    ' One line typed into a new bill, saved.
+    Friend Shared Sub SaveOneLine(bill As BaseTextDG, fno As String, item As String, qty As Integer)
+        bill.SetHeadCtlText("FNo", fno)
+        Part040_EventFunctionTests.TypeIntoCell(bill.DG, 0, "FEPm", item)
+        Part040_EventFunctionTests.TypeIntoCell(bill.DG, 0, "FEQty", qty.ToString)
+        Assert.Equal({"保存成功"}, Click(bill.TS, "Save"))
+    End Sub
+
+    <Fact>
+    Public Sub Bill_AuditUnauditAndPrintWithItsTemplate()
+        Dim id As Integer = DesignedBill("PT7Out", Sub(f) f.SetHeadCtlText("FTaoDa", "PT7Out.xls"))
+        ' The print template: the bill number, then one line of the lines.
+        Directory.CreateDirectory(Path.Combine(m_Dir, "PrintFileTemplate"))
+        Dim book As New NPOI.HSSF.UserModel.HSSFWorkbook
+        Dim sheet = book.CreateSheet("Sheet1")
+        sheet.CreateRow(0).CreateCell(0).SetCellValue("#编号#")
+        sheet.CreateRow(2).CreateCell(0).SetCellValue("#品名#")
+        sheet.GetRow(2).CreateCell(1).SetCellValue("#数量#")
+        Using fs As New FileStream(Path.Combine(m_Dir, "PrintFileTemplate", "PT7Out.xls"), FileMode.Create)
+            book.Write(fs)
+        End Using
+        PelbeNorEnum.g_AppPath = m_Dir
+        Dim status = Function() BaseFunction.GetDataSet("select FHStatusID,FHChecker1 from PT7Out").Tables(0).Rows(0).ItemArray.Select(Function(v) v.ToString).ToArray()
+        InNewBill(id, Sub(bill)
+                          SaveOneLine(bill, "CK01", "螺丝", 3)
+                          Assert.Equal({"审核成功"}, Click(bill.TS, "Check"))
+                          Assert.Equal({"51", "管理员"}, status())
+                          Assert.Equal({"反审核成功"}, Click(bill.TS, "UnCheck"))
+                          Assert.Equal({"50", ""}, status())
+                          Assert.Empty(Click(bill.TS, "Print"))
+                      End Sub)
+        Dim page = Cells(Directory.GetFiles(Path.Combine(m_Dir, "print")).Single())
+        Assert.Equal("CK01", page(0))
+        Assert.Equal("螺丝|3", page(2))
+    End Sub
 End Class

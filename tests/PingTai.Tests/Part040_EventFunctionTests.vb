@@ -35,13 +35,13 @@ Public Class Part040_EventFunctionTests
         Return CType(f, T)
     End Function
 
-    ' A value typed into a grid cell, then the user moves to the next column (the cell is validated).
-    Private Shared Sub TypeIntoCell(dg As DataGridView, row As Integer, col As String, text As String)
+    ' A value typed into a grid cell and entered (the cell is validated).
+    Friend Shared Sub TypeIntoCell(dg As DataGridView, row As Integer, col As String, text As String)
         ModalDriver.Watch(Sub()
                               dg.CurrentCell = dg.Rows(row).Cells(col)
                               dg.BeginEdit(True)
                               dg.EditingControl.Text = text
-                              dg.CurrentCell = dg.Rows(row).Cells(dg.Columns(col).Index + 1)
+                              dg.EndEdit()
                           End Sub)
     End Sub
 

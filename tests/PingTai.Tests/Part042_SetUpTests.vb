@@ -55,7 +55,7 @@ Public Class Part042_SetUpTests
                     Dim lv = Find(Of ListView)(f, "lvHead")
                     Assert.Equal({"甲", "乙", "丙"}, lv.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray())
                     Dim options = Find(Of DataGridView)(Find(Of Control)(f, "CSLG"), "DG")
-                    Assert.Equal("打印后关闭", options.Rows(0).Cells("FHeadText").Value)
+                    Assert.Contains("打印后关闭", options.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("FHeadText").Value)))
                     lv.Items(1).Checked = False
                     lv.FocusedItem = lv.Items(2)
                     Find(Of Button)(f, "Button1").PerformClick()   ' up
