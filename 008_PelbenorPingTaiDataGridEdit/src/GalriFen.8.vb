@@ -39,7 +39,8 @@ Partial Public Class GalriFen
                         ' text in these column types also counts as empty and gets the default.
                         If Val(GetGridCellValue(FRow, m_HeadCol(HIndex)("MapName"))) = 0 Then IsFixed = True
                     Else
-                        If GetGridCellValue(FRow, m_HeadCol(HIndex)("MapName")) = "" Then IsFixed = True
+                        ' The cell itself: GetGridCellValue reads an empty number cell as "0".
+                        If Trim(Rows(FRow).Cells(m_HeadCol(HIndex)("MapName")).Value & "") = "" Then IsFixed = True
                     End If
                     ' Only empty cells receive a default, so values the user typed survive a
                     ' repeat call.

@@ -82,6 +82,8 @@ Partial Public Class GalriFen
         Dim ListInsert As String = "", ListValue As String = "", ListUpdate As String = ""
         Dim CanUpdate As Boolean = GetCtlIndex(m_HeadCol, "FInDb") <> -1 AndAlso GetCtlIndex(m_HeadCol, "FID") <> -1
         For I As Integer = 0 To FLastRow
+            ' A row to insert takes the defaults (DValue) of the cells left empty.
+            If Not (CanUpdate AndAlso Val(GetGridCellValue(I, "FInDb")) <> 0) Then SetDValue(I, True)
             GetRowSqlParts(I, ListInsert, ListValue, ListUpdate)
             If ListInsert = "" Then Continue For
             If CanUpdate AndAlso Val(GetGridCellValue(I, "FInDb")) <> 0 Then

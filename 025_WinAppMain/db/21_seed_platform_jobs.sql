@@ -109,3 +109,8 @@ insert into SysItemBase(FID,FNo,FParentID,FHeadText,FHValue,FHRealValue,FHColTyp
 insert into SysItemBase(FID,FNo,FParentID,FHeadText,FHValue,FHRealValue,FHColTypeID,FHKey,FHName,FHQTKJ,FHAffectType,FHRemark) values(915204,'915204',2,'单据打印每页行数','0','0',-100,'PrintRowCount','单据打印每页行数',1,'overall','0 不分页')
 insert into SysItemBase(FID,FNo,FParentID,FHeadText,FHValue,FHRealValue,FHColTypeID,FHKey,FHName,FHQTKJ,FHAffectType,FHRemark) values(915205,'915205',2,'编辑全部数据','否','0',-102,'BaseEditEditAllData','编辑全部数据',1,'overall','是:表格编辑打开列表的全部记录')
 GO
+
+-- -105 edits bssubmessage as a tree form's grid (FType -1), whose save sets FHNamePingYin from
+-- FHName (007 BaseDG.save): the column that table lacks.
+alter table bssubmessage add FHName varchar(100) not null default('')
+GO

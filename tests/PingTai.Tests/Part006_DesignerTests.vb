@@ -112,7 +112,7 @@ Public Class Part006_DesignerTests
     End Sub
 
     ' The menu manager's editor (-100) on a new menu node, linked to form id, saved.
-    Private Shared Function PutOnMenu(id As Integer, node As Integer) As List(Of String)
+    Friend Shared Function PutOnMenu(id As Integer, node As Integer) As List(Of String)
         BaseFunction.ExecNoReturn("insert into tgroup(FID,FNo,FName,FType,FParentID) values(" & node & ",'" & node & "','菜单" & node & "',-100,-33)")
         Dim f As BaseText = Nothing
         ModalDriver.Watch(Sub() f = New ClsPub().ShowBaseText(Nothing, False, "BaseEdit-100", -100, New Hashtable From {{"FParentID", node}}))
