@@ -149,28 +149,39 @@ Public Class Part007_DesignedFormTests
     End Sub
 
     <Fact>
-    Public Sub Bill_AuditUnauditAndPrintWithItsTemplate()
+    Public Sub Bill_EventFunctionOnALineField_AuditUnauditAndPrintWithItsTemplate()
         Dim id As Integer = DesignedBill("PT7Out", Sub(f) f.SetHeadCtlText("FTaoDa", "PT7Out.xls"))
-        ' The print template: the bill number, then one line of the lines.
-        Directory.CreateDirectory(Path.Combine(m_Dir, "PrintFileTemplate"))
+        ' The print template in the program's folder (where 040's functions load from too): the bill
+        ' number, then one line of the lines.
+        Dim template = Path.Combine(PelbeNorEnum.g_AppPath, "PrintFileTemplate", "PT7Out.xls")
+        Directory.CreateDirectory(Path.GetDirectoryName(template))
         Dim book As New NPOI.HSSF.UserModel.HSSFWorkbook
         Dim sheet = book.CreateSheet("Sheet1")
         sheet.CreateRow(0).CreateCell(0).SetCellValue("#编号#")
         sheet.CreateRow(2).CreateCell(0).SetCellValue("#品名#")
         sheet.GetRow(2).CreateCell(1).SetCellValue("#数量#")
-        Using fs As New FileStream(Path.Combine(m_Dir, "PrintFileTemplate", "PT7Out.xls"), FileMode.Create)
+        Using fs As New FileStream(template, FileMode.Create)
             book.Write(fs)
         End Using
-        PelbeNorEnum.g_AppPath = m_Dir
+        ' An event function on the line field 品名: the quantity comes from the stock of the item typed.
+        BaseFunction.ExecNoReturn("create table PT7Stock(FName varchar(50), FQty int) insert into PT7Stock values('螺丝',3)")
+        Part040_EventFunctionTests.EventRow(id, "FillRowDataBySQL", "AEvDGCellValidatedEnd", "FEPm", "FEPm", "FEQty", "select FQty FEQty from PT7Stock where FName='#FEPm#'")
         Dim status = Function() BaseFunction.GetDataSet("select FHStatusID,FHChecker1 from PT7Out").Tables(0).Rows(0).ItemArray.Select(Function(v) v.ToString).ToArray()
-        InNewBill(id, Sub(bill)
-                          SaveOneLine(bill, "CK01", "螺丝", 3)
-                          Assert.Equal({"审核成功"}, Click(bill.TS, "Check"))
-                          Assert.Equal({"51", "管理员"}, status())
-                          Assert.Equal({"反审核成功"}, Click(bill.TS, "UnCheck"))
-                          Assert.Equal({"50", ""}, status())
-                          Assert.Empty(Click(bill.TS, "Print"))
-                      End Sub)
+        Try
+            InNewBill(id, Sub(bill)
+                              bill.SetHeadCtlText("FNo", "CK01")
+                              Part040_EventFunctionTests.TypeIntoCell(bill.DG, 0, "FEPm", "螺丝")
+                              Assert.Equal(3D, CDec(bill.DG.GetGridCellValue(0, "FEQty")))
+                              Assert.Equal({"保存成功"}, Click(bill.TS, "Save"))
+                              Assert.Equal({"审核成功"}, Click(bill.TS, "Check"))
+                              Assert.Equal({"51", "管理员"}, status())
+                              Assert.Equal({"反审核成功"}, Click(bill.TS, "UnCheck"))
+                              Assert.Equal({"50", ""}, status())
+                              Assert.Empty(Click(bill.TS, "Print"))
+                          End Sub)
+        Finally
+            File.Delete(template)
+        End Try
         Dim page = Cells(Directory.GetFiles(Path.Combine(m_Dir, "print")).Single())
         Assert.Equal("CK01", page(0))
         Assert.Equal("螺丝|3", page(2))
