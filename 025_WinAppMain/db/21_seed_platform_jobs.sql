@@ -114,3 +114,45 @@ GO
 -- FHName (007 BaseDG.save): the column that table lacks.
 alter table bssubmessage add FHName varchar(100) not null default('')
 GO
+
+-- 027 MRP run (Pelbenor.ObreRix.MrpRun, no menu or caller): its own tables (requirement sources,
+-- work orders, run log) and the BOM expansion it calls by name.
+create table MrpXuQiuLaiYuan (FHItemID int not null default(0), FHQty decimal(28,10) not null default(0), FHNeedDate datetime null,
+  FHTempID int not null default(0), FHBillID int not null default(0), FHEntryID int not null default(0), FHBomID int not null default(0),
+  FHBillNo varchar(50) not null default(''))
+create table WorkRenWu (FID int not null primary key, FNo varchar(50) not null default(''), FBiller varchar(50) not null default(''),
+  FParentID int not null default(0), FHSaOrderNo varchar(50) not null default(''), FHSaOrderID int not null default(0),
+  FHSaEntryID int not null default(0), FHJHQty decimal(28,10) not null default(0), FHEDate datetime null, FHBDate datetime null,
+  FHDate datetime null, FHItemNoID int not null default(0), FHDeptNoID int not null default(0))
+create table MrpMsg (FNo varchar(50) not null default(''), FBiller varchar(50) not null default(''), FHDate datetime null,
+  FHDateTime datetime null, FHMsg varchar(500) not null default(''))
+insert into BsMaxID(FTable,FID) values('WorkRenWu',0)
+GO
+-- MutiBomExpand @Levels, @BomID, @Flag: the rows an item made by BOM @BomID needs for one unit of
+-- it, to @Levels levels: the item itself (level 0, quantity 1) and the lines of each in-use BOM
+-- (FHZhuangTaiID 7) below it, the quantity multiplied down the levels (line quantity / the
+-- quantity the BOM makes); with the item's lead time, FPType 1 for an item made by an in-use BOM
+-- (0: bought) and the BOM the row comes from. Its one caller passes @Flag 0.
+create procedure MutiBomExpand @Levels int, @BomID int, @Flag int
+as
+begin
+  set nocount on
+  create table #Bom (FLevel int, FEItemNoID int, FEQty decimal(28,10), FHBomID int)
+  insert into #Bom(FLevel,FEItemNoID,FEQty,FHBomID) select 0, FHItemNoID, 1, FID from bsbom where FID=@BomID
+  declare @Level int
+  set @Level = 0
+  while @Level < @Levels and exists(select * from #Bom where FLevel=@Level)
+  begin
+    insert into #Bom(FLevel,FEItemNoID,FEQty,FHBomID)
+    select @Level+1, e.FEItemNoID, a.FEQty*e.FEQty/(case when b.FHQty=0 then 1 else b.FHQty end), b.FID
+    from #Bom a, bsbom b, BsBomEntry e
+    where a.FLevel=@Level and b.FHItemNoID=a.FEItemNoID and b.FHZhuangTaiID=7 and e.FEID=b.FID
+    set @Level = @Level + 1
+  end
+  select a.FEItemNoID, a.FEQty, isnull(c.FHTiQianQi,0) FHTiQianQi,
+    case when exists(select * from bsbom d where d.FHItemNoID=a.FEItemNoID and d.FHZhuangTaiID=7) then 1 else 0 end FPType, a.FHBomID
+  from #Bom a left join bsitem c on a.FEItemNoID=c.FID order by a.FLevel
+  drop table #Bom
+  set nocount off
+end
+GO
