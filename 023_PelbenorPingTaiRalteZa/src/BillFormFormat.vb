@@ -1,4 +1,4 @@
-Imports Pelbenor.PingTai.PelbeNorPublicEnum
+﻿Imports Pelbenor.PingTai.PelbeNorPublicEnum
 Imports Pelbenor.PingTai.PelbeNorDataView
 Imports Pelbenor.PingTai.DataGridEdit
 Imports Pelbenor.PingTai.BaseFunction
@@ -85,8 +85,9 @@ Public Class BillFormFormat
             Case -4, -3
             Case Else
                 ' With the grid hidden, the splitter is kept at the full height so the header area
-                ' fills the window after each resize.
-                If DG.Visible = False Then
+                ' fills the window after each resize. Before Run has read the type (resizes while
+                ' the form is built, its grid not yet shown) a bill's lines would lose their room.
+                If m_InitCtl AndAlso DG.Visible = False Then
                     SplitContainer1.SplitterDistance = SplitContainer1.Height
                 End If
         End Select

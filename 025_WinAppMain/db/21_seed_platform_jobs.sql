@@ -91,9 +91,9 @@ GO
 -- approval: its print templates (a file in the program or PrintFileTemplate folder) and the
 -- multi-level approval switches that -108 lists (FMutiCheck) and CheckFunction reads.
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue)
-  select -103,0,24,'FTaoDa','单据打印模板',1,1,1,0,1,'' where not exists(select * from BsTemplate where FType=-103 and MapName='FTaoDa')
+  select -103,0,25,'FTaoDa','单据打印模板',1,1,1,0,1,'' where not exists(select * from BsTemplate where FType=-103 and MapName='FTaoDa')
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue)
-  select -103,0,25,'FTaoDaQuery','列表打印模板',1,1,1,0,1,'' where not exists(select * from BsTemplate where FType=-103 and MapName='FTaoDaQuery')
+  select -103,0,24,'FTaoDaQuery','列表打印模板',1,1,1,0,1,'' where not exists(select * from BsTemplate where FType=-103 and MapName='FTaoDaQuery')
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue)
   select -103,0,26,'FMutiCheck','多级审核',5,1,1,0,1,'0' where not exists(select * from BsTemplate where FType=-103 and MapName='FMutiCheck')
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue)

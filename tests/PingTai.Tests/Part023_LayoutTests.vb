@@ -67,6 +67,20 @@ Public Class Part023_LayoutTests
     End Sub
 
     <Fact>
+    Public Sub LayoutEditor_OpensWithRoomForTheLines_AndSavesThatSplitForTheBill()
+        Dim id As Integer = Part006_DesignerTests.DefineForm("单据", "分隔", "PT23Split")
+        Part006_DesignerTests.AddNumberField(id, 1, "数量", "FEQty")
+        Dim head As Integer
+        InLayoutEditor(id, Sub(f)
+                               Assert.True(f.DG.Height > f.GB.Height, f.GB.Height & " of " & f.SplitContainer1.Height)
+                               head = f.GB.Height
+                               Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
+                           End Sub)
+        ' The bill opens with its head this high (BaseTextDG.3), unless the user's own split in its ini file overrides it.
+        Assert.Equal(head, CInt(BaseFunction.ExecReturnName("select FGBHeight from bstransaction where fid=" & id, "FGBHeight")))
+    End Sub
+
+    <Fact>
     Public Sub BodyButton_ColumnHiddenThereIsHiddenInTheBillOpenedFromItsList()
         Dim id As Integer = Part006_DesignerTests.DefineForm("单据", "表体", "PT23Body")
         Part006_DesignerTests.AddNumberField(id, 1, "数量", "FEQty")
