@@ -9,13 +9,20 @@ Imports Pelbenor.PingTai.SyroDor
 Public Class Part023_LayoutTests
     Implements IDisposable
     Private ReadOnly m_Saved As Object()
+    Private ReadOnly m_Dir As String
 
     Public Sub New(db As DatabaseFixture)
         m_Saved = Part006_DesignerTests.SignIn()
+        ' A program folder of its own once the designer is open (it loads its plug-in from the
+        ' program's): the editor's size and the columns hidden from 表体 are kept in ini files there
+        ' by form id, which the next run's forms of the same id would read.
+        m_Dir = IO.Path.Combine(IO.Path.GetTempPath(), "pt023-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(m_Dir)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Part006_DesignerTests.SignOut(m_Saved)
+        IO.Directory.Delete(m_Dir, True)
     End Sub
 
     ' The designer opened as its menu opens it, with the form's node picked under its group 01.
@@ -32,12 +39,15 @@ Public Class Part023_LayoutTests
     End Function
 
     ' The layout editor as the designer's 格式 button opens it for form id; work runs in it.
-    Private Shared Sub InLayoutEditor(id As Integer, work As Action(Of RalteZa.BillFormFormat))
+    Private Sub InLayoutEditor(id As Integer, work As Action(Of RalteZa.BillFormFormat))
         Dim d = OpenDesignerOn(id)
+        Dim program = PelbeNorEnum.g_AppPath
+        PelbeNorEnum.g_AppPath = m_Dir
         Try
             ModalDriver.RunModal(Of RalteZa.BillFormFormat, Object)(work, Function() Click(d.TS, "Format"))
         Finally
             d.Close()
+            PelbeNorEnum.g_AppPath = program
         End Try
     End Sub
 
@@ -97,6 +107,7 @@ Public Class Part023_LayoutTests
                                    Function() Click(f.TS, "BiaoTi")))
                            End Sub)
         Dim list As BaseDGView = Nothing
+        PelbeNorEnum.g_AppPath = m_Dir
         ModalDriver.Watch(Sub() list = CType(New ClsPub().ShowFrom(Nothing, False, "ShowSelf" & id, id), BaseDGView))
         Try
             ModalDriver.RunModal(Of BaseTextDG, List(Of String))(
