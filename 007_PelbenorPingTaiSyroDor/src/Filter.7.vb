@@ -41,6 +41,9 @@ Partial Public Class Filter
         Controls.Add(DG1)
         Controls.Add(Bottom)
         AcceptButton = Button1
+        ' The form's binding context made now: under Mono one made while the grid opens its logic
+        ' list (the first cell) rebinds the grid and stores "System.Data.DataRowView" there.
+        BindingContext = New BindingContext
         AddHandler Load, AddressOf Filter_Load
         AddHandler FormClosing, AddressOf Filter_FormClosing
         AddHandler Button1.Click, AddressOf Button1_Click

@@ -77,6 +77,33 @@ Public Class Part007_DesignedFormTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub List_FilterWithTheLogicCellLeftAsTheDialogOpensIt()
+        Dim list = GoodsList("PT7Logic")
+        Try
+            ModalDriver.RunModal(Of Filter, Object)(
+                Sub(dlg)
+                    Dim grid = CType(dlg.Controls.Find("DG", True)(0), DataGridEdit.GalriFen)
+                    Assert.Equal("FLuoJi", grid.Columns(grid.CurrentCell.ColumnIndex).Name)
+                    ' The user leaves the logic cell the dialog opens on, then fills field, relation and value.
+                    grid.CurrentCell = grid.Rows(0).Cells("FValue")
+                    grid.SetGridCellText(0, "HeadText", "名称")
+                    grid.SetGridCellText(0, "MapName", "FHName")
+                    grid.SetGridCellText(0, "ColType", "1")
+                    grid.Rows(0).Cells("FRe").Value = "等于"
+                    grid.SetGridCellText(0, "FValue", "乙")
+                    dlg.PackageData()
+                End Sub,
+                Function()
+                    Click(list.DgView.TS, "Filter")
+                    Return Nothing
+                End Function)
+            Assert.Equal({"G2"}, FNos(list))
+        Finally
+            list.Close()
+        End Try
+    End Sub
+
     Private Shared Function Cells(file As String) As String()
         Using fs As New FileStream(file, FileMode.Open, FileAccess.Read)
             Dim sh = WorkbookFactory.Create(fs).GetSheetAt(0)
