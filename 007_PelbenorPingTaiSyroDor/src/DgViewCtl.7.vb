@@ -61,12 +61,13 @@ Partial Public Class DgViewCtl
             m_Trans.m_EventDt = GetEventDatable(m_TempID)
 
             TS.Items.Clear()
-            m_BsButtonDs = GetDataSet("select * from bsbutton where FHInQuery=1 and fhtype=" & CStr(m_TempID) & " order by FHIndex,fid", "DefaultTable")
-            m_BsButtonDt = m_BsButtonDs.Tables(0)
+            ' The list's own buttons; m_BsButtonDs keeps the edit form's (FHInQuery=2) for Edit.
+            Dim ListButtonDs As DataSet = GetDataSet("select * from bsbutton where FHInQuery=1 and fhtype=" & CStr(m_TempID) & " order by FHIndex,fid", "DefaultTable")
+            m_BsButtonDt = ListButtonDs.Tables(0)
             If m_BsButtonDt.Rows.Count = 0 Then
                 AddButton(g_ButtonDs_110)
             Else
-                AddButton(m_BsButtonDs)
+                AddButton(ListButtonDs)
             End If
             Dim Lb As New ToolStripLabel
             Lb.Name = "QuitFindText"

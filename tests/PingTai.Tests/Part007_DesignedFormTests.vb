@@ -176,6 +176,21 @@ Public Class Part007_DesignedFormTests
     End Sub
 
     <Fact>
+    Public Sub Bill_FromAListWithButtonsOfItsOwn_HasItsButtons_AndImportsLinesFromATextFile()
+        Dim id As Integer = DesignedBill("PT7Imp")
+        Part007_FormTests.Buttons(id, 1, "Add,Reflesh,Exits")
+        Part007_FormTests.Buttons(id, 2, "Save,DaoRuText,Exits")
+        Part040_EventFunctionTests.EventRow(id, "ImportsFromTextFile", "AEvButtonClick", "DaoRuText", "", "FEPm,FEQty", "select a.FEPm,a.FEQty from #Temp a order by a.FEQty")
+        Dim file As String = Path.Combine(m_Dir, "lines.txt")
+        IO.File.WriteAllText(file, "螺母,6;螺丝,4")
+        InNewBill(id, Sub(bill)
+                          Assert.Equal({"Save", "DaoRuText", "Exits"}, bill.TS.Items.Cast(Of ToolStripItem).Where(Function(b) b.Available).Select(Function(b) b.Name).ToArray())
+                          Part040_EventFunctionTests.PickFile(file, Sub() Click(bill.TS, "DaoRuText"))
+                          Assert.Equal({"螺丝|4", "螺母|6"}, bill.DG.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) r.Cells("FEPm").Value & "|" & CDec(r.Cells("FEQty").Value)).ToArray())
+                      End Sub)
+    End Sub
+
+    <Fact>
     Public Sub Bill_EventFunctionOnALineField_AuditUnauditAndPrintWithItsTemplate()
         Dim id As Integer = DesignedBill("PT7Out", Sub(f) f.SetHeadCtlText("FTaoDa", "PT7Out.xls"))
         ' The print template in the program's folder (where 040's functions load from too): the bill

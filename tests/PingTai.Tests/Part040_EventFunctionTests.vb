@@ -24,7 +24,7 @@ Public Class Part040_EventFunctionTests
     ' The row of form tempID that runs function func on event evt of field mapName (ids from the catalogue).
     Friend Shared Sub EventRow(tempID As Integer, func As String, evt As String, mapName As String, canShu As String, canShu2 As String, canShu3 As String)
         BaseFunction.ExecParam("delete from PTBaseFunctionExec where FHTempID=@T insert into PTBaseFunctionExec(FID,FHTempID,FHFuncNoID,FHEventNoID,FHMapName,FHCanShu,FHCanShu2,FHCanShu3,FHIndex) " &
-            "select @T*10,@T,f.FID,v.FID,@M,@C1,@C2,@C3,1 from PTBaseFunction f,PTBaseFunction v where f.FHFuncName=@F and v.FNo=@E",
+            "select @T*10,@T,min(f.FID),min(v.FID),@M,@C1,@C2,@C3,1 from PTBaseFunction f,PTBaseFunction v where f.FHFuncName=@F and v.FNo=@E",
             "@T", tempID, "@F", func, "@E", evt, "@M", mapName, "@C1", canShu, "@C2", canShu2, "@C3", canShu3)
     End Sub
 
