@@ -553,6 +553,9 @@ Partial Public Class PelbeNorDataGridView
             End If
             m_BillLoading = False
             SetRowHeader()  '索引会变化
+            ' Under Mono the cell being edited got its editor while its row was still empty; the
+            ' editor shows the value filled in since, or moving on would write the empty text back.
+            If IsCurrentCellInEditMode Then RefreshEdit()
         End Try
     End Sub
     ''' <summary>

@@ -186,6 +186,8 @@ Public Class Part007_DesignedFormTests
         InNewBill(id, Sub(bill)
                           Assert.Equal({"Save", "DaoRuText", "Exits"}, bill.TS.Items.Cast(Of ToolStripItem).Where(Function(b) b.Available).Select(Function(b) b.Name).ToArray())
                           Part040_EventFunctionTests.PickFile(file, Sub() Click(bill.TS, "DaoRuText"))
+                          ' The user then goes to the second line.
+                          ModalDriver.Watch(Sub() bill.DG.CurrentCell = bill.DG.Rows(1).Cells("FEPm"))
                           Assert.Equal({"螺丝|4", "螺母|6"}, bill.DG.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) r.Cells("FEPm").Value & "|" & CDec(r.Cells("FEQty").Value)).ToArray())
                       End Sub)
     End Sub
