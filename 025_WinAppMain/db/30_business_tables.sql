@@ -3,7 +3,7 @@
 -- form definition (006 TextEditTrans) gives it: FID, FNo, FHName, FBiller, FParentID (tree group),
 -- FHBranchID, FDeleted (-150 in use, -151 stopped), FHCDate, FHNamePingYin (pinyin initials).
 
--- items: 002, 003 (FHDanJia price, FHZheKou discount), 016, 024, 027, 033
+-- items: 002, 003 (FHDanJia price, FHZheKou discount), 016, 024, 027 (FHSuppNoID supplier, FHTiQianQi lead time in days), 033
 create table bsitem (
   FID int not null primary key,
   FNo varchar(100) not null default(''),
@@ -25,7 +25,9 @@ create table bsitem (
   FHBianDong decimal(28,14) not null default(0),
   FHGongDing decimal(28,14) not null default(0),
   FHDanJia decimal(28,10) not null default(0),
-  FHZheKou decimal(28,10) not null default(1)
+  FHZheKou decimal(28,10) not null default(1),
+  FHSuppNoID int not null default(0),
+  FHTiQianQi int not null default(0)
 )
 -- stores: 001, 002, 003, 016, 045 (FHBuMenID = the branch that keeps the store, FHLevel = price level A-D of a shop)
 create table bsstore (
@@ -95,6 +97,12 @@ create table SaOrder (
   FHBranchID int not null default(0),
   FHCDate datetime not null default(getdate())
 )
+-- sales order lines: 027 (item, quantity, delivery date FEJiaoHuoTime)
+create table SaOrderEntry (FEID int not null,
+  FEIndex int not null default(0),
+  FEItemNoID int not null default(0),
+  FEQty decimal(28,10) not null default(0),
+  FEJiaoHuoTime datetime null)
 create table PuOrder (
   FID int not null primary key,
   FNo varchar(100) not null default(''),
@@ -153,4 +161,18 @@ create table bszhiyuan (FID int not null primary key, FNo varchar(100) not null 
   FHGongShi varchar(2000) not null default(''), FHSX decimal(28,10) not null default(0),
   FHFenji varchar(50) not null default(''), FHYXZH varchar(200) not null default(''), FHYXMM varchar(100) not null default(''),
   FHSMTP varchar(200) not null default(''), FHJiBenGongZi decimal(18,2) not null default(0))
+GO
+
+-- the MRP gross requirements: 027 writes them, 016 reads them
+create table MrpMaoXuQiu (FHItemID int not null default(0),
+  FHQty decimal(28,10) not null default(0),
+  FHNeedDate datetime null,
+  FHTempID int not null default(0),
+  FHBillID int not null default(0),
+  FHEntryID int not null default(0),
+  FHBillNo varchar(50) not null default(''),
+  FPTypeID int not null default(0),
+  FHBomID int not null default(0),
+  FHSuppID int not null default(0))
+insert into BsMaxID(FTable,FID) values('PuOrder',0)
 GO

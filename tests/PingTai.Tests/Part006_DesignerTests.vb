@@ -13,36 +13,49 @@ Public Class Part006_DesignerTests
     Private ReadOnly m_Saved As Object()
 
     Public Sub New(db As DatabaseFixture)
-        ' Signed in as Admin with a session row, as the login leaves it.
+        m_Saved = SignIn()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        SignOut(m_Saved)
+    End Sub
+
+    ' Signed in as Admin with a session row, as the login leaves it; the globals it replaces.
+    Friend Shared Function SignIn() As Object()
         PelbeNorEnum.g_SystemTime = Now
         PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
-        m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath}
+        Dim saved As Object() = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath, PelbeNorEnum.g_UserName}
         ' The program folder, where the 006 classes named by the template rows are loaded from.
         PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
         BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
         PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
         PelbeNorEnum.g_UserID = "Admin"
+        PelbeNorEnum.g_UserName = "管理员"
         ' The toolbar sets and lookup tables frmMain loads at start.
         PelbeNorEnum.g_SelectedItemTableNameDs = BaseFunction.GetDataSet("select FID, FHeadTable from bstransaction where ftype=-1 order by fid")
         For Each t As Integer In {110, 111, 112, 113, 114}
             GetType(PelbeNorEnum).GetField("g_ButtonDs_" & t).SetValue(Nothing, BaseFunction.GetDataSet("select * from bsbutton where fhtype=-" & t & " order by FHIndex,fid"))
         Next
-    End Sub
+        Return saved
+    End Function
 
-    Public Sub Dispose() Implements IDisposable.Dispose
-        PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_ZhanDianID = m_Saved(1) : PelbeNorEnum.g_AppPath = m_Saved(2)
+    Friend Shared Sub SignOut(saved As Object())
+        PelbeNorEnum.g_UserID = saved(0) : PelbeNorEnum.g_ZhanDianID = saved(1) : PelbeNorEnum.g_AppPath = saved(2) : PelbeNorEnum.g_UserName = saved(3)
     End Sub
 
     ' The form-definition editor as the designer's "Add" opens it (BrowerTrans.EditTransaction),
     ' a kind picked in its FHType box, then saved.
-    Friend Shared Function DefineForm(kind As String, description As String, headTable As String) As Integer
+    Friend Shared Function DefineForm(kind As String, description As String, headTable As String, Optional more As Action(Of BaseText) = Nothing) As Integer
         Dim f As BaseText = Nothing
         ModalDriver.Watch(Sub() f = New ClsPub().ShowBaseText(Nothing, False, "BaseEdit-103", -103, New Hashtable From {{"FType", 0}, {"FParentID", 1}}))
         Try
             Dim kindBox As ComboBox = CType(f.Controls.Find("FHType", True)(0), ComboBox)
-            ModalDriver.Watch(Sub() kindBox.SelectedIndex = kindBox.Items.Cast(Of Object).ToList().FindIndex(Function(o) kindBox.GetItemText(o).Contains(kind)))
+            ' The kind of that name, else the first whose name holds it.
+            Dim kinds = kindBox.Items.Cast(Of Object).Select(Function(o) kindBox.GetItemText(o)).ToList()
+            ModalDriver.Watch(Sub() kindBox.SelectedIndex = If(kinds.Contains(kind), kinds.IndexOf(kind), kinds.FindIndex(Function(k) k.Contains(kind))))
             f.SetHeadCtlText("FDescription", description)
             f.SetHeadCtlText("FHeadTable", headTable)
+            If more IsNot Nothing Then more(f)
             Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
             Return CInt(f.GetHeadText("FID"))
         Finally
@@ -64,7 +77,13 @@ Public Class Part006_DesignerTests
     End Sub
 
     ' The field editor (frmSelfDefAdd) as the designer opens it for a new number field, saved.
-    Private Shared Sub AddNumberField(id As Integer, page As Integer, headText As String, mapName As String)
+    Friend Shared Sub AddNumberField(id As Integer, page As Integer, headText As String, mapName As String)
+        AddField(id, page, headText, mapName, 1)
+    End Sub
+
+    ' A new field of the data type at index dataType (字符, 数字, 日期, 整数, ...), with what more
+    ' sets in the editor before it is saved.
+    Friend Shared Sub AddField(id As Integer, page As Integer, headText As String, mapName As String, dataType As Integer, Optional more As Action(Of Form) = Nothing)
         Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Using f As New Pelbenor.PingTai.BillTransaction.frmSelfDefAdd With {.m_FTempID = id, .m_FPage = page, .m_FID = 0}
             Dim t As Type = f.GetType()
@@ -73,7 +92,8 @@ Public Class Part006_DesignerTests
                     t.GetMethod("frmSelfDefAdd_Load", Flags).Invoke(f, New Object() {f, EventArgs.Empty})
                     CType(f.Controls.Find("TxtHeadText", True)(0), TextBox).Text = headText
                     CType(f.Controls.Find("TxtColName", True)(0), TextBox).Text = mapName
-                    CType(f.Controls.Find("ComboColDataType", True)(0), ComboBox).SelectedIndex = 1
+                    CType(f.Controls.Find("ComboColDataType", True)(0), ComboBox).SelectedIndex = dataType
+                    If more IsNot Nothing Then more(f)
                     Dim tb As ToolBar = CType(f.Controls.Find("TB", True)(0), ToolBar)
                     Dim save As ToolBarButton = tb.Buttons.Cast(Of ToolBarButton).First(Function(b) b.Text = "保存")
                     t.GetMethod("TB_ButtonClick", Flags).Invoke(f, New Object() {tb, New ToolBarButtonClickEventArgs(save)})
@@ -92,7 +112,7 @@ Public Class Part006_DesignerTests
     End Sub
 
     ' The menu manager's editor (-100) on a new menu node, linked to form id, saved.
-    Private Shared Function PutOnMenu(id As Integer, node As Integer) As List(Of String)
+    Friend Shared Function PutOnMenu(id As Integer, node As Integer) As List(Of String)
         BaseFunction.ExecNoReturn("insert into tgroup(FID,FNo,FName,FType,FParentID) values(" & node & ",'" & node & "','菜单" & node & "',-100,-33)")
         Dim f As BaseText = Nothing
         ModalDriver.Watch(Sub() f = New ClsPub().ShowBaseText(Nothing, False, "BaseEdit-100", -100, New Hashtable From {{"FParentID", node}}))
