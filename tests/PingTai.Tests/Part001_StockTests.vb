@@ -8,43 +8,16 @@ Friend Module ShopSession
     Public Const S01 As Integer = 916021, S02 As Integer = 916022, FZ001 As Integer = 916061, FZ002 As Integer = 916062
     Public Const Red As Integer = 916051, Black As Integer = 916052, White As Integer = 916053, SizeM As Integer = 916032, SizeL As Integer = 916033
 
+    ' Admin signed in (ProgramSession.SignIn) with the branch of the user and the branch tables frmMain loads.
     Sub SignIn()
-        PelbeNorEnum.g_SystemTime = Now
-        PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
-        PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
-        BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
-        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
-        PelbeNorEnum.g_UserID = "Admin" : PelbeNorEnum.g_UserName = "Admin" : PelbeNorEnum.g_UserFID = 1
+        ProgramSession.SignIn()
         PelbeNorEnum.g_BranchID = CInt(BaseFunction.ExecReturnName("select FHBranchID from bsuser where FNo='Admin'", "FHBranchID"))
-        PelbeNorEnum.g_SelectedItemTableNameDs = BaseFunction.GetDataSet("select FID, FHeadTable from bstransaction where ftype=-1 order by fid")
         PelbeNorEnum.g_Check_Close_ZuoFei_Ds = BaseFunction.GetDataSet("select * from bssubmessage where fparentid in (385,386,387) order by fparentid,fno")
         PelbeNorEnum.g_UseBranchManageDt = BaseFunction.GetDataTable("select FID,FHKey,FBillID,FHRealValue from SysItem where fhkey='UseBranchManage'")
-        For Each t As Integer In {110, 111, 112, 113, 114}
-            GetType(PelbeNorEnum).GetField("g_ButtonDs_" & t).SetValue(Nothing, BaseFunction.GetDataSet("select * from bsbutton where fhtype=-" & t & " order by FHIndex,fid"))
-        Next
     End Sub
 
     Function Qty(item As Integer, store As Integer, color As Integer, size As Integer) As Decimal
         Return CDec(Val(BaseFunction.ExecReturnName("select isnull(sum(FQty),0) q from fzstoreqty where FID=" & item & " and FStID=" & store & " and FColorID=" & color & " and FSizeID=" & size, "q")))
-    End Function
-
-    ' A new bill of the template as its menu opens it (the list's editor, BaseTextDG with the module class).
-    Function NewBill(tempID As Integer) As BaseTextDG
-        Dim f As BaseTextDG = Nothing
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(tempID, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
-        Return f
-    End Function
-
-    Function OpenBill(tempID As Integer, fid As Integer) As BaseTextDG
-        Dim f As BaseTextDG = Nothing
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(tempID, fid, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
-        Return f
-    End Function
-
-    Function OpenList(tempID As Integer) As BaseDGView
-        Dim f As BaseDGView = Nothing
-        ModalDriver.Watch(Sub() f = CType(New ClsPub().ShowFrom(Nothing, False, "L" & tempID, tempID), BaseDGView))
-        Return f
     End Function
 
     ' A head lookup filled as a pick leaves it (code, id, name).
@@ -53,7 +26,6 @@ Friend Module ShopSession
         f.SetHeadCtlText(field & "_" & idField, store.ToString)
     End Sub
 
-    ' One grid line: item (when the bill has FEItemNo), colour and quantities by size id.
     ' Runs open (a click that shows a modal dialog T) and, once the dialog shows, work in it; work
     ' must not block (a click that raises a box goes through BeginInvoke). The dialog is closed on
     ' the next tick if still open. Gives the texts of the message boxes raised meanwhile (closed).
@@ -61,8 +33,8 @@ Friend Module ShopSession
         Dim failure As Exception = Nothing, seen As Boolean, shown As New List(Of String)
         Dim tick As New Timer With {.Interval = 50}
         AddHandler tick.Tick, Sub()
-                                  For Each b As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox")).ToArray()
-                                      shown.Add(CStr(b.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(b)))
+                                  For Each b As Form In ModalDriver.MessageBoxes()
+                                      shown.Add(ModalDriver.BoxText(b))
                                       b.Close()
                                   Next
                                   Dim d = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible)
@@ -90,19 +62,7 @@ Friend Module ShopSession
         Return shown
     End Function
 
-    ' A toolbar click as the user makes it, without watching message boxes (for InDialog).
-    Sub Press(ts As ToolStrip, name As String)
-        GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ts, {New ToolStripItemClickedEventArgs(ts.Items(name))})
-    End Sub
-
-    ' The line of a bill list (one row per entry line) of the bill fid, made the current row.
-    Sub SelectBill(l As BaseDGView, fid As Integer)
-        l.DgView.Reflash()
-        Dim row = l.DgView.DG.Rows.Cast(Of DataGridViewRow).First(Function(r) Val(r.Cells("FID").Value & "") = fid)
-        l.DgView.DG.CurrentCell = row.Cells("FNo")
-        row.Selected = True
-    End Sub
-
+    ' One grid line: item (when the bill has FEItemNo), colour and quantities by size id.
     Sub Line(f As BaseTextDG, row As Integer, item As Integer, color As Integer, ParamArray sizeQty() As Integer)
         While f.DG.Rows.Count <= row + 1
             f.DG.Rows.Add()
@@ -128,7 +88,7 @@ Public Class Part001_StockTests
     ' A transfer of 4 red M FZ001 from S01 to S02, entered as its menu opens it: the list's 新增
     ' opens the bill, which is saved with its own toolbar's 保存.
     Private Shared Function SavedTransfer() As Integer
-        Dim l = OpenList(10100), fid As Integer
+        Dim l = OpenForm(Of BaseDGView)(10100, "L10100"), fid As Integer
         Try
             Assert.Equal({"保存成功"}, InDialog(Of BaseTextDG)(Sub(f)
                                                                SetStore(f, "FHStNoChu", "FHStNoIDChu", S01)
@@ -149,22 +109,22 @@ Public Class Part001_StockTests
     Public Sub Transfer_AuditedFromTheList_MovesStockFromOneStoreToTheOther()
         Dim fid = SavedTransfer()
         Dim before = Qty(FZ001, S01, Red, SizeM), there = Qty(FZ001, S02, Red, SizeM)
-        Dim l = OpenList(10100)
+        Dim l = OpenForm(Of BaseDGView)(10100, "L10100")
         Try
             ' Dispatch (level 0) takes the goods out of S01, receipt (level 1) puts them into S02.
-            SelectBill(l, fid)
+            SelectRow(l, fid)
             Assert.Equal({"审核成功"}, Click(l.DgView.TS, "Check"))
             Assert.Equal(before - 4, Qty(FZ001, S01, Red, SizeM))
             Assert.Equal(there, Qty(FZ001, S02, Red, SizeM))
-            SelectBill(l, fid)
+            SelectRow(l, fid)
             Assert.Equal({"审核成功"}, Click(l.DgView.TS, "Check"))
             Assert.Equal(there + 4, Qty(FZ001, S02, Red, SizeM))
             ' Un-audit undoes the last level only.
-            SelectBill(l, fid)
+            SelectRow(l, fid)
             Assert.Equal({"反审核成功"}, Click(l.DgView.TS, "UnCheck"))
             Assert.Equal(there, Qty(FZ001, S02, Red, SizeM))
             Assert.Equal(before - 4, Qty(FZ001, S01, Red, SizeM))
-            SelectBill(l, fid)
+            SelectRow(l, fid)
             Assert.Equal({"审核成功"}, Click(l.DgView.TS, "Check"))
         Finally
             l.Close()
@@ -175,7 +135,7 @@ Public Class Part001_StockTests
     Public Sub Transfer_AuditedInTheBill_MovesStockAndLocksTheBill()
         Dim fid = SavedTransfer()
         Dim before = Qty(FZ001, S01, Red, SizeM), there = Qty(FZ001, S02, Red, SizeM)
-        Dim f = OpenBill(10100, fid)
+        Dim f = OpenEdit(Of BaseTextDG)(10100, fid)
         Try
             Assert.Equal({"审核成功"}, Click(f.TS, "Check"))
             Assert.Equal(before - 4, Qty(FZ001, S01, Red, SizeM))
@@ -199,7 +159,7 @@ Public Class Part001_StockTests
             "insert into BsStore(FID,FNo,FHName,FHBuMenID) values(916029,'X2','外店二',916999)" & vbCrLf &
             "insert into FZDiaoBoDan(FID,FNo,FHStNoIDChu,FHStNoID) values(916998,'X',916028,916029)" & vbCrLf &
             "insert into FZDiaoBoDanEntry(FEID,FEIndex,FEItemNoID,FEColorNoID,FESize,FEQty) values(916998,1,916061,916051,916032,1)")
-        Dim l = OpenList(10100)
+        Dim l = OpenForm(Of BaseDGView)(10100, "L10100")
         Try
             l.DgView.Reflash()
             Dim ids = l.DgView.DG.Rows.Cast(Of DataGridViewRow).Select(Function(r) CInt(Val(r.Cells("FID").Value & ""))).ToList()
@@ -211,17 +171,9 @@ Public Class Part001_StockTests
         End Try
     End Sub
 
-    ' Text typed into a cell of the first line, then the next cell entered.
-    Private Shared Sub TypeCell(f As BaseTextDG, column As String, text As String, nextColumn As String)
-        f.DG.CurrentCell = f.DG.Rows(0).Cells(column)
-        f.DG.BeginEdit(True)
-        f.DG.EditingControl.Text = text
-        ModalDriver.Watch(Sub() f.DG.CurrentCell = f.DG.Rows(0).Cells(nextColumn))
-    End Sub
-
     <Fact>
     Public Sub TransferLine_SizesGivePiecesAmountsStockPriceAndSizeList()
-        Dim f = NewBill(10100)
+        Dim f = OpenEdit(Of BaseTextDG)(10100, 0)
         Try
             SetStore(f, "FHStNoChu", "FHStNoIDChu", S01)
             ' The item and colour codes typed into their cells are looked up when the cell is left.
@@ -232,7 +184,8 @@ Public Class Part001_StockTests
             Assert.True(f.DG.Rows(0).Cells("FESize_916034").ReadOnly)
             Assert.False(f.DG.Rows(0).Cells("FESize_916032").ReadOnly)
             ' The colour code typed into its cell is looked up when the cell is left.
-            TypeCell(f, "FEColorNo", "C01", "FEXSDJ")
+            Part008_DefectTests.TypeInto(f.DG, 0, "FEColorNo", "C01")
+            ModalDriver.Watch(Sub() f.DG.CurrentCell = f.DG.Rows(0).Cells("FEXSDJ"))
             Assert.Equal(Red.ToString, f.DG.GetGridCellValue(0, "FEColorNo_FEColorNoID"))
             ' The stock price of S01's red FZ001 (amount over quantity).
             Dim price = BaseFunction.RoundDec(Val(BaseFunction.ExecReturnName("select sum(FAmount)/sum(FQty) p from fzstoreqty where FID=916061 and FStID=916021 and FColorID=916051", "p")), 2)
@@ -252,7 +205,7 @@ Public Class Part001_StockTests
 
     <Fact>
     Public Sub ColourPick_OffersOnlyTheItemsColours()
-        Dim f = NewBill(10100)
+        Dim f = OpenEdit(Of BaseTextDG)(10100, 0)
         Try
             f.DG.Rows(0).Cells("FEItemNo_FEItemNoID").Value = FZ002
             f.DG.CurrentCell = f.DG.Rows(0).Cells("FEColorNo")
@@ -263,8 +216,7 @@ Public Class Part001_StockTests
                     Dim t = CType(dg.DataSource, DataTable)
                     Assert.Equal({"C02", "C03"}, t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("FNo"))).OrderBy(Function(x) x).ToArray())
                     dg.CurrentCell = New DataGridCell(t.Rows.IndexOf(t.Select("FNo='C03'")(0)), 0)
-                    Dim tb = CType(p.Controls.Find("TB", True)(0), ToolBar)
-                    GetType(ToolBar).GetMethod("OnButtonClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tb, {New ToolBarButtonClickEventArgs(tb.Buttons.Cast(Of ToolBarButton)().First(Function(b) b.Text = "选择"))})
+                    Part013_PickListTests.PressSelect(p)
                 End Sub,
                 Sub()
                     ' F7 in the cell's editor asks for the pick list.
@@ -281,7 +233,7 @@ Public Class Part001_StockTests
     <Fact>
     Public Sub Receipt_DeletedFromTheList_TakesItsQuantitiesBackOutOfStock()
         Dim before = Qty(FZ001, S01, Black, SizeL), fid As Integer
-        Dim f = NewBill(10073)
+        Dim f = OpenEdit(Of BaseTextDG)(10073, 0)
         Try
             SetStore(f, "FHStNo", "FHStNoID", S01)
             f.SetHeadCtlText("FHItemNo", "FZ001") : f.SetHeadCtlText("FHItemNo_FHItemNoID", FZ001.ToString) : f.SetHeadCtlText("FHItemNo_FHPrice", "40")
@@ -292,9 +244,9 @@ Public Class Part001_StockTests
             f.Close()
         End Try
         Assert.Equal(before + 3, Qty(FZ001, S01, Black, SizeL))
-        Dim l = OpenList(10073)
+        Dim l = OpenForm(Of BaseDGView)(10073, "L10073")
         Try
-            SelectBill(l, fid)
+            SelectRow(l, fid)
             Assert.Equal({"总共将删除: 1 张单据.点<是>确认删除,点<否>取消删除"}, Click(l.DgView.TS, "Delete"))
         Finally
             l.Close()
@@ -305,7 +257,7 @@ Public Class Part001_StockTests
 
     <Fact>
     Public Sub ReceiptLineDeleted_HeadTotalsFollow()
-        Dim f = NewBill(10073)
+        Dim f = OpenEdit(Of BaseTextDG)(10073, 0)
         Try
             f.SetHeadCtlText("FHItemNo_FHPrice", "40")
             Line(f, 0, FZ001, Red, SizeM, 2)
@@ -323,7 +275,7 @@ Public Class Part001_StockTests
     <Fact>
     Public Sub ReceiptEdited_MovesStockByTheDifferenceOnly()
         Dim before = Qty(FZ002, S02, White, SizeM), fid As Integer
-        Dim f = NewBill(10090)
+        Dim f = OpenEdit(Of BaseTextDG)(10090, 0)
         Try
             SetStore(f, "FHStNo", "FHStNoID", S02)
             Line(f, 0, FZ002, White, SizeM, 5)
@@ -333,7 +285,7 @@ Public Class Part001_StockTests
             f.Close()
         End Try
         Assert.Equal(before + 5, Qty(FZ002, S02, White, SizeM))
-        f = OpenBill(10090, fid)
+        f = OpenEdit(Of BaseTextDG)(10090, fid)
         Try
             Assert.Equal("5", f.DG.Rows(0).Cells("FESize_" & SizeM).Value.ToString)
             f.DG.Rows(0).Cells("FESize_" & SizeM).Value = 8
@@ -346,7 +298,7 @@ Public Class Part001_StockTests
 
     ' A saved stocktake of S02 counting lines (item, colour, size, quantity).
     Private Shared Function SavedCount(ParamArray lines()() As Integer) As Integer
-        Dim f = NewBill(10222)
+        Dim f = OpenEdit(Of BaseTextDG)(10222, 0)
         Try
             SetStore(f, "FHStNo", "FHStNoID", S02)
             For i As Integer = 0 To lines.Length - 1
@@ -364,7 +316,7 @@ Public Class Part001_StockTests
         BaseFunction.ExecNoReturn("delete from fzstoreqty where FID=916062 and FStID=916022 and FColorID=916052 and FSizeID=916033" & vbCrLf &
             "insert into fzstoreqty(FID,FStID,FSizeID,FColorID,FQty,FAmount) values(916062,916022,916033,916052,9,540)")
         Dim fid = SavedCount({FZ002, Black, SizeL, 7})
-        Dim f = OpenBill(10222, fid)
+        Dim f = OpenEdit(Of BaseTextDG)(10222, fid)
         Try
             Assert.False(f.TS.Items("UnCheck").Visible)
             Assert.Equal({"审核成功"}, Click(f.TS, "Check"))
@@ -382,7 +334,7 @@ Public Class Part001_StockTests
     Public Sub Stocktake_RefusedWhileATransferIsNotFullyAudited_AndForARepeatedLine()
         Dim transfer = SavedTransfer()
         Try
-            Dim f = NewBill(10222)
+            Dim f = OpenEdit(Of BaseTextDG)(10222, 0)
             Try
                 SetStore(f, "FHStNo", "FHStNoID", S02)
                 Line(f, 0, FZ002, Black, SizeL, 1)
@@ -394,7 +346,7 @@ Public Class Part001_StockTests
         Finally
             BaseFunction.ExecNoReturn("delete from FZDiaoBoDanEntry where FEID=" & transfer & " delete from FZDiaoBoDan where FID=" & transfer)
         End Try
-        Dim g = NewBill(10222)
+        Dim g = OpenEdit(Of BaseTextDG)(10222, 0)
         Try
             SetStore(g, "FHStNo", "FHStNoID", S02)
             Line(g, 0, FZ002, Black, SizeL, 1)
@@ -409,7 +361,7 @@ Public Class Part001_StockTests
     <Fact>
     Public Sub Stocktake_DeletedFromTheList_RebuildsItsItemsStockFromTheBills()
         ' White L FZ002 in S02: 2 received, the stock row drifted to 99.
-        Dim f = NewBill(10090)
+        Dim f = OpenEdit(Of BaseTextDG)(10090, 0)
         Try
             SetStore(f, "FHStNo", "FHStNoID", S02)
             Line(f, 0, FZ002, White, SizeL, 2)
@@ -420,10 +372,10 @@ Public Class Part001_StockTests
         Dim received = BaseFunction.ExecReturnName("select sum(b.FEQty) q from FZInStoreEx a,FZInStoreExEntry b where a.FID=b.FEID and a.FHStNoID=916022 and b.FEItemNoID=916062 and b.FEColorNoID=916053 and b.FESize=916033", "q")
         BaseFunction.ExecNoReturn("update fzstoreqty set FQty=99 where FID=916062 and FStID=916022 and FColorID=916053 and FSizeID=916033")
         Dim fid = SavedCount({FZ002, White, SizeL, 1})
-        Dim l = OpenList(10222)
+        Dim l = OpenForm(Of BaseDGView)(10222, "L10222")
         Try
             Assert.False(l.DgView.TS.Items("Check").Visible)
-            SelectBill(l, fid)
+            SelectRow(l, fid)
             Click(l.DgView.TS, "Delete")
         Finally
             l.Close()
@@ -433,7 +385,7 @@ Public Class Part001_StockTests
 
     <Fact>
     Public Sub StockList_DetailShowsTheItemsStockByColourAndSize()
-        Dim l = OpenList(10076), shown As String() = Nothing
+        Dim l = OpenForm(Of BaseDGView)(10076, "L10076"), shown As String() = Nothing
         Try
             Dim row = l.DgView.DG.Rows.Cast(Of DataGridViewRow).First(Function(r) CInt(r.Cells("FItemNoID").Value) = FZ001 And CInt(r.Cells("FStNoID").Value) = S01)
             l.DgView.DG.CurrentCell = row.Cells("FItemNo")
@@ -455,7 +407,7 @@ Public Class Part001_StockTests
 
     <Fact>
     Public Sub MonthEnd_KeepsTheMonthsClosingStock()
-        Dim l = OpenList(10223)
+        Dim l = OpenForm(Of BaseDGView)(10223, "L10223")
         Try
             Dim boxes = InDialog(Of PelbeNor.LorvoNia.StYueJie)(
                 Sub(d)

@@ -9,106 +9,22 @@ Imports WinAppMain
 Friend Class SalesDesk
     Implements IDisposable
     Public ReadOnly Main As frmMain
-    Private ReadOnly m_Known As New HashSet(Of Form)
 
     Public Sub New()
-        PelbeNorEnum.g_UserFID = 1 : PelbeNorEnum.g_UserID = "Admin" : PelbeNorEnum.g_UserName = "Admin"
-        PelbeNorEnum.g_BranchID = 0 : PelbeNorEnum.g_BranchAccount = False : PelbeNorEnum.g_LoginType = ""
-        PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
-        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("insert into bsdenglu(FHUserID,FHUserName) values(1,'Admin') select cast(scope_identity() as int) FID", "FID"))
-        Main = New frmMain With {.m_strCmd = "", .M_LoginText = ""}
-        ModalDriver.Watch(Sub()
-                              Main.AddManu()
-                              Main.Show()
-                          End Sub)
-        m_Known.UnionWith(Application.OpenForms.Cast(Of Form))
+        ProgramSession.SignIn()
+        PelbeNorEnum.g_BranchID = 0 : PelbeNorEnum.g_BranchAccount = False
+        Main = MainWindow(True)
     End Sub
 
     ' The menu item (tgroup FID) clicked; the form it opened.
     Public Function Open(menuID As Integer) As Form
-        Dim item = FindItem(Main.Menu.MenuItems, menuID.ToString)
-        Assert.NotNull(item)
-        ModalDriver.Watch(Sub() item.PerformClick())
-        Dim opened = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) Not m_Known.Contains(f))
-        Assert.NotNull(opened)
-        m_Known.Add(opened)
-        Return opened
+        Return OpenFromMenu(Main, menuID.ToString)
     End Function
 
     ' A list toolbar button (Add, Edit) clicked: work runs on the modal editor it opens, which is then
-    ' closed. A message box outside work fails the test with its text.
+    ' closed. A message box outside work fails the test.
     Public Shared Sub Edit(Of T As Form)(list As BaseDGView, button As String, work As Action(Of T))
-        Dim tick As New Timer With {.Interval = 50}
-        Dim failure As Exception = Nothing, ran, inWork As Boolean, shown As String = Nothing
-        AddHandler tick.Tick, Sub()
-                                  If inWork Then Exit Sub
-                                  For Each b In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox")).ToArray()
-                                      shown = If(shown, CStr(b.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(b)))
-                                      b.Close()
-                                  Next
-                                  Dim f = Application.OpenForms.OfType(Of T)().LastOrDefault(Function(x) x.Modal AndAlso x.Visible)
-                                  If f Is Nothing OrElse ran Then Exit Sub
-                                  ran = True : inWork = True
-                                  Try
-                                      work(f)
-                                  Catch ex As Exception
-                                      failure = ex
-                                  Finally
-                                      inWork = False
-                                  End Try
-                                  f.Close()
-                              End Sub
-        tick.Start()
-        Try
-            Dim raise = GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            raise.Invoke(list.DgView.TS, {New ToolStripItemClickedEventArgs(list.DgView.TS.Items(button))})
-        Finally
-            tick.Dispose()
-        End Try
-        If failure IsNot Nothing Then Throw New Exception("in the editor", failure)
-        If shown IsNot Nothing Then Throw New Exception("message box: " & shown)
-        Assert.True(ran, button & " opened no " & GetType(T).Name)
-    End Sub
-
-    ' A modal dialog of type T that open shows: work runs on it, then it is closed if still open.
-    Public Shared Sub Dialog(Of T As Form)(work As Action(Of T), open As Action)
-        Dim tick As New Timer With {.Interval = 50}
-        Dim failure As Exception = Nothing, ran As Boolean
-        AddHandler tick.Tick, Sub()
-                                  Dim d = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible)
-                                  If d Is Nothing Then Exit Sub
-                                  tick.Stop()
-                                  ran = True
-                                  Try
-                                      work(d)
-                                  Catch ex As Exception
-                                      failure = ex
-                                  End Try
-                                  If d.Visible Then d.Close()
-                              End Sub
-        tick.Start()
-        Try
-            ModalDriver.Watch(open)
-        Finally
-            tick.Dispose()
-        End Try
-        If failure IsNot Nothing Then Throw New Exception("in the dialog", failure)
-        Assert.True(ran, "no " & GetType(T).Name)
-    End Sub
-
-    ' The user leaves a head field (after typing into it): the form's Leave handlers run.
-    Public Shared Sub Leave(f As Control, name As String)
-        Dim c = f.Controls.Find(name, True)(0)
-        ModalDriver.Watch(Sub() GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty}))
-    End Sub
-
-    ' The list's current row is the record with this FID (as a click on it selects it).
-    Public Shared Sub SelectRow(list As BaseDGView, fid As Integer)
-        list.DgView.Reflash()
-        Dim row = list.DgView.DG.Rows.Cast(Of DataGridViewRow)().First(Function(r) Val(r.Cells("FID").Value) = fid)
-        list.DgView.DG.CurrentCell = row.Cells.Cast(Of DataGridViewCell)().First(Function(c) c.Visible)
-        list.DgView.DG.ClearSelection()
-        row.Selected = True
+        Assert.Empty(ModalDriver.ClickInto(list.DgView.TS, button, work))
     End Sub
 
     ' The account type of the data file (BsSystemProfile AccountType, which frmMain reads at start).
@@ -116,21 +32,11 @@ Friend Class SalesDesk
         BaseFunction.ExecNoReturn("update BsSystemProfile set FValue='" & value & "' where FKey='AccountType'")
     End Sub
 
-    Private Shared Function FindItem(items As Menu.MenuItemCollection, name As String) As MenuItem
-        For Each m As MenuItem In items
-            If m.Name = name Then Return m
-            Dim found = FindItem(m.MenuItems, name)
-            If found IsNot Nothing Then Return found
-        Next
-        Return Nothing
-    End Function
-
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x IsNot Main AndAlso Not x.IsMdiChild AndAlso x.Visible).ToArray()
             f.Close()
         Next
-        For Each c In Main.MdiChildren : c.Close() : Next
-        Main.Dispose()
+        CloseMainWindow(Main)
         SetAccountType("")
         PelbeNorEnum.g_AccountType = ""
     End Sub
@@ -190,7 +96,7 @@ Public Class Part002_DistributionTests
             Assert.Equal("1001:917301:10:35|1001:917302:20:35|1001:917303:5:35|1003:917301:0:70|1003:917302:70:70|1003:917303:0:70",
                          String.Join("|", BaseFunction.GetDataTable("select i.FNo,e.FECustID,e.FEQty,e.FEHeJi from PelbeNorHPSCDEntry e,bsitem i where e.FEItemNoID=i.FID and e.FECustID between 917300 and 917399 and e.FEID=" & fid & " order by e.FEIndex", "T").Rows.Cast(Of DataRow)().Select(Function(r) String.Format("{0}:{1}:{2:0.##}:{3:0.##}", r(0), r(1), r(2), r(3)))))
             ' Opened again from the list, the bill shows its quantities; shift and type can no longer change.
-            SalesDesk.SelectRow(list, fid)
+            SelectRow(list, fid)
             SalesDesk.Edit(Of BaseTextDG)(list, "Edit", Sub(f)
                                                            Assert.Equal({"1001|10|20|5|35", "1003|0|70|0|70"}, Lines(f))
                                                            Assert.Equal("早班", Combo(f, "FHBanCi_FName").Text)
@@ -236,8 +142,8 @@ Public Class Part002_DistributionTests
         Using desk As New SalesDesk
             Dim list = CType(desk.Open(917018), BaseDGView)
             ' The allocation button of the loading bill: C01 is the key customer, overflow goes to it (会批).
-            SalesDesk.SelectRow(list, 917751)
-            SalesDesk.Edit(Of BaseTextDG)(list, "Edit", Sub(f) SalesDesk.Dialog(Of PelbeNor.FenveTra.frmFenPeiFangAn)(
+            SelectRow(list, 917751)
+            SalesDesk.Edit(Of BaseTextDG)(list, "Edit", Sub(f) ModalDriver.RunModal(Of PelbeNor.FenveTra.frmFenPeiFangAn)(
                 Sub(d)
                     Dim cust = CType(d.Controls("cbCust"), ComboBox)
                     cust.SelectedIndex = cust.Items.IndexOf("C01 一店")
@@ -246,7 +152,7 @@ Public Class Part002_DistributionTests
                 End Sub, Sub() ModalDriver.Click(f.TS, "FenPei")))
             Assert.Equal("917301|2", BaseFunction.GetSystemProfile("FenveTraPengFenPeiCustID") & "|" & BaseFunction.GetSystemProfile("FenveTraPengJunFenPei"))
             ' 40 loaded where 35 were planned: the 5 over the plan go to C01; the load is saved and leaves the stock.
-            SalesDesk.SelectRow(list, 917751)
+            SelectRow(list, 917751)
             SalesDesk.Edit(Of BaseTextDG)(list, "Edit", Sub(f)
                                                            Assert.Equal({"1001|35|0|0|35"}, Lines(f))
                                                            Type(f.DG, 0, "FERuKu", 40)
@@ -280,7 +186,7 @@ Public Class Part002_DistributionTests
             Dim list = CType(desk.Open(917019), BaseDGView)
             SalesDesk.Edit(Of BaseTextDG)(list, "Add", Sub(f)
                                                           f.SetHeadCtlText("FHDeptNo", "01")
-                                                          SalesDesk.Leave(f, "FHDeptNo")
+                                                          ModalDriver.Leave(f, "FHDeptNo")
                                                           Assert.Equal({"2001|7|7|2", "2002|3.5|3.5|0", "2004|1.75|1.75|0"}, f.DG.Rows.Cast(Of DataGridViewRow)().Where(Function(x) Not x.IsNewRow).
                                                               Select(Function(x) String.Join("|", x.Cells("FEItemNo").Value, Val(x.Cells("FEYingLing").Value), Val(x.Cells("FEQty").Value), Val(x.Cells("FEYue").Value))).ToArray())
                                                           Type(f.DG, 0, "FEQty", 10)

@@ -55,7 +55,7 @@ Public Class Part003_CashierTests
 
     ' A sale of FZ001 red M and a pair of socks to card 8003 (points card, no discount), paid cash.
     Private Shared Function Sale() As DataRow
-        Dim f = NewBill(1110)
+        Dim f = OpenEdit(Of BaseTextDG)(1110, 0)
         Try
             Assert.Empty(Typ(f, "F8*8003"))
             Assert.Empty(Typ(f, "6900001"))
@@ -72,7 +72,7 @@ Public Class Part003_CashierTests
     <Fact>
     Public Sub Checkout_SavesTheSaleWithStockPrices_AndTheMembersPoints()
         Dim points = Member("8001", "FHJIFen"), clothes = Qty(FZ001, S01, Red, SizeM), socks = GoodsQty(P001)
-        Dim f = NewBill(1110)
+        Dim f = OpenEdit(Of BaseTextDG)(1110, 0)
         Try
             Assert.Empty(Typ(f, "F8*8001"))
             Assert.Equal("张三", f.GetHeadText("FHKaNO_FHName"))
@@ -113,7 +113,7 @@ Public Class Part003_CashierTests
         Dim points = Member("8003", "FHJIFen"), times = Member("8003", "FHXiaoFeiTimes"), clothes = Qty(FZ001, S01, Red, SizeM), socks = GoodsQty(P001)
         Dim s = Sale()
         Assert.Equal(points + 109, Member("8003", "FHJIFen"))
-        Dim f = NewBill(1110)
+        Dim f = OpenEdit(Of BaseTextDG)(1110, 0)
         Try
             Assert.Empty(Typ(f, "F35*" & s("FNo")))
             Assert.Equal(CInt(s("FID")), f.m_FID)
@@ -131,7 +131,7 @@ Public Class Part003_CashierTests
     <Fact>
     Public Sub StoredValueCard_PaysFromItsBalance_AndIsRefusedBeyondIt()
         Dim balance = Member("8002", "FHYue")
-        Dim f = NewBill(1110)
+        Dim f = OpenEdit(Of BaseTextDG)(1110, 0)
         Try
             ' The card typed into 会员卡 (leaving the box looks it up).
             Dim card = f.GB.Controls("FHKaNO")
@@ -157,7 +157,7 @@ Public Class Part003_CashierTests
 
     <Fact>
     Public Sub KeyboardCommands_ChangeQuantityDiscountSalesmanAndLines()
-        Dim f = NewBill(1110)
+        Dim f = OpenEdit(Of BaseTextDG)(1110, 0)
         Try
             Assert.Empty(Typ(f, "FZ002"))
             ' FZ002 has a shop price in S01 (119, not the list price 129).
@@ -180,7 +180,7 @@ Public Class Part003_CashierTests
 
     <Fact>
     Public Sub Barcodes_AddClothingByColourAndSize_AndABundleWithItsParts()
-        Dim f = NewBill(1110)
+        Dim f = OpenEdit(Of BaseTextDG)(1110, 0)
         Try
             Assert.Empty(Typ(f, "6900002"))
             Assert.Equal({"FZ002", "C03", "2"}, {f.DG.GetGridCellValue(0, "FEItemNo"), f.DG.GetGridCellValue(0, "FEColorNo"), f.DG.GetGridCellValue(0, "FESize")})
@@ -197,7 +197,7 @@ Public Class Part003_CashierTests
 
     <Fact>
     Public Sub MemberPickAndPointsPayment_FillTheHead()
-        Dim f = NewBill(1110)
+        Dim f = OpenEdit(Of BaseTextDG)(1110, 0)
         Try
             Assert.Empty(TypInto(Of HuiYuan)(f, "F8", Sub(d)
                                                           d.Controls("TextBox1").Text = "李四"
@@ -222,7 +222,7 @@ Public Class Part003_CashierTests
 
     <Fact>
     Public Sub ColourSizePick_SetsTheLinesColourAndSize()
-        Dim f = NewBill(1110)
+        Dim f = OpenEdit(Of BaseTextDG)(1110, 0)
         Try
             Assert.Empty(Typ(f, "FZ001"))
             Assert.Empty(TypInto(Of frmSizeColor)(f, "F29", Sub(d)
@@ -242,7 +242,7 @@ Public Class Part003_CashierTests
         Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "pt003_" & Guid.NewGuid().ToString("N"))
         Environment.SetEnvironmentVariable("PINGTAI_PRINT_DIR", dir)
         Dim s = Sale()
-        Dim f = NewBill(1110)
+        Dim f = OpenEdit(Of BaseTextDG)(1110, 0)
         Try
             Assert.Empty(Typ(f, "F35*" & s("FNo")))
             Assert.Empty(Typ(f, "F26"))
@@ -261,8 +261,7 @@ Public Class Part003_CashierTests
 
     ' The card list (tree list 1094) with the row of a card current.
     Private Shared Function CardList(card As String) As BaseTreeDG
-        Dim l As BaseTreeDG = Nothing
-        ModalDriver.Watch(Sub() l = CType(New ClsPub().ShowFrom(Nothing, False, "L1094", 1094), BaseTreeDG))
+        Dim l = OpenForm(Of BaseTreeDG)(1094, "L1094")
         ' The cards of the group 会员.
         Dim tv = l.Controls.Find("TV", True).OfType(Of TreeView)().First()
         tv.ExpandAll()

@@ -48,22 +48,8 @@ Public Class Part006_DatabaseTests
     Public Sub frmSelfDefAdd_Save_AddsColumnAndTemplateRow()
         BaseFunction.ExecNoReturn("create table PT006Demo (FID int not null primary key, FNo varchar(100) not null default(''), FHName varchar(100) not null default(''))")
         BaseFunction.ExecNoReturn("insert into BsTransaction(FID,FNo,FType,FDescription,FFormName,FHeadTable,FHBillTypeID) values(990601,'990601',-1,'演示','演示','PT006Demo',0)")
-        Const Flags As System.Reflection.BindingFlags = System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance
-        Using f As New frmSelfDefAdd With {.m_FTempID = 990601, .m_FPage = 0, .m_FID = 0}
-            Dim t As Type = GetType(frmSelfDefAdd)
-            Dim boxes As Integer = Part008_GridEditTests.ClosingMessageBoxes(
-                Sub()
-                    t.GetMethod("frmSelfDefAdd_Load", Flags).Invoke(f, New Object() {f, EventArgs.Empty})
-                    CType(f.Controls.Find("TxtHeadText", True)(0), TextBox).Text = "数量"
-                    CType(f.Controls.Find("TxtColName", True)(0), TextBox).Text = "FHQty"
-                    CType(f.Controls.Find("ComboColDataType", True)(0), ComboBox).SelectedIndex = 1
-                    CType(f.Controls.Find("TextBox3", True)(0), TextBox).Text = "2"
-                    Dim tb As ToolBar = CType(f.Controls.Find("TB", True)(0), ToolBar)
-                    Dim save As ToolBarButton = tb.Buttons.Cast(Of ToolBarButton).First(Function(b) b.Text = "保存")
-                    t.GetMethod("TB_ButtonClick", Flags).Invoke(f, New Object() {tb, New ToolBarButtonClickEventArgs(save)})
-                End Sub)
-            Assert.Equal(1, boxes)   ' only "保存成功"
-        End Using
+        ' The field editor on the head page: a number field with two decimals, saved ("保存成功" only).
+        Part006_DesignerTests.AddField(990601, 0, "数量", "FHQty", 1, Sub(f) f.Controls.Find("TextBox3", True)(0).Text = "2")
         Assert.Equal(1, BaseFunction.ExecReturnRowCount("select c.name from syscolumns c,sysobjects o where c.id=o.id and o.name='PT006Demo' and c.name='FHQty'"))
         Dim row As DataRow = BaseFunction.GetDataSet("select * from bstemplate where ftype=990601 and mapname='FHQty'").Tables(0).Rows(0)
         Assert.Equal("数量", row("HeadText").ToString)

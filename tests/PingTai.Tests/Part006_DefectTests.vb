@@ -11,30 +11,12 @@ Imports Pelbenor.PingTai.BillTransaction
 ''' </summary>
 <Collection("Database")>
 Public Class Part006_DefectTests
-    Implements IDisposable
+    Inherits SignedInTests
     Private ReadOnly m_Db As DatabaseFixture
-    Private ReadOnly m_Saved As Object()
 
     Public Sub New(db As DatabaseFixture)
+        MyBase.New("Admin", "PingTai")
         m_Db = db
-        ' Signed in as Admin with a session row, as the login leaves it.
-        PelbeNorEnum.g_SystemTime = Now
-        PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
-        m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath, PelbeNorEnum.g_UserFID, PelbeNorEnum.g_UserName, PelbeNorEnum.g_LoginType}
-        PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
-        BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
-        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
-        PelbeNorEnum.g_UserID = "Admin"
-        PelbeNorEnum.g_LoginType = "PingTai"
-        PelbeNorEnum.g_SelectedItemTableNameDs = BaseFunction.GetDataSet("select FID, FHeadTable from bstransaction where ftype=-1 order by fid")
-        For Each t As Integer In {110, 111, 112, 113, 114}
-            GetType(PelbeNorEnum).GetField("g_ButtonDs_" & t).SetValue(Nothing, BaseFunction.GetDataSet("select * from bsbutton where fhtype=-" & t & " order by FHIndex,fid"))
-        Next
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_ZhanDianID = m_Saved(1) : PelbeNorEnum.g_AppPath = m_Saved(2)
-        PelbeNorEnum.g_UserFID = m_Saved(3) : PelbeNorEnum.g_UserName = m_Saved(4) : PelbeNorEnum.g_LoginType = m_Saved(5)
     End Sub
 
     Private Shared Function FindNode(nodes As TreeNodeCollection, tag As Integer) As TreeNode
@@ -48,8 +30,7 @@ Public Class Part006_DefectTests
 
     ' A tree list (ShowFrom of an FType -1 template) with the group of that tag selected by the user.
     Friend Shared Function OpenTreeAt(tempID As Integer, ParamArray path() As Integer) As BaseTreeDG
-        Dim f As BaseTreeDG = Nothing
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowFrom(Nothing, False, "ShowSelf" & tempID, tempID))
+        Dim f = OpenForm(Of BaseTreeDG)(tempID)
         Dim tv As TreeView = CType(f.Controls.Find("TV", True)(0), PelbeNorDataView.PelbeNorTreeView).TV
         For Each tag As Integer In path
             ModalDriver.Watch(Sub() tv.SelectedNode = FindNode(tv.Nodes, tag))
@@ -97,25 +78,14 @@ Public Class Part006_DefectTests
     Public Sub DesignedBill_WithASavedLookupName_SavesTwoLinesAndReadsThemBack()
         Dim id As Integer = Part006_DesignerTests.DefineForm("单据", "领料", "PT6Pick")
         ' The field editor on the lines page: a lookup of the users (template 9) whose name is saved.
-        Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Using fe As New frmSelfDefAdd With {.m_FTempID = id, .m_FPage = 1, .m_FID = 0}
-            Dim t As Type = fe.GetType()
-            Dim shown = Boxes(Sub()
-                                  t.GetMethod("frmSelfDefAdd_Load", Flags).Invoke(fe, New Object() {fe, EventArgs.Empty})
-                                  fe.Controls.Find("TxtHeadText", True)(0).Text = "领料人"
-                                  fe.Controls.Find("TxtColName", True)(0).Text = "FEMan"
-                                  CType(fe.Controls.Find("ComboColDataType", True)(0), ComboBox).SelectedIndex = 0
-                                  fe.Controls.Find("TextBox4", True)(0).Text = "50"
-                                  fe.Controls.Find("TxtSelItemCls", True)(0).Text = "9 用户"
-                                  fe.Controls.Find("TxtSelFieldName", True)(0).Text = "用户名称"
-                                  CType(fe.Controls.Find("CheckBoxSave", True)(0), CheckBox).Checked = True
-                                  Dim tb As ToolBar = CType(fe.Controls.Find("TB", True)(0), ToolBar)
-                                  t.GetMethod("TB_ButtonClick", Flags).Invoke(fe, New Object() {tb, New ToolBarButtonClickEventArgs(tb.Buttons.Cast(Of ToolBarButton).First(Function(b) b.Text = "保存"))})
-                              End Sub)
-            Assert.Equal("保存成功", shown.Last())
-        End Using
-        Dim f As BaseTextDG = Nothing, fid As Integer
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(id, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Part006_DesignerTests.AddField(id, 1, "领料人", "FEMan", 0,
+            Sub(fe)
+                fe.Controls.Find("TextBox4", True)(0).Text = "50"
+                fe.Controls.Find("TxtSelItemCls", True)(0).Text = "9 用户"
+                fe.Controls.Find("TxtSelFieldName", True)(0).Text = "用户名称"
+                CType(fe.Controls.Find("CheckBoxSave", True)(0), CheckBox).Checked = True
+            End Sub, {"此字段为从其他资料选择而来,通常不需要保存,<Yes>需要保存,<No>不需要保存", "保存成功"})
+        Dim f = OpenEdit(Of BaseTextDG)(id, 0), fid As Integer
         Try
             f.DG.CurrentCell = Nothing
             f.DG.Rows(0).Cells("FEMan").Value = "Admin"
@@ -131,7 +101,7 @@ Public Class Part006_DefectTests
         Dim lines = BaseFunction.GetDataTable("select FEIndex,FEMan,FEManID from PT6PickEntry where FEID=" & fid & " order by FEIndex", "e")
         Assert.Equal({"Admin", "孙七"}, lines.Rows.Cast(Of DataRow).Select(Function(l) l("FEMan").ToString).ToArray())
         Assert.NotEqual(lines.Rows(0)("FEIndex"), lines.Rows(1)("FEIndex"))
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(id, fid, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        f = OpenEdit(Of BaseTextDG)(id, fid)
         Try
             Assert.Equal("孙七", f.DG.GetGridCellValue(1, "FEMan"))
         Finally

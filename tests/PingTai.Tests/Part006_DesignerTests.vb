@@ -3,44 +3,16 @@ Imports Pelbenor.PingTai.SyroDor
 ''' <summary>
 ''' 006 as the program reaches it, over the SQL Server stand-in: the form-definition editor (-103,
 ''' TextEditTrans) makes a form's tables and default fields; the field editor adds a column; the
-''' menu manager's editor (-100, ManuEditTrans) puts the form on a menu that opens it; its rights
-''' rows drive CheckRight; the message form (2) leaves a row in the recipient's inbox; a formula
-''' saved in the formula editor computes on the form.
+''' menu manager's editor (-100, ManuEditTrans) puts the form on a menu that opens it (a bill's
+''' lookup templates get their rights too); its rights rows drive CheckRight; the message form (2)
+''' leaves a row in the recipient's inbox; a formula saved in the formula editor computes on the form.
 ''' </summary>
 <Collection("Database")>
 Public Class Part006_DesignerTests
-    Implements IDisposable
-    Private ReadOnly m_Saved As Object()
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        m_Saved = SignIn()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        SignOut(m_Saved)
-    End Sub
-
-    ' Signed in as Admin with a session row, as the login leaves it; the globals it replaces.
-    Friend Shared Function SignIn() As Object()
-        PelbeNorEnum.g_SystemTime = Now
-        PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
-        Dim saved As Object() = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath, PelbeNorEnum.g_UserName}
-        ' The program folder, where the 006 classes named by the template rows are loaded from.
-        PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
-        BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
-        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
-        PelbeNorEnum.g_UserID = "Admin"
-        PelbeNorEnum.g_UserName = "管理员"
-        ' The toolbar sets and lookup tables frmMain loads at start.
-        PelbeNorEnum.g_SelectedItemTableNameDs = BaseFunction.GetDataSet("select FID, FHeadTable from bstransaction where ftype=-1 order by fid")
-        For Each t As Integer In {110, 111, 112, 113, 114}
-            GetType(PelbeNorEnum).GetField("g_ButtonDs_" & t).SetValue(Nothing, BaseFunction.GetDataSet("select * from bsbutton where fhtype=-" & t & " order by FHIndex,fid"))
-        Next
-        Return saved
-    End Function
-
-    Friend Shared Sub SignOut(saved As Object())
-        PelbeNorEnum.g_UserID = saved(0) : PelbeNorEnum.g_ZhanDianID = saved(1) : PelbeNorEnum.g_AppPath = saved(2) : PelbeNorEnum.g_UserName = saved(3)
+        MyBase.New("管理员", "")
     End Sub
 
     ' The form-definition editor as the designer's "Add" opens it (BrowerTrans.EditTransaction),
@@ -82,8 +54,8 @@ Public Class Part006_DesignerTests
     End Sub
 
     ' A new field of the data type at index dataType (字符, 数字, 日期, 整数, ...), with what more
-    ' sets in the editor before it is saved.
-    Friend Shared Sub AddField(id As Integer, page As Integer, headText As String, mapName As String, dataType As Integer, Optional more As Action(Of Form) = Nothing)
+    ' sets in the editor before it is saved; the save shows these boxes (保存成功 unless given).
+    Friend Shared Sub AddField(id As Integer, page As Integer, headText As String, mapName As String, dataType As Integer, Optional more As Action(Of Form) = Nothing, Optional expected As String() = Nothing)
         Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Using f As New Pelbenor.PingTai.BillTransaction.frmSelfDefAdd With {.m_FTempID = id, .m_FPage = page, .m_FID = 0}
             Dim t As Type = f.GetType()
@@ -98,7 +70,7 @@ Public Class Part006_DesignerTests
                     Dim save As ToolBarButton = tb.Buttons.Cast(Of ToolBarButton).First(Function(b) b.Text = "保存")
                     t.GetMethod("TB_ButtonClick", Flags).Invoke(f, New Object() {tb, New ToolBarButtonClickEventArgs(save)})
                 End Sub)
-            Assert.Equal({"保存成功"}, shown)
+            Assert.Equal(If(expected, New String() {"保存成功"}), shown)
         End Using
     End Sub
 
@@ -111,9 +83,9 @@ Public Class Part006_DesignerTests
         Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from BsTemplate where FType=" & id & " and FPage=1 and MapName='FEQty' and ColType=2"))
     End Sub
 
-    ' The menu manager's editor (-100) on a new menu node, linked to form id, saved.
-    Friend Shared Function PutOnMenu(id As Integer, node As Integer) As List(Of String)
-        BaseFunction.ExecNoReturn("insert into tgroup(FID,FNo,FName,FType,FParentID) values(" & node & ",'" & node & "','菜单" & node & "',-100,-33)")
+    ' The menu manager's editor (-100) on a new menu node (named 菜单<node> unless named), linked to form id, saved.
+    Friend Shared Function PutOnMenu(id As Integer, node As Integer, Optional name As String = Nothing) As List(Of String)
+        BaseFunction.ExecNoReturn("insert into tgroup(FID,FNo,FName,FType,FParentID) values(" & node & ",'" & node & "','" & If(name, "菜单" & node) & "',-100,-33)")
         Dim f As BaseText = Nothing
         ModalDriver.Watch(Sub() f = New ClsPub().ShowBaseText(Nothing, False, "BaseEdit-100", -100, New Hashtable From {{"FParentID", node}}))
         Try
@@ -132,15 +104,22 @@ Public Class Part006_DesignerTests
         Assert.Equal({"保存成功"}, PutOnMenu(id, 9601))
         Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from sysmanu where FParentID=9601 and FTypeID=" & id))
         Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from bsrightlist where FID='" & id & "_001' and FParentID=9601"))
+        ' A bill form (单据, not 树形单据): its lookup fields' templates (-115 group data) get their rights
+        ' with no error box.
+        Dim bill As Integer = DefineForm("单据", "发货", "PT6Ship")
+        Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from BsTransaction where FID=" & bill & " and FType=-4"))
+        Assert.Equal({"保存成功"}, PutOnMenu(bill, 9611))
+        Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from bsrightlist where FID='" & bill & "_002' and FParentID=9611"))
+        Assert.True(BaseFunction.ExecReturnRowCount("select * from bsrightlist where FID='-115_001' and FParentID=9611") > 0)
         ' The main form opens a menu item's form this way.
-        Dim opened As Form = Nothing
-        ModalDriver.Watch(Sub() opened = New ClsPub().ShowFrom(Nothing, False, "Frm" & id, id))
-        Try
-            Assert.NotNull(opened)
-            Assert.Equal(id, CInt(CallByName(opened, "m_TempID", CallType.Get)))
-        Finally
-            opened.Close()
-        End Try
+        For Each form In {id, bill}
+            Dim opened = OpenForm(Of Form)(form, "Frm" & form)
+            Try
+                Assert.Equal(form, CInt(CallByName(opened, "m_TempID", CallType.Get)))
+            Finally
+                opened.Close()
+            End Try
+        Next
     End Sub
 
     <Fact>
@@ -208,8 +187,7 @@ Public Class Part006_DesignerTests
         End Using
         Assert.Equal("[FHQty]*[FHPrice]", BaseFunction.ExecReturnName("select * from BsFormu where FHTempID=" & id & " and FHName='FHQty' and FHMapName='FHAmount'", "FHFormu"))
         ' A new card of the form: entering 单价 and 数量 fills 金额.
-        Dim f As BaseText = Nothing
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(id, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Dim f = OpenEdit(Of BaseText)(id, 0)
         Try
             ' Typed into the boxes as a user does.
             ModalDriver.Watch(Sub()

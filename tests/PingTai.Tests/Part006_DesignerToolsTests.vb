@@ -7,15 +7,10 @@ Imports Pelbenor.PingTai.SyroDor
 ''' </summary>
 <Collection("Database")>
 Public Class Part006_DesignerToolsTests
-    Implements IDisposable
-    Private ReadOnly m_Saved As Object()
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        m_Saved = Part006_DesignerTests.SignIn()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Part006_DesignerTests.SignOut(m_Saved)
+        MyBase.New("管理员", "")
     End Sub
 
     <Fact>
@@ -62,8 +57,7 @@ Public Class Part006_DesignerToolsTests
     <Fact>
     Public Sub LogPurge_DeletesTheLogRowsAfterTheDayPicked()
         BaseFunction.ExecNoReturn("delete from BsLog insert into BsLog(FUserName,FText,FCDate) values('a','旧','2026-01-05') insert into BsLog(FUserName,FText,FCDate) values('b','新','2026-03-05')")
-        Dim list As BaseDGView = Nothing
-        ModalDriver.Watch(Sub() list = CType(New ClsPub().ShowFrom(Nothing, False, "ShowSelf1114", 1114), BaseDGView))
+        Dim list = OpenForm(Of BaseDGView)(1114)
         Try
             Dim boxes = ModalDriver.RunModal(Of Pelbenor.PingTai.BillTransaction.Filter1114, List(Of String))(
                 Sub(f)

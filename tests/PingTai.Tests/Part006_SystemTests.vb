@@ -7,15 +7,10 @@ Imports Pelbenor.PingTai.SyroDor
 ''' </summary>
 <Collection("Database")>
 Public Class Part006_SystemTests
-    Implements IDisposable
-    Private ReadOnly m_Saved As Object()
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        m_Saved = Part006_DesignerTests.SignIn()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Part006_DesignerTests.SignOut(m_Saved)
+        MyBase.New("管理员", "")
     End Sub
 
     <Fact>
@@ -38,8 +33,7 @@ Public Class Part006_SystemTests
 
     ' The auxiliary data form as its menu opens it; its tree's top categories.
     Private Shared Function OpenAuxiliaryData(ByRef tree As TreeView) As BaseTreeDG
-        Dim f As BaseTreeDG = Nothing
-        ModalDriver.Watch(Sub() f = CType(New ClsPub().ShowFrom(Nothing, False, "ShowSelf-105", -105), BaseTreeDG))
+        Dim f = OpenForm(Of BaseTreeDG)(-105)
         tree = f.Controls.Find("TV", True).OfType(Of TreeView)().First(Function(x) x.Nodes.Count > 0)
         tree.Nodes(0).Expand()
         Return f
@@ -96,8 +90,7 @@ Public Class Part006_SystemTests
             BaseFunction.ExecNoReturn("insert into bsrightgrant(FUserID,FRightID) select '" & u & "',FID from bsrightlist where FID like '" & id & "[_]%'")
         Next
         ' 多级审核: the bill's two approval fields, one approver each.
-        Dim f As BaseTreeBill = Nothing
-        ModalDriver.Watch(Sub() f = CType(New ClsPub().ShowFrom(Nothing, False, "ShowSelf-108", -108), BaseTreeBill))
+        Dim f = OpenForm(Of BaseTreeBill)(-108)
         Try
             Dim node = f.TV.TV.Nodes(0).Nodes.Cast(Of TreeNode)().Single(Function(n) CStr(n.Tag) = id.ToString)
             ModalDriver.Watch(Sub() f.TV.SelectedNode = node)
@@ -124,8 +117,7 @@ Public Class Part006_SystemTests
                                                 End Sub)
         Dim audit = Function(user As String, name As String, button As String) As List(Of String)
                         PelbeNorEnum.g_UserID = user : PelbeNorEnum.g_UserName = name
-                        Dim bill As BaseTextDG = Nothing
-                        ModalDriver.Watch(Sub() bill = New ClsPub().ShowEdit(id, fid, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+                        Dim bill = OpenEdit(Of BaseTextDG)(id, fid)
                         Try
                             Return Click(bill.TS, button)
                         Finally

@@ -7,25 +7,9 @@ Imports Pelbenor.PingTai.SyroDor
 ''' </summary>
 <Collection("Database")>
 Public Class Part007_DefectTests
-    Implements IDisposable
-    Private ReadOnly m_Saved As Object()
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        ' Signed in as Admin with a session row, as the login leaves it.
-        PelbeNorEnum.g_SystemTime = Now
-        PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
-        m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath}
-        PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
-        BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
-        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
-        PelbeNorEnum.g_UserID = "Admin"
-        For Each t As Integer In {110, 111, 112, 113, 114}
-            GetType(PelbeNorEnum).GetField("g_ButtonDs_" & t).SetValue(Nothing, BaseFunction.GetDataSet("select * from bsbutton where fhtype=-" & t & " order by FHIndex,fid"))
-        Next
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_ZhanDianID = m_Saved(1) : PelbeNorEnum.g_AppPath = m_Saved(2)
     End Sub
 
     <Fact>
@@ -34,8 +18,7 @@ Public Class Part007_DefectTests
             "insert into BsTransaction(FID,FNo,FType,FParentID,FFormName,FHeadTable,FEntryTable) values(991311,'991311',-4,1,'合计','T13Sum','T13SumE')" & vbCrLf &
             "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,FIsSum) values(991311,0,1,'FNo','单号',1,0)" & vbCrLf &
             "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,FIsSum) values(991311,1,1,'FEQty','数量',2,2)")
-        Dim f As BaseTextDG = Nothing
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(991311, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Dim f = OpenEdit(Of BaseTextDG)(991311, 0)
         Try
             f.DG.CurrentCell = Nothing
             f.DG.Rows(0).Cells("FEQty").Value = 3
@@ -61,8 +44,7 @@ Public Class Part007_DefectTests
             "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991313,1,1,'FEItem','货品',1)" & vbCrLf &
             "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(991313,1,2,'FEID','单据',7,0)" & vbCrLf &
             "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(991313,1,3,'FEIndex','行号',7,0)")
-        Dim f As BaseTextDG = Nothing
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(991313, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Dim f = OpenEdit(Of BaseTextDG)(991313, 0)
         Try
             f.SetHeadCtlText("FNo", "B1")
             f.DG.CurrentCell = f.DG.Rows(0).Cells("FEItem")
@@ -83,8 +65,7 @@ Public Class Part007_DefectTests
             "insert into BsTransaction(FID,FNo,FType,FParentID,FFormName,FHeadTable) values(991312,'991312',-6,1,'卡片','T13Card')" & vbCrLf &
             "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991312,0,1,'FID','内码',7)" & vbCrLf &
             "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991312,0,2,'FNo','编号',1)")
-        Dim f As BaseText = Nothing
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(991312, 7, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Dim f = OpenEdit(Of BaseText)(991312, 7)
         Try
             Dim opened As Integer
             Assert.Empty(ClickInto(Of BaseDGView)(f.TS, "FuJian", Sub(list) opened = list.m_TempID))

@@ -9,14 +9,13 @@ Imports Pelbenor.PingTai.SyroDor
 ''' </summary>
 <Collection("Database")>
 Public Class Part007_DesignedFormTests
-    Implements IDisposable
-    Private ReadOnly m_Saved As Object()
+    Inherits SignedInTests
     Private ReadOnly m_LuoJi As DataSet
     Private ReadOnly m_Dir As String
 
     Public Sub New(db As DatabaseFixture)
-        m_Saved = Part006_DesignerTests.SignIn()
-        m_LuoJi = Part007_FormTests.LoadFilterNames()
+        MyBase.New("管理员", "")
+        m_LuoJi = LoadFilterNames()
         ' A program folder of its own for the settings files; prints land in its print folder.
         m_Dir = Path.Combine(Path.GetTempPath(), "pt007d-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(m_Dir)
@@ -24,10 +23,10 @@ Public Class Part007_DesignedFormTests
         Environment.SetEnvironmentVariable("PINGTAI_PRINT_DIR", Path.Combine(m_Dir, "print"))
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Part006_DesignerTests.SignOut(m_Saved)
+    Public Overrides Sub Dispose()
         PelbeNorEnum.g_FilterDS_LuoJi = m_LuoJi
         Directory.Delete(m_Dir, True)
+        MyBase.Dispose()
     End Sub
 
     ' A card form (list + card) defined in the designer with a number field, and three goods.
@@ -37,8 +36,7 @@ Public Class Part007_DesignedFormTests
         BaseFunction.ExecNoReturn("insert into " & table & "(FID,FNo,FHName,FHQty) values(1,'G1','甲',3) insert into " & table & "(FID,FNo,FHName,FHQty) values(2,'G2','乙',5)" &
                                   " insert into " & table & "(FID,FNo,FHName,FHQty) values(3,'G3','丙',7)")
         PelbeNorEnum.g_AppPath = m_Dir
-        Dim list As BaseDGView = Nothing
-        ModalDriver.Watch(Sub() list = CType(New ClsPub().ShowFrom(Nothing, False, "ShowSelf" & id, id), BaseDGView))
+        Dim list = OpenForm(Of BaseDGView)(id)
         Assert.Empty(Click(list.DgView.TS, "Reflesh"))
         Return list
     End Function
@@ -81,7 +79,7 @@ Public Class Part007_DesignedFormTests
     Public Sub List_FilterWithTheLogicCellLeftAsTheDialogOpensIt()
         Dim list = GoodsList("PT7Logic")
         Try
-            ModalDriver.RunModal(Of Filter, Object)(
+            ModalDriver.RunModal(Of Filter)(
                 Sub(dlg)
                     Dim grid = CType(dlg.Controls.Find("DG", True)(0), DataGridEdit.GalriFen)
                     Assert.Equal("FLuoJi", grid.Columns(grid.CurrentCell.ColumnIndex).Name)
@@ -94,10 +92,7 @@ Public Class Part007_DesignedFormTests
                     grid.SetGridCellText(0, "FValue", "乙")
                     dlg.PackageData()
                 End Sub,
-                Function()
-                    Click(list.DgView.TS, "Filter")
-                    Return Nothing
-                End Function)
+                Sub() Click(list.DgView.TS, "Filter"))
             Assert.Equal({"G2"}, FNos(list))
         Finally
             list.Close()
@@ -129,7 +124,7 @@ Public Class Part007_DesignedFormTests
                 Assert.Contains(rows, Function(r) r.Contains("G2") AndAlso r.Contains("乙") AndAlso r.Contains("5"))
             Next
             Dim target = Path.Combine(m_Dir, "goods.xls")
-            Part040_EventFunctionTests.PickFile(target, Sub() Assert.Empty(Click(list.DgView.TS, "Export")))
+            ModalDriver.PickFile(target, Sub() Assert.Empty(Click(list.DgView.TS, "Export")))
             Dim exported = Cells(target)
             Assert.Contains("编号", exported(0))
             Assert.Contains(exported, Function(r) r.Contains("G3") AndAlso r.Contains("丙") AndAlso r.Contains("7"))
@@ -158,8 +153,7 @@ Public Class Part007_DesignedFormTests
 
     ' The bill's list as its menu opens it; work runs in the bill that its 新增 opens.
     Friend Shared Sub InNewBill(id As Integer, work As Action(Of BaseTextDG))
-        Dim list As BaseDGView = Nothing
-        ModalDriver.Watch(Sub() list = CType(New ClsPub().ShowFrom(Nothing, False, "ShowSelf" & id, id), BaseDGView))
+        Dim list = OpenForm(Of BaseDGView)(id)
         Try
             Assert.Empty(ModalDriver.RunModal(Of BaseTextDG, List(Of String))(work, Function() Click(list.DgView.TS, "Add")))
         Finally
@@ -185,7 +179,7 @@ Public Class Part007_DesignedFormTests
         IO.File.WriteAllText(file, "螺母,6;螺丝,4")
         InNewBill(id, Sub(bill)
                           Assert.Equal({"Save", "DaoRuText", "Exits"}, bill.TS.Items.Cast(Of ToolStripItem).Where(Function(b) b.Available).Select(Function(b) b.Name).ToArray())
-                          Part040_EventFunctionTests.PickFile(file, Sub() Click(bill.TS, "DaoRuText"))
+                          ModalDriver.PickFile(file, Sub() Click(bill.TS, "DaoRuText"))
                           ' The user then goes to the second line.
                           ModalDriver.Watch(Sub() bill.DG.CurrentCell = bill.DG.Rows(1).Cells("FEPm"))
                           Assert.Equal({"螺丝|4", "螺母|6"}, bill.DG.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) r.Cells("FEPm").Value & "|" & CDec(r.Cells("FEQty").Value)).ToArray())

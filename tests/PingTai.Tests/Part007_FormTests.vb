@@ -6,26 +6,9 @@ Imports Pelbenor.PingTai.SyroDor
 ''' </summary>
 <Collection("Database")>
 Partial Public Class Part007_FormTests
-    Implements IDisposable
-    Private ReadOnly m_Db As DatabaseFixture
-    Private ReadOnly m_Saved As Object()
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        m_Db = db
-        ' The session clock as frmMain sets it at start, so the idle-time check lets buttons work.
-        PelbeNorEnum.g_SystemTime = Now
-        PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
-        m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath}
-        ' The program's folder: the module classes and 040's event functions are loaded from it by name.
-        PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
-        ' Signed in as Admin with a session row, as the login leaves it (rights are checked against bsdenglu).
-        BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
-        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
-        PelbeNorEnum.g_UserID = "Admin"
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_ZhanDianID = m_Saved(1) : PelbeNorEnum.g_AppPath = m_Saved(2)
     End Sub
 
     ' A template: its BsTransaction row and one BsTemplate row per "page|MapName|HeadText|ColType".
@@ -50,44 +33,28 @@ Partial Public Class Part007_FormTests
         BaseFunction.ExecNoReturn(sql)
     End Sub
 
-    ' A click on a toolbar item as the user makes it: the ToolStrip raises ItemClicked. A message box
-    ' other than the expected one fails the test.
-    Private Shared Sub Click(ts As ToolStrip, name As String, Optional box As String = Nothing)
-        Dim item As ToolStripItem = ts.Items(name)
-        Assert.NotNull(item)
-        Dim raise = GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        Dim shown As String = Nothing
-        Try
-            ModalDriver.Watch(Sub() raise.Invoke(ts, {New ToolStripItemClickedEventArgs(item)}))
-        Catch ex As Exception When box IsNot Nothing
-            shown = ex.Message
-        End Try
-        If box IsNot Nothing Then Assert.Equal("message box: " & box, shown)
-    End Sub
-
     <Fact>
     Public Sub Card_NewRecordIsSavedAndShownWhenReopened()
         BaseFunction.ExecNoReturn("if object_id('T7Card') is null create table T7Card(FID int primary key, FNo varchar(50), FName varchar(50))" & vbCrLf & "delete from T7Card")
         Template(9760, -6, "T7Card", "", {"0|FID|内码|1", "0|FNo|编号|1", "0|FName|名称|1"})
         Buttons(9760, 2, "Add,Save,Delete,Exits")
-        Dim f As BaseText = Nothing, fid As Integer
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(9760, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Dim f = OpenEdit(Of BaseText)(9760, 0), fid As Integer
         Try
             Assert.True(f.m_IsNewRecord)
             f.SetHeadCtlText("FNo", "C01")
             f.SetHeadCtlText("FName", "卡片")
-            Click(f.TS, "Save", "保存成功")
+            Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
             Assert.Equal("卡片", BaseFunction.ExecReturnName("select FName from T7Card where FNo='C01'", "FName"))
             fid = f.m_FID
             Assert.NotEqual(0, fid)
             Assert.False(f.m_IsNewRecord)
-            Click(f.TS, "Add")
+            Assert.Empty(Click(f.TS, "Add"))
             Assert.Equal("", f.GetHeadText("FName"))
         Finally
             f.Close()
         End Try
         ' Opened again on the saved record, the card shows what was entered.
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(9760, fid, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        f = OpenEdit(Of BaseText)(9760, fid)
         Try
             Assert.False(f.m_IsNewRecord)
             Assert.Equal("C01", f.GetHeadText("FNo"))
@@ -102,8 +69,7 @@ Partial Public Class Part007_FormTests
             "if object_id('T7BillE') is null create table T7BillE(FEID int, FEIndex int, FEName varchar(50), FEQty decimal(18,2))" & vbCrLf & "delete from T7Bill delete from T7BillE")
         Template(9770, -4, "T7Bill", "T7BillE", {"0|FID|内码|1", "0|FNo|单号|1", "0|FName|客户|1", "1|FEID|单据|1", "1|FEIndex|行|1", "1|FEName|品名|1", "1|FEQty|数量|2"})
         Buttons(9770, 2, "Add,Save,Delete,Exits")
-        Dim f As BaseTextDG = Nothing, fid As Integer
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(9770, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Dim f = OpenEdit(Of BaseTextDG)(9770, 0), fid As Integer
         Try
             Assert.True(f.m_IsNewRecord)
             f.SetHeadCtlText("FNo", "B01")
@@ -114,7 +80,7 @@ Partial Public Class Part007_FormTests
             Dim r = f.DG.Rows(f.DG.Rows.Add())
             r.Cells("FEName").Value = "梨"
             r.Cells("FEQty").Value = 5
-            Click(f.TS, "Save", "保存成功")
+            Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
             fid = f.m_FID
             Assert.NotEqual(0, fid)
             Assert.Equal("客户甲", BaseFunction.ExecReturnName("select FName from T7Bill where FID=" & fid, "FName"))
@@ -122,7 +88,7 @@ Partial Public Class Part007_FormTests
         Finally
             f.Close()
         End Try
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(9770, fid, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        f = OpenEdit(Of BaseTextDG)(9770, fid)
         Try
             Assert.False(f.m_IsNewRecord)
             Assert.Equal("B01", f.GetHeadText("FNo"))
@@ -140,19 +106,18 @@ Partial Public Class Part007_FormTests
         BaseFunction.ExecNoReturn("update BsTransaction set FTransPos='PingTai.Tests.dll', FTransName='PingTai.Tests.Part007_ListModule' where FID=9790")
         Buttons(9790, 1, "Add,Delete,Reflesh,Exits")
         Part007_ListModule.Calls.Clear()
-        Dim f As BaseDGView = Nothing
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowFrom(Nothing, False, "ShowSelf9790", 9790))
+        Dim f = OpenForm(Of BaseDGView)(9790)
         Try
             ' No saved filter: the list stays empty until the user refreshes it.
             Assert.Null(f.DgView.m_Ds)
-            Click(f.DgView.TS, "Reflesh")
+            Assert.Empty(Click(f.DgView.TS, "Reflesh"))
             Assert.Equal({"L1", "L2"}, f.DgView.m_Ds.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("FNo"))).OrderBy(Function(x) x).ToArray())
             Assert.Equal(2, f.DgView.DG.Rows.Count)
             BaseFunction.ExecNoReturn("insert into T7List(FID,FNo,FName) values(3,'L3','丙')")
-            Click(f.DgView.TS, "Reflesh")
+            Assert.Empty(Click(f.DgView.TS, "Reflesh"))
             Assert.Equal(3, f.DgView.m_Ds.Tables(0).Rows.Count)
             ' The module cancels Delete: the rows stay.
-            Click(f.DgView.TS, "Delete")
+            Assert.Empty(Click(f.DgView.TS, "Delete"))
             Assert.Equal(3, BaseFunction.ExecReturnRowCount("select * from T7List"))
             Assert.Equal({"Init 9790", "FormLoadEnd", "Click Reflesh", "Click Reflesh", "Click Delete"}, Part007_ListModule.Calls.ToArray())
         Finally
@@ -160,19 +125,10 @@ Partial Public Class Part007_FormTests
         End Try
     End Sub
 
-    ' The relation and logic names of the filter grid, as frmMain loads them at start; the ones replaced.
-    Friend Shared Function LoadFilterNames() As DataSet
-        Dim saved = PelbeNorEnum.g_FilterDS_LuoJi
-        PelbeNorEnum.g_FilterDS_LuoJi = BaseFunction.GetDataSet("select * from bssubmessage where fParentid=-1000105 order by fno" & vbCrLf & "select * from bssubmessage where fParentid=-1000117 order by fno")
-        PelbeNorEnum.g_FilterDS_LuoJi.Tables(0).TableName = "-1000105"
-        PelbeNorEnum.g_FilterDS_LuoJi.Tables(1).TableName = "-1000117"
-        Return saved
-    End Function
-
     ' In the list's modal filter dialog the user writes 并且 <headText> 等于 <value> in the first
     ' line (the field picked from its list) and confirms.
     Friend Shared Sub FilterBy(list As BaseDGView, headText As String, mapName As String, colType As Integer, value As String)
-        ModalDriver.RunModal(Of Filter, Object)(
+        ModalDriver.RunModal(Of Filter)(
             Sub(dlg)
                 Dim grid = CType(dlg.Controls.Find("DG", True)(0), DataGridEdit.GalriFen)
                 ' The logic and relation cells hold the name picked from their lists.
@@ -184,10 +140,7 @@ Partial Public Class Part007_FormTests
                 grid.SetGridCellText(0, "ColType", colType.ToString)
                 dlg.PackageData()
             End Sub,
-            Function()
-                Click(list.DgView.TS, "Filter")
-                Return Nothing
-            End Function)
+            Sub() Assert.Empty(Click(list.DgView.TS, "Filter")))
     End Sub
 
     <Fact>
@@ -201,8 +154,7 @@ Partial Public Class Part007_FormTests
         ' A program folder of its own: the dialog keeps the user's choices in FilterSetting.ini there.
         PelbeNorEnum.g_AppPath = IO.Path.Combine(IO.Path.GetTempPath(), "pt007-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(PelbeNorEnum.g_AppPath)
-        Dim f As BaseDGView = Nothing
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowFrom(Nothing, False, "ShowSelf9820", 9820))
+        Dim f = OpenForm(Of BaseDGView)(9820)
         Try
             FilterBy(f, "名称", "FName", 1, "乙")
             Assert.Equal({"F2"}, f.DgView.m_Ds.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("FNo"))).ToArray())
@@ -222,12 +174,11 @@ Partial Public Class Part007_FormTests
             "insert into PTBaseFunctionExec(FID,FHTempID,FHFuncNoID,FHEventNoID,FHIndex) values(9811,9800,9801,9802,1)")
         Template(9800, -6, "T7Ev", "", {"0|FID|内码|1", "0|FNo|编号|1", "0|FName|名称|1"})
         Buttons(9800, 2, "Add,Save,Exits")
-        Dim f As BaseText = Nothing
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(9800, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Dim f = OpenEdit(Of BaseText)(9800, 0)
         Try
             f.SetHeadCtlText("FName", "x")
             ' 040's SetFNo writes the number and cancels the button: nothing is saved.
-            Click(f.TS, "Save")
+            Assert.Empty(Click(f.TS, "Save"))
             Assert.Equal("abc", f.GetHeadText("FNo"))
             Assert.Equal(0, BaseFunction.ExecReturnRowCount("select * from T7Ev"))
         Finally

@@ -6,21 +6,9 @@ Imports Pelbenor.PingTai.SyroDor
 ''' </summary>
 <Collection("Database")>
 Public Class Part007_FormTypeTests
-    Implements IDisposable
-    Private ReadOnly m_Saved As Object()
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        PelbeNorEnum.g_SystemTime = Now
-        PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
-        m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath}
-        PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
-        BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
-        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
-        PelbeNorEnum.g_UserID = "Admin"
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_ZhanDianID = m_Saved(1) : PelbeNorEnum.g_AppPath = m_Saved(2)
     End Sub
 
     ' Table T<id> (FID, FNo, FName, FParentID) with rows A1 甲, A2 乙 under tree group <id>1 (tgroup type <id>), its
@@ -45,17 +33,6 @@ Public Class Part007_FormTypeTests
         Return {page & "|FID|内码|1", page & "|FNo|编号|1", page & "|FName|名称|1", page & "|FParentID|组|1"}
     End Function
 
-    Private Shared Function Open(id As Integer) As Form
-        Dim f As Form = Nothing
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowFrom(Nothing, False, "ShowSelf" & id, id))
-        Assert.NotNull(f)
-        Return f
-    End Function
-
-    Private Shared Function Descendants(c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Descendants(x)))
-    End Function
-
     Private Shared Function Find(Of T As Control)(c As Control, name As String) As T
         Return Descendants(c).OfType(Of T)().First(Function(x) x.Name = name)
     End Function
@@ -77,7 +54,7 @@ Public Class Part007_FormTypeTests
     <Fact>
     Public Sub TreeGrid_GroupPickedShowsItsRows()
         Seed(9841, -1, Head(0))
-        Dim f = Open(9841)
+        Dim f = OpenForm(Of Form)(9841)
         Try
             Assert.IsType(Of BaseTreeDG)(f)
             PickGroup(f)
@@ -92,7 +69,7 @@ Public Class Part007_FormTypeTests
         BaseFunction.ExecNoReturn("if object_id('T9843E') is null create table T9843E(FEID int, FEIndex int, FENo varchar(50))" & vbCrLf &
             "delete from T9843E insert into T9843E values(1,1,'E1') insert into T9843E values(2,1,'E2')")
         Seed(9843, -3, Head(0).Concat({"1|FEID|单据|1", "1|FEIndex|行|1", "1|FENo|行号|1"}).ToArray(), "T9843E")
-        Dim f = Open(9843)
+        Dim f = OpenForm(Of Form)(9843)
         Try
             Assert.IsType(Of BaseTreeBill)(f)
             PickGroup(f)
@@ -112,11 +89,8 @@ Public Class Part007_FormTypeTests
         ' The detail's link field names the tree grid's column it takes its value from.
         BaseFunction.ExecNoReturn("update T9854 set FParentID=FID update BsTemplate set SelFieldName='FID' where FType=9854 and MapName='FParentID'")
         ' The relation and logic names of the filter grid, as frmMain loads them at start (the tab's filter is built on them).
-        Dim saved = PelbeNorEnum.g_FilterDS_LuoJi
-        PelbeNorEnum.g_FilterDS_LuoJi = BaseFunction.GetDataSet("select * from bssubmessage where fParentid=-1000105 order by fno" & vbCrLf & "select * from bssubmessage where fParentid=-1000117 order by fno")
-        PelbeNorEnum.g_FilterDS_LuoJi.Tables(0).TableName = "-1000105"
-        PelbeNorEnum.g_FilterDS_LuoJi.Tables(1).TableName = "-1000117"
-        Dim f = Open(9851)
+        Dim saved = LoadFilterNames()
+        Dim f = OpenForm(Of Form)(9851)
         Try
             Dim t = Assert.IsType(Of BaseTreeDgTab)(f)
             PickGroup(f)
@@ -134,7 +108,7 @@ Public Class Part007_FormTypeTests
         Seed(9854, -6, Head(0))
         Seed(9855, -6, Head(0))
         Seed(9852, -12, {"1|FID|甲表|1|9854", "2|FID|乙表|1|9855"})
-        Dim f = Open(9852)
+        Dim f = OpenForm(Of Form)(9852)
         Try
             Assert.IsType(Of BaseTab)(f)
             Dim tabs = Descendants(f).OfType(Of CSTabCtl)().Single().TabPages.Cast(Of TabPage)()
@@ -153,7 +127,7 @@ Public Class Part007_FormTypeTests
     Public Sub TextTab_OpensTheListOfTheTemplateNamedInSelItemCls()
         Seed(9854, -6, Head(0))
         Seed(9856, -10, {"0|FID|内码|1|9854"})
-        Dim f = Open(9856)
+        Dim f = OpenForm(Of Form)(9856)
         Try
             Dim v = Assert.IsType(Of BaseDGView)(f)
             Assert.Equal(9854, v.DgView.m_TempID)

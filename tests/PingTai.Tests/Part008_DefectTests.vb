@@ -9,27 +9,10 @@ Imports Pelbenor.PingTai.ElsaNix
 ''' </summary>
 <Collection("Database")>
 Public Class Part008_DefectTests
-    Implements IDisposable
-    Private ReadOnly m_Saved As Object()
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        ' Signed in as Admin with a session row, as the login leaves it.
-        PelbeNorEnum.g_SystemTime = Now
-        PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
-        m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath, PelbeNorEnum.g_LoginType}
-        PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
-        BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
-        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
-        PelbeNorEnum.g_UserID = "Admin"
         PelbeNorEnum.g_SelectedTemplateCol = New Collection
-        PelbeNorEnum.g_SelectedItemTableNameDs = BaseFunction.GetDataSet("select FID, FHeadTable from bstransaction where ftype=-1 order by fid")
-        For Each t As Integer In {110, 111, 112, 113, 114}
-            GetType(PelbeNorEnum).GetField("g_ButtonDs_" & t).SetValue(Nothing, BaseFunction.GetDataSet("select * from bsbutton where fhtype=-" & t & " order by FHIndex,fid"))
-        Next
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_ZhanDianID = m_Saved(1) : PelbeNorEnum.g_AppPath = m_Saved(2) : PelbeNorEnum.g_LoginType = m_Saved(3)
     End Sub
 
     ' Text typed into a grid cell as a user does; the cell stays in edit until the user moves on.
@@ -83,18 +66,15 @@ Public Class Part008_DefectTests
                 Const Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
                 Dim field As Control = c.GB.GetHeadControl("FHManuNo")
                 ' A double click opens the list of forms; the user double-clicks 客户资料 (1001).
-                ModalDriver.RunModal(Of frmGroupSelectItem, Object)(
+                ModalDriver.RunModal(Of frmGroupSelectItem)(
                     Sub(list)
                         Dim grid = CType(list.Controls.Find("DG", True)(0), DataGridView)
                         Dim row = grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells("FID").Value) = "1001")
                         grid.CurrentCell = row.Cells("FID")
                         GetType(DataGridView).GetMethod("OnCellDoubleClick", Flags).Invoke(grid, {New DataGridViewCellEventArgs(0, row.Index)})
                     End Sub,
-                    Function()
-                        GetType(Control).GetMethod("OnDoubleClick", Flags).Invoke(field, {EventArgs.Empty})
-                        Return Nothing
-                    End Function)
-                GetType(Control).GetMethod("OnLeave", Flags).Invoke(field, {EventArgs.Empty})   ' the user moves on
+                    Sub() GetType(Control).GetMethod("OnDoubleClick", Flags).Invoke(field, {EventArgs.Empty}))
+                ModalDriver.Leave(field)   ' the user moves on
                 c.SetHeadCtlText("FNo", "991306")
                 Assert.Equal({"保存成功"}, Click(c.TS, "Save"))
             End Sub))

@@ -53,7 +53,7 @@ Public Class Part008_GridEditTests
     ' under Mono), and the next EndDGEdit writes that back.
     Private Shared Sub OnEntryGrid(work As Action(Of GalriFen))
         Using host As New Form
-            Assert.Equal(0, ClosingMessageBoxes(
+            Assert.Empty(ModalDriver.Boxes(
                 Sub()
                     Dim dg As New GalriFen With {.Dock = DockStyle.Fill, .m_TempID = Part008_GridEditTests.TempID}
                     host.Controls.Add(dg)
@@ -131,7 +131,7 @@ Public Class Part008_GridEditTests
     <Fact>
     Public Sub Record_grid_SQL_updates_stored_rows_and_inserts_new_ones()
         Using host As New Form
-            Assert.Equal(0, ClosingMessageBoxes(
+            Assert.Empty(ModalDriver.Boxes(
                 Sub()
                     Dim dg As New GalriFen With {.Dock = DockStyle.Fill, .m_TempID = TempID, .m_TableName = "TestItem"}
                     host.Controls.Add(dg)
@@ -157,28 +157,6 @@ Public Class Part008_GridEditTests
                 End Sub))
         End Using
     End Sub
-
-    ' Runs work while closing any message box it opens; gives the number of boxes.
-    Friend Shared Function ClosingMessageBoxes(work As Action) As Integer
-        Dim count As Integer
-        Dim known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
-        Dim t As New Timer With {.Interval = 50}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                   If Not known.Contains(f) AndAlso f.Modal Then
-                                       count += 1
-                                       f.Close()
-                                   End If
-                               Next
-                           End Sub
-        t.Start()
-        Try
-            work()
-        Finally
-            t.Dispose()
-        End Try
-        Return count
-    End Function
 End Class
 
 ''' <summary>
@@ -207,7 +185,7 @@ Public Class Part008_HeadPanelTests
                                                                {"FHDate", "日期", PelbeNorEnum.ColumnType.DatePick, 0, 0},
                                                                {"FHOk", "审核", PelbeNorEnum.ColumnType.CheckBox, 0, 0})
             gb.m_SQL = "select a.* from TestBill a where 1=1"
-            Assert.Equal(0, Part008_GridEditTests.ClosingMessageBoxes(Sub() gb.Run()))   ' no error reported
+            Assert.Empty(ModalDriver.Boxes(Sub() gb.Run()))   ' no error reported
 
             Assert.IsType(Of TextBox)(gb.GetHeadControl("FHName"))
             Assert.IsType(Of DateTimePicker)(gb.GetHeadControl("FHDate"))
@@ -238,11 +216,6 @@ Public Class Part008_HeadPanelTests
         End Using
     End Sub
 
-    ' Raises a mouse event on a control as WinForms would (OnMouseDown/OnMouseMove/OnMouseUp).
-    Private Shared Sub Mouse(ctl As Control, name As String, x As Integer, y As Integer)
-        GetType(Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ctl, New Object() {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
-    End Sub
-
     <Fact>
     Public Sub Layout_mode_drags_a_field_and_snaps_it_to_the_grid()
         Using host As New Form
@@ -252,7 +225,7 @@ Public Class Part008_HeadPanelTests
             gb.m_BsTransactionDs = Part008_GridEditTests.Transaction()
             gb.m_BsTemplateDs = Part008_GridEditTests.Template({"FHName", "名称", PelbeNorEnum.ColumnType.TextBoxString, 0, 0})
             gb.m_SQL = "select a.* from TestBill a where 1=1"
-            Assert.Equal(0, Part008_GridEditTests.ClosingMessageBoxes(Sub() gb.Run()))
+            Assert.Empty(ModalDriver.Boxes(Sub() gb.Run()))
             Dim txt As Control = gb.GetHeadControl("FHName")
             Assert.Equal(New Point(72, 14), txt.Location)   ' first cell of the default layout
 
@@ -288,7 +261,7 @@ Public Class Part008_HeadPanelTests
             gb.m_BsTransactionDs = Part008_GridEditTests.Transaction()
             gb.m_BsTemplateDs = tpl
             gb.m_SQL = "select a.* from TestBill a where 1=1"
-            Assert.Equal(0, Part008_GridEditTests.ClosingMessageBoxes(Sub() gb.Run()))   ' no error reported
+            Assert.Empty(ModalDriver.Boxes(Sub() gb.Run()))   ' no error reported
 
             gb.SetHeadCtlText("FHStatus", "2")
             Assert.Equal("已审核", gb.GetHeadText("FHStatus_FHStatusName"))

@@ -49,32 +49,25 @@ End Class
 ''' </summary>
 <Collection("Database")>
 Public Class Part010_MailTests
-    Implements IClassFixture(Of MailServerFixture), IDisposable
+    Inherits SignedInTests
+    Implements IClassFixture(Of MailServerFixture)
     Private Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
-    Private ReadOnly m_Saved As Object()
     Private ReadOnly m_Mail As MailServerFixture
     Private m_Main As frmMain
     Private ReadOnly m_Context As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
 
     Public Sub New(db As DatabaseFixture, mail As MailServerFixture)
         m_Mail = mail
-        PelbeNorEnum.g_SystemTime = Now
-        PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
-        m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_UserName, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath}
-        PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
-        BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
-        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
-        PelbeNorEnum.g_UserID = "Admin" : PelbeNorEnum.g_UserName = "Admin"
         BaseFunction.ExecParam("update GarneVanAdd set FHPopDK=@pop, FHSMTPDK=@smtp where FID=1", "@pop", mail.Pop3Port, "@smtp", mail.SmtpPort)
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         If m_Main IsNot Nothing Then
             For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x IsNot m_Main).ToArray() : f.Dispose() : Next
             m_Main.Dispose()
         End If
         Threading.SynchronizationContext.SetSynchronizationContext(m_Context)
-        PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_UserName = m_Saved(1) : PelbeNorEnum.g_ZhanDianID = m_Saved(2) : PelbeNorEnum.g_AppPath = m_Saved(3)
+        MyBase.Dispose()
     End Sub
 
     ' A mailbox of the test server set up in GarneVanAdd (as the settings form 1123 saves it).
@@ -84,21 +77,11 @@ Public Class Part010_MailTests
             "@fid", fid, "@name", account & "@pingtai.local", "@pop", m_Mail.Pop3Port, "@acc", account, "@pwd", password, "@smtp", m_Mail.SmtpPort)
     End Sub
 
-    Private Shared Function FindItem(items As Menu.MenuItemCollection, name As String) As MenuItem
-        For Each m As MenuItem In items
-            If m.Name = name Then Return m
-            Dim found = FindItem(m.MenuItems, name)
-            If found IsNot Nothing Then Return found
-        Next
-        Return Nothing
-    End Function
-
     ' The main window as a plain login builds it; its menu item 邮件 opens the mail screen. As on the program's
     ' UI thread, the mail jobs report back through this thread's message loop (not the test runner's threads).
     Private Function OpenMailScreen() As MailListForm
         Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
-        m_Main = New frmMain With {.m_strCmd = "", .M_LoginText = ""}
-        ModalDriver.Watch(Sub() m_Main.AddManu())
+        m_Main = MainWindow(False)
         Dim item = FindItem(m_Main.Menu.MenuItems, "920001")
         Assert.Equal("邮件", item.Text)
         ModalDriver.Watch(Sub() item.PerformClick())
@@ -108,35 +91,6 @@ Public Class Part010_MailTests
     Private Shared Function Part(Of T As Control)(f As Control, name As String) As T
         Return CType(f.Controls.Find(name, True).Single(), T)
     End Function
-
-    ' A toolbar click as the user makes it (raised on the strip).
-    Private Shared Sub Press(ts As ToolStrip, name As String)
-        GetType(ToolStrip).GetMethod("OnItemClicked", Flags).Invoke(ts, {New ToolStripItemClickedEventArgs(ts.Items(name))})
-    End Sub
-
-    ' Runs work in the modal dialog of type T that open raises.
-    Private Shared Sub InDialog(Of T As Form)(open As Action, work As Action(Of T))
-        Dim failure As Exception = Nothing
-        Dim tick As New Timer With {.Interval = 50}
-        AddHandler tick.Tick, Sub()
-                                  Dim dlg = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible)
-                                  If dlg Is Nothing Then Exit Sub
-                                  tick.Stop()
-                                  Try
-                                      work(dlg)
-                                  Catch ex As Exception
-                                      failure = ex
-                                  End Try
-                                  If dlg.Visible Then dlg.Close()
-                              End Sub
-        tick.Start()
-        Try
-            ModalDriver.Watch(open)
-        Finally
-            tick.Dispose()
-        End Try
-        If failure IsNot Nothing Then Throw New Exception("in the dialog", failure)
-    End Sub
 
     ' Picks the mailbox (or its folder) in the mail screen's tree.
     Private Shared Sub Pick(screen As MailListForm, mailbox As String, Optional folder As String = Nothing)
@@ -182,12 +136,12 @@ Public Class Part010_MailTests
         Dim tsMain = Part(Of ToolStrip)(screen, "tsMain")
         ModalDriver.Watch(Sub() Press(tsMain, "newmail"))
         Dim compose = Application.OpenForms.OfType(Of SendMailForm)().Single()
-        InDialog(Of SelectCustTreeListForm)(Sub() Press(Part(Of ToolStrip)(compose, "TS"), "CustList"),
+        ModalDriver.RunModal(Of SelectCustTreeListForm)(
             Sub(dlg)
                 Dim group = Part(Of TreeView)(dlg, "tvwCust").Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text = "01(客户)")
                 group.Checked = True
                 Press(Part(Of ToolStrip)(dlg, "toolStrip1"), "select")
-            End Sub)
+            End Sub, Sub() Press(Part(Of ToolStrip)(compose, "TS"), "CustList"))
         Assert.Equal("新邮件,选择2客户", compose.Text)
         Part(Of CaptionTextBox)(compose, "txtMailSubject").Text = subject
         Part(Of Control)(compose, "txtBody").Text = "<p>附件是报价单。</p>"
@@ -255,14 +209,14 @@ Public Class Part010_MailTests
         Dim compose = Application.OpenForms.OfType(Of SendMailForm)().Single()
         Dim ts = Part(Of ToolStrip)(compose, "TS")
         ' 客户: the customers named 客户… picked in the customer list.
-        InDialog(Of SelectCustomForm)(Sub() Press(ts, "MailTo"),
+        ModalDriver.RunModal(Of SelectCustomForm)(
             Sub(dlg)
                 Dim bar = Part(Of ToolStrip)(dlg, "toolStrip1")
                 Part(Of CaptionTextBox)(dlg, "txtCustName").Text = "客户"
                 Press(bar, "Search")
                 Press(bar, "SelAll")
                 Press(bar, "select")
-            End Sub)
+            End Sub, Sub() Press(ts, "MailTo"))
         Dim sendTo = Part(Of CaptionTextBox)(compose, "txtSendTo")
         Assert.Equal("kehu1@pingtai.local;kehu2@pingtai.local", sendTo.Text)
         Part(Of CaptionTextBox)(compose, "txtMailSubject").Text = subject

@@ -102,6 +102,17 @@ Friend Module ModalDriver
         Return f.Visible AndAlso f.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox")
     End Function
 
+    ' The message boxes shown now.
+    Function MessageBoxes() As Form()
+        Return Application.OpenForms.Cast(Of Form)().Where(AddressOf IsMessageBox).ToArray()
+    End Function
+
+    ' The text of a message box (the title of another dialog).
+    Function BoxText(f As Form) As String
+        Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Return If(fld Is Nothing, f.Text, CStr(fld.GetValue(f)))
+    End Function
+
     ' How many Boxes calls are running: only the innermost collects (a click made inside a dialog
     ' that another click or Watch opened).
     Private m_Collecting As Integer
@@ -114,9 +125,8 @@ Friend Module ModalDriver
         Dim watchdog As New Timer With {.Interval = 100}
         AddHandler watchdog.Tick, Sub()
                                       If m_Collecting > 0 Then Exit Sub
-                                      For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(AddressOf IsMessageBox).ToArray()
-                                          Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                                          shown = If(shown, If(fld Is Nothing, f.Text, CStr(fld.GetValue(f))))
+                                      For Each f As Form In MessageBoxes()
+                                          shown = If(shown, BoxText(f))
                                           f.Close()
                                       Next
                                   End Sub
@@ -168,13 +178,55 @@ Friend Module ModalDriver
         If Not seen Then Throw New Exception("no " & dialogType.Name & " was shown")
     End Sub
 
+    ' The same for a dialog that open (an action) shows.
+    Sub RunModal(Of T As Form)(work As Action(Of T), open As Action)
+        RunModal(GetType(T), Sub(f) work(CType(f, T)), open)
+    End Sub
+
+    ' The file named in the open or save file dialog (Mono's own dialog form) that open shows.
+    Sub PickFile(path As String, open As Action)
+        Const Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        RunModal(GetType(CommonDialog).GetNestedType("DialogForm", Flags),
+            Sub(dlg)
+                Dim fd = dlg.GetType().GetField("owner", Flags).GetValue(dlg)
+                CType(GetType(FileDialog).GetField("fileNameComboBox", Flags).GetValue(fd), ComboBox).Text = path
+                CType(GetType(FileDialog).GetField("openSaveButton", Flags).GetValue(fd), Button).PerformClick()
+            End Sub, open)
+    End Sub
+
+    ' A click on a toolbar (or menu strip) item as the user makes it: the strip raises ItemClicked.
+    Sub Press(ts As ToolStrip, item As ToolStripItem)
+        GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ts, {New ToolStripItemClickedEventArgs(item)})
+    End Sub
+
+    Sub Press(ts As ToolStrip, name As String)
+        Assert.NotNull(ts.Items(name))
+        Press(ts, ts.Items(name))
+    End Sub
+
+    ' That click, to be made by a driver that waits for the dialog it opens.
+    Function Clicking(ts As ToolStrip, name As String) As Action
+        Return Sub() Press(ts, name)
+    End Function
+
+    ' The user leaves a field (after typing into it): its Leave handlers run.
+    Sub Leave(c As Control)
+        Watch(Sub() GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty}))
+    End Sub
+
+    Sub Leave(f As Control, name As String)
+        Leave(f.Controls.Find(name, True)(0))
+    End Sub
+
+    ' A mouse event raised on a control as WinForms would (OnMouseDown/OnMouseMove/OnMouseUp/OnMouseClick).
+    Sub Mouse(ctl As Control, name As String, x As Integer, y As Integer)
+        GetType(Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ctl, New Object() {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
+    End Sub
+
     ' A toolbar click as the user makes it; the texts of the message boxes it raises (closed, or
     ' answered with answer).
     Function Click(ts As ToolStrip, name As String, Optional answer As DialogResult = DialogResult.None) As List(Of String)
-        Dim item As ToolStripItem = ts.Items(name)
-        Assert.NotNull(item)
-        Dim raise = GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        Return Boxes(Sub() raise.Invoke(ts, {New ToolStripItemClickedEventArgs(item)}), answer)
+        Return Boxes(Clicking(ts, name), answer)
     End Function
 
     ' Runs work; the texts of the message boxes (or titles of other modal dialogs) it raises, each
@@ -186,10 +238,9 @@ Friend Module ModalDriver
         Dim level As Integer = m_Collecting + 1
         AddHandler watchdog.Tick, Sub()
                                       If m_Collecting <> level Then Exit Sub
-                                      For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso (x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox") OrElse (x.Modal AndAlso Not known.Contains(x) AndAlso Not m_Awaited.Any(Function(t) t.IsInstanceOfType(x))))).ToArray()
-                                          Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                                          shown.Add(If(fld Is Nothing, f.Text, CStr(fld.GetValue(f))))
-                                          If fld IsNot Nothing AndAlso answer <> DialogResult.None Then f.DialogResult = answer Else f.Close()
+                                      For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) IsMessageBox(x) OrElse (x.Visible AndAlso x.Modal AndAlso Not known.Contains(x) AndAlso Not m_Awaited.Any(Function(t) t.IsInstanceOfType(x)))).ToArray()
+                                          shown.Add(BoxText(f))
+                                          If IsMessageBox(f) AndAlso answer <> DialogResult.None Then f.DialogResult = answer Else f.Close()
                                       Next
                                   End Sub
         watchdog.Start()
@@ -203,23 +254,23 @@ Friend Module ModalDriver
         Return shown
     End Function
 
-    ' A click on a toolbar item that opens a modal form of type T (a card, a grid editor): work runs
-    ' in it while it is shown (its message boxes are closed and collected), then it is closed.
-    Function ClickInto(Of T As Form)(ts As ToolStrip, name As String, work As Action(Of T)) As List(Of String)
+    ' Runs open, which shows a form of type T (a card, a grid editor, a dialog): work runs in it while
+    ' it is shown, then it is closed. The texts of the message boxes raised meanwhile outside work
+    ' (closed) and the titles of other dialogs (closed so that nothing waits) are returned; the test
+    ' fails when no T was shown or work failed.
+    Function InModal(Of T As Form)(open As Action, work As Action(Of T)) As List(Of String)
         Dim shown As New List(Of String)
         Dim known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
         Dim busy As Boolean, failure As Exception = Nothing
         Dim tick As New Timer With {.Interval = 50}
         AddHandler tick.Tick, Sub()
-                                  For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox")).ToArray()
-                                      Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                                      shown.Add(If(fld Is Nothing, f.Text, CStr(fld.GetValue(f))))
+                                  For Each f As Form In MessageBoxes()
+                                      shown.Add(BoxText(f))
                                       f.Close()
                                   Next
                                   If busy Then Exit Sub
                                   Dim card = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible AndAlso Not known.Contains(x))
                                   If card Is Nothing Then
-                                      ' Any other dialog is closed so that nothing waits.
                                       For Each other As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.Modal AndAlso Not known.Contains(x)).ToArray()
                                           shown.Add(other.Text) : other.Close()
                                       Next
@@ -231,17 +282,21 @@ Friend Module ModalDriver
                                   Catch ex As Exception
                                       failure = ex
                                   End Try
-                                  card.Close()
+                                  If Not card.IsDisposed AndAlso card.Visible Then card.Close()
                               End Sub
         tick.Start()
         Try
-            Dim raise = GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            raise.Invoke(ts, {New ToolStripItemClickedEventArgs(ts.Items(name))})
+            open()
         Finally
             tick.Dispose()
         End Try
-        If failure IsNot Nothing Then Throw New Exception("in the card", failure)
-        Assert.True(busy, "nothing opened")
+        If failure IsNot Nothing Then Throw New Exception("in the " & GetType(T).Name, failure)
+        Assert.True(busy, "no " & GetType(T).Name & " was shown")
         Return shown
+    End Function
+
+    ' A click on a toolbar item that opens a form of type T, driven as InModal drives it.
+    Function ClickInto(Of T As Form)(ts As ToolStrip, name As String, work As Action(Of T)) As List(Of String)
+        Return InModal(Of T)(Clicking(ts, name), work)
     End Function
 End Module

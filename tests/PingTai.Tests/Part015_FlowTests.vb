@@ -8,11 +8,6 @@ Imports FlowCtl
 ''' </summary>
 Public Class Part015_FlowTests
 
-    ' Raises a mouse event on a control as WinForms would (OnMouseDown/OnMouseMove/OnMouseUp/OnMouseClick).
-    Private Shared Sub Mouse(ctl As Control, name As String, x As Integer, y As Integer)
-        GetType(Control).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ctl, New Object() {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
-    End Sub
-
     ' Opens the designer from the show control as frmFlowChar's button does, runs work on it
     ' once it is up, and closes it.
     Private Shared Sub InDesigner(show As FlowShow, work As Action(Of Form))

@@ -31,31 +31,6 @@ Public Class Part016_SaleTests
         Return If(t.Rows.Count = 0, "none", CDec(t.Rows(0)("FQty")).ToString("0.##") & "|" & CDec(t.Rows(0)("FAmount")).ToString("0.##"))
     End Function
 
-    ' A toolbar click that opens a file dialog (Mono's): the file is chosen in it as the user does.
-    Private Shared Sub ChooseFile(ts As ToolStrip, button As String, file As String)
-        Dim tick As New Timer With {.Interval = 50}
-        Dim chosen As Boolean
-        AddHandler tick.Tick, Sub()
-                                  Dim dlg = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Visible AndAlso x.GetType().FullName = "System.Windows.Forms.CommonDialog+DialogForm")
-                                  If dlg Is Nothing Then Exit Sub
-                                  tick.Stop()
-                                  Dim owner = dlg.GetType().GetField("owner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(dlg)
-                                  Dim field = Function(n As String) GetType(FileDialog).GetField(n, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(owner)
-                                  CType(field("fileNameComboBox"), ComboBox).Text = file
-                                  CType(field("openSaveButton"), Button).PerformClick()
-                                  chosen = True
-                              End Sub
-        tick.Start()
-        Try
-            Assert.NotNull(ts.Items(button))
-            Dim raise = GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            ModalDriver.Watch(Sub() raise.Invoke(ts, {New ToolStripItemClickedEventArgs(ts.Items(button))}))
-        Finally
-            tick.Dispose()
-        End Try
-        Assert.True(chosen, "no file dialog")
-    End Sub
-
     ' Pumps the message loop (timers tick) until done holds, at most 10 s; a message box fails the test.
     Private Shared Sub WaitFor(done As Func(Of Boolean))
         Dim until = Now.AddSeconds(10)
@@ -84,7 +59,7 @@ Public Class Part016_SaleTests
             Using desk As New SalesDesk
                 Dim list = CType(desk.Open(917020), BaseDGView)
                 SalesDesk.Edit(Of BaseTextDG)(list, "Add", Sub(f)
-                                                              ChooseFile(f.TS, "DaoRu", file)
+                                                              ModalDriver.PickFile(file, ModalDriver.Clicking(f.TS, "DaoRu"))
                                                               Dim lines = f.DG.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).Select(Function(r) Cells(f.DG, r.Index, "FHNo", "FEItemNo", "FEItemNo_FEItemName", "FEItemNo_FEItemNoID", "FEQty")).ToArray()
                                                               Assert.Equal({"D001|1001|奶油蛋糕|917201|1", "D001|2001|面粉|917203|1"}, lines)
                                                           End Sub)
@@ -122,7 +97,7 @@ Public Class Part016_SaleTests
                                                           Dim box = f.DG.EditingControl
                                                           box.Text = "b"
                                                           ' "t" typed after "b": the stock pick lists 白糖 (BT) in store 01, the user takes it.
-                                                          SalesDesk.Dialog(Of Pelbenor.PingTai.ElsaNix.ItemSelect)(
+                                                          ModalDriver.RunModal(Of Pelbenor.PingTai.ElsaNix.ItemSelect)(
                                                               Sub(d)
                                                                   Dim g = CType(d.Controls.Find("DG", True)(0), DataGridView)
                                                                   Assert.Equal(1, g.Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow))
@@ -142,21 +117,21 @@ Public Class Part016_SaleTests
             Dim list = CType(desk.Open(917022), BaseDGView)
             Dim fid As Integer
             SalesDesk.Edit(Of BaseTextDG)(list, "Add", Sub(f)
-                                                          f.SetHeadCtlText("FHStDiaoChu", "01") : SalesDesk.Leave(f, "FHStDiaoChu")
-                                                          f.SetHeadCtlText("FHStDiaoRu", "01") : SalesDesk.Leave(f, "FHStDiaoRu")
+                                                          f.SetHeadCtlText("FHStDiaoChu", "01") : ModalDriver.Leave(f, "FHStDiaoChu")
+                                                          f.SetHeadCtlText("FHStDiaoRu", "01") : ModalDriver.Leave(f, "FHStDiaoRu")
                                                           Type(f.DG, 0, "FEItemNo", "2001")
                                                           Type(f.DG, 0, "FEQty", 10)
                                                           Dim price = before(1) / before(0)
                                                           Assert.Equal(String.Join("|", price.ToString("0.##"), (price * 10).ToString("0.##"), price.ToString("0.##")), Cells(f.DG, 0, "FEPrice", "FEAmount", "FESalePrice"))
                                                           Assert.Equal({"调出仓库和调入仓库不能相同"}, ModalDriver.Click(f.TS, "Save"))
-                                                          f.SetHeadCtlText("FHStDiaoRu", "02") : SalesDesk.Leave(f, "FHStDiaoRu")
+                                                          f.SetHeadCtlText("FHStDiaoRu", "02") : ModalDriver.Leave(f, "FHStDiaoRu")
                                                           Assert.Equal({"保存成功"}, ModalDriver.Click(f.TS, "Save"))
                                                           fid = f.m_FID
                                                       End Sub)
             Assert.Equal((before(0) - 10).ToString("0.##"), Stock(917203, 917401).Split("|"c)(0))
             Assert.Equal("10", Stock(917203, 917402).Split("|"c)(0))
             ' The line changed from 10 to 15: only the difference moves.
-            SalesDesk.SelectRow(list, fid)
+            SelectRow(list, fid)
             SalesDesk.Edit(Of BaseTextDG)(list, "Edit", Sub(f)
                                                            Type(f.DG, 0, "FEQty", 15)
                                                            Assert.Equal({"保存成功"}, ModalDriver.Click(f.TS, "Save"))
@@ -171,7 +146,7 @@ Public Class Part016_SaleTests
         Using desk As New SalesDesk
             Dim list = CType(desk.Open(917021), BaseDGView)
             SalesDesk.Edit(Of BaseTextDG)(list, "Add", Sub(f)
-                                                          f.SetHeadCtlText("FHBsSuppno", "S01") : SalesDesk.Leave(f, "FHBsSuppno")
+                                                          f.SetHeadCtlText("FHBsSuppno", "S01") : ModalDriver.Leave(f, "FHBsSuppno")
                                                           Type(f.DG, 0, "FEItemNo", "2001")
                                                           Assert.Equal("面粉|3.8", Cells(f.DG, 0, "FEItemNo_FEItemName", "FEPrice"))
                                                           Assert.True(f.DG.Rows(0).Cells("FEPrice").ReadOnly)
@@ -190,8 +165,8 @@ Public Class Part016_SaleTests
         Using desk As New SalesDesk
             Dim f = CType(desk.Open(917023), BaseTextDG)
             ModalDriver.Watch(Sub() f.DG.CurrentCell = f.DG.Rows(0).Cells("FEItemNo"))
-            f.SetHeadCtlText("FHItem", "1001") : SalesDesk.Leave(f, "FHItem")
-            f.SetHeadCtlText("FHQty", "25") : SalesDesk.Leave(f, "FHQty")
+            f.SetHeadCtlText("FHItem", "1001") : ModalDriver.Leave(f, "FHItem")
+            f.SetHeadCtlText("FHQty", "25") : ModalDriver.Leave(f, "FHQty")
             Dim lines = f.DG.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).Select(Function(r) Cells(f.DG, r.Index, "FEItemNo", "FEQty", "FEPrice", "FEAmount")).ToArray()
             Assert.Equal({"2001|5|4|20", "2002|2.5|30|75", "2004|1.25|6|7.5"}, lines)
             ' The user moves on in the grid: the first line keeps its item.
@@ -209,7 +184,7 @@ Public Class Part016_SaleTests
             Assert.Equal({"条码入库", "条码出库", "条码调拨"}, {"RuKu", "ChuKu", "DiaoBo"}.Select(Function(k) list.DgView.TS.Items(k).Text).ToArray())
             SalesDesk.Edit(Of BaseText)(list, "RuKu", Sub(f)
                                                          Assert.Equal("条码入库", f.Text)
-                                                         f.SetHeadCtlText("FHStNo", "01") : SalesDesk.Leave(f, "FHStNo")
+                                                         f.SetHeadCtlText("FHStNo", "01") : ModalDriver.Leave(f, "FHStNo")
                                                          For Each sn In {"SN1002A001", "SN1002A002"}
                                                              f.SetHeadCtlText("FNo", sn)
                                                              WaitFor(Function() BaseFunction.ExecReturnRowCount("select * from TMRuKu where FNo='" & sn & "' and FHItemNoID=917202 and FHStNoID=917401") = 1)
@@ -217,17 +192,17 @@ Public Class Part016_SaleTests
                                                      End Sub)
             Assert.Equal(q0 + 2, qty())
             SalesDesk.Edit(Of BaseText)(list, "ChuKu", Sub(f)
-                                                          f.SetHeadCtlText("FHStNoChu", "01") : SalesDesk.Leave(f, "FHStNoChu")
+                                                          f.SetHeadCtlText("FHStNoChu", "01") : ModalDriver.Leave(f, "FHStNoChu")
                                                           f.SetHeadCtlText("FNo", "SN1002A001")
                                                           WaitFor(Function() BaseFunction.ExecReturnRowCount("select * from TMRuKu where FNo='SN1002A001' and FHYiChuKu=1") = 1)
                                                       End Sub)
             Assert.Equal(q0 + 1, qty())
             ' The shipped serial cannot be deleted; the one still in stock is, and leaves the stock.
             Dim rowOf = Function(sn As String) CInt(BaseFunction.ExecReturnName("select FID from TMRuKu where FNo='" & sn & "'", "FID"))
-            SalesDesk.SelectRow(list, rowOf("SN1002A001"))
+            SelectRow(list, rowOf("SN1002A001"))
             Assert.Contains(ModalDriver.Click(list.DgView.TS, "Delete"), Function(m) m.Contains("此条码已经出库不能删除"))
             Assert.Equal(q0 + 1, qty())
-            SalesDesk.SelectRow(list, rowOf("SN1002A002"))
+            SelectRow(list, rowOf("SN1002A002"))
             Assert.Equal({"总共将删除: 1 张单据.点<是>确认删除,点<否>取消删除"}, ModalDriver.Click(list.DgView.TS, "Delete"))
             Assert.Equal(0, BaseFunction.ExecReturnRowCount("select * from TMRuKu where FNo='SN1002A002'"))
             Assert.Equal(q0, qty())

@@ -10,34 +10,18 @@ Public Class Part017_SerialScanTests
     Implements IDisposable
     Private ReadOnly m_Main As frmMain
     Private ReadOnly m_Sn As Form
-    Private ReadOnly m_Login As String
 
     Public Sub New(db As DatabaseFixture)
         ShopSession.SignIn()
         ' The main window of a plain login, shown, then the menu item.
-        m_Login = PelbeNorEnum.g_LoginType
-        PelbeNorEnum.g_LoginType = ""
-        m_Main = New frmMain With {.m_strCmd = "", .M_LoginText = ""}
-        ModalDriver.Watch(Sub() m_Main.AddManu())
-        ModalDriver.Watch(Sub() m_Main.Show())
+        m_Main = MainWindow(True)
         ModalDriver.Watch(Sub() FindItem(m_Main.Menu.MenuItems, "916132").PerformClick())
         m_Sn = m_Main.MdiChildren.Single(Function(c) c.GetType().FullName = "PelbeNor.StroreSn.frmSN")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each c In m_Main.MdiChildren : c.Close() : Next
-        m_Main.Dispose()
-        PelbeNorEnum.g_LoginType = m_Login
+        CloseMainWindow(m_Main)
     End Sub
-
-    Private Shared Function FindItem(items As Menu.MenuItemCollection, name As String) As MenuItem
-        For Each m As MenuItem In items
-            If m.Name = name Then Return m
-            Dim found = FindItem(m.MenuItems, name)
-            If found IsNot Nothing Then Return found
-        Next
-        Return Nothing
-    End Function
 
     Private Function Head(name As String) As Control
         Return m_Sn.Controls.Find(name, True)(0)
@@ -110,18 +94,7 @@ Public Class Part017_SerialScanTests
         Dim menu = dg.m_CMenu
         Dim item = menu.Items.Cast(Of ToolStripItem).First(Function(i) CStr(i.Tag) = "Delete")
         ' 删除 from the grid's menu, answered 是.
-        Dim answer As New Timer With {.Interval = 50}
-        AddHandler answer.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox")).ToArray()
-                                        f.DialogResult = DialogResult.Yes
-                                    Next
-                                End Sub
-        answer.Start()
-        Try
-            GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(menu, {New ToolStripItemClickedEventArgs(item)})
-        Finally
-            answer.Dispose()
-        End Try
+        ModalDriver.Boxes(Sub() ModalDriver.Press(menu, item), DialogResult.Yes)
         Assert.Equal(0, Scans("10000077", 0).Rows.Count)
         Dim good = BaseFunction.ExecReturnName("select count(*) n from SnJianCe where FHType=0 and FHGongDanID=916097", "n")
         Assert.Equal(good, Head("FHSCQty").Text)

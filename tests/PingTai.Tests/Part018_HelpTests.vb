@@ -7,15 +7,10 @@ Imports Pelbenor.PingTai.SyroDor
 ''' </summary>
 <Collection("Database")>
 Public Class Part018_HelpTests
-    Implements IDisposable
-    Private ReadOnly m_SignOut As Action
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        m_SignOut = BusinessSession.SignIn()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_SignOut()
+        LoadFilterNames()
     End Sub
 
     ' The help form with the topic group picked and the first entry entered; its RTF pane.
@@ -23,7 +18,7 @@ Public Class Part018_HelpTests
         Dim opened As Form = Nothing
         ModalDriver.Watch(Sub() opened = New ClsPub().ShowFrom(Nothing, False, "ShowSelf919001", Pelbenor.PingTai.RaltaTro.EnumCSTemplet.帮助))
         f = Assert.IsType(Of BaseTreeDgTab)(opened)
-        Dim tv = BusinessSession.Descendants(f).OfType(Of TreeView)().First(Function(x) x.Nodes.Count > 0)
+        Dim tv = Descendants(f).OfType(Of TreeView)().First(Function(x) x.Nodes.Count > 0)
         tv.Nodes(0).Expand()
         ModalDriver.Watch(Sub() tv.SelectedNode = tv.Nodes(0).Nodes(0))
         Dim dg = f.TreeDg.DG
@@ -31,7 +26,7 @@ Public Class Part018_HelpTests
                               dg.CurrentCell = Nothing
                               dg.CurrentCell = dg.Rows(0).Cells("FNo")
                           End Sub)
-        Return BusinessSession.Descendants(f.CsTab.TabPages(0)).OfType(Of RichTextBox)().Single()
+        Return Descendants(f.CsTab.TabPages(0)).OfType(Of RichTextBox)().Single()
     End Function
 
     <Fact>
@@ -43,18 +38,15 @@ Public Class Part018_HelpTests
             Assert.StartsWith("在左侧选择一个主题", pane.Text)
             Assert.True(pane.ReadOnly)
             Dim treeBar = CType(f.Controls.Find("TreeViewTB", True)(0), ToolStrip)
-            Dim raise = GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
             ' 编辑内容: the editor opens on the entry's text; the user rewrites it and saves.
-            Dim shown = BusinessSession.DriveDialog(Function(x) TypeOf x Is Pelbenor.PingTai.RaltaTro.HelpEdit,
+            Dim shown = ModalDriver.Boxes(Sub() ModalDriver.RunModal(Of Pelbenor.PingTai.RaltaTro.HelpEdit)(
                 Sub(d)
                     ' (Mono writes RTF of CJK text that it cannot read back, so the new text is Latin.)
                     Dim body = CType(d.Controls.Find("Txtbody", True)(0), RichTextBox)
                     Assert.NotEqual("", body.Text)
                     body.Text = "Pier extension: plan, build, accept."
-                    Dim bar = CType(d.Controls.Find("TS", True)(0), ToolStrip)
-                    raise.Invoke(bar, {New ToolStripItemClickedEventArgs(bar.Items("Save"))})
-                End Sub,
-                Sub() raise.Invoke(treeBar, {New ToolStripItemClickedEventArgs(treeBar.Items("EditHelp"))}))
+                    ModalDriver.Press(CType(d.Controls.Find("TS", True)(0), ToolStrip), "Save")
+                End Sub, ModalDriver.Clicking(treeBar, "EditHelp")))
             Assert.Equal({"保存成功"}, shown)
             Assert.StartsWith("Pier extension: plan, build, accept.", pane.Text)
         Finally

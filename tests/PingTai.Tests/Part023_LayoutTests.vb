@@ -7,12 +7,11 @@ Imports Pelbenor.PingTai.SyroDor
 ''' </summary>
 <Collection("Database")>
 Public Class Part023_LayoutTests
-    Implements IDisposable
-    Private ReadOnly m_Saved As Object()
+    Inherits SignedInTests
     Private ReadOnly m_Dir As String
 
     Public Sub New(db As DatabaseFixture)
-        m_Saved = Part006_DesignerTests.SignIn()
+        MyBase.New("管理员", "")
         ' A program folder of its own once the designer is open (it loads its plug-in from the
         ' program's): the editor's size and the columns hidden from 表体 are kept in ini files there
         ' by form id, which the next run's forms of the same id would read.
@@ -20,15 +19,14 @@ Public Class Part023_LayoutTests
         IO.Directory.CreateDirectory(m_Dir)
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Part006_DesignerTests.SignOut(m_Saved)
+    Public Overrides Sub Dispose()
         IO.Directory.Delete(m_Dir, True)
+        MyBase.Dispose()
     End Sub
 
     ' The designer opened as its menu opens it, with the form's node picked under its group 01.
     Friend Shared Function OpenDesignerOn(id As Integer) As BaseTreeBill
-        Dim d As BaseTreeBill = Nothing
-        ModalDriver.Watch(Sub() d = CType(New ClsPub().ShowFrom(Nothing, False, "ShowSelf-102", -102), BaseTreeBill))
+        Dim d = OpenForm(Of BaseTreeBill)(-102)
         Dim root = d.TV.TV.Nodes(0)
         ModalDriver.Watch(Sub() d.TV.SelectedNode = root)
         Dim group = root.Nodes.Cast(Of TreeNode)().First(Function(n) CStr(n.Tag) = "1")
@@ -53,8 +51,7 @@ Public Class Part023_LayoutTests
 
     ' The head control of a field where a new record of the bill shows it.
     Private Shared Function PlaceInBill(id As Integer, mapName As String) As Drawing.Point
-        Dim bill As BaseTextDG = Nothing
-        ModalDriver.Watch(Sub() bill = New ClsPub().ShowEdit(id, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Dim bill = OpenEdit(Of BaseTextDG)(id, 0)
         Try
             Return bill.GB.Controls(mapName).Location
         Finally
@@ -106,9 +103,8 @@ Public Class Part023_LayoutTests
                                    End Sub,
                                    Function() Click(f.TS, "BiaoTi")))
                            End Sub)
-        Dim list As BaseDGView = Nothing
         PelbeNorEnum.g_AppPath = m_Dir
-        ModalDriver.Watch(Sub() list = CType(New ClsPub().ShowFrom(Nothing, False, "ShowSelf" & id, id), BaseDGView))
+        Dim list = OpenForm(Of BaseDGView)(id)
         Try
             ModalDriver.RunModal(Of BaseTextDG, List(Of String))(
                 Sub(bill)

@@ -15,7 +15,7 @@ Public Class Part024_KitTests
     Public Sub KitRequirement_OfFiveCakes_ListsThePartsOfEachLevelWithStock()
         Using desk As New SalesDesk
             Dim list = CType(desk.Open(917025), BaseDGView)
-            SalesDesk.Dialog(Of Pelbenor.BomTrans.PeiTaoYongLiang)(
+            ModalDriver.RunModal(Of Pelbenor.BomTrans.PeiTaoYongLiang)(
                 Sub(d)
                     d.Controls("TextBox1").Text = "BOM1001"
                     d.Controls("TextBox2").Text = "5"
@@ -26,7 +26,7 @@ Public Class Part024_KitTests
             Assert.Equal({"1|2001|1|0", "1|2002|0.5|0", "1|2004|0.25|0", "2|2003|1|0"}, rows)
             ' The dialog opens again with the last BOM and quantity.
             Dim shown As String = Nothing
-            SalesDesk.Dialog(Of Pelbenor.BomTrans.PeiTaoYongLiang)(
+            ModalDriver.RunModal(Of Pelbenor.BomTrans.PeiTaoYongLiang)(
                 Sub(d) shown = d.Controls("TextBox1").Text & "|" & d.Controls("TextBox2").Text, Sub() ModalDriver.Click(list.DgView.TS, "Filter"))
             Assert.Equal("BOM1001|5", shown)
         End Using

@@ -8,37 +8,16 @@ Imports WinAppMain
 ''' </summary>
 <Collection("Database")>
 Public Class Part025_StartTests
-    Implements IDisposable
-    Private ReadOnly m_Db As DatabaseFixture
-    Private ReadOnly m_Saved As Object()
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        m_Db = db
-        m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_UserFID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_SystemTime, PelbeNorEnum.g_LoginType}
     End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_UserFID = m_Saved(1) : PelbeNorEnum.g_ZhanDianID = m_Saved(2)
-        PelbeNorEnum.g_SystemTime = m_Saved(3) : PelbeNorEnum.g_LoginType = m_Saved(4)
-    End Sub
-
-    Friend Shared Function FindItem(items As Menu.MenuItemCollection, name As String) As MenuItem
-        For Each m As MenuItem In items
-            If m.Name = name Then Return m
-            Dim found = FindItem(m.MenuItems, name)
-            If found IsNot Nothing Then Return found
-        Next
-        Return Nothing
-    End Function
 
     <Fact>
     Public Sub Menu_click_opens_its_MDI_child_and_exit_removes_the_session_row()
-        PelbeNorEnum.g_UserID = "Admin"
         PelbeNorEnum.g_LoginType = "PingTai"
-        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("insert into bsdenglu(FHUserID,FHUserName) values(1,'Admin') select cast(scope_identity() as int) FID", "FID"))
-        Dim f As New frmMain With {.m_strCmd = "PingTai", .M_LoginText = ""}
+        Dim f = MainWindow(False, "PingTai")
         Try
-            ModalDriver.Watch(Sub() f.AddManu())
             Dim item = FindItem(f.Menu.MenuItems, "-19")
             Assert.Equal("主界面", item.Text)
             ModalDriver.Watch(Sub() item.PerformClick())
@@ -46,25 +25,19 @@ Public Class Part025_StartTests
             ModalDriver.Watch(Sub() FindItem(f.Menu.MenuItems, "Exits").PerformClick())
             Assert.Equal(0, BaseFunction.ExecReturnRowCount("select * from bsdenglu where fid=" & PelbeNorEnum.g_ZhanDianID))
         Finally
-            For Each c In f.MdiChildren : c.Close() : Next
-            f.Dispose()
+            CloseMainWindow(f)
         End Try
     End Sub
 
     <Fact>
     Public Sub MainWindow_ShownAfterAPlainLogin_LoadsItsStatusBarAndMainScreen()
-        PelbeNorEnum.g_UserID = "Admin"
-        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("insert into bsdenglu(FHUserID,FHUserName) values(1,'Admin') select cast(scope_identity() as int) FID", "FID"))
-        Dim f As New frmMain With {.m_strCmd = "", .M_LoginText = ""}
+        Dim f = MainWindow(True)   ' frmMain_Load shows any error in a message box
         Try
-            ModalDriver.Watch(Sub() f.AddManu())
-            ModalDriver.Watch(Sub() f.Show())   ' frmMain_Load shows any error in a message box
             Assert.StartsWith("用户:Admin", CType(f.Controls.Find("StsBar", True)(0), StatusBar).Panels("User").Text)
             ' The main screen, then the FastOpenManu menus (the seed names 003's cashier bill).
             Assert.Equal("CalsaVan.DortaTra.frmMainForm", f.MdiChildren(0).GetType().FullName)
         Finally
-            For Each c In f.MdiChildren : c.Close() : Next
-            f.Dispose()
+            CloseMainWindow(f)
         End Try
     End Sub
 

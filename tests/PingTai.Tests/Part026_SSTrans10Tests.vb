@@ -7,18 +7,17 @@ Imports Pelbenor.PingTai.SyroDor
 ''' </summary>
 <Collection("Database")>
 Public Class Part026_SSTrans10Tests
-    Implements IDisposable
-    Private ReadOnly m_SignOut As Action
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        m_SignOut = BusinessSession.SignIn()
+        LoadFilterNames()
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         For Each f In Application.OpenForms.OfType(Of Form)().Where(Function(x) TypeOf x Is BaseTreeDG OrElse TypeOf x Is BaseDG).ToArray()
             ModalDriver.Boxes(Sub() f.Close())
         Next
-        m_SignOut()
+        MyBase.Dispose()
     End Sub
 
     <Fact>

@@ -6,21 +6,13 @@ Imports Pelbenor.PingTai.SyroDor
 ''' </summary>
 <Collection("Database")>
 Public Class Part028_ReportTests
-    Private ReadOnly m_Db As DatabaseFixture
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        m_Db = db
     End Sub
 
     <Fact>
     Public Sub MonthlyDepositFilterRunsTheCursorPivotOverTheCategories()
-        Dim saved As Object() = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath}
-        PelbeNorEnum.g_SystemTime = Now
-        PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
-        PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
-        BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
-        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
-        PelbeNorEnum.g_UserID = "Admin"
         ' Two deposit categories (Tgroup FType 21) and the monthly amounts the report pivots.
         BaseFunction.ExecNoReturn("if object_id('yajinyueEx') is null create table yajinyueEx(FID int identity(1,1) primary key, FYear int, FMonth int, FTypeID int, FLAmount decimal(18,2), FChaiQiang decimal(18,2))" & vbCrLf &
             "delete from yajinyueEx delete from tgroup where FID in (2801,2802)" & vbCrLf &
@@ -33,38 +25,20 @@ Public Class Part028_ReportTests
             "insert into bsbutton(FID,FHType,FHIndex,FHKey,FHName,FHInQuery) values(100000310,1000003,0,'Filter','Filter',1)")
         Dim f As BaseDGView = Nothing
         Try
-            ModalDriver.Watch(Sub() f = New ClsPub().ShowFrom(Nothing, False, "ShowSelf1000003", 1000003))
+            f = OpenForm(Of BaseDGView)(1000003)
             ' In the month dialog the user picks January to March 2026 and presses OK.
-            Dim failure As Exception = Nothing
-            Dim tick As New Timer With {.Interval = 50}
-            AddHandler tick.Tick, Sub()
-                                      Dim dlg = Application.OpenForms.OfType(Of SaTran.frmYuefilter)().FirstOrDefault(Function(x) x.Visible)
-                                      If dlg Is Nothing Then Exit Sub
-                                      tick.Stop()
-                                      Try
-                                          CType(dlg.Controls("dtpDate1"), DateTimePicker).Value = New Date(2026, 1, 15)
-                                          CType(dlg.Controls("dtpDate2"), DateTimePicker).Value = New Date(2026, 3, 15)
-                                          CType(dlg.Controls("btnOK"), Button).PerformClick()
-                                      Catch ex As Exception
-                                          failure = ex
-                                      End Try
-                                      If dlg.Visible Then dlg.Close()
-                                  End Sub
-            tick.Start()
-            Try
-                Dim raise = GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                ModalDriver.Watch(Sub() raise.Invoke(f.DgView.TS, {New ToolStripItemClickedEventArgs(f.DgView.TS.Items("Filter"))}))
-            Finally
-                tick.Dispose()
-            End Try
-            If failure IsNot Nothing Then Throw New Exception("in the month dialog", failure)
+            ModalDriver.RunModal(Of SaTran.frmYuefilter)(
+                Sub(dlg)
+                    CType(dlg.Controls("dtpDate1"), DateTimePicker).Value = New Date(2026, 1, 15)
+                    CType(dlg.Controls("dtpDate2"), DateTimePicker).Value = New Date(2026, 3, 15)
+                    CType(dlg.Controls("btnOK"), Button).PerformClick()
+                End Sub, Sub() ModalDriver.Press(f.DgView.TS, "Filter"))
             ' One row a month; a month without a category row leaves its column and the total NULL.
             Dim rows = f.DgView.m_Ds.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) String.Join("|", r("FHYear"), r("FHMonth"), r("FHType1"), r("FHType2"), r("FHHeJi"), r("FHChaiQiang"))).ToArray()
             Assert.Equal({"2026|1|100|50|150|10", "2026|2|200|||5", "2026|3||||"}, rows.Select(Function(s) System.Text.RegularExpressions.Regex.Replace(s, "\.0+(?=\||$)", "")).ToArray())
         Finally
             If f IsNot Nothing Then f.Close()
             BaseFunction.ExecNoReturn("delete from tgroup where FID in (2801,2802) delete from yajinyueEx")
-            PelbeNorEnum.g_UserID = saved(0) : PelbeNorEnum.g_ZhanDianID = saved(1) : PelbeNorEnum.g_AppPath = saved(2)
         End Try
     End Sub
 End Class

@@ -4,26 +4,15 @@
 ''' </summary>
 <Collection("Database")>
 Public Class Part029_SmsTests
-    Private ReadOnly m_Db As DatabaseFixture
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        m_Db = db
     End Sub
 
     <Fact>
     Public Sub Message_sent_from_code_is_queued_in_the_outbox_at_its_time()
-        ' Logged in as Admin, with the session row the right check asks for.
-        Dim saved As Object() = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_UserName, PelbeNorEnum.g_ZhanDianID}
-        PelbeNorEnum.g_UserID = "Admin"
-        PelbeNorEnum.g_UserName = "Admin"
-        BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserID,FHUserName) values(1,'Admin')")
-        PelbeNorEnum.g_ZhanDianID = BaseFunction.ExecReturnName("select max(fid) FID from bsdenglu", "FID")
         Dim t As New DateTime(2026, 3, 4, 10, 30, 0)
-        Try
-            Call New CalsaVan.ZenleVia.manuclick().SendMobileMsgSingle("13800138000", "到货通知", t, False)
-        Finally
-            PelbeNorEnum.g_UserID = saved(0) : PelbeNorEnum.g_UserName = saved(1) : PelbeNorEnum.g_ZhanDianID = saved(2)
-        End Try
+        Call New CalsaVan.ZenleVia.manuclick().SendMobileMsgSingle("13800138000", "到货通知", t, False)
         Dim dt = BaseFunction.GetDataTable("select username,mbno,Msg,SendTime from OutBox where mbno='13800138000'", "DefaultTable")
         Assert.Equal(1, dt.Rows.Count)
         Assert.Equal("Admin", dt.Rows(0)("username"))

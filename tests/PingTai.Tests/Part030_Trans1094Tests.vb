@@ -7,27 +7,26 @@ Imports Pelbenor.PingTai.SyroDor
 ''' </summary>
 <Collection("Database")>
 Public Class Part030_Trans1094Tests
-    Implements IDisposable
-    Private ReadOnly m_SignOut As Action
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        m_SignOut = BusinessSession.SignIn()
+        LoadFilterNames()
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         For Each f In Application.OpenForms.OfType(Of Form)().Where(Function(x) TypeOf x Is BaseTreeDG OrElse TypeOf x Is BaseDG).ToArray()
             ModalDriver.Boxes(Sub() f.Close())
         Next
-        m_SignOut()
+        MyBase.Dispose()
     End Sub
 
     <Fact>
     Public Sub CalsaVanTrans1094_ShowsItsTestMessageOnADoubleClickInTheGrid()
         Dim f As BaseTreeDG = Nothing
         Assert.Empty(ModalDriver.Boxes(Sub() f = New ClsPub().ShowFrom(Nothing, False, "ShowSelf919030", 919030)))
-        Dim tv = BusinessSession.Descendants(f).OfType(Of TreeView)().First(Function(x) x.Nodes.Count > 0)
+        Dim tv = Descendants(f).OfType(Of TreeView)().First(Function(x) x.Nodes.Count > 0)
         ModalDriver.Watch(Sub() tv.SelectedNode = tv.Nodes(0))
-        Dim grid = BusinessSession.Descendants(f).OfType(Of DataGridView)().First(Function(x) x.Name = "DG")
+        Dim grid = Descendants(f).OfType(Of DataGridView)().First(Function(x) x.Name = "DG")
         Dim raise = GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
         Assert.Equal("a", ModalDriver.Boxes(Sub() raise.Invoke(grid, {EventArgs.Empty})).First())
     End Sub

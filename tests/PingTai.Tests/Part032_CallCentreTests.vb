@@ -8,60 +8,31 @@ Imports Pelbenor.PingTai.SyroDor
 ''' (server 127.0.0.1, prefix 9, SMS account) and the customers C001-C003.
 ''' </summary>
 Public MustInherit Class CallCentreTestBase
-    Implements IDisposable
-    Private ReadOnly m_Saved As Object()
+    Inherits SignedInTests
+    Private ReadOnly m_LuoJi As DataSet
     Protected ReadOnly PhoneLog As String = Path.GetTempFileName()
     Protected ReadOnly SmsOutbox As String = Path.GetTempFileName()
 
     Protected Sub New()
-        PelbeNorEnum.g_SystemTime = Now
-        PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
-        m_Saved = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_UserName, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath, PelbeNorEnum.g_FHEmpNoID, PelbeNorEnum.g_FilterDS_LuoJi}
-        PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
-        BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
-        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
-        PelbeNorEnum.g_UserID = "Admin" : PelbeNorEnum.g_UserName = "Admin" : PelbeNorEnum.g_FHEmpNoID = 1
-        PelbeNorEnum.g_SelectedItemTableNameDs = BaseFunction.GetDataSet("select FID, FHeadTable from bstransaction where ftype=-1 order by fid")
-        For Each t As Integer In {110, 111, 112, 113, 114}
-            GetType(PelbeNorEnum).GetField("g_ButtonDs_" & t).SetValue(Nothing, BaseFunction.GetDataSet("select * from bsbutton where fhtype=-" & t & " order by FHIndex,fid"))
-        Next
-        PelbeNorEnum.g_FilterDS_LuoJi = BaseFunction.GetDataSet(String.Join(vbCrLf, {-1000117, -1000118, -1000105, -1000119}.Select(Function(p) "select * from bssubmessage where fParentid=" & p & " order by fno")))
-        For Each t As DataTable In PelbeNorEnum.g_FilterDS_LuoJi.Tables
-            t.TableName = t.Rows(0)("FParentID").ToString
-        Next
+        PelbeNorEnum.g_FHEmpNoID = 1
+        m_LuoJi = LoadFilterNames(-1000117, -1000118, -1000105, -1000119)
         Environment.SetEnvironmentVariable("PINGTAI_PHONE_LOG", PhoneLog)
         Environment.SetEnvironmentVariable("PINGTAI_SMS_OUTBOX", SmsOutbox)
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
             f.Close()
         Next
-        PelbeNorEnum.g_UserID = m_Saved(0) : PelbeNorEnum.g_UserName = m_Saved(1) : PelbeNorEnum.g_ZhanDianID = m_Saved(2)
-        PelbeNorEnum.g_AppPath = m_Saved(3) : PelbeNorEnum.g_FHEmpNoID = m_Saved(4) : PelbeNorEnum.g_FilterDS_LuoJi = m_Saved(5)
+        PelbeNorEnum.g_FilterDS_LuoJi = m_LuoJi
         File.Delete(PhoneLog) : File.Delete(SmsOutbox)
+        MyBase.Dispose()
     End Sub
 
     ' The lines the telephony stand-in logged for one action ("dial", "connect", ...): server, extension, number.
     Protected Function Logged(action As String) As String()
         Return File.ReadAllLines(PhoneLog).Select(Function(l) l.Split(ChrW(9))).Where(Function(p) p(1) = action).
             Select(Function(p) String.Join("|", p.Skip(2))).ToArray()
-    End Function
-
-    ' A list opened from its menu (ClsPub.ShowFrom), with the rows it shows at once.
-    Protected Shared Function OpenList(tempId As Integer) As BaseDGView
-        Dim f As BaseDGView = Nothing
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowFrom(Nothing, False, "ShowSelf" & tempId, tempId))
-        Assert.NotNull(f)
-        Return f
-    End Function
-
-    ' A record's card opened as the list opens it (ClsPub.ShowEdit), left open beside the test.
-    Protected Shared Function OpenCard(tempId As Integer, fid As Integer) As BaseText
-        Dim f As BaseText = Nothing
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(tempId, fid, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
-        Assert.NotNull(f)
-        Return f
     End Function
 
     ' A head button of a card pressed as the user presses it; the texts of the message boxes it shows.
@@ -85,7 +56,7 @@ Public Class Part032_CallCentreTests
 
     <Fact>
     Public Sub CardDialButtonDialsTheCustomersMobileWithThePrefixFromTheEmployeesExtension()
-        Dim card = OpenCard(1001, 1)
+        Dim card = OpenEdit(Of BaseText)(1001, 1)
         Assert.Equal("", card.GetHeadText("FHHFSJ"))
         Assert.Empty(Press(card.GB, "FHHB1"))
         ' Connected to the voice server of the settings, dialled 9 + 13800000001 from extension 8001, hung up.
@@ -96,7 +67,7 @@ Public Class Part032_CallCentreTests
 
     <Fact>
     Public Sub CardSmsButtonHandsTheSettingsTextToTheGatewayForTheCompanyPhone()
-        Dim card = OpenCard(1001, 1)
+        Dim card = OpenEdit(Of BaseText)(1001, 1)
         Dim shown = Press(card.GB, "FHF2")
         Assert.Equal({"服务器返回结果标示：0", "服务器返回结果描述：已写入发件箱 1 条"}, shown.Select(Function(s) s.Trim()).ToArray())
         Dim sent = File.ReadAllLines(SmsOutbox).Single().Split(ChrW(9))
@@ -107,7 +78,7 @@ Public Class Part032_CallCentreTests
     Public Sub TabbedCardShowsTheCustomerWithItsContactsAndDialsTheCompanyPhone()
         BaseFunction.ExecNoReturn("delete from PelbeNorCustCont insert into PelbeNorCustCont(FID,FNo,FHCustNoID,FHZhuangTaiID,FHCont) values(91,'L1',1,1,'寄了样品')")
         ' The list of 10151 is the customer list 1001; editing a row opens the tabbed card (TextTabl) on it.
-        Dim list = OpenList(10151)
+        Dim list = OpenForm(Of BaseDGView)(10151)
         Assert.Equal(1001, list.DgView.m_TempID)
         list.DgView.DG.CurrentCell = list.DgView.DG.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells("FNo").Value) = "C001").Cells("FNo")
         ModalDriver.RunModal(Of BaseTextTab, List(Of String))(
@@ -123,7 +94,7 @@ Public Class Part032_CallCentreTests
 
     <Fact>
     Public Sub RecordingsListConnectsToTheVoiceServerAndPlaysTheRowsRecording()
-        Dim list = OpenList(1086)
+        Dim list = OpenForm(Of BaseDGView)(1086)
         Assert.Equal({"127.0.0.1||"}, Logged("connect"))
         list.DgView.DG.CurrentCell = list.DgView.DG.Rows(0).Cells("FNo")
         Dim played = ModalDriver.RunModal(Of DalnoDor.PlayVoi, List(Of String))(
@@ -134,7 +105,7 @@ Public Class Part032_CallCentreTests
 
     <Fact>
     Public Sub CustomerListImportOpensTheGridEditorOfTheCustomers()
-        Dim list = OpenList(1001)
+        Dim list = OpenForm(Of BaseDGView)(1001)
         ModalDriver.RunModal(Of BaseDG, List(Of String))(
             Sub(f)
                 Assert.Equal(1001, f.m_TempID)
@@ -151,7 +122,7 @@ Public Class Part032_CallCentreTests
             sql &= " insert into SSYouXiaoLv(FID,FHSJBH,FHSFYLXYX) values(" & i & ",'S" & i & "','" & If(i Mod 3 = 0 OrElse i = 8, "√", "") & "')"
         Next
         BaseFunction.ExecNoReturn(sql)
-        Dim list = OpenList(921003)
+        Dim list = OpenForm(Of BaseDGView)(921003)
         ' 过滤 confirmed with no condition, as the user does; the report then reruns the list's query.
         ModalDriver.RunModal(Of Filter, List(Of String))(Sub(dlg) dlg.PackageData(), Function() ModalDriver.Click(list.DgView.TS, "Filter"))
         Dim rows = list.DgView.m_Ds.Tables(0).Rows.Cast(Of DataRow)().ToArray()
@@ -162,34 +133,20 @@ Public Class Part032_CallCentreTests
 
     <Fact>
     Public Sub DialPadFromTheMenuDialsThePrefixedNumberAndHangsUp()
-        Dim main As New WinAppMain.frmMain With {.m_strCmd = "", .M_LoginText = ""}
+        Dim main = MainWindow(False)
         Try
-            ModalDriver.Watch(Sub() main.AddManu())
             Dim item = FindItem(main.Menu.MenuItems, "921104")
             Assert.Equal("拨号", item.Text)
-            ModalDriver.RunModal(Of DalnoDor.bohao, Object)(
+            ModalDriver.RunModal(Of DalnoDor.bohao)(
                 Sub(pad)
                     For Each key In {"btnNum8", "btnNum8", "btnNum0", "btnNum1", "btnOnCallout", "btnDisOut"}
                         CType(pad.Controls.Find(key, True).Single(), Button).PerformClick()
                     Next
-                End Sub,
-                Function()
-                    item.PerformClick()
-                    Return Nothing
-                End Function)
+                End Sub, Sub() item.PerformClick())
         Finally
-            main.Dispose()
+            CloseMainWindow(main)
         End Try
         Assert.Equal({"127.0.0.1|8001|98801"}, Logged("dial"))
         Assert.Equal({"127.0.0.1||8801"}, Logged("stop"))
     End Sub
-
-    Private Shared Function FindItem(items As Menu.MenuItemCollection, name As String) As MenuItem
-        For Each m As MenuItem In items
-            If m.Name = name Then Return m
-            Dim found = FindItem(m.MenuItems, name)
-            If found IsNot Nothing Then Return found
-        Next
-        Return Nothing
-    End Function
 End Class

@@ -9,15 +9,9 @@ Imports PelbeNor.XianJinZhang
 ''' </summary>
 <Collection("Database")>
 Public Class Part034_CashTests
-    Implements IDisposable
-    Private ReadOnly m_Saved As Object()
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        m_Saved = BizDriver.SignIn()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        BizDriver.SignOut(m_Saved)
     End Sub
 
     ' The user types into a head field and leaves it.
@@ -39,33 +33,33 @@ Public Class Part034_CashTests
     <Fact>
     Public Sub JournalEntry_ContinuesTheAccountsBalance()
         Dim opening = LastBalance(918431)
-        BizDriver.WithMenu(918031, Sub(list As BaseDGView)
-                                       Dim saved As List(Of String) = Nothing
-                                       BizDriver.InModal(Of BaseText)(BizDriver.Clicking(list.DgView.TS, "Add"),
-                                           Sub(card)
-                                               Choose(card, "FHShouZhiType_FName", "收入")
-                                               Enter(card, "FHZhanDianNo", "1001")
-                                               Assert.Equal("现金", card.GetHeadText("FHZhanDianNo_FHZhanDianName"))
-                                               Assert.Equal(opening, CDec(Val(card.GetHeadText("FHYuE1"))))
-                                               card.GB.GetHeadControl("FHShouRu").Text = "200"
-                                               Assert.Equal(opening + 200, CDec(Val(card.GetHeadText("FHYuE"))))
-                                               card.SetHeadCtlText("FHRemark", "034-4")
-                                               saved = ModalDriver.Click(card.TS, "Save")
-                                           End Sub)
-                                       Assert.DoesNotContain(saved, Function(s) s.Contains("Exception"))
-                                       ' An entry with both income and expense is refused and not written.
-                                       Dim refused As List(Of String) = Nothing
-                                       BizDriver.InModal(Of BaseText)(BizDriver.Clicking(list.DgView.TS, "Add"),
-                                           Sub(card)
-                                               Choose(card, "FHShouZhiType_FName", "收入")
-                                               Enter(card, "FHZhanDianNo", "1001")
-                                               card.GB.GetHeadControl("FHShouRu").Text = "5"
-                                               card.GB.GetHeadControl("FHZhiChu").Text = "5"
-                                               card.SetHeadCtlText("FHRemark", "034-4 refused")
-                                               refused = ModalDriver.Click(card.TS, "Save")
-                                           End Sub)
-                                       Assert.Equal({"收入和支出必需且只能录入一个！"}, refused)
-                                   End Sub)
+        WithMenu(918031, Sub(list As BaseDGView)
+                             Dim saved As List(Of String) = Nothing
+                             ModalDriver.InModal(Of BaseText)(ModalDriver.Clicking(list.DgView.TS, "Add"),
+                                 Sub(card)
+                                     Choose(card, "FHShouZhiType_FName", "收入")
+                                     Enter(card, "FHZhanDianNo", "1001")
+                                     Assert.Equal("现金", card.GetHeadText("FHZhanDianNo_FHZhanDianName"))
+                                     Assert.Equal(opening, CDec(Val(card.GetHeadText("FHYuE1"))))
+                                     card.GB.GetHeadControl("FHShouRu").Text = "200"
+                                     Assert.Equal(opening + 200, CDec(Val(card.GetHeadText("FHYuE"))))
+                                     card.SetHeadCtlText("FHRemark", "034-4")
+                                     saved = ModalDriver.Click(card.TS, "Save")
+                                 End Sub)
+                             Assert.DoesNotContain(saved, Function(s) s.Contains("Exception"))
+                             ' An entry with both income and expense is refused and not written.
+                             Dim refused As List(Of String) = Nothing
+                             ModalDriver.InModal(Of BaseText)(ModalDriver.Clicking(list.DgView.TS, "Add"),
+                                 Sub(card)
+                                     Choose(card, "FHShouZhiType_FName", "收入")
+                                     Enter(card, "FHZhanDianNo", "1001")
+                                     card.GB.GetHeadControl("FHShouRu").Text = "5"
+                                     card.GB.GetHeadControl("FHZhiChu").Text = "5"
+                                     card.SetHeadCtlText("FHRemark", "034-4 refused")
+                                     refused = ModalDriver.Click(card.TS, "Save")
+                                 End Sub)
+                             Assert.Equal({"收入和支出必需且只能录入一个！"}, refused)
+                         End Sub)
         Dim row = BaseFunction.GetDataTable("select * from BsShouKuanDan where FHRemark='034-4'", "T").Rows(0)
         Assert.Equal({918431D, 918131D, 200D, opening, opening + 200}, {CDec(row("FHZhanDianNoID")), CDec(row("FHShouZhiTypeID")), CDec(row("FHShouRu")), CDec(row("FHYuE1")), CDec(row("FHYuE"))})
         Assert.Equal(0, BaseFunction.ExecReturnRowCount("select * from BsShouKuanDan where FHRemark='034-4 refused'"))
@@ -74,28 +68,28 @@ Public Class Part034_CashTests
     <Fact>
     Public Sub Transfer_WritesBothAccountsAtTheExchangeRate()
         Dim opening = LastBalance(918431), openingOut = LastBalance(918432)
-        BizDriver.WithMenu(918032, Sub(list As BaseDGView)
-                                       BizDriver.InModal(Of BaseText)(BizDriver.Clicking(list.DgView.TS, "Add"),
-                                           Sub(card)
-                                               Choose(card, "FHShouZhiType_FName", "转账")
-                                               Assert.False(CType(card.GB.GetHeadControl("FHZHChu"), TextBox).ReadOnly)
-                                               Assert.True(CType(card.GB.GetHeadControl("FHShouRu"), TextBox).ReadOnly)
-                                               card.SetHeadCtlText("FNo", "ZZ034")
-                                               card.SetHeadCtlText("FHRemark", "034-4 transfer")
-                                               Enter(card, "FHZhanDianNo", "1001")
-                                               Enter(card, "FHZHChu", "1002")
-                                               Assert.Equal(7.2, Val(card.GetHeadText("FHHuiLv")))
-                                               card.GB.GetHeadControl("FHZhiChu").Text = "100"
-                                               Assert.Equal(720.0, Val(card.GetHeadText("FHShouRu")))
-                                               Assert.Equal(opening + 720, CDec(Val(card.GetHeadText("FHYuE"))))
-                                               Assert.Equal(openingOut - 100, CDec(Val(card.GetHeadText("FHYuEChu"))))
-                                               ' Saved as a pair; the card goes on to a new entry, asking first about the
-                                               ' changed (already stored) figures: 否 leaves them.
-                                               Assert.Equal({"保存成功", "数据已修改，是否需要保存"}, BizDriver.Answering(MsgBoxResult.No, BizDriver.Clicking(card.TS, "Save")))
-                                               Assert.True(card.m_IsNewRecord)
-                                               Assert.Equal("", card.GetHeadText("FHZHChu"))
-                                           End Sub)
-                                   End Sub)
+        WithMenu(918032, Sub(list As BaseDGView)
+                             ModalDriver.InModal(Of BaseText)(ModalDriver.Clicking(list.DgView.TS, "Add"),
+                                 Sub(card)
+                                     Choose(card, "FHShouZhiType_FName", "转账")
+                                     Assert.False(CType(card.GB.GetHeadControl("FHZHChu"), TextBox).ReadOnly)
+                                     Assert.True(CType(card.GB.GetHeadControl("FHShouRu"), TextBox).ReadOnly)
+                                     card.SetHeadCtlText("FNo", "ZZ034")
+                                     card.SetHeadCtlText("FHRemark", "034-4 transfer")
+                                     Enter(card, "FHZhanDianNo", "1001")
+                                     Enter(card, "FHZHChu", "1002")
+                                     Assert.Equal(7.2, Val(card.GetHeadText("FHHuiLv")))
+                                     card.GB.GetHeadControl("FHZhiChu").Text = "100"
+                                     Assert.Equal(720.0, Val(card.GetHeadText("FHShouRu")))
+                                     Assert.Equal(opening + 720, CDec(Val(card.GetHeadText("FHYuE"))))
+                                     Assert.Equal(openingOut - 100, CDec(Val(card.GetHeadText("FHYuEChu"))))
+                                     ' Saved as a pair; the card goes on to a new entry, asking first about the
+                                     ' changed (already stored) figures: 否 leaves them.
+                                     Assert.Equal({"保存成功", "数据已修改，是否需要保存"}, ModalDriver.Click(card.TS, "Save", DialogResult.No))
+                                     Assert.True(card.m_IsNewRecord)
+                                     Assert.Equal("", card.GetHeadText("FHZHChu"))
+                                 End Sub)
+                         End Sub)
         Dim rows = BaseFunction.GetDataTable("select * from BsShouKuanDan where FHRemark='034-4 transfer' order by FID", "T").Rows
         Assert.Equal(2, rows.Count)
         Assert.Equal({"ZZ034", "918431", "720", "0", (opening + 720).ToString("0"), "1067"}, {rows(0)("FNo"), rows(0)("FHZhanDianNoID"), CDec(rows(0)("FHShouRu")).ToString("0"), CDec(rows(0)("FHZhiChu")).ToString("0"), CDec(rows(0)("FHYuE")).ToString("0"), rows(0)("FHSourTypeID")}.Select(Function(o) o.ToString).ToArray())
@@ -110,19 +104,19 @@ Public Class Part034_CashTests
             "insert into BsShouKuanDan(FID,FNo,FHZhanDianNoID,FHShouZhiTypeID,FHShouRu,FHZhiChu,FHYuE1,FHYuE) values(918983,'T3',918980,918132,0,30,150,120)" & vbCrLf &
             "insert into BsShouKuanDan(FID,FNo,FHZhanDianNoID,FHShouZhiTypeID,FHZhiChu,FHSourTypeID,FHSourID) values(918984,'T1_2',918980,10049,10,1067,918981)")
         Try
-            BizDriver.WithMenu(918031, Sub(list As BaseDGView)
-                                           BizDriver.SelectRow(list, "FNo", "T2")
-                                           Dim boxes = BizDriver.Answering(MsgBoxResult.Yes, BizDriver.Clicking(list.DgView.TS, "Delete"))
-                                           Assert.Single(boxes)
-                                           Assert.Equal(0, BaseFunction.ExecReturnRowCount("select * from BsShouKuanDan where FID=918982"))
-                                           ' The transfer's second row edits the entry it came from.
-                                           BizDriver.SelectRow(list, "FNo", "T1_2")
-                                           BizDriver.InModal(Of BaseText)(BizDriver.Clicking(list.DgView.TS, "Edit"),
-                                               Sub(card)
-                                                   Assert.Equal(918981, card.m_FID)
-                                                   Assert.Equal("T1", card.GetHeadText("FNo"))
-                                               End Sub)
-                                       End Sub)
+            WithMenu(918031, Sub(list As BaseDGView)
+                                 SelectRow(list, "FNo", "T2")
+                                 Dim boxes = ModalDriver.Click(list.DgView.TS, "Delete", DialogResult.Yes)
+                                 Assert.Single(boxes)
+                                 Assert.Equal(0, BaseFunction.ExecReturnRowCount("select * from BsShouKuanDan where FID=918982"))
+                                 ' The transfer's second row edits the entry it came from.
+                                 SelectRow(list, "FNo", "T1_2")
+                                 ModalDriver.InModal(Of BaseText)(ModalDriver.Clicking(list.DgView.TS, "Edit"),
+                                     Sub(card)
+                                         Assert.Equal(918981, card.m_FID)
+                                         Assert.Equal("T1", card.GetHeadText("FNo"))
+                                     End Sub)
+                             End Sub)
             Dim t3 = BaseFunction.GetDataTable("select * from BsShouKuanDan where FID=918983", "T").Rows(0)
             Assert.Equal({100D, 70D}, {CDec(t3("FHYuE1")), CDec(t3("FHYuE"))})
         Finally
@@ -132,14 +126,14 @@ Public Class Part034_CashTests
 
     ' The generating run for January 2026 from the list's 自动生成, then the selected row offset with 自动核销.
     Private Shared Sub CreateAndOffset(menuFID As Integer, sourceNo As String)
-        BizDriver.WithMenu(menuFID, Sub(list As BaseDGView)
-                                        Dim boxes = BizDriver.InModal(Of frmMonthSelect)(BizDriver.Clicking(list.DgView.TS, "AutoCreate"),
+        WithMenu(menuFID, Sub(list As BaseDGView)
+                                        Dim boxes = ModalDriver.InModal(Of frmMonthSelect)(ModalDriver.Clicking(list.DgView.TS, "AutoCreate"),
                                             Sub(f)
                                                 CType(f.Controls("DateTimePicker1"), DateTimePicker).Value = New Date(2026, 1, 20)
                                                 CType(f.Controls("Button1"), Button).PerformClick()
                                             End Sub)
                                         Assert.Equal({"生成成功"}, boxes)
-                                        BizDriver.SelectRow(list, "FHSourNo", sourceNo)
+                                        SelectRow(list, "FHSourNo", sourceNo)
                                         Assert.Equal({"核销完成"}, ModalDriver.Click(list.DgView.TS, "AutoHeXiao"))
                                     End Sub)
     End Sub

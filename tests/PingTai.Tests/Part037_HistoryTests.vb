@@ -18,10 +18,10 @@ Public Class Part037_HistoryTests
             Dim list = CType(desk.Open(917027), BaseDGView)
             SalesDesk.Edit(Of BaseText)(list, "Add", Sub(f)
                                                         f.SetHeadCtlText("FHSJBH", "1001")
-                                                        SalesDesk.Leave(f.GB, "FHSJBH")
+                                                        ModalDriver.Leave(f.GB, "FHSJBH")
                                                         Assert.Equal("第二次", f.GetHeadText("FHSRJY"))
                                                     End Sub)
-            SalesDesk.SelectRow(list, 917783)
+            SelectRow(list, 917783)
             SalesDesk.Edit(Of BaseText)(list, "Edit", Sub(f) Assert.Equal("第一次", f.GetHeadText("FHSRJY")))
         End Using
     End Sub

@@ -7,16 +7,15 @@ Imports Pelbenor.PingTai.SyroDor
 ''' </summary>
 <Collection("Database")>
 Public Class Part039_ProfitGanttTests
-    Implements IDisposable
-    Private ReadOnly m_SignOut As Action
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        m_SignOut = BusinessSession.SignIn()
+        LoadFilterNames()
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         BaseFunction.ExecNoReturn("delete from SSGZRZEntry delete from SSGZRZ")
-        m_SignOut()
+        MyBase.Dispose()
     End Sub
 
     ' A day's log of project P001: hours on a task.
@@ -28,8 +27,7 @@ Public Class Part039_ProfitGanttTests
     <Fact>
     Public Sub ProfitQuery_QuickFindOnAProjectNumberShowsItsIncomeCostsAndWages()
         Log(1, 6, 50)
-        Dim f As BaseDGView = Nothing
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowFrom(Nothing, False, "ShowSelf1001107", 1001107))
+        Dim f = OpenForm(Of BaseDGView)(1001107)
         Try
             ' The quick-find field chosen in the list settings (042 writes these keys).
             Dim ini = BaseFunction.GetAppPath() & "\ColVisibleSetting.ini", key = f.DgView.Name & "1001107"

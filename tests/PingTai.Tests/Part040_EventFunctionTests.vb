@@ -8,17 +8,12 @@ Imports Pelbenor.PingTai.SyroDor
 ''' </summary>
 <Collection("Database")>
 Public Class Part040_EventFunctionTests
-    Implements IDisposable
-    Private ReadOnly m_Saved As Object()
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        m_Saved = Part006_DesignerTests.SignIn()
+        MyBase.New("管理员", "")
         BaseFunction.ExecNoReturn("if object_id('T40Item') is null create table T40Item(FID int primary key, FNo varchar(50), FName varchar(50), FPrice decimal(18,2))" & vbCrLf &
             "delete from T40Item insert into T40Item values(1,'A1','苹果',3) insert into T40Item values(2,'B2','梨',4)")
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Part006_DesignerTests.SignOut(m_Saved)
     End Sub
 
     ' The row of form tempID that runs function func on event evt of field mapName (ids from the catalogue).
@@ -95,15 +90,12 @@ Public Class Part040_EventFunctionTests
 
     ' The user picks row row of the pick list (031's frmSelectItem) that open() shows.
     Private Shared Sub PickRow(row As Integer, open As Action)
-        ModalDriver.RunModal(Of Pelbenor.PingTai.SelectItem.frmSelectItem, Object)(
+        ModalDriver.RunModal(Of Pelbenor.PingTai.SelectItem.frmSelectItem)(
             Sub(f)
                 CType(f.Controls.Find("DG", True)(0), DataGrid).CurrentCell = New DataGridCell(row, 0)
                 Part013_PickListTests.PressSelect(f)
             End Sub,
-            Function()
-                open()
-                Return Nothing
-            End Function)
+            open)
     End Sub
 
     <Fact>
@@ -153,8 +145,7 @@ Public Class Part040_EventFunctionTests
         Part007_FormTests.Template(9406, -6, "T40List", "", {"0|FID|内码|1", "0|FNo|编号|1", "0|FName|状态|1"})
         Part007_FormTests.Buttons(9406, 1, "Reflesh,ChaKan,Exits")
         EventRow(9406, "ButtionClick_View", "AEvButtonClick", "ChaKan", "标记选中的记录?;已标记;true", "FNo", "update T40List set FName='已看' where FNo='#FNo#'")
-        Dim list As BaseDGView = Nothing
-        ModalDriver.Watch(Sub() list = CType(New ClsPub().ShowFrom(Nothing, False, "ShowSelf9406", 9406), BaseDGView))
+        Dim list = OpenForm(Of BaseDGView)(9406)
         Try
             Assert.Empty(Click(list.DgView.TS, "Reflesh"))
             Dim dg = list.DgView.DG
@@ -169,17 +160,6 @@ Public Class Part040_EventFunctionTests
         End Try
     End Sub
 
-    ' The file named in the open-file dialog that open() shows (Mono's own dialog form).
-    Friend Shared Sub PickFile(path As String, open As Action)
-        Const Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        ModalDriver.RunModal(GetType(CommonDialog).GetNestedType("DialogForm", Flags),
-            Sub(dlg)
-                Dim fd = dlg.GetType().GetField("owner", Flags).GetValue(dlg)
-                CType(GetType(FileDialog).GetField("fileNameComboBox", Flags).GetValue(fd), ComboBox).Text = path
-                CType(GetType(FileDialog).GetField("openSaveButton", Flags).GetValue(fd), Button).PerformClick()
-            End Sub, open)
-    End Sub
-
     <Fact>
     Public Sub ImportsFromTextFile_BillButtonFillsTheLinesFromAFile()
         BaseFunction.ExecNoReturn("if object_id('T40Imp') is null create table T40Imp(FID int primary key, FNo varchar(50))" & vbCrLf &
@@ -192,7 +172,7 @@ Public Class Part040_EventFunctionTests
         IO.File.WriteAllText(file, "B2,5;A1,2")
         Dim bill = Edit(Of BaseTextDG)(9407)
         Try
-            PickFile(file, Sub() Click(bill.TS, "DaoRuText"))
+            ModalDriver.PickFile(file, Sub() Click(bill.TS, "DaoRuText"))
             Dim lines = bill.DG.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) r.Cells("FEItem").Value & "|" & r.Cells("FEItemName").Value & "|" & CDec(r.Cells("FEQty").Value)).ToArray()
             Assert.Equal({"A1|苹果|2", "B2|梨|5"}, lines)
         Finally
@@ -218,17 +198,14 @@ Public Class Part040_EventFunctionTests
         Dim bill = Edit(Of BaseTextDG)(9408)
         Try
             InFieldPicker(bill, Sub(f)
-                                    ModalDriver.RunModal(Of Pelbenor.PingTai.SelectItem.frmSelectItem, Object)(
+                                    ModalDriver.RunModal(Of Pelbenor.PingTai.SelectItem.frmSelectItem)(
                                         Sub(p)
                                             Dim dg = CType(p.Controls.Find("DG", True)(0), DataGrid)
                                             dg.Select(2)
                                             dg.Select(3)
                                             Part013_PickListTests.PressSelect(p)
                                         End Sub,
-                                        Function()
-                                            CType(f.Controls.Find("Button1", True)(0), Button).PerformClick()
-                                            Return Nothing
-                                        End Function)
+                                        Sub() CType(f.Controls.Find("Button1", True)(0), Button).PerformClick())
                                     Assert.Equal("货品,数量", f.Controls.Find("TextBox1", True)(0).Text)
                                     Assert.Equal({"保存成功"}, ModalDriver.Boxes(Sub() CType(f.Controls.Find("Button3", True)(0), Button).PerformClick()))
                                 End Sub)

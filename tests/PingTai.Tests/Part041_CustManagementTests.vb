@@ -15,35 +15,10 @@ Public Class Part041_CustManagementTests
     Public Sub New(db As DatabaseFixture)
     End Sub
 
-    ' Runs work on the form of type T that open() shows modally (message boxes are closed and kept in
-    ' m_Shown), then closes it if it is still open.
+    ' Runs work on the form of type T that open() shows (ModalDriver.InModal), keeping the message
+    ' boxes closed meanwhile in m_Shown.
     Private Sub Answer(Of T As Form)(work As Action(Of T), open As Action)
-        Dim known As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
-        Dim failure As Exception = Nothing, done As Boolean
-        Dim tick As New Timer With {.Interval = 50}
-        AddHandler tick.Tick, Sub()
-                                  For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox")).ToArray()
-                                      m_Shown.Add(CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box)))
-                                      box.Close()
-                                  Next
-                                  Dim target = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(x) x.Visible AndAlso Not known.Contains(x))
-                                  If done OrElse target Is Nothing Then Exit Sub
-                                  done = True
-                                  Try
-                                      work(target)
-                                  Catch ex As Exception
-                                      failure = ex
-                                  End Try
-                                  If Not target.IsDisposed AndAlso target.Visible Then target.Close()
-                              End Sub
-        tick.Start()
-        Try
-            open()
-        Finally
-            tick.Dispose()
-        End Try
-        If failure IsNot Nothing Then Throw New Exception("in " & GetType(T).Name, failure)
-        Assert.True(done, GetType(T).Name & " did not open")
+        m_Shown.AddRange(ModalDriver.InModal(open, work))
     End Sub
 
     Private Shared Function Row(list As BaseDGView, fno As String) As DataGridViewRow
@@ -53,7 +28,7 @@ Public Class Part041_CustManagementTests
     <Fact>
     Public Sub TwoCustomersAssignedToASalespersonAreReadBack()
         BaseFunction.ExecNoReturn("delete from SSCustFenPei insert into SSCustFenPei(FHKHID,FHYWYBHID) values(1,3)")
-        Dim list = OpenList(10148)
+        Dim list = OpenForm(Of BaseDGView)(10148)
         list.DgView.DG.ClearSelection()
         Row(list, "C001").Selected = True
         Row(list, "C003").Selected = True
@@ -75,7 +50,7 @@ Public Class Part041_CustManagementTests
 
     <Fact>
     Public Sub CustomerInfoDoubleClickOpensTheTabbedCardOfThatCustomer()
-        Dim list = OpenList(10149)
+        Dim list = OpenForm(Of BaseDGView)(10149)
         list.DgView.DG.CurrentCell = Row(list, "C003").Cells("FNo")
         Dim name As String = Nothing
         ' The customer list of 10151 opens; whichever row is edited there, the card shows the double-clicked customer.
@@ -113,7 +88,7 @@ Public Class Part041_CustManagementTests
 
     <Fact>
     Public Sub ServiceSheetKeepsEachEntryWithItsStatusAboveTheEarlierOnes()
-        Dim f = OpenCard(1072, 0)
+        Dim f = OpenEdit(Of BaseText)(1072, 0)
         f.SetHeadCtlText("FNo", "FW1")
         f.SetHeadCtlText("FHCustNo", "C001")
         CType(f.GB.Controls.Find("FHSta", True).Single(), ComboBox).SelectedItem = "待处理"
@@ -128,7 +103,7 @@ Public Class Part041_CustManagementTests
 
     <Fact>
     Public Sub WorkContactSheetPrependsFeedbackAndAnswerToTheirHistories()
-        Dim f = OpenCard(10196, 0)
+        Dim f = OpenEdit(Of BaseText)(10196, 0)
         f.SetHeadCtlText("FNo", "GZ1")
         f.SetHeadCtlText("FHFanKui", "发货慢")
         Assert.Equal({"保存成功"}, ModalDriver.Click(f.TS, "Save"))
@@ -145,7 +120,7 @@ Public Class Part041_CustManagementTests
     Public Sub ContractCarriedOverIsANewContractAMonthLaterAndClosesTheSource()
         BaseFunction.ExecNoReturn("delete from SSHeTongGuanLi insert into SSHeTongGuanLi(FID,FNo,FHKeHu,FHBDate,FHEDate,FHGuiDangDate,FHHTDate,FHHTZTID,FHClosedID) " &
             "values(51,'HT001','华东贸易公司','2026-01-31','2026-12-31','2026-01-31','2026-01-15',921420,54)")
-        Dim f = OpenCard(10193, 51)
+        Dim f = OpenEdit(Of BaseText)(10193, 51)
         Assert.Empty(ModalDriver.Click(f.TS, "JieZhuan"))
         Assert.Equal("HT001_1", f.GetHeadText("FNo"))
         Assert.Equal("2026-02-28", f.GetHeadText("FHBDate"))

@@ -7,10 +7,7 @@ Imports Pelbenor.PingTai.FormConfig
 ''' </summary>
 <Collection("Database")>
 Public Class Part042_SetUpTests
-    Private ReadOnly m_Db As DatabaseFixture
-
     Public Sub New(db As DatabaseFixture)
-        m_Db = db
     End Sub
 
     ' Opens the dialog as the list's "Setup" button does, runs work on it once it is shown.
@@ -20,19 +17,14 @@ Public Class Part042_SetUpTests
         bt.Rows.Add(tempID, PelbeNorEnum.BillType.Dg, 0)
         Dim btDs As New DataSet
         btDs.Tables.Add(bt)
-        ModalDriver.RunModal(Of FrmSetUp, Object)(
+        ModalDriver.RunModal(Of FrmSetUp)(
             work,
-            Function()
+            Sub()
                 Using f As New FrmSetUp With {.m_FSaveKey = saveKey, .m_FType = 1, .m_FTempID = tempID, .m_BstransactionDs = btDs, .m_HeadCol = headCol}
                     f.ShowDialog()
                 End Using
-                Return Nothing
-            End Function)
+            End Sub)
     End Sub
-
-    Private Shared Function Find(Of T As Control)(f As Control, name As String) As T
-        Return CType(f.Controls.Find(name, True)(0), T)
-    End Function
 
     <Fact>
     Public Sub Column_settings_saved_on_OK_are_shown_again_and_options_are_copied_once()
@@ -40,8 +32,7 @@ Public Class Part042_SetUpTests
         IO.Directory.CreateDirectory(dir)
         PelbeNorEnum.g_AppPath = dir
         ' As the login loads it: the relations list of the quick-find combo.
-        PelbeNorEnum.g_FilterDS_LuoJi = BaseFunction.GetDataSet("select * from bssubmessage where fParentid=-1000105 order by fno")
-        PelbeNorEnum.g_FilterDS_LuoJi.Tables(0).TableName = "-1000105"
+        LoadFilterNames(-1000105)
         BaseFunction.ExecNoReturn("insert into SysItemBase(FID,FNo,FHeadText,FHValue,FHRealValue,FHKey,FHName,FHQTKJ) values(900,'900','打印后关闭','0','0','CloseAfterPrint','打印后关闭',1)")
         Dim headCol As New Collection
         For Each c In {"A,甲", "B,乙", "C,丙"}
@@ -52,22 +43,22 @@ Public Class Part042_SetUpTests
         Try
             InSetUp(4201, "BaseDGView4201", headCol,
                 Sub(f)
-                    Dim lv = Find(Of ListView)(f, "lvHead")
+                    Dim lv = Ctl(Of ListView)(f, "lvHead")
                     Assert.Equal({"甲", "乙", "丙"}, lv.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray())
-                    Dim options = Find(Of DataGridView)(Find(Of Control)(f, "CSLG"), "DG")
+                    Dim options = Ctl(Of DataGridView)(Ctl(Of Control)(f, "CSLG"), "DG")
                     Assert.Contains("打印后关闭", options.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("FHeadText").Value)))
                     lv.Items(1).Checked = False
                     lv.FocusedItem = lv.Items(2)
-                    Find(Of Button)(f, "Button1").PerformClick()   ' up
-                    Find(Of TextBox)(f, "TextBox1").Text = "1"
-                    Find(Of Button)(f, "Button3").PerformClick()   ' OK
+                    Ctl(Of Button)(f, "Button1").PerformClick()   ' up
+                    Ctl(Of TextBox)(f, "TextBox1").Text = "1"
+                    Ctl(Of Button)(f, "Button3").PerformClick()   ' OK
                 End Sub)
             InSetUp(4201, "BaseDGView4201", headCol,
                 Sub(f)
-                    Dim lv = Find(Of ListView)(f, "lvHead")
+                    Dim lv = Ctl(Of ListView)(f, "lvHead")
                     Assert.Equal({"甲", "丙", "乙"}, lv.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray())
                     Assert.Equal({True, True, False}, lv.Items.Cast(Of ListViewItem)().Select(Function(i) i.Checked).ToArray())
-                    Assert.Equal("1", Find(Of TextBox)(f, "TextBox1").Text)
+                    Assert.Equal("1", Ctl(Of TextBox)(f, "TextBox1").Text)
                 End Sub)
             Assert.Equal("1", BaseFunction.ExecReturnName("select count(*) N from SysItem where FBillID=4201 and FHKey='CloseAfterPrint'", "N").ToString)
         Finally

@@ -7,15 +7,10 @@ Imports Pelbenor.PingTai.SyroDor
 ''' </summary>
 <Collection("Database")>
 Public Class Part044_ProjectTests
-    Implements IDisposable
-    Private ReadOnly m_SignOut As Action
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        m_SignOut = BusinessSession.SignIn()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_SignOut()
+        LoadFilterNames()
     End Sub
 
     Private Shared Sub SetLine(f As BaseTextDG, row As Integer, ParamArray cells As Object())
@@ -28,12 +23,12 @@ Public Class Part044_ProjectTests
     <Fact>
     Public Sub TaskAllocation_TakesThePlanOfTheParentTask_ChildHoursMustMatchIt_AndTheParentStopsBeingLowestLevel()
         BaseFunction.ExecNoReturn("insert into SSXMRWDY(FID,FNo,FHName,FParentID) values(4,'T04','土建',919112)")
-        Dim f As BaseTextDG = BusinessSession.OpenEdit(10120, 0)
+        Dim f = OpenEdit(Of BaseTextDG)(10120, 0)
         Try
             ' Project P001 (its top allocation is RWFP001); the parent task T02 is picked.
             f.SetHeadCtlText("FHXMBH", "P001") : f.SetHeadCtlText("FHXMBH_FHXMBHID", "1")
             f.SetHeadCtlText("FHRWBH", "T02") : f.SetHeadCtlText("FHRWBH_FHRWBHID", "2")
-            BusinessSession.Leave(f.GB.GetHeadControl("FHRWBH"))
+            ModalDriver.Leave(f.GB.GetHeadControl("FHRWBH"))
             Assert.Equal(80, Val(f.GetHeadText("FHJHGZL")))
             Assert.Equal("2026-02-01", CDate(f.GetHeadText("FHJHKSSJ")).ToString("yyyy-MM-dd"))
             Assert.True(CType(f.GB.GetHeadControl("FHJHGZL"), TextBox).ReadOnly)
@@ -59,7 +54,7 @@ Public Class Part044_ProjectTests
     <Fact>
     Public Sub WorkLog_RatesTheLinesFromThePerson_ChecksTheTasksAreTheirs_AndTakesOneLogADay()
         PelbeNorEnum.g_FHEmpNoID = 919211
-        Dim f As BaseTextDG = BusinessSession.OpenEdit(10121, 0), g As BaseTextDG = Nothing
+        Dim f = OpenEdit(Of BaseTextDG)(10121, 0), g As BaseTextDG = Nothing
         Try
             f.SetHeadCtlText("FHUserID", "919211")
             ' 验收 (T03) of P001 is nobody's task yet.
@@ -70,7 +65,7 @@ Public Class Part044_ProjectTests
             Dim line = BaseFunction.GetDataTable("select FESX,FEAmount from SSGZRZEntry where FEID=" & f.m_FID, "T").Rows(0)
             Assert.Equal(50D, CDec(line("FESX")))
             Assert.Equal(300D, CDec(line("FEAmount")))
-            g = BusinessSession.OpenEdit(10121, 0)
+            g = OpenEdit(Of BaseTextDG)(10121, 0)
             g.SetHeadCtlText("FHUserID", "919211")
             SetLine(g, 0, "FEXMBH_FEXMBHID", 1, "FERWBH_FERWBHID", 1, "FEGZYS", 2)
             Assert.Equal({"本日已经录入了工作日志,不能重复录入，保存失败"}, Click(g.TS, "Save"))
@@ -103,10 +98,9 @@ Public Class Part044_ProjectTests
     Public Sub Document_TheChosenFileIsStoredInTheDatabase()
         Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), "pt044-" & Guid.NewGuid().ToString("N") & ".txt")
         IO.File.WriteAllText(file, "项目文档 v1")
-        Dim f As BaseText = Nothing
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(10125, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
+        Dim f = OpenEdit(Of BaseText)(10125, 0)
         Try
-            Assert.Empty(BusinessSession.AnswerFileDialog(file, Sub() CType(f.GB.GetHeadControl("FHXZWJ"), Button).PerformClick()))
+            Assert.Empty(ModalDriver.Boxes(Sub() ModalDriver.PickFile(file, Sub() CType(f.GB.GetHeadControl("FHXZWJ"), Button).PerformClick())))
             Assert.Equal(New IO.FileInfo(file).Length & "byte", f.GetHeadText("FHWJDX"))
             Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
             Dim bytes = CType(BaseFunction.GetDataTable("select FHFile from SSWenDangBody where FID=" & f.m_FID, "T").Rows(0)(0), Byte())
@@ -120,96 +114,3 @@ Public Class Part044_ProjectTests
         End Try
     End Sub
 End Class
-
-''' <summary>
-''' The business modules' tests: signed in as Admin the way the login and frmMain leave it, forms
-''' opened from their rows, the dialogs a user would answer.
-''' </summary>
-Friend Module BusinessSession
-    ''' <summary>Admin's session row, the program folder and the caches frmMain loads; returns the undo.</summary>
-    Function SignIn() As Action
-        Dim saved As Object() = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_ZhanDianID, PelbeNorEnum.g_AppPath, PelbeNorEnum.g_FHEmpNoID, PelbeNorEnum.g_LoginType, PelbeNorEnum.g_UserName}
-        PelbeNorEnum.g_SystemTime = Now
-        PelbeNorEnum.g_DengLuUpdateTime = PelbeNorEnum.g_SystemTime
-        PelbeNorEnum.g_AppPath = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c, "\"c)
-        BaseFunction.ExecNoReturn("insert into bsdenglu(FHUserName) values('Admin')")
-        PelbeNorEnum.g_ZhanDianID = CInt(BaseFunction.ExecReturnName("select max(FID) a from bsdenglu", "a"))
-        PelbeNorEnum.g_UserID = "Admin"
-        PelbeNorEnum.g_UserName = "Admin"
-        PelbeNorEnum.g_SelectedItemTableNameDs = BaseFunction.GetDataSet("select FID, FHeadTable from bstransaction where ftype=-1 order by fid")
-        For Each t As Integer In {110, 111, 112, 113, 114}
-            GetType(PelbeNorEnum).GetField("g_ButtonDs_" & t).SetValue(Nothing, BaseFunction.GetDataSet("select * from bsbutton where fhtype=-" & t & " order by FHIndex,fid"))
-        Next
-        PelbeNorEnum.g_FilterDS_LuoJi = BaseFunction.GetDataSet("select * from bssubmessage where fParentid=-1000105 order by fno" & vbCrLf & "select * from bssubmessage where fParentid=-1000117 order by fno")
-        PelbeNorEnum.g_FilterDS_LuoJi.Tables(0).TableName = "-1000105"
-        PelbeNorEnum.g_FilterDS_LuoJi.Tables(1).TableName = "-1000117"
-        Return Sub()
-                   PelbeNorEnum.g_UserID = saved(0) : PelbeNorEnum.g_ZhanDianID = saved(1) : PelbeNorEnum.g_AppPath = saved(2)
-                   PelbeNorEnum.g_FHEmpNoID = saved(3) : PelbeNorEnum.g_LoginType = saved(4) : PelbeNorEnum.g_UserName = saved(5)
-               End Sub
-    End Function
-
-    ''' <summary>The record editor of a template, as a list's Add/Edit opens it.</summary>
-    Function OpenEdit(tempID As Integer, fid As Integer) As Object
-        Dim f As Object = Nothing
-        ModalDriver.Watch(Sub() f = New ClsPub().ShowEdit(tempID, fid, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
-        Assert.NotNull(f)
-        Return f
-    End Function
-
-    ''' <summary>The user leaves a head field (its Leave event, as when the focus moves on).</summary>
-    Sub Leave(c As Control)
-        GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {EventArgs.Empty})
-    End Sub
-
-    ''' <summary>
-    ''' Runs open(); the first dialog it shows that match() accepts gets work() done in it and is
-    ''' closed, the message boxes shown meanwhile are closed; returns their texts.
-    ''' </summary>
-    Function DriveDialog(match As Func(Of Form, Boolean), work As Action(Of Form), open As Action) As List(Of String)
-        Dim done As Boolean, failure As Exception = Nothing, shown As New List(Of String)
-        Dim boxes As New Timer With {.Interval = 50}, drive As New Timer With {.Interval = 50}
-        AddHandler boxes.Tick, Sub()
-                                   For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox")).ToArray()
-                                       shown.Add(CStr(box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box)))
-                                       box.Close()
-                                   Next
-                               End Sub
-        AddHandler drive.Tick, Sub()
-                                   Dim dlg = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Visible AndAlso match(x))
-                                   If dlg Is Nothing OrElse done Then Exit Sub
-                                   done = True
-                                   drive.Stop()
-                                   Try
-                                       work(dlg)
-                                   Catch ex As Exception
-                                       failure = ex
-                                   End Try
-                                   If dlg.Visible Then dlg.Close()
-                               End Sub
-        boxes.Start() : drive.Start()
-        Try
-            open()
-        Finally
-            boxes.Dispose() : drive.Dispose()
-        End Try
-        If failure IsNot Nothing Then Throw New Exception("in the dialog", failure)
-        Assert.True(done, "no dialog")
-        Return shown
-    End Function
-
-    ''' <summary>open() with its file dialog answered with this file (name typed, Open pressed).</summary>
-    Function AnswerFileDialog(file As String, open As Action) As List(Of String)
-        Return DriveDialog(Function(x) x.GetType().FullName.Contains("DialogForm"),
-                           Sub(dlg)
-                               Dim all = Descendants(dlg).ToList()
-                               ' the file name box is the upper of the two plain combo boxes
-                               all.Where(Function(c) c.GetType() Is GetType(ComboBox)).OrderBy(Function(c) c.Top).First().Text = file
-                               CType(all.First(Function(c) TypeOf c Is Button AndAlso c.Text = "Open"), Button).PerformClick()
-                           End Sub, open)
-    End Function
-
-    Function Descendants(c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(Descendants(x)))
-    End Function
-End Module

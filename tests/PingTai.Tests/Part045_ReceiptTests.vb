@@ -7,22 +7,21 @@ Imports Pelbenor.PingTai.SyroDor
 ''' </summary>
 <Collection("Database")>
 Public Class Part045_ReceiptTests
-    Implements IDisposable
-    Private ReadOnly m_SignOut As Action
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        m_SignOut = BusinessSession.SignIn()
+        LoadFilterNames()
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overrides Sub Dispose()
         BaseFunction.ExecNoReturn("delete from BPOutStore delete from BPOutStoreEntry delete from BPDiaoBoStore delete from BPDiaoBoStoreEntry" & vbCrLf &
             "delete from BPInStoreEntry where FEID<>1 delete from BPInStore where FID<>1 update BPInStoreEntry set FEIsOutStore=0,FESuoKu=0 delete from bsstore where FID=919222")
-        m_SignOut()
+        MyBase.Dispose()
     End Sub
 
     ' An issue-type bill (10163, 10166, ...) with one line per receipt line (FEIndex) of RK001.
     Private Shared Function Issue(tempID As Integer, ParamArray sourceLines As Integer()) As BaseTextDG
-        Dim f As BaseTextDG = BusinessSession.OpenEdit(tempID, 0)
+        Dim f = OpenEdit(Of BaseTextDG)(tempID, 0)
         f.SetHeadCtlText("FHStNo", "K01") : f.SetHeadCtlText("FHStNo_FHStNoID", "919221")
         For i As Integer = 0 To sourceLines.Length - 1
             If i >= f.DG.Rows.Count - 1 Then f.DG.Rows.Add()
@@ -37,7 +36,7 @@ Public Class Part045_ReceiptTests
 
     <Fact>
     Public Sub Receipt_LineAndHeadTotalsFollowThePieces()
-        Dim f As BaseTextDG = BusinessSession.OpenEdit(10159, 0)
+        Dim f = OpenEdit(Of BaseTextDG)(10159, 0)
         Try
             f.DG.Rows(0).Cells("FEQtyEx_1").Value = 12.3
             f.DG.Rows(0).Cells("FEQtyEx_2").Value = 0
@@ -61,7 +60,7 @@ Public Class Part045_ReceiptTests
         BaseFunction.ExecNoReturn("insert into bsstore(FID,FNo,FHName,FHBuMenID,FParentID) values(919223,'K03','分部仓',919230,919115)")
         Dim branch = PelbeNorEnum.g_BranchID
         PelbeNorEnum.g_BranchID = 919230
-        Dim f As BaseTextDG = BusinessSession.OpenEdit(10159, 0)
+        Dim f = OpenEdit(Of BaseTextDG)(10159, 0)
         Try
             Assert.Equal({"K03", "分部仓", "919223"}, {f.GetHeadText("FHStNo"), f.GetHeadText("FHStNo_FHName"), f.GetHeadText("FHStNo_FHStNoID")})
         Finally
@@ -74,7 +73,7 @@ Public Class Part045_ReceiptTests
     <Fact>
     Public Sub Receipt_WithAnIssuedLineOpensLocked()
         BaseFunction.ExecNoReturn("update BPInStoreEntry set FEIsOutStore=1 where FEID=1 and FEIndex=2")
-        Dim f As BaseTextDG = BusinessSession.OpenEdit(10159, 1)
+        Dim f = OpenEdit(Of BaseTextDG)(10159, 1)
         Try
             Assert.True(f.m_LockBill)
             Assert.Equal({"不能进行操作"}, Click(f.TS, "Save"))

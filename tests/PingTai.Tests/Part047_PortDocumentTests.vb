@@ -9,15 +9,10 @@ Imports WinAppMain
 ''' </summary>
 <Collection("Database")>
 Public Class Part047_PortDocumentTests
-    Implements IDisposable
-    Private ReadOnly m_SignOut As Action
+    Inherits SignedInTests
 
     Public Sub New(db As DatabaseFixture)
-        m_SignOut = BusinessSession.SignIn()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        m_SignOut()
+        LoadFilterNames()
     End Sub
 
     <Fact>
@@ -25,10 +20,9 @@ Public Class Part047_PortDocumentTests
         PelbeNorEnum.g_UserFID = 1
         ' The main screen as frmMain opens it from its menu (here without the MDI frame): menu
         ' data, shown, then INit; it loads its plug-in class when it is shown.
-        Dim main As New frmMain With {.m_strCmd = "", .M_LoginText = ""}
+        Dim main = MainWindow(False)
         Dim screen As New CalsaVan.DortaTra.frmMainForm
         Try
-            ModalDriver.Watch(Sub() main.AddManu())
             screen.m_ManuDs = CType(GetType(frmMain).GetField("m_ManuDs", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(main), DataSet)
             ModalDriver.Watch(Sub() screen.Show())
             ModalDriver.Watch(Sub() screen.INit())
@@ -42,7 +36,7 @@ Public Class Part047_PortDocumentTests
             report.Close()
         Finally
             screen.Close()
-            main.Dispose()
+            CloseMainWindow(main)
         End Try
     End Sub
 
@@ -63,8 +57,7 @@ Public Class Part047_PortDocumentTests
         ModalDriver.Watch(Sub() Call New ClsPub().ShowEdit(100011, 0, New Hashtable From {{"ShowDialog", False}, {"Parent", Nothing}}))
         Dim f = Application.OpenForms.OfType(Of BaseDG)().Single(Function(x) x.Name = "BaseEdit100011")
         Try
-            Dim raise = GetType(ToolStrip).GetMethod("OnItemClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            Dim shown = BusinessSession.AnswerFileDialog(file, Sub() raise.Invoke(f.TS, {New ToolStripItemClickedEventArgs(f.TS.Items("DaoRu"))}))
+            Dim shown = ModalDriver.Boxes(Sub() ModalDriver.PickFile(file, ModalDriver.Clicking(f.TS, "DaoRu")))
             Assert.Equal({"以下识别码重复，请检查。<HG002>"}, shown)
             Dim rows = f.DG.m_DataTable.Rows.Cast(Of DataRow)().Select(Function(r) String.Join("|", r("FHNO"), r("FHRuStatus"), r("FHRuStatus_FHRuStatusID"), r("FBiller"))).ToArray()
             Assert.Equal({"HG001|01|919523|Admin", "HG002|02|919524|Admin"}, rows)
