@@ -143,12 +143,7 @@ Partial Public Class DgViewCtl
 
 #Region "工具栏"
     Public Sub AddButton(ByVal FText As String, ByVal FName As String, Optional ByVal InsertBefore As String = "", Optional ByVal ImageKey As String = "", Optional ByVal FVisible As Boolean = True)
-        Dim Tb As New ToolStripButton
-        Tb.Name = FName
-        Tb.Text = FText
-        Tb.Visible = FVisible
-        Tb.ImageKey = IIf(ImageKey <> "", ImageKey, "Default")
-        AddButton(Tb, InsertBefore)
+        AddButton(FText, FName, PelbeNorEnum.PelbeNorStripButton.ToolStripButton, InsertBefore, ImageKey, FVisible)
     End Sub
 
     Public Sub AddButton(ByVal FText As String, ByVal FName As String, ByVal FButtonType As PelbeNorEnum.PelbeNorStripButton, Optional ByVal InsertBefore As String = "", Optional ByVal ImageKey As String = "", Optional ByVal FVisible As Boolean = True)
@@ -204,32 +199,27 @@ Partial Public Class DgViewCtl
         Next
     End Sub
 
-    Public Sub SetButtonVisible(ByVal FName As String, ByVal FVisible As Boolean)
-        Dim Item As ToolStripItem
-        For Each Item In TS.Items
-            If Item.Name.ToLower = Trim(FName).ToLower Then
-                Item.Visible = FVisible
-                Exit Sub
-            End If
+    ''' <summary>The toolbar item of that name (any case), or Nothing.</summary>
+    Private Function FindButton(ByVal FName As String) As ToolStripItem
+        For Each Item As ToolStripItem In TS.Items
+            If Item.Name.ToLower = Trim(FName).ToLower Then Return Item
         Next
+        Return Nothing
+    End Function
+
+    Public Sub SetButtonVisible(ByVal FName As String, ByVal FVisible As Boolean)
+        Dim Item As ToolStripItem = FindButton(FName)
+        If Item IsNot Nothing Then Item.Visible = FVisible
     End Sub
 
     Public Sub ReNameButton(ByVal FName As String, ByVal FText As String)
-        Dim Item As ToolStripItem
-        For Each Item In TS.Items
-            If Item.Name.ToLower = Trim(FName).ToLower Then
-                Item.Text = FText
-                Exit Sub
-            End If
-        Next
+        Dim Item As ToolStripItem = FindButton(FName)
+        If Item IsNot Nothing Then Item.Text = FText
     End Sub
 
     Public Function GetButtonText(ByVal FName As String) As String
-        Dim Item As ToolStripItem
-        For Each Item In TS.Items
-            If Item.Name.ToLower = Trim(FName).ToLower Then Return Item.Text
-        Next
-        Return ""
+        Dim Item As ToolStripItem = FindButton(FName)
+        Return If(Item Is Nothing, "", Item.Text)
     End Function
 
     ''' <summary>Quick-find settings saved by the display settings dialog (042) for this list.</summary>

@@ -1,5 +1,3 @@
-Imports System.Data.SqlClient
-
 ''' <summary>
 ''' Find dialog of the tree forms: the rows of m_TableName whose number or name contains the text
 ''' typed (m_FType 0: the form definitions, searched by FNo, FDescription and FFormName; otherwise
@@ -45,16 +43,8 @@ Public Class FindItem
     Public Function Find(ByVal FindText As String) As DataSet
         Dim Fields As String() = IIf(m_FType = 0, New String() {"FNo", "FDescription", "FFormName"}, New String() {"FNo", "FHName"})
         Dim Where As String = String.Join(" or ", Array.ConvertAll(Fields, Function(F) F & " like @Text"))
-        Using Conn As New SqlConnection(g_ConnString)
-            Using Cmd As New SqlCommand("select * from " & m_TableName & " where " & Where & " order by FID", Conn)
-                Cmd.Parameters.AddWithValue("@Text", "%" & FindText & "%")
-                Dim Ds As New DataSet
-                Using Da As New SqlDataAdapter(Cmd)
-                    Da.Fill(Ds, "DefaultTable")
-                End Using
-                m_Ds = Ds
-            End Using
-        End Using
+        m_Ds = New DataSet
+        m_Ds.Tables.Add(GetDataTableParam("select * from " & m_TableName & " where " & Where & " order by FID", "@Text", "%" & FindText & "%"))
         Return m_Ds
     End Function
 

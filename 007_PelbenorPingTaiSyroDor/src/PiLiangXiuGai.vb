@@ -1,5 +1,3 @@
-Imports System.Data.SqlClient
-
 Namespace Global.CalsaVan.PingTai.SoftTools
 
     ''' <summary>
@@ -74,14 +72,7 @@ Namespace Global.CalsaVan.PingTai.SoftTools
         Public Function Apply(ByVal Field As String, ByVal Value As String) As Integer
             If Fields.Select("MapName='" & Field.Replace("'", "''") & "'").Length = 0 Then Return 0
             Dim Table As String = m_Bstransaction.Tables(0).Rows(0)("FHeadTable").ToString
-            Using Conn As New SqlConnection(Pelbenor.PingTai.PelbeNorEnum.g_ConnString)
-                Using Cmd As New SqlCommand("update " & Table & " set " & Field & "=@Value where FParentID=@GroupID", Conn)
-                    Cmd.Parameters.AddWithValue("@Value", Value)
-                    Cmd.Parameters.AddWithValue("@GroupID", m_GroupID)
-                    Conn.Open()
-                    Return Cmd.ExecuteNonQuery()
-                End Using
-            End Using
+            Return Pelbenor.PingTai.BaseFunction.ExecParam("update " & Table & " set " & Field & "=@Value where FParentID=@GroupID", "@Value", Value, "@GroupID", m_GroupID)
         End Function
 
         Private Sub BtnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnOK.Click

@@ -117,14 +117,8 @@ Public Class frmLogin
             g_InternetServer = IIf(g_HttpUrl = "", 0, 1)
             g_CustName = GetSystemProfile("CustName")
             If g_CustName = "" Then g_CustName = m_AccountName
-            Using cn As New SqlConnection(conn)
-                cn.Open()
-                Dim cmd As New SqlCommand("insert into bsdenglu(FHUserID,FHUserName,FHComputer) values(@FHUserID,@FHUserName,@FHComputer) select cast(scope_identity() as int)", cn)
-                cmd.Parameters.AddWithValue("@FHUserID", g_UserFID)
-                cmd.Parameters.AddWithValue("@FHUserName", g_UserName)
-                cmd.Parameters.AddWithValue("@FHComputer", Environment.MachineName)
-                g_ZhanDianID = cmd.ExecuteScalar()
-            End Using
+            g_ZhanDianID = GetDataTableParam("insert into bsdenglu(FHUserID,FHUserName,FHComputer) values(@FHUserID,@FHUserName,@FHComputer) select cast(scope_identity() as int)",
+                                             "@FHUserID", g_UserFID, "@FHUserName", g_UserName, "@FHComputer", Environment.MachineName).Rows(0)(0)
             m_OK = True
             Me.DialogResult = DialogResult.OK
         Catch ex As Exception

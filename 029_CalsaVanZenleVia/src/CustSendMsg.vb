@@ -1,6 +1,4 @@
-Imports System.Data.SqlClient
 Imports Pelbenor.PingTai.BaseFunction
-Imports Pelbenor.PingTai.PelbeNorEnum
 ''' <summary>
 ''' Group SMS (menu FHKey SendMobileMsgGroup): the recipients come from an SQL statement returning
 ''' FNo, FHName, FHPh, FHSelected (edited in frmSQL, which shows bscust as the example); every selected
@@ -64,20 +62,12 @@ Public Class CustSendMsg
             Dim SendTime As Date = Now
             If CheckBox1.Checked Then SendTime = DateTimePicker1.Value
             Dim n As Integer = 0
-            Using cn As New SqlConnection(g_ConnString)
-                cn.Open()
-                For Each r As DataRow In dt.Rows
-                    If Val(r("FHSelected").ToString) <> 0 And r("FHPh").ToString.Trim <> "" Then
-                        Dim cmd As New SqlCommand("insert into OutBox(username,mbno,Msg,SendTime) values(@username,@mbno,@Msg,@SendTime)", cn)
-                        cmd.Parameters.AddWithValue("@username", g_UserName)
-                        cmd.Parameters.AddWithValue("@mbno", r("FHPh").ToString.Trim)
-                        cmd.Parameters.AddWithValue("@Msg", TextBox1.Text.Trim)
-                        cmd.Parameters.AddWithValue("@SendTime", SendTime)
-                        cmd.ExecuteNonQuery()
-                        n += 1
-                    End If
-                Next
-            End Using
+            For Each r As DataRow In dt.Rows
+                If Val(r("FHSelected").ToString) <> 0 And r("FHPh").ToString.Trim <> "" Then
+                    SendMsg.QueueInOutBox(r("FHPh").ToString.Trim, TextBox1.Text.Trim, SendTime)
+                    n += 1
+                End If
+            Next
             ShowMsgBox("已加入发送队列" & n & "条", MsgBoxStyle.OkOnly)
         Catch ex As Exception
             ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)

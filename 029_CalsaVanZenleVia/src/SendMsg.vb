@@ -1,4 +1,3 @@
-Imports System.Data.SqlClient
 Imports Pelbenor.PingTai.BaseFunction
 Imports Pelbenor.PingTai.PelbeNorEnum
 ''' <summary>
@@ -55,18 +54,15 @@ Public Class SendMsg
         End If
         Dim SendTime As Date = Now
         If CheckBox1.Checked Then SendTime = DateTimePicker1.Value
-        Using cn As New SqlConnection(g_ConnString)
-            cn.Open()
-            Dim cmd As New SqlCommand("insert into OutBox(username,mbno,Msg,SendTime) values(@username,@mbno,@Msg,@SendTime)", cn)
-            cmd.Parameters.AddWithValue("@username", g_UserName)
-            cmd.Parameters.AddWithValue("@mbno", TextBox1.Text.Trim)
-            cmd.Parameters.AddWithValue("@Msg", TextBox2.Text.Trim)
-            cmd.Parameters.AddWithValue("@SendTime", SendTime)
-            cmd.ExecuteNonQuery()
-        End Using
+        QueueInOutBox(TextBox1.Text.Trim, TextBox2.Text.Trim, SendTime)
         If ShowMsg Then ShowMsgSaveSuccess()
         Return True
     End Function
+
+    ''' <summary>One OutBox row from the signed-in user, for the SMS server screen to send at SendTime.</summary>
+    Friend Shared Sub QueueInOutBox(ByVal MbNo As String, ByVal Msg As String, ByVal SendTime As Date)
+        ExecParam("insert into OutBox(username,mbno,Msg,SendTime) values(@username,@mbno,@Msg,@SendTime)", "@username", g_UserName, "@mbno", MbNo, "@Msg", Msg, "@SendTime", SendTime)
+    End Sub
 
     Private Sub Button1_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Button1.Click
         Try

@@ -75,13 +75,13 @@ namespace Microsoft.Office.Interop.Excel
         /// <summary>Prints the workbook as it stands now (see PrintSpool).</summary>
         public void PrintOut()
         {
-            PrintSpool.Print(this, false);
+            PrintSpool.Print(Name, Extension, false, WriteTo);
         }
 
         /// <summary>Shows the print preview (see PrintSpool).</summary>
         public void PrintPreview()
         {
-            PrintSpool.Print(this, true);
+            PrintSpool.Print(Name, Extension, true, WriteTo);
         }
 
         internal string Extension { get { return Book is XSSFWorkbook ? ".xlsx" : ".xls"; } }

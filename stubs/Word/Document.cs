@@ -101,13 +101,13 @@ namespace Microsoft.Office.Interop.Word
         /// <summary>Prints the document as it stands now (see PrintSpool).</summary>
         public void PrintOut()
         {
-            PrintSpool.Print(this, false);
+            PrintSpool.Print(Name, ".docx", false, WriteTo);
         }
 
         /// <summary>Shows the print preview (see PrintSpool).</summary>
         public void PrintPreview()
         {
-            PrintSpool.Print(this, true);
+            PrintSpool.Print(Name, ".docx", true, WriteTo);
         }
 
         internal void WriteTo(string fileName)
