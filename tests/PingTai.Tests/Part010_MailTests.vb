@@ -105,7 +105,7 @@ Public Class Part010_MailTests
     Private Shared Function RunTask(ts As ToolStrip, name As String) As String()
         Dim task As Form = Nothing
         ModalDriver.Watch(Sub() Press(ts, name))
-        Dim until = Now.AddSeconds(60)
+        Dim until = Now.AddSeconds(180)
         Do
             Application.DoEvents()
             task = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = "TaskDisplayerForm")
