@@ -37,7 +37,7 @@ Public Class frmFenPeiFangAn
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOK.Click
-        SetSystemProfile("FenveTraPengFenPeiCustID", IIf(cbCust.SelectedIndex > 0, m_CustDt.Rows(cbCust.SelectedIndex - 1)("FID").ToString, "0"), "分配方案:重点客户")
+        SetSystemProfile("FenveTraPengFenPeiCustID", If(cbCust.SelectedIndex > 0, m_CustDt.Rows(cbCust.SelectedIndex - 1)("FID").ToString, "0"), "分配方案:重点客户")
         SetSystemProfile("FenveTraPengJunFenPei", IIf(ckHuiPi.Checked, "2", "0"), "分配方案:2 会批")
         DialogResult = DialogResult.OK
     End Sub

@@ -165,6 +165,35 @@ Public Class Part002_DistributionTests
     End Sub
 
     <Fact>
+    Public Sub Loading_AllocationWithTheEmptyEntry_ClearsTheKeyCustomer()
+        BaseFunction.SetSystemProfile("FenveTraPengFenPeiCustID", "917301", "分配方案:重点客户")
+        Using desk As New SalesDesk
+            Dim list = CType(desk.Open(917018), BaseDGView)
+            SelectRow(list, 917751)
+            SalesDesk.Edit(Of BaseTextDG)(list, "Edit", Sub(f) ModalDriver.RunModal(Of PelbeNor.FenveTra.frmFenPeiFangAn)(
+                Sub(d)
+                    CType(d.Controls("cbCust"), ComboBox).SelectedIndex = 0
+                    CType(d.Controls("btnOK"), Button).PerformClick()
+                End Sub, Sub() ModalDriver.Click(f.TS, "FenPei")))
+        End Using
+        Assert.Equal("0", BaseFunction.GetSystemProfile("FenveTraPengFenPeiCustID"))
+    End Sub
+
+    <Fact>
+    Public Sub PlanAndLoadingLists_ShowTheSavedTotalOfTheLines()
+        Using desk As New SalesDesk
+            For Each menu In {917017, 917018}
+                Dim list = CType(desk.Open(menu), BaseDGView)
+                Rows(list)
+                ' The sample plan: one line per customer, each with the item's total 35.
+                Assert.Equal({35D, 35D, 35D}, list.DgView.DG.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Val(r.Cells("FID").Value & "") = 917751).
+                                                  Select(Function(r) CDec(r.Cells("FEHeJi").Value)).ToArray())
+                list.Close()
+            Next
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Issue_ClinicAccount_TakesTheOutletPriceAndItsStore()
         SalesDesk.SetAccountType("LianShuoMenZhen")
         BaseFunction.ExecNoReturn("delete from PelbeNorFDYPPrice where FID=917799 insert into PelbeNorFDYPPrice(FID,FHMenZenID,FHItemNoID,FHPrice) values(917799,917801,917201,48)")

@@ -87,26 +87,34 @@ Public Class Part016_SaleTests
         End Using
     End Sub
 
+    ' "t" typed after "b" in the item cell of the first line: the stock pick lists 白糖 (BT) in store 01, the user takes it.
+    Private Shared Sub TypePinyin(f As BaseTextDG)
+        f.DG.CurrentCell = f.DG.Rows(0).Cells("FEItemNo")
+        If Not f.DG.IsCurrentCellInEditMode Then f.DG.BeginEdit(True)
+        Dim box = f.DG.EditingControl
+        box.Text = "b"
+        ModalDriver.RunModal(Of Pelbenor.PingTai.ElsaNix.ItemSelect)(
+            Sub(d)
+                Dim g = CType(d.Controls.Find("DG", True)(0), DataGridView)
+                Assert.Equal(1, g.Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow))
+                GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {EventArgs.Empty})
+            End Sub,
+            Sub() GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {New KeyPressEventArgs("t"c)}))
+    End Sub
+
     <Fact>
-    Public Sub Transfer_ItemPickedByItsPinyinInitials()
+    Public Sub TransferAndReceipt_ItemPickedByItsPinyinInitials()
         Using desk As New SalesDesk
-            Dim list = CType(desk.Open(917022), BaseDGView)
-            SalesDesk.Edit(Of BaseTextDG)(list, "Add", Sub(f)
-                                                          f.DG.CurrentCell = f.DG.Rows(0).Cells("FEItemNo")
-                                                          If Not f.DG.IsCurrentCellInEditMode Then f.DG.BeginEdit(True)
-                                                          Dim box = f.DG.EditingControl
-                                                          box.Text = "b"
-                                                          ' "t" typed after "b": the stock pick lists 白糖 (BT) in store 01, the user takes it.
-                                                          ModalDriver.RunModal(Of Pelbenor.PingTai.ElsaNix.ItemSelect)(
-                                                              Sub(d)
-                                                                  Dim g = CType(d.Controls.Find("DG", True)(0), DataGridView)
-                                                                  Assert.Equal(1, g.Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow))
-                                                                  GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {EventArgs.Empty})
-                                                              End Sub,
-                                                              Sub() GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {New KeyPressEventArgs("t"c)}))
-                                                          Assert.Equal("2004|白糖|917206|10|6|60", Cells(f.DG, 0, "FEItemNo", "FEItemNo_FEItemName", "FEItemNo_FEItemNoID", "FEQty", "FEPrice", "FEAmount"))
-                                                          Assert.Equal("01|917401", Head(f, "FHStDiaoChu", "FHStDiaoChu_FHStDiaoChuID"))
-                                                      End Sub)
+            SalesDesk.Edit(Of BaseTextDG)(CType(desk.Open(917022), BaseDGView), "Add", Sub(f)
+                                                                                          TypePinyin(f)
+                                                                                          Assert.Equal("2004|白糖|917206|10|6|60", Cells(f.DG, 0, "FEItemNo", "FEItemNo_FEItemName", "FEItemNo_FEItemNoID", "FEQty", "FEPrice", "FEAmount"))
+                                                                                          Assert.Equal("01|917401", Head(f, "FHStDiaoChu", "FHStDiaoChu_FHStDiaoChuID"))
+                                                                                      End Sub)
+            ' The receipt takes item, unit and store into the line.
+            SalesDesk.Edit(Of BaseTextDG)(CType(desk.Open(917020), BaseDGView), "Add", Sub(f)
+                                                                                          TypePinyin(f)
+                                                                                          Assert.Equal("2004|白糖|kg|917206|01|917401", Cells(f.DG, 0, "FEItemNo", "FEItemNo_FEItemName", "FEItemNo_FEUnit", "FEItemNo_FEItemNoID", "FEStNo", "FEStNo_FEStNoID"))
+                                                                                      End Sub)
         End Using
     End Sub
 
