@@ -55,6 +55,22 @@ Public Class Part005_PayrollTests
     End Sub
 
     <Fact>
+    Public Sub FormulaList_NewFormulaKeepsTheLinesTypedIntoIt()
+        WithMenu(918024, Sub(list As BaseDGView)
+                             Dim saved As List(Of String) = Nothing
+                             ModalDriver.InModal(Of frmFormulaEdit)(ModalDriver.Clicking(list.DgView.TS, "Add"),
+                                 Sub(f)
+                                     Ctl(Of TextBox)(f, "TextBox1").Text = "0003"
+                                     Part002_DistributionTests.Type(Ctl(Of DataGridView)(f, "DG"), 0, "FHText", "b.FHJiBenGongZi*2")
+                                     saved = ModalDriver.Boxes(Sub() Ctl(Of Button)(f, "Button1").PerformClick())
+                                 End Sub)
+                             Assert.Equal({"保存成功"}, saved)
+                             Assert.Equal("FHJiBen|b.FHJiBenGongZi*2", String.Join("|", BaseFunction.GetDataTable("select FHMapName,FHText from BsFormu where FHNo='0003'", "T").Rows.Cast(Of DataRow)().Single().ItemArray))
+                             BaseFunction.ExecNoReturn("delete from BsFormu where FHNo='0003' delete from BsFormuText where FNo='0003'")
+                         End Sub)
+    End Sub
+
+    <Fact>
     Public Sub FormulaList_RebuildsTheCalculationViewsWhenItOpens()
         ' A new attendance item (a column of both attendance tables and a field of 10024).
         BaseFunction.ExecNoReturn("if col_length('bskaoqin','FHQingJia') is null alter table bskaoqin add FHQingJia decimal(18,2) not null default(1)" & vbCrLf &
