@@ -60,8 +60,11 @@ Public Class TextTabl
                         ' 1234 gives " and a.fid=1234".
                         m_Trans.m_Bill.GB.FillData(Pelbenor.PingTai.BaseFunction.GetDataSet(m_Trans.m_Bill.GB.m_SQL & " and a.fid=" & CLng(m_Trans.m_Bill.GB.m_ParCol("FCustID")).ToString(Globalization.CultureInfo.InvariantCulture), "DefaultTable"), 0)
                     End If
-                    m_Trans.m_Bill.SetHeadCtlText("fhph", m_Trans.m_Bill.GB.m_ParCol("LaiDianNum"))
-                    m_Trans.m_Bill.SetHeadCtlText("FHBZ", m_Trans.m_Bill.GB.m_ParCol("city"))
+                    ' Only a caller with the incoming number (041's double click has none) overwrites 手机/备注.
+                    If m_Trans.m_Bill.GB.m_ParCol.Contains("LaiDianNum") Then
+                        m_Trans.m_Bill.SetHeadCtlText("fhph", m_Trans.m_Bill.GB.m_ParCol("LaiDianNum"))
+                        m_Trans.m_Bill.SetHeadCtlText("FHBZ", m_Trans.m_Bill.GB.m_ParCol("city"))
+                    End If
                 End If
             End If
             If m_Trans.m_Bill.m_TempID = 10151 Then

@@ -53,16 +53,17 @@ Public Class Part041_CustManagementTests
         Dim list = OpenForm(Of BaseDGView)(10149)
         list.DgView.DG.CurrentCell = Row(list, "C003").Cells("FNo")
         Dim name As String = Nothing
-        ' The customer list of 10151 opens; whichever row is edited there, the card shows the double-clicked customer.
+        ' The customer list of 10151 opens; whichever row is edited there, the card shows the double-clicked customer
+        ' with its mobile number (no incoming call's number overwrites it).
         Answer(Of BaseDGView)(Sub(custList)
                                   Assert.Equal("MyCustInfo", custList.Name)
                                   custList.DgView.DG.CurrentCell = custList.DgView.DG.Rows(0).Cells("FNo")
-                                  Answer(Of BaseTextTab)(Sub(card) name = card.GetHeadText("FHName"),
+                                  Answer(Of BaseTextTab)(Sub(card) name = card.GetHeadText("FHName") & "|" & card.GetHeadText("FHPh"),
                                                          Sub() ModalDriver.Click(custList.DgView.TS, "Edit"))
                               End Sub,
                               Sub() GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(list.DgView.DG, {EventArgs.Empty}))
         Assert.Empty(m_Shown)
-        Assert.Equal("北方机械厂", name)
+        Assert.Equal("北方机械厂|13700000003", name)
     End Sub
     <Fact>
     Public Sub NewContactFromTheCustomersTabTakesItsStageAndSavingSetsTheCustomersStage()
