@@ -98,12 +98,13 @@ Partial Public Class DgViewCtl
             DG.SetColWidth(Me.Name & m_TempID, "ColWidth")
             SetQuitFind()
             AddDataBaseButton()
-            ' The list's own query (all records); filters and plug-ins append "and ..." to it.
+            ' The list's own query (all records); filters and plug-ins append "and ..." to it. A
+            ' report (-5) runs its stored query, as its filter does (DgViewCtl.vb).
             Dim SqlPar As New Hashtable
             SqlPar("BsTransactionDs") = m_BsTransactionDs
             SqlPar("BsTemplateDs") = m_BsTemplateDs
             SqlPar("FilterSQL") = m_FilterStringInside
-            m_SQLOrg = GetSelectSQLByTemplateIDEx(m_TempID, 0, SqlPar)
+            m_SQLOrg = If(m_FType = -5, GetSQL(SqlPar), GetSelectSQLByTemplateIDEx(m_TempID, 0, SqlPar))
 
             ' Default filters: template fields with a default value that take part in filtering.
             m_FilterColDefault = New Collection

@@ -49,6 +49,16 @@ Public Class Part039_ProfitGanttTests
     End Sub
 
     <Fact>
+    Public Sub ProfitQuery_RefreshListsTheProjects()
+        Dim f = OpenForm(Of BaseDGView)(1001107)
+        Try
+            Assert.Contains("P001|码头扩建|华东船务", Rows(f).Select(Function(r) String.Join("|", r("FHXMBH"), r("FHXMMC"), r("FHKHMC"))))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Gantt_AProjectWithTwoTasksDrawsItsOwnRowAndOneRowOfBarsATask()
         ' 设计 is over and all its 40 h are logged: one bar, done. 施工 is half way through its
         ' plan with 20 of its 80 h logged: planned and actual bars.
