@@ -71,7 +71,8 @@ public class Tx
                 FunctionCall fc => Function(fc),
                 LeftFunctionCall l => $"t_left({X(l.Parameters[0])}, {X(l.Parameters[1])})",
                 RightFunctionCall r => $"t_right({X(r.Parameters[0])}, {X(r.Parameters[1])})",
-                ConvertCall cv => $"t_convert('{TypeText(cv.DataType)}', {X(cv.Parameter)}{(cv.Style != null ? ", " + X(cv.Style) : "")})",
+                // a decimal's scale goes along: convert(varchar, 50.00) is '50.00'
+                ConvertCall cv => $"t_convert('{TypeText(cv.DataType)}', {X(cv.Parameter)}, {(cv.Style != null ? X(cv.Style) : "NULL")}, {(TypeOf(cv.Parameter) is { Name: "decimal" } dt ? dt.Scale : 0)})",
                 TryConvertCall cv => $"t_convert('{TypeText(cv.DataType)}', {X(cv.Parameter)}{(cv.Style != null ? ", " + X(cv.Style) : "")})",
                 CastCall cc => $"t_convert('{TypeText(cc.DataType)}', {X(cc.Parameter)})",
                 TryCastCall cc => $"t_convert('{TypeText(cc.DataType)}', {X(cc.Parameter)})",

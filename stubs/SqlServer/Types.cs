@@ -223,7 +223,7 @@ public static class Funcs
         F("t_floor", a => N(a[0]) switch { null => null, long l => l, var o => Math.Floor(Conv.ToDouble(o).Value) });
         F("t_ceiling", a => N(a[0]) switch { null => null, long l => l, var o => Math.Ceiling(Conv.ToDouble(o).Value) });
         F("t_power", a => N(a[0]) == null ? null : Math.Pow(Conv.ToDouble(a[0]).Value, Conv.ToDouble(a[1]).Value));
-        F("t_convert", a => DoConvert(S(a[0]), a[1], a.Length > 2 ? N(a[2]) : null));
+        F("t_convert", a => DoConvert(S(a[0]), a[1], a.Length > 2 ? N(a[2]) : null, a.Length > 3 ? L(a[3]) : 0));
         F("t_dt", a => N(a[0]) == null ? null : Conv.TryDate(a[0], out var d) ? Conv.DtText(d) : a[0]);
         F("t_datepart", a => N(a[1]) == null ? null : (object)DatePart(S(a[0]), Conv.ToDate(a[1])));
         F("t_datename", a => N(a[1]) == null ? null : Unit(S(a[0])) == "month" ? Conv.ToDate(a[1]).ToString("MMMM", Inv) : Unit(S(a[0])) == "weekday" ? Conv.ToDate(a[1]).DayOfWeek.ToString() : DatePart(S(a[0]), Conv.ToDate(a[1])).ToString(Inv));
@@ -306,11 +306,12 @@ public static class Funcs
         return Conv.ToDouble(a) + Conv.ToDouble(b);
     }
 
-    static object DoConvert(string type, object v, object style)
+    static object DoConvert(string type, object v, object style, long scale = 0)
     {
         var t = SqlType.Parse(type) ?? throw new SqlError(243, $"Type {type} is not a defined system type.");
         v = N(v);
         if (v == null) return null;
+        if (t.IsString && scale > 0 && v is long or double) v = Conv.ToDouble(v).Value.ToString("F" + scale, Inv);
         if (t.IsString && style != null && (v is string sv && sv.Trim() != "" && !Conv.IsNumericText(v)) && Conv.TryDate(v, out var d))
         {
             string f = Conv.ToLong(style) switch
