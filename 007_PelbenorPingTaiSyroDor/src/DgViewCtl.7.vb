@@ -104,6 +104,8 @@ Partial Public Class DgViewCtl
             SqlPar("BsTemplateDs") = m_BsTemplateDs
             SqlPar("FilterSQL") = m_FilterStringInside
             m_SQLOrg = GetSelectSQLByTemplateIDEx(m_TempID, 0, SqlPar)
+            ' A caller asking for the data (ParCol FillData 1) starts from it; the module may narrow it at FormLoadEnd.
+            If m_ParCol IsNot Nothing AndAlso Val(m_ParCol("FillData") & "") = 1 Then m_SQL = m_SQLOrg
 
             ' Default filters: template fields with a default value that take part in filtering.
             m_FilterColDefault = New Collection
