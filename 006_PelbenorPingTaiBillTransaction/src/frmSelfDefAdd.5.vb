@@ -472,6 +472,7 @@ Partial Public Class frmSelfDefAdd
 
             TxtHeadText.Text = "选单类型"
             Me.ButtonSelbill.Enabled = True
+            Me.TextBoxSelbill.Enabled = True
             Me.CheckBoxSave.Checked = False
         Else
             ' Page 0 fields get the FH prefix; other pages get FE.
@@ -496,6 +497,7 @@ Partial Public Class frmSelfDefAdd
 
             Me.GroupBox6.Enabled = True
             Me.ButtonSelbill.Enabled = False
+            Me.TextBoxSelbill.Enabled = False
         End If
 
     End Sub

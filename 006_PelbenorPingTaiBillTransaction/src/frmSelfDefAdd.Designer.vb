@@ -370,7 +370,6 @@ Partial Public Class frmSelfDefAdd
         Me.Label6.Size = New System.Drawing.Size(50, 16)
         Me.Label6.TabIndex = 47
         Me.Label6.Text = "TEMPID"
-        Me.Label6.Visible = False
         '
         'TxtSelFieldName
         '
@@ -404,7 +403,6 @@ Partial Public Class frmSelfDefAdd
         Me.TextBoxSelbill.Name = "TextBoxSelbill"
         Me.TextBoxSelbill.Size = New System.Drawing.Size(101, 21)
         Me.TextBoxSelbill.TabIndex = 43
-        Me.TextBoxSelbill.Visible = False
         '
         'ButtonSelbill
         '

@@ -417,7 +417,7 @@ Public Module ModPub
                 LineDt.Columns.Add(Dest)
             End If
         Next
-        For Each Pair As String() In {New String() {"FHSourID", "FID"}, New String() {"FHSourTypeID", ""}}
+        For Each Pair As String() In {New String() {"FHSourID", "FID"}, New String() {"FHSourTypeName_FHSourTypeID", ""}}
             Dim Ht As New Hashtable
             Ht("FiledName") = Pair(0)
             Ht("FValue") = IIf(Pair(1) = "", SourType.ToString, If(HeadRow Is Nothing, "0", HeadRow("FID").ToString))

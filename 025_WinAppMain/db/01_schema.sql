@@ -110,7 +110,7 @@ create table BsSelBills (FID int not null default(0), FBiller varchar(50) not nu
 create table BsSelBillData (FID int not null default(0), FBiller varchar(50) not null default(''), FParentID int not null default(0),
   FHSourType int not null default(0), FHDestType int not null default(0), FHDestField varchar(100) not null default(''),
   FHSourText varchar(100) not null default(''), FHSourField varchar(100) not null default(''), FHSourColType int not null default(0),
-  FSourSelItemCls varchar(50) not null default(''), FDestSelItemCls varchar(50) not null default(''))
+  FSourSelItemCls varchar(50) not null default(''), FDestSelItemCls varchar(50) not null default(''), FHPage int not null default(0))
 create table BsMutiCheck (FID int not null default(0), FBiller varchar(50) not null default(''), FParentID int not null default(0),
   FType int not null default(0), FMapName varchar(100) not null default(''), FNo varchar(50) not null default(''),
   FName varchar(100) not null default(''), FLevel int not null default(0))

@@ -11,7 +11,7 @@
 -- bssubmessage list) plus rows <Field>_<Column> whose SelFieldName is the picked row's column.
 
 delete from BsTemplate where FType in (-105,-108,-109,-117,-118,-123,1111,1114,1142,1143,10020)
-delete from BsTransaction where FID in (-115,-105,-108,-109,-117,-118,-123,1111,1114,1142,1143,10020)
+delete from BsTransaction where FID in (-101,-115,-119,-105,-108,-109,-117,-118,-123,1111,1114,1142,1143,10020)
 GO
 
 -- -105: auxiliary data (辅助资料): tree of tgroup FType -105 categories, grid of their
@@ -30,6 +30,11 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 -- -115: group data (组别资料), the lookup of the FParent/FHBranch fields -103 gives every form;
 -- ManuEditTrans gives its rights under the menus of forms using it (PubMod.SetRightList reads this row).
 insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName,FHeadTable) values(-115,'-115',-9,0,'组别资料','组别资料','tgroup')
+-- -101: the lookup of a select-bill field's 源单类型 (frmSelfDefAdd: SelItemCls -101, SelFieldName
+-- FDescription, joined on its FHSourTypeID): the forms themselves. -119: the tab form of a list's
+-- linked bills (LianCha, BaseTab); its pages come from the caller.
+insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName,FHeadTable) values(-101,'-101',-2,0,'源单类型','源单类型','BsTransaction')
+insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName) values(-119,'-119',-12,0,'联查','联查')
 
 -- the categories of the lists 03_seed.sql fills (bssubmessage.FParentID = tgroup.FID), so the
 -- auxiliary data form and the field editor ("-105 辅助资料", SelParentID) can pick them

@@ -1,0 +1,89 @@
+Imports Pelbenor.PingTai.SyroDor
+
+''' <summary>
+''' Follow-on bills on bills made in the designer, over the SQL Server stand-in: an order A (head
+''' 客户, lines 品名/数量) and a delivery B whose 选单类型 field names A; the lists' 生成, 联查 and 作废.
+''' </summary>
+<Collection("Database")>
+Public Class Part007_FollowOnTests
+    Inherits SignedInTests
+
+    Public Sub New(db As DatabaseFixture)
+        MyBase.New("管理员", "")
+    End Sub
+
+    ' A head field of kind 单据关联 in the field editor as the designer opens it, its source typed
+    ' into the box beside 数据关联, saved (head and lines from the source: 否).
+    Private Shared Sub AddSelBillField(id As Integer, source As Integer)
+        Using f As New Pelbenor.PingTai.BillTransaction.frmSelfDefAdd With {.m_FTempID = id, .m_FPage = 0, .m_FID = 0}
+            ModalDriver.RunModal(Of Pelbenor.PingTai.BillTransaction.frmSelfDefAdd)(
+                Sub(dlg)
+                    Ctl(Of RadioButton)(dlg, "RadioSelBill").Checked = True
+                    Dim box = Ctl(Of TextBox)(dlg, "TextBoxSelbill")
+                    Assert.True(box.Visible AndAlso box.Enabled)
+                    box.Text = source.ToString
+                    Dim tb = Ctl(Of ToolBar)(dlg, "TB")
+                    Dim save = tb.Buttons.Cast(Of ToolBarButton).First(Function(b) b.Text = "保存")
+                    Dim click = GetType(Pelbenor.PingTai.BillTransaction.frmSelfDefAdd).GetMethod("TB_ButtonClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                    Assert.Equal({"选单数据只对应表头则选YES", "保存成功"}, Boxes(Sub() click.Invoke(dlg, {tb, New ToolBarButtonClickEventArgs(save)}), DialogResult.No))
+                End Sub, Sub() f.ShowDialog())
+        End Using
+    End Sub
+
+    ' The rows of the first page of the 联查 window that the list's button opens.
+    Private Shared Function Linked(list As BaseDGView, button As String) As String()
+        Dim fnos As String() = Nothing
+        ModalDriver.RunModal(Of BaseTab)(Sub(t) fnos = CType(Descendants(t).OfType(Of CSTabCtl)().Single().GetControlCSGridView(0), DgViewCtl).m_Ds.Tables(0).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("FNo"))).ToArray(),
+                                         Sub() Click(list.DgView.TS, button))
+        Return fnos
+    End Function
+
+    <Fact>
+    Public Sub Order_CreateMakesTheDeliveryFromIt_LinkedBothWays()
+        ' Designed in platform mode: its start puts the new forms' ids after the platform's.
+        CloseMainWindow(MainWindow(False, "PingTai"))
+        Dim a As Integer = Part006_DesignerTests.DefineForm("单据", "订单", "PT26A")
+        Part006_DesignerTests.AddField(a, 0, "客户", "FHCust", 0)
+        Part006_DesignerTests.AddField(a, 1, "品名", "FEPm", 0)
+        Part006_DesignerTests.AddNumberField(a, 1, "数量", "FEQty")
+        Dim b As Integer = Part006_DesignerTests.DefineForm("单据", "发货", "PT26B")
+        Part006_DesignerTests.AddField(b, 1, "品名", "FEPm", 0)
+        Part006_DesignerTests.AddNumberField(b, 1, "数量", "FEQty")
+        AddSelBillField(b, a)
+        Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from BsSelBills where FHSourType=" & a & " and FHDestType=" & b))
+        ' The pair chosen in the designer's 生成单据, its lines mapped field to field.
+        BaseFunction.ExecNoReturn("update BsSelBills set FHSelected=1 where FHDestType=" & b & vbCrLf &
+            "insert into BsSelBillData(FHSourType,FHDestType,FHPage,FHSourField,FHDestField) values(" & a & "," & b & ",1,'FEPm','FEPm')" & vbCrLf &
+            "insert into BsSelBillData(FHSourType,FHDestType,FHPage,FHSourField,FHDestField) values(" & a & "," & b & ",1,'FEQty','FEQty')")
+        Part007_FormTests.Buttons(a, 1, "Add,Reflesh,Create,ViewDown,Exits")
+        Part007_FormTests.Buttons(b, 1, "Reflesh,ViewUp,Exits")
+        Part007_DesignedFormTests.InNewBill(a, Sub(bill)
+                                                   bill.SetHeadCtlText("FHCust", "甲")
+                                                   Part007_DesignedFormTests.SaveOneLine(bill, "DD01", "螺丝", 5)
+                                               End Sub)
+        Dim order As Integer = CInt(BaseFunction.ExecReturnName("select FID from PT26A where FNo='DD01'", "FID"))
+        Dim orders = OpenForm(Of BaseDGView)(a)
+        Try
+            SelectRow(orders, order)
+            Assert.Empty(ClickInto(Of BaseTextDG)(orders.DgView.TS, "Create",
+                Sub(bill)
+                    Assert.Equal({order.ToString, a.ToString}, {bill.GetHeadText("FHSourID"), bill.GetHeadText("FHSourTypeName_FHSourTypeID")})
+                    Assert.Equal({"螺丝", "5"}, {CStr(bill.DG.GetGridCellValue(0, "FEPm")), CDec(bill.DG.GetGridCellValue(0, "FEQty")).ToString})
+                    bill.SetHeadCtlText("FNo", "FH01")
+                    Assert.Equal({"保存成功"}, Click(bill.TS, "Save"))
+                End Sub))
+            Assert.Equal({"FH01"}, Linked(orders, "ViewDown"))
+        Finally
+            orders.Close()
+        End Try
+        Dim deliveries = OpenForm(Of BaseDGView)(b)
+        Try
+            Dim row = Rows(deliveries).Single()
+            Assert.Equal({order.ToString, a.ToString, "订单"}, {row("FHSourID").ToString, row("FHSourTypeName_FHSourTypeID").ToString, row("FHSourTypeName").ToString})
+            SelectRow(deliveries, "FNo", "FH01")
+            Assert.Equal({"DD01"}, Linked(deliveries, "ViewUp"))
+        Finally
+            deliveries.Close()
+        End Try
+    End Sub
+End Class
