@@ -36,6 +36,17 @@ Partial Public Class DgViewCtl
         If Item IsNot Nothing AndAlso Item.Visible AndAlso Item.Enabled Then TsItemClicked(TS, New ToolStripItemClickedEventArgs(Item))
     End Sub
 
+    ' Under Mono a click on a row header selects the row without making it current (Windows does
+    ' both), so 作废 and the other current-row commands took another row; the selection stays.
+    Private Sub DG_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs) Handles DG.MouseUp
+        Dim Hit As DataGridView.HitTestInfo = DG.HitTest(e.X, e.Y)
+        If Hit.Type <> DataGridViewHitTestType.RowHeader OrElse DG.CurrentRow Is Nothing OrElse DG.CurrentRow.Index = Hit.RowIndex Then Exit Sub
+        Dim Sel() As DataGridViewRow = DG.SelectedRows.Cast(Of DataGridViewRow).ToArray
+        DG.CurrentCell = DG.Rows(Hit.RowIndex).Cells(DG.CurrentCell.ColumnIndex)
+        DG.ClearSelection()
+        For Each Row As DataGridViewRow In Sel : Row.Selected = True : Next
+    End Sub
+
     ''' <summary>
     ''' Builds the list from its template: rights codes, event object, toolbar (bsbutton rows with
     ''' FHInQuery=1, else the -110 set), columns, quick find, default filters; then shows the

@@ -10,6 +10,8 @@ Public Class Part007_FollowOnTests
 
     Public Sub New(db As DatabaseFixture)
         MyBase.New("管理员", "")
+        ' Designed in platform mode: its start puts the new forms' ids after the platform's.
+        CloseMainWindow(MainWindow(False, "PingTai"))
     End Sub
 
     ' A head field of kind 单据关联 in the field editor as the designer opens it, its source typed
@@ -40,8 +42,6 @@ Public Class Part007_FollowOnTests
 
     <Fact>
     Public Sub Order_CreateMakesTheDeliveryFromIt_LinkedBothWays()
-        ' Designed in platform mode: its start puts the new forms' ids after the platform's.
-        CloseMainWindow(MainWindow(False, "PingTai"))
         Dim a As Integer = Part006_DesignerTests.DefineForm("单据", "订单", "PT26A")
         Part006_DesignerTests.AddField(a, 0, "客户", "FHCust", 0)
         Part006_DesignerTests.AddField(a, 1, "品名", "FEPm", 0)
@@ -84,6 +84,34 @@ Public Class Part007_FollowOnTests
             Assert.Equal({"DD01"}, Linked(deliveries, "ViewUp"))
         Finally
             deliveries.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub List_VoidsTheRowSelectedByItsHeader()
+        Dim id As Integer = Part006_DesignerTests.DefineForm("单据", "订单", "PT26V")
+        ' The reserved field 作废 (its list of states is not saved with the record: 否).
+        Part006_DesignerTests.AddField(id, 0, "作废", "", 0,
+            Sub(f)
+                Dim kind = Ctl(Of ComboBox)(f, "ComboFieldType")
+                kind.SelectedIndex = kind.Items.IndexOf("作废/反作废")
+            End Sub, {"此字段为从其他资料选择而来,通常不需要保存,<Yes>需要保存,<No>不需要保存", "保存成功"})
+        Part007_FormTests.Buttons(id, 1, "Reflesh,ZuoFei,UnZuoFei,Exits")
+        BaseFunction.ExecNoReturn("insert into PT26V(FID,FNo,FHZuoFeiID) values(1,'O1',56) insert into PT26V(FID,FNo,FHZuoFeiID) values(2,'O2',56)" &
+                                  " insert into PT26VEntry(FEID,FEIndex) values(1,1) insert into PT26VEntry(FEID,FEIndex) values(2,1)")
+        Dim list = OpenForm(Of BaseDGView)(id)
+        Try
+            Rows(list)
+            Dim dg = list.DgView.DG
+            Dim head = dg.GetCellDisplayRectangle(-1, dg.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("FNo").Value) = "O2").Index, False)
+            ' The mouse goes down and up on O2's row header.
+            For Each m In {"OnMouseDown", "OnMouseUp"}
+                ModalDriver.Mouse(dg, m, head.X + 5, head.Y + 5)
+            Next
+            Assert.Equal({"作废成功"}, Click(list.DgView.TS, "ZuoFei"))
+            Assert.Equal({"O1|56", "O2|57"}, BaseFunction.GetDataTable("select FNo,FHZuoFeiID from PT26V order by FNo").Rows.Cast(Of DataRow).Select(Function(r) r(0) & "|" & r(1)).ToArray())
+        Finally
+            list.Close()
         End Try
     End Sub
 End Class
