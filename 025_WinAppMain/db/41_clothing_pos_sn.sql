@@ -28,29 +28,30 @@ create table PelbeNorCMFZEntry (FEID int not null default(0), FEIndex int not nu
 -- stock on hand by store, item, size and colour
 create table fzstoreqty (FID int not null default(0), FStID int not null default(0), FSizeID int not null default(0),
   FColorID int not null default(0), FQty decimal(28,10) not null default(0), FAmount decimal(28,10) not null default(0))
--- stock bills: receipt / issue of one item (10073, 10077), of several items (10090, 10083), transfer
--- (10100, FHStNoIDChu out, FHStNoID in), stocktake (10222); month-end closings (10223)
+-- stock bills: receipt / issue of one item (10073, 10077; each line names it too, for its colours and
+-- sizes), of several items (10090, 10083), transfer (10100, FHStNoIDChu out, FHStNoID in), stocktake
+-- (10222); month-end closings (10223)
 create table FZInStore (FID int not null primary key, FNo varchar(50) not null default(''), FBiller varchar(50) not null default(''),
   FHDate datetime null, FHStNoID int not null default(0), FHItemNoID int not null default(0), FHPrice decimal(28,10) not null default(0),
   FHHeJi decimal(28,10) not null default(0), FHAmount decimal(28,10) not null default(0), FHYiShou decimal(28,10) not null default(0),
   FHWeiShou decimal(28,10) not null default(0), FHRemark varchar(200) not null default(''), FHStatusID int not null default(50),
   FHChecker1 varchar(50) not null default(''))
 create table FZInStoreEntry (FEID int not null default(0), FEIndex int not null default(0), FERow int not null default(0),
-  FEColorNoID int not null default(0), FESize int not null default(0), FEQty decimal(28,10) not null default(0))
+  FEItemNoID int not null default(0), FEColorNoID int not null default(0), FESize int not null default(0), FEQty decimal(28,10) not null default(0))
 create table FZOutStore (FID int not null primary key, FNo varchar(50) not null default(''), FBiller varchar(50) not null default(''),
   FHDate datetime null, FHStNoID int not null default(0), FHItemNoID int not null default(0), FHPrice decimal(28,10) not null default(0),
   FHStPrice decimal(28,10) not null default(0), FHHeJi decimal(28,10) not null default(0), FHAmount decimal(28,10) not null default(0),
   FHYiShou decimal(28,10) not null default(0), FHWeiShou decimal(28,10) not null default(0), FHRemark varchar(200) not null default(''),
   FHStatusID int not null default(50), FHChecker1 varchar(50) not null default(''))
 create table FZOutStoreEntry (FEID int not null default(0), FEIndex int not null default(0), FERow int not null default(0),
-  FEColorNoID int not null default(0), FESize int not null default(0), FEQty decimal(28,10) not null default(0))
+  FEItemNoID int not null default(0), FEColorNoID int not null default(0), FESize int not null default(0), FEQty decimal(28,10) not null default(0))
 create table FZOutStoreEx (FID int not null primary key, FNo varchar(50) not null default(''), FBiller varchar(50) not null default(''),
   FHDate datetime null, FHStNoID int not null default(0), FHHeJi decimal(28,10) not null default(0), FHAmount decimal(28,10) not null default(0),
   FHStAmount decimal(28,10) not null default(0), FHYiShou decimal(28,10) not null default(0), FHWeiShou decimal(28,10) not null default(0),
   FHRemark varchar(200) not null default(''), FHStatusID int not null default(50), FHChecker1 varchar(50) not null default(''))
 create table FZOutStoreExEntry (FEID int not null default(0), FEIndex int not null default(0), FERow int not null default(0),
   FEItemNoID int not null default(0), FEPrice decimal(28,10) not null default(0), FEColorNoID int not null default(0),
-  FESize int not null default(0), FEQty decimal(28,10) not null default(0), FEXJQty decimal(28,10) not null default(0),
+  FESize int not null default(0), FEQty decimal(28,10) not null default(0), FEXJQty int not null default(0),
   FEAmount decimal(28,10) not null default(0), FEStPrice decimal(28,10) not null default(0), FEStAmount decimal(28,10) not null default(0),
   FEQtySize varchar(200) not null default(''))
 create table FZInStoreEx (FID int not null primary key, FNo varchar(50) not null default(''), FBiller varchar(50) not null default(''),
@@ -59,7 +60,7 @@ create table FZInStoreEx (FID int not null primary key, FNo varchar(50) not null
   FHStatusID int not null default(50), FHChecker1 varchar(50) not null default(''))
 create table FZInStoreExEntry (FEID int not null default(0), FEIndex int not null default(0), FERow int not null default(0),
   FEItemNoID int not null default(0), FEPrice decimal(28,10) not null default(0), FEColorNoID int not null default(0),
-  FESize int not null default(0), FEQty decimal(28,10) not null default(0), FEXJQty decimal(28,10) not null default(0),
+  FESize int not null default(0), FEQty decimal(28,10) not null default(0), FEXJQty int not null default(0),
   FEAmount decimal(28,10) not null default(0), FEQtySize varchar(200) not null default(''))
 create table FZDiaoBoDan (FID int not null primary key, FNo varchar(50) not null default(''), FBiller varchar(50) not null default(''),
   FHDate datetime null, FHStNoIDChu int not null default(0), FHStNoID int not null default(0), FHHeJi decimal(28,10) not null default(0),
@@ -68,14 +69,14 @@ create table FZDiaoBoDan (FID int not null primary key, FNo varchar(50) not null
   FHChecker2 varchar(50) not null default(''))
 create table FZDiaoBoDanEntry (FEID int not null default(0), FEIndex int not null default(0), FERow int not null default(0),
   FEItemNoID int not null default(0), FEColorNoID int not null default(0), FESize int not null default(0),
-  FEQty decimal(28,10) not null default(0), FEStPrice decimal(28,10) not null default(0), FEXXJ decimal(28,10) not null default(0),
+  FEQty decimal(28,10) not null default(0), FEStPrice decimal(28,10) not null default(0), FEXXJ int not null default(0),
   FEXSDJ decimal(28,10) not null default(0), FEXSJE decimal(28,10) not null default(0), FEQtySize varchar(200) not null default(''))
 create table FZPanDian (FID int not null primary key, FNo varchar(50) not null default(''), FBiller varchar(50) not null default(''),
   FHDate datetime null, FHStNoID int not null default(0), FHHeJi decimal(28,10) not null default(0), FHAmount decimal(28,10) not null default(0),
   FHRemark varchar(200) not null default(''), FHStatusID int not null default(50), FHChecker1 varchar(50) not null default(''))
 create table FZPanDianEntry (FEID int not null default(0), FEIndex int not null default(0), FERow int not null default(0),
   FEItemNoID int not null default(0), FEPrice decimal(28,10) not null default(0), FEColorNoID int not null default(0),
-  FESize int not null default(0), FEQty decimal(28,10) not null default(0), FEXJQty decimal(28,10) not null default(0),
+  FESize int not null default(0), FEQty decimal(28,10) not null default(0), FEXJQty int not null default(0),
   FEAmount decimal(28,10) not null default(0), FEZMSL varchar(200) not null default(''), FEPYPK varchar(200) not null default(''),
   FEStoreQty decimal(28,10) not null default(0), FEPanDianQty decimal(28,10) not null default(0))
 create table FZYueJie (FID int identity(1,1) primary key, FNo varchar(20) not null default(''), FHDate datetime not null default(getdate()),
@@ -318,6 +319,8 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(10073,1,1,'FEID','单据',7,0,0,1,'','',0,'',0,0,1,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(10073,1,2,'FEIndex','序号',7,0,0,1,'','',0,'',0,0,1,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(10073,1,3,'FERow','行号',7,0,0,1,'','',0,'',0,0,1,0,'',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(10073,1,3,'FEItemNo','款号',1,1,1,0,'916002','FNo',0,'',0,0,0,0,'',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(10073,1,3,'FEItemNo_FEItemNoID','款号内码',7,0,0,1,'','FID',0,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(10073,1,4,'FEColorNo','颜色',1,1,1,0,'916003','FNo',0,'',0,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(10073,1,5,'FEColorNo_FEColorNoID','颜色内码',7,0,0,1,'','FID',0,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(10073,1,6,'FEColorNo_FEColorName','颜色名称',1,1,1,0,'','FHName',0,'',1,0,0,0,'',0)
@@ -347,6 +350,8 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(10077,1,1,'FEID','单据',7,0,0,1,'','',0,'',0,0,1,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(10077,1,2,'FEIndex','序号',7,0,0,1,'','',0,'',0,0,1,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(10077,1,3,'FERow','行号',7,0,0,1,'','',0,'',0,0,1,0,'',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(10077,1,3,'FEItemNo','款号',1,1,1,0,'916002','FNo',0,'',0,0,0,0,'',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(10077,1,3,'FEItemNo_FEItemNoID','款号内码',7,0,0,1,'','FID',0,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(10077,1,4,'FEColorNo','颜色',1,1,1,0,'916003','FNo',0,'',0,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(10077,1,5,'FEColorNo_FEColorNoID','颜色内码',7,0,0,1,'','FID',0,'',1,0,0,0,'',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,NeedSave,SelItemCls,SelFieldName,SelParentID,DValue,FReadOnly,FDec,FEditType,FIsSum,FAction,FHHeadTextFromBaseItem) values(10077,1,6,'FEColorNo_FEColorName','颜色名称',1,1,1,0,'','FHName',0,'',1,0,0,0,'',0)

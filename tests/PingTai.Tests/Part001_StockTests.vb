@@ -237,7 +237,10 @@ Public Class Part001_StockTests
         Try
             SetStore(f, "FHStNo", "FHStNoID", S01)
             f.SetHeadCtlText("FHItemNo", "FZ001") : f.SetHeadCtlText("FHItemNo_FHItemNoID", FZ001.ToString) : f.SetHeadCtlText("FHItemNo_FHPrice", "40")
-            Line(f, 0, FZ001, Black, SizeL, 3)
+            ' The line's item and colour typed as the user does (each looked up when the cell is left).
+            Part008_DefectTests.TypeInto(f.DG, 0, "FEItemNo", "FZ001")
+            Part008_DefectTests.TypeInto(f.DG, 0, "FEColorNo", "C02")
+            Part008_DefectTests.TypeInto(f.DG, 0, "FESize_" & SizeL, "3")
             Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
             fid = f.m_FID
         Finally
@@ -294,6 +297,14 @@ Public Class Part001_StockTests
             f.Close()
         End Try
         Assert.Equal(before + 8, Qty(FZ002, S02, White, SizeM))
+        ' Saved again as reopened, the line keeps its 小计.
+        f = OpenEdit(Of BaseTextDG)(10090, fid)
+        Try
+            Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
+        Finally
+            f.Close()
+        End Try
+        Assert.Equal("8", BaseFunction.ExecReturnName("select max(FEXJQty) q from FZInStoreExEntry where FEID=" & fid, "q"))
     End Sub
 
     ' A saved stocktake of S02 counting lines (item, colour, size, quantity).
