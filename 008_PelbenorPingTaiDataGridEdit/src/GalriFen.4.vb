@@ -185,6 +185,8 @@ Partial Public Class GalriFen
                             SetReturnRowValue(NextRow + RowNo - 1, Me.CurrentCell.ColumnIndex, CType(obj, Collection)(mPro))
                             Me.Rows(NextRow + RowNo - 1).Cells(Me.CurrentCell.ColumnIndex).Value = CType(obj, Collection)(mPro)(m_HeadCol(B)("SelFieldName"))
                         Next
+                        ' The editor shows the picked text (Mono writes the editor's text back when the cell is left).
+                        If IsCurrentCellInEditMode Then RefreshEdit()
                     End If
                 End If
             Else
@@ -244,6 +246,8 @@ Partial Public Class GalriFen
 
                 B = BaseFunction.GetCtlIndex(m_HeadCol, Me.Columns(Me.CurrentCell.ColumnIndex).Name)
                 If m_HeadCol(B)("SelItemCls").ToString = "" And m_HeadCol(B)("FHProperty").ToString.IndexOf("FHSelbillFromRpt^") = -1 Then Exit Sub
+                ' A pick from a report or of several rows fills the line as a double click does (the code below fills no rows).
+                If m_HeadCol(B)("FHProperty").ToString.IndexOf("FHSelbillFromRpt^") <> -1 Then mytext_DoubleClick(sender, e) : Exit Sub
                 m_F3Selecting = True
                 obj = SelectItem(sender, B, msg, IsCancel)
                 If msg Then Fsel = 1 Else Fsel = 0

@@ -14,6 +14,8 @@ Partial Public Class GalriFen
             Hsh("MapName") = m_HeadCol(FIndex)("MapName")
             RaiseEvent AEvDGSelectItemBefore(Sender, Hsh, bCancel)
             If bCancel = True Then
+                ' A handler that filled the cell itself: its editor shows that value, or Mono writes the old text back on leaving.
+                If IsCurrentCellInEditMode Then RefreshEdit()
                 obj = Nothing
                 Return obj
             End If

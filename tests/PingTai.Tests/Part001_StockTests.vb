@@ -207,8 +207,8 @@ Public Class Part001_StockTests
     Public Sub ColourPick_OffersOnlyTheItemsColours()
         Dim f = OpenEdit(Of BaseTextDG)(10100, 0)
         Try
-            f.DG.Rows(0).Cells("FEItemNo_FEItemNoID").Value = FZ002
-            f.DG.CurrentCell = f.DG.Rows(0).Cells("FEColorNo")
+            Part008_DefectTests.TypeInto(f.DG, 0, "FEItemNo", "FZ002")
+            ModalDriver.Watch(Sub() f.DG.CurrentCell = f.DG.Rows(0).Cells("FEColorNo"))
             Dim key = GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
             Assert.Empty(InDialog(Of Pelbenor.PingTai.SelectItem.frmSelectItem)(
                 Sub(p)
@@ -223,8 +223,9 @@ Public Class Part001_StockTests
                     f.DG.BeginEdit(True)
                     key.Invoke(f.DG.EditingControl, {New KeyEventArgs(Keys.F7)})
                 End Sub))
-            Assert.Equal(White.ToString, f.DG.Rows(0).Cells("FEColorNo_FEColorNoID").Value.ToString)
-            Assert.Equal("白", f.DG.Rows(0).Cells("FEColorNo_FEColorName").Value.ToString)
+            ' The pick is kept when the user moves on.
+            ModalDriver.Watch(Sub() f.DG.CurrentCell = f.DG.Rows(0).Cells("FEXSDJ"))
+            Assert.Equal({White.ToString, "C03", "白"}, {"FEColorNo_FEColorNoID", "FEColorNo", "FEColorNo_FEColorName"}.Select(Function(c) f.DG.GetGridCellValue(0, c)).ToArray())
         Finally
             f.Close()
         End Try

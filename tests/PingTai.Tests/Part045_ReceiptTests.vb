@@ -55,6 +55,28 @@ Public Class Part045_ReceiptTests
     End Sub
 
     <Fact>
+    Public Sub Issue_StockPickedWithF7_FillsTheLine()
+        PelbeNorEnum.g_SelectedTemplateCol = New Collection
+        Dim f = OpenEdit(Of BaseTextDG)(10163, 0)
+        Try
+            f.DG.CurrentCell = f.DG.Rows(0).Cells("FEKCXZ")
+            f.DG.BeginEdit(True)
+            Assert.Empty(InDialog(Of Pelbenor.PingTai.SelectItem.frmSelectItem)(
+                Sub(p)
+                    Dim dg = CType(p.Controls.Find("DG", True)(0), DataGrid)
+                    dg.CurrentCell = New DataGridCell(CType(dg.DataSource, DataTable).Rows.IndexOf(CType(dg.DataSource, DataTable).Select("FEGangHao='G002'")(0)), 0)
+                    Part013_PickListTests.PressSelect(p)
+                End Sub,
+                Sub() GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.DG.EditingControl, {New KeyEventArgs(Keys.F7)})))
+            ' Kept when the user moves on.
+            ModalDriver.Watch(Sub() f.DG.CurrentCell = f.DG.Rows(0).Cells("FEKCXZ_FEPrice"))
+            Assert.Equal({"G002", "1", "2"}, {"FEKCXZ", "FEKCXZ_FESourBillID", "FEKCXZ_FESourBillIndex"}.Select(Function(c) f.DG.GetGridCellValue(0, c)).ToArray())
+        Finally
+            ModalDriver.Boxes(Sub() f.Close())
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Receipt_NewBillTakesTheFirstStoreOfTheBranch()
         ' A branch of its own with one store (other modules keep stores in branch 0 too).
         BaseFunction.ExecNoReturn("insert into bsstore(FID,FNo,FHName,FHBuMenID,FParentID) values(919223,'K03','分部仓',919230,919115)")
