@@ -315,6 +315,8 @@ Public Class BillEdit
                                 m_Trans.m_Bill.SetHeadCtlText("FHYLSH", dds.Tables(0).Rows(0)("FNo"))
                                 m_Trans.m_Bill.CopyBill()
                                 Call TuiDan()
+                                ' The card's points and balance now, as leaving the card box fills them: the save adds to them.
+                                Call FillDataToBill(m_Trans.m_Bill.GetHeadText("FHKaNO"))
                                 sender.text = ""
                                 Exit Sub
                             End If
@@ -521,6 +523,7 @@ Public Class BillEdit
                 m_Trans.m_Bill.SetHeadCtlText("FHYue", "")
                 m_Trans.m_Bill.SetHeadCtlText("FHJIFen", "")
                 m_Trans.m_Bill.SetHeadCtlText("FHSCJF", "")
+                m_Trans.m_Bill.SetHeadCtlText("FHSCYue", "")
                 m_Trans.m_Bill.SetHeadCtlText("FHName", "")
                 m_Trans.m_Bill.SetHeadCtlText("FHKaType", "")
                 m_Trans.m_Bill.SetHeadCtlText("FHKaJieBie", "")
@@ -535,6 +538,7 @@ Public Class BillEdit
                 m_Trans.m_Bill.SetHeadCtlText("FHYue", RoundDec(Ds.Tables(0).Rows(0)("FHYue"), 2))
                 m_Trans.m_Bill.SetHeadCtlText("FHJIFen", RoundDec(Ds.Tables(0).Rows(0)("FHJIFen"), 2).ToString)
                 m_Trans.m_Bill.SetHeadCtlText("FHSCJF", RoundDec(Ds.Tables(0).Rows(0)("FHJIFen"), 2).ToString)
+                m_Trans.m_Bill.SetHeadCtlText("FHSCYue", RoundDec(Ds.Tables(0).Rows(0)("FHYue"), 2).ToString)
                 m_Trans.m_Bill.SetHeadCtlText("FHName", Ds.Tables(0).Rows(0)("FHName"))
                 m_Trans.m_Bill.SetHeadCtlText("FHKaType", GetDsValue(Ds, 0, "FHKaType_FName"))
                 m_Trans.m_Bill.SetHeadCtlText("FHKaJieBie", GetDsValue(Ds, 0, "FHKaJiBie_FHJieBieName"))

@@ -129,19 +129,32 @@ Public Class Part003_CashierTests
     End Sub
 
     <Fact>
+    Public Sub ReturnedSale_TakesItsPointsBackOffTheCard()
+        Dim points = Member("8003", "FHJIFen"), s = Sale()
+        Dim f = OpenEdit(Of BaseTextDG)(1110, 0)
+        Try
+            Assert.Empty(Typ(f, "F40*" & s("FNo")))
+            Assert.Empty(Checkout(f, "0"))
+        Finally
+            f.Close()
+        End Try
+        Assert.Equal(-109D, CDec(LastSale()("FHHeji")))
+        Assert.Equal(points, Member("8003", "FHJIFen"))
+    End Sub
+
+    <Fact>
     Public Sub StoredValueCard_PaysFromItsBalance_AndIsRefusedBeyondIt()
         Dim balance = Member("8002", "FHYue")
         Dim f = OpenEdit(Of BaseTextDG)(1110, 0)
         Try
-            ' The card typed into 会员卡 (leaving the box looks it up).
-            Dim card = f.GB.Controls("FHKaNO")
-            card.Text = "8002"
-            ModalDriver.Watch(Sub() GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(card, {EventArgs.Empty}))
+            ' The card picked with F8.
+            Assert.Empty(Typ(f, "F8*8002"))
             Assert.Equal("储值卡", f.GetHeadText("FHKaNO_FHKaType"))
             Assert.Empty(Typ(f, "P001"))
             Assert.Empty(Checkout(f, "0", "10"))
             Assert.Equal(balance - 10, Member("8002", "FHYue"))
-            ' A second sale dearer than what is left on the card.
+            ' A second sale dearer than what is left on the card, the card typed into 会员卡 (leaving the box looks it up).
+            Dim card = f.GB.Controls("FHKaNO")
             card.Text = "8002"
             ModalDriver.Watch(Sub() GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(card, {EventArgs.Empty}))
             Assert.Empty(Typ(f, "P001"))
