@@ -199,6 +199,8 @@ Partial Public Class GalriFen
             Initm_CalsaVan_ListItem()
             Initm_CalsaVan_TextItem()
             Initm_CalsaVan_ToolTipControls()
+            ' A right click shows the menu of AddContextMenu, as the base grid's InitRun attaches it.
+            Me.ContextMenuStrip = m_CMenu
         Catch ex As Exception
             ShowMsgBox(ex.ToString(), MsgBoxStyle.OkOnly)
         End Try

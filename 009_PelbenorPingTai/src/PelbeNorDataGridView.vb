@@ -1283,6 +1283,7 @@ Partial Public Class PelbeNorDataGridView
 
     Private Sub CMenu_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles m_CMenu.ItemClicked
         Dim bCancel As Boolean
+        m_CMenu.Close() ' Mono left the menu on screen when the handler showed a message box
         RaiseEvent AEvCMenuItemClicked(sender, e, bCancel)
     End Sub
 

@@ -91,10 +91,13 @@ Public Class Part017_SerialScanTests
         Dim dg = Grid("DG")
         Dim row = Enumerable.Range(0, dg.Rows.Count).First(Function(i) dg.GetGridCellValue(i, "FHSn") = "10000077")
         dg.CurrentCell = dg.Rows(row).Cells("FHSn")
-        Dim menu = dg.m_CMenu
+        ' The menu a right click on the grid shows.
+        Dim menu = dg.ContextMenuStrip
+        menu.Show(dg, New Point(20, 30))
         Dim item = menu.Items.Cast(Of ToolStripItem).First(Function(i) CStr(i.Tag) = "Delete")
-        ' 删除 from the grid's menu, answered 是.
+        ' 删除 from the grid's menu, answered 是; the menu is gone.
         ModalDriver.Boxes(Sub() ModalDriver.Press(menu, item), DialogResult.Yes)
+        Assert.False(menu.Visible)
         Assert.Equal(0, Scans("10000077", 0).Rows.Count)
         Dim good = BaseFunction.ExecReturnName("select count(*) n from SnJianCe where FHType=0 and FHGongDanID=916097", "n")
         Assert.Equal(good, Head("FHSCQty").Text)
