@@ -55,6 +55,22 @@ Public Class Part045_ReceiptTests
     End Sub
 
     <Fact>
+    Public Sub Receipt_DyeLotTypedWhenSaved_IsKeptThroughTheNextSave()
+        Dim f = OpenEdit(Of BaseTextDG)(10159, 0)
+        Try
+            Part008_DefectTests.TypeInto(f.DG, 0, "FEQtyEx_1", "12")
+            Part008_DefectTests.TypeInto(f.DG, 0, "FEGangHao", "G009")
+            Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
+            ' The user moves on in the reloaded line and saves again.
+            ModalDriver.Watch(Sub() f.DG.CurrentCell = f.DG.Rows(0).Cells("FEPrice"))
+            Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
+            Assert.Equal("G009", BaseFunction.ExecReturnName("select FEGangHao from BPInStoreEntry where FEID=" & f.m_FID, "FEGangHao"))
+        Finally
+            ModalDriver.Boxes(Sub() f.Close())
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Issue_StockPickedWithF7_FillsTheLine()
         PelbeNorEnum.g_SelectedTemplateCol = New Collection
         Dim f = OpenEdit(Of BaseTextDG)(10163, 0)
