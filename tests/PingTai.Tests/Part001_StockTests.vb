@@ -207,8 +207,8 @@ Public Class Part001_StockTests
     Public Sub ColourPick_OffersOnlyTheItemsColours()
         Dim f = OpenEdit(Of BaseTextDG)(10100, 0)
         Try
-            f.DG.Rows(0).Cells("FEItemNo_FEItemNoID").Value = FZ002
-            f.DG.CurrentCell = f.DG.Rows(0).Cells("FEColorNo")
+            Part008_DefectTests.TypeInto(f.DG, 0, "FEItemNo", "FZ002")
+            ModalDriver.Watch(Sub() f.DG.CurrentCell = f.DG.Rows(0).Cells("FEColorNo"))
             Dim key = GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
             Assert.Empty(InDialog(Of Pelbenor.PingTai.SelectItem.frmSelectItem)(
                 Sub(p)
@@ -223,8 +223,9 @@ Public Class Part001_StockTests
                     f.DG.BeginEdit(True)
                     key.Invoke(f.DG.EditingControl, {New KeyEventArgs(Keys.F7)})
                 End Sub))
-            Assert.Equal(White.ToString, f.DG.Rows(0).Cells("FEColorNo_FEColorNoID").Value.ToString)
-            Assert.Equal("白", f.DG.Rows(0).Cells("FEColorNo_FEColorName").Value.ToString)
+            ' The pick is kept when the user moves on.
+            ModalDriver.Watch(Sub() f.DG.CurrentCell = f.DG.Rows(0).Cells("FEXSDJ"))
+            Assert.Equal({White.ToString, "C03", "白"}, {"FEColorNo_FEColorNoID", "FEColorNo", "FEColorNo_FEColorName"}.Select(Function(c) f.DG.GetGridCellValue(0, c)).ToArray())
         Finally
             f.Close()
         End Try
@@ -237,7 +238,10 @@ Public Class Part001_StockTests
         Try
             SetStore(f, "FHStNo", "FHStNoID", S01)
             f.SetHeadCtlText("FHItemNo", "FZ001") : f.SetHeadCtlText("FHItemNo_FHItemNoID", FZ001.ToString) : f.SetHeadCtlText("FHItemNo_FHPrice", "40")
-            Line(f, 0, FZ001, Black, SizeL, 3)
+            ' The line's item and colour typed as the user does (each looked up when the cell is left).
+            Part008_DefectTests.TypeInto(f.DG, 0, "FEItemNo", "FZ001")
+            Part008_DefectTests.TypeInto(f.DG, 0, "FEColorNo", "C02")
+            Part008_DefectTests.TypeInto(f.DG, 0, "FESize_" & SizeL, "3")
             Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
             fid = f.m_FID
         Finally
@@ -294,6 +298,14 @@ Public Class Part001_StockTests
             f.Close()
         End Try
         Assert.Equal(before + 8, Qty(FZ002, S02, White, SizeM))
+        ' Saved again as reopened, the line keeps its 小计.
+        f = OpenEdit(Of BaseTextDG)(10090, fid)
+        Try
+            Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
+        Finally
+            f.Close()
+        End Try
+        Assert.Equal("8", BaseFunction.ExecReturnName("select max(FEXJQty) q from FZInStoreExEntry where FEID=" & fid, "q"))
     End Sub
 
     ' A saved stocktake of S02 counting lines (item, colour, size, quantity).
