@@ -14,24 +14,6 @@ Partial Public Class BaseTextDG
         SaveBill(False)
     End Sub
 
-    ''' <summary>
-    ''' Lines without a line number (FEIndex) get the next ones after the highest in the bill, so
-    ''' that saved lines keep theirs and each line of a bill has its own.
-    ''' </summary>
-    Private Sub NumberLines()
-        If Not DG.Columns.Contains("FEIndex") Then Exit Sub
-        Dim Last As Integer = 0, i As Integer
-        For i = 0 To DG.Rows.Count - 1
-            If Not DG.Rows(i).IsNewRow Then Last = Math.Max(Last, CInt(Val(DG.GetGridCellValue(i, "FEIndex"))))
-        Next
-        For i = 0 To DG.Rows.Count - 1
-            If Not DG.Rows(i).IsNewRow AndAlso Val(DG.GetGridCellValue(i, "FEIndex")) = 0 Then
-                Last += 1
-                DG.Rows(i).Cells("FEIndex").Value = Last
-            End If
-        Next
-    End Sub
-
     ''' <summary>Save for a bill whose lines are spread over base-item columns.</summary>
     Public Sub SaveForFHHeadTextFromBaseItem()
         SaveBill(True)
@@ -46,7 +28,6 @@ Partial Public Class BaseTextDG
             m_FID = GB.m_FID
             m_FNo = GB.m_FNo
             DG.m_TableName = m_TableNameEntry
-            NumberLines()
             Dim EntrySQL As String
             If FromBaseItem Then
                 EntrySQL = DG.GetEntrySqlForHeadTextFromBaseItem(m_FID, m_FHHeadTextFromBaseItemMapName)

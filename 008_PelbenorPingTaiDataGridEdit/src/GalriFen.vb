@@ -219,7 +219,8 @@ Partial Public Class GalriFen
     Public Sub SetFIndex(ByVal FID As Int32)
         Dim i As Int32
         For i = 0 To Me.Rows.Count - 1
-            If Val(GetGridCellValue(i, "FEIndex")) = 0 Then
+            ' The new-row placeholder is left out: its value would become the next bill's first line.
+            If Not Me.Rows(i).IsNewRow AndAlso Val(GetGridCellValue(i, "FEIndex")) = 0 Then
                 ' Only rows whose FEIndex is zero or blank are numbered, as FID plus the row
                 ' index. For example, FID = 10 gives 10, 11, 12 down the rows.
                 Me.Rows(i).Cells("FEIndex").Value = FID + i

@@ -5,7 +5,8 @@ Imports Pelbenor.PingTai.SyroDor
 ''' <summary>
 ''' Forms made in the designer (-103 and the field editor) used as the program opens them, over the
 ''' SQL Server stand-in: a list's filter, settings (042) and quick find; its print, preview and
-''' export through the Excel stand-in, the written files read back.
+''' export through the Excel stand-in, the written files read back; a second bill after 新增 numbers its
+''' lines from 1.
 ''' </summary>
 <Collection("Database")>
 Public Class Part007_DesignedFormTests
@@ -184,6 +185,17 @@ Public Class Part007_DesignedFormTests
                           ModalDriver.Watch(Sub() bill.DG.CurrentCell = bill.DG.Rows(1).Cells("FEPm"))
                           Assert.Equal({"螺丝|4", "螺母|6"}, bill.DG.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) r.Cells("FEPm").Value & "|" & CDec(r.Cells("FEQty").Value)).ToArray())
                       End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Bill_SecondOneMadeAfterAdd_NumbersItsFirstLine1()
+        Dim id As Integer = DesignedBill("PT7Two")
+        InNewBill(id, Sub(bill)
+                          SaveOneLine(bill, "N1", "螺母", 2)
+                          Assert.Empty(Click(bill.TS, "Add"))
+                          SaveOneLine(bill, "N2", "螺丝", 3)
+                      End Sub)
+        Assert.Equal({"N1|1", "N2|1"}, BaseFunction.GetDataSet("select h.FNo,e.FEIndex from PT7Two h,PT7TwoEntry e where e.FEID=h.FID order by h.FNo").Tables(0).Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray)).ToArray())
     End Sub
 
     <Fact>
