@@ -136,7 +136,7 @@ insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName,FHeadTa
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,1,'FHName','文件名',1,1,1,1,1)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,2,'FHDescription','说明',1,1,1,0,1)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,3,'FHSize','大小',1,1,1,1,1)
-insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,4,'FHDate','日期',6,1,1,1,1)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,DValue) values(-117,0,4,'FHDate','日期',6,1,1,1,1,'getdate')
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,5,'FHTempID','单据模板',7,0,0,1,1)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,6,'FHBillID','单据ID',7,0,0,1,1)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,FEditType) values(-117,0,7,'FID','内码',7,0,0,1,1,1)

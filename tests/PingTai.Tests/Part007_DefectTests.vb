@@ -3,7 +3,7 @@ Imports Pelbenor.PingTai.SyroDor
 ''' <summary>
 ''' 007's editors opened as the program opens them (ClsPub.ShowEdit), over the SQL Server stand-in:
 ''' a bill's sum row shows the totals of its lines; a saved bill refilled keeps the line being edited;
-''' 附件 on a saved card opens the attachment manager (template -117).
+''' 附件 on a saved card opens the attachment manager (template -117), where a row is added.
 ''' </summary>
 <Collection("Database")>
 Public Class Part007_DefectTests
@@ -68,8 +68,16 @@ Public Class Part007_DefectTests
         Dim f = OpenEdit(Of BaseText)(991312, 7)
         Try
             Dim opened As Integer
-            Assert.Empty(ClickInto(Of BaseDGView)(f.TS, "FuJian", Sub(list) opened = list.m_TempID))
+            Assert.Empty(ClickInto(Of BaseDGView)(f.TS, "FuJian", Sub(list)
+                                                                    opened = list.m_TempID
+                                                                    ' 新增 then 保存: a row of its own.
+                                                                    Assert.Empty(ClickInto(Of BaseDG)(list.DgView.TS, "Add", Sub(d)
+                                                                                                                             Part040_EventFunctionTests.TypeIntoCell(d.DG, 0, "FHDescription", "合同")
+                                                                                                                             Assert.Equal({"保存成功"}, Click(d.TS, "Save"))
+                                                                                                                         End Sub))
+                                                                End Sub))
             Assert.Equal(-117, opened)
+            Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from BsFuJianGuanLi where FHDescription='合同' and FHDate is not null"))
         Finally
             f.Close()
         End Try
