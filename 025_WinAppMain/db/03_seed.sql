@@ -341,6 +341,7 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(-116,0,10,'FNo','编号',1,0,0,1,1,'','',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(-116,0,11,'FParentID','FParentID',7,0,0,1,1,'','',0)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(-116,0,12,'FID','FID',7,0,0,1,1,'','',0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,SelItemCls,SelFieldName,SelParentID) values(-116,0,13,'FInDb','保存标志',7,0,0,1,0,'','',0)
 
 -- tips of the main screen (FParentID 1 marks the tip shown last)
 insert into PelbeNorJiQiao(FID,FParentID,FHJiQiao) values(1,0,'按F1键获取当前窗口的帮助。')

@@ -14,21 +14,25 @@ Public Class Part006_SystemTests
     End Sub
 
     <Fact>
-    Public Sub SystemParameters_OfAFormSetFromTheDesigner()
+    Public Sub SystemParameters_OfAFormSetFromTheDesigner_AndChangedAgain()
         Dim id As Integer = Part006_DesignerTests.DefineForm("卡片", "参数", "PT6Par")
         Dim d = Part023_LayoutTests.OpenDesignerOn(id)
         Try
-            Assert.Empty(ModalDriver.RunModal(Of BaseDG, List(Of String))(
-                Sub(f)
-                    Dim row = f.DG.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells("FHKey").Value) = "QueryPrintTitle")
-                    Part040_EventFunctionTests.TypeIntoCell(f.DG, row.Index, "FHRealValue", "2")
-                    Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
-                End Sub,
-                Function() Click(d.TS, "Setup")))
+            For Each value In {"2", "3"}
+                Assert.Empty(ModalDriver.RunModal(Of BaseDG, List(Of String))(
+                    Sub(f)
+                        Dim row = f.DG.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells("FHKey").Value) = "QueryPrintTitle")
+                        Part040_EventFunctionTests.TypeIntoCell(f.DG, row.Index, "FHRealValue", value)
+                        Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
+                    End Sub,
+                    Function() Click(d.TS, "Setup")))
+            Next
         Finally
             d.Close()
         End Try
-        Assert.Equal("2", BaseFunction.GetSysItem("QueryPrintTitle", id))
+        ' The second change updates the stored row.
+        Assert.Equal("3", BaseFunction.GetSysItem("QueryPrintTitle", id))
+        Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from SysItem where FHKey='QueryPrintTitle' and FBillID=" & id))
     End Sub
 
     ' The auxiliary data form as its menu opens it; its tree's top categories.
