@@ -328,10 +328,10 @@ Public Class BaseManage
         Try
             '比如修改时将前台的菜单组属性改变了
             Dim Node As TreeNode
-            ' The tree is rebuilt only when a node tagged -31 is found under the root. Errors here
-            ' are ignored.
+            ' The tree is rebuilt only when a node tagged -31 is found under the root, and, as at
+            ' load, not for PingTai login (its tree keeps -31/-10/-32). Errors here are ignored.
             Node = m_Trans.m_Bill.FindNode(m_Trans.m_Bill.TV.TV.Nodes(0), "-31")
-            If Not (Node Is Nothing) Then
+            If Not (Node Is Nothing) And g_LoginType <> "PingTai" Then
                 InitTree()
             End If
         Catch ex As Exception

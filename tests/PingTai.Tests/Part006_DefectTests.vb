@@ -7,7 +7,8 @@ Imports Pelbenor.PingTai.BillTransaction
 ''' stand-in: a user account saved in 用户管理 (9) logs in; a bill defined in the designer with a
 ''' looked-up name it saves takes two lines; the formula editor follows the row moved to; a button
 ''' row typed in 按钮 is saved; 1143's new row takes the form it was opened for; rows added in the
-''' grid editor (1111) get their own ids; the menu manager links a form to a node with no form.
+''' grid editor (1111) get their own ids; the menu manager links a form to a node with no form, and
+''' (platform login) makes two new groups under the selected one.
 ''' </summary>
 <Collection("Database")>
 Public Class Part006_DefectTests
@@ -196,6 +197,25 @@ Public Class Part006_DefectTests
         Assert.Equal(2, ids.Count)
         Assert.DoesNotContain(0, ids)
         Assert.NotEqual(ids(0), ids(1))
+    End Sub
+
+    <Fact>
+    Public Sub MenuManager_TwoNewGroups_AreMadeUnderTheSelectedGroup()
+        Dim f As BaseTreeDG = OpenTreeAt(-100, -32)
+        Try
+            For Each no In {"99251", "99252"}
+                Assert.Empty(ModalDriver.RunModal(Of frmGroup, List(Of String))(
+                    Sub(g)
+                        Ctl(Of TextBox)(g, "TextBox1").Text = no
+                        Ctl(Of TextBox)(g, "TextBox2").Text = "组" & no
+                        Assert.Equal({"保存成功"}, ModalDriver.Boxes(Sub() Ctl(Of Button)(g, "Button1").PerformClick()))
+                    End Sub,
+                    Function() Click(f.TS, "AddGroup")))
+            Next
+        Finally
+            f.Close()
+        End Try
+        Assert.Equal({"-32", "-32"}, BaseFunction.GetDataTable("select FParentID from tgroup where FNo in ('99251','99252')", "g").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString).ToArray())
     End Sub
 
     <Fact>
