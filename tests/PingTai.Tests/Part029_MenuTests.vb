@@ -1,6 +1,7 @@
 ''' <summary>
 ''' 029's SMS menus (sysmanu FHKey SendMobileMsg / SendMobileMsgGroup naming CalsaVan.ZenleVia
-''' manuclick) in the main window of a plain login: the menu item opens the sending dialog.
+''' manuclick, and 短信服务 on card 914100) in the main window of a plain login: the menu items open
+''' the sending dialog and the SMS server screen.
 ''' </summary>
 <Collection("Database")>
 Public Class Part029_MenuTests
@@ -11,7 +12,7 @@ Public Class Part029_MenuTests
 
     <Fact>
     Public Sub PlainLogin_SendSmsMenuItem_OpensTheSendingDialog()
-        Dim f = MainWindow(False)
+        Dim f = MainWindow(True)
         Try
             Dim item = FindItem(f.Menu.MenuItems, "913002")
             Assert.Equal("发送短信", item.Text)
@@ -19,6 +20,10 @@ Public Class Part029_MenuTests
             Dim opened As Boolean
             ModalDriver.RunModal(Of CalsaVan.ZenleVia.SendMsg)(Sub(d) opened = True, Sub() item.PerformClick())
             Assert.True(opened)
+            ' 短信服务 opens the SMS server screen.
+            Dim server = CType(OpenFromMenu(f, "913004"), Pelbenor.PingTai.SyroDor.BaseText)
+            Assert.Equal("请选择端口并启动服务", server.GetHeadText("FHZhuangTAi"))
+            server.Close()
         Finally
             CloseMainWindow(f)
         End Try
