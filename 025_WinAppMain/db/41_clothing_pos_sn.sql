@@ -33,20 +33,20 @@ create table fzstoreqty (FID int not null default(0), FStID int not null default
 -- (10222); month-end closings (10223)
 create table FZInStore (FID int not null primary key, FNo varchar(50) not null default(''), FBiller varchar(50) not null default(''),
   FHDate datetime null, FHStNoID int not null default(0), FHItemNoID int not null default(0), FHPrice decimal(28,10) not null default(0),
-  FHHeJi decimal(28,10) not null default(0), FHAmount decimal(28,10) not null default(0), FHYiShou decimal(28,10) not null default(0),
+  FHHeJi int not null default(0), FHAmount decimal(28,10) not null default(0), FHYiShou decimal(28,10) not null default(0),
   FHWeiShou decimal(28,10) not null default(0), FHRemark varchar(200) not null default(''), FHStatusID int not null default(50),
   FHChecker1 varchar(50) not null default(''))
 create table FZInStoreEntry (FEID int not null default(0), FEIndex int not null default(0), FERow int not null default(0),
   FEItemNoID int not null default(0), FEColorNoID int not null default(0), FESize int not null default(0), FEQty decimal(28,10) not null default(0))
 create table FZOutStore (FID int not null primary key, FNo varchar(50) not null default(''), FBiller varchar(50) not null default(''),
   FHDate datetime null, FHStNoID int not null default(0), FHItemNoID int not null default(0), FHPrice decimal(28,10) not null default(0),
-  FHStPrice decimal(28,10) not null default(0), FHHeJi decimal(28,10) not null default(0), FHAmount decimal(28,10) not null default(0),
+  FHStPrice decimal(28,10) not null default(0), FHHeJi int not null default(0), FHAmount decimal(28,10) not null default(0),
   FHYiShou decimal(28,10) not null default(0), FHWeiShou decimal(28,10) not null default(0), FHRemark varchar(200) not null default(''),
   FHStatusID int not null default(50), FHChecker1 varchar(50) not null default(''))
 create table FZOutStoreEntry (FEID int not null default(0), FEIndex int not null default(0), FERow int not null default(0),
   FEItemNoID int not null default(0), FEColorNoID int not null default(0), FESize int not null default(0), FEQty decimal(28,10) not null default(0))
 create table FZOutStoreEx (FID int not null primary key, FNo varchar(50) not null default(''), FBiller varchar(50) not null default(''),
-  FHDate datetime null, FHStNoID int not null default(0), FHHeJi decimal(28,10) not null default(0), FHAmount decimal(28,10) not null default(0),
+  FHDate datetime null, FHStNoID int not null default(0), FHHeJi int not null default(0), FHAmount decimal(28,10) not null default(0),
   FHStAmount decimal(28,10) not null default(0), FHYiShou decimal(28,10) not null default(0), FHWeiShou decimal(28,10) not null default(0),
   FHRemark varchar(200) not null default(''), FHStatusID int not null default(50), FHChecker1 varchar(50) not null default(''))
 create table FZOutStoreExEntry (FEID int not null default(0), FEIndex int not null default(0), FERow int not null default(0),
@@ -55,7 +55,7 @@ create table FZOutStoreExEntry (FEID int not null default(0), FEIndex int not nu
   FEAmount decimal(28,10) not null default(0), FEStPrice decimal(28,10) not null default(0), FEStAmount decimal(28,10) not null default(0),
   FEQtySize varchar(200) not null default(''))
 create table FZInStoreEx (FID int not null primary key, FNo varchar(50) not null default(''), FBiller varchar(50) not null default(''),
-  FHDate datetime null, FHStNoID int not null default(0), FHHeJi decimal(28,10) not null default(0), FHAmount decimal(28,10) not null default(0),
+  FHDate datetime null, FHStNoID int not null default(0), FHHeJi int not null default(0), FHAmount decimal(28,10) not null default(0),
   FHYiShou decimal(28,10) not null default(0), FHWeiShou decimal(28,10) not null default(0), FHRemark varchar(200) not null default(''),
   FHStatusID int not null default(50), FHChecker1 varchar(50) not null default(''))
 create table FZInStoreExEntry (FEID int not null default(0), FEIndex int not null default(0), FERow int not null default(0),
@@ -63,7 +63,7 @@ create table FZInStoreExEntry (FEID int not null default(0), FEIndex int not nul
   FESize int not null default(0), FEQty decimal(28,10) not null default(0), FEXJQty int not null default(0),
   FEAmount decimal(28,10) not null default(0), FEQtySize varchar(200) not null default(''))
 create table FZDiaoBoDan (FID int not null primary key, FNo varchar(50) not null default(''), FBiller varchar(50) not null default(''),
-  FHDate datetime null, FHStNoIDChu int not null default(0), FHStNoID int not null default(0), FHHeJi decimal(28,10) not null default(0),
+  FHDate datetime null, FHStNoIDChu int not null default(0), FHStNoID int not null default(0), FHHeJi int not null default(0),
   FHAmount decimal(28,10) not null default(0), FHYiShou decimal(28,10) not null default(0), FHWeiShou decimal(28,10) not null default(0),
   FHRemark varchar(200) not null default(''), FHStatusID int not null default(50), FHChecker1 varchar(50) not null default(''),
   FHChecker2 varchar(50) not null default(''))
@@ -72,7 +72,7 @@ create table FZDiaoBoDanEntry (FEID int not null default(0), FEIndex int not nul
   FEQty decimal(28,10) not null default(0), FEStPrice decimal(28,10) not null default(0), FEXXJ int not null default(0),
   FEXSDJ decimal(28,10) not null default(0), FEXSJE decimal(28,10) not null default(0), FEQtySize varchar(200) not null default(''))
 create table FZPanDian (FID int not null primary key, FNo varchar(50) not null default(''), FBiller varchar(50) not null default(''),
-  FHDate datetime null, FHStNoID int not null default(0), FHHeJi decimal(28,10) not null default(0), FHAmount decimal(28,10) not null default(0),
+  FHDate datetime null, FHStNoID int not null default(0), FHHeJi int not null default(0), FHAmount decimal(28,10) not null default(0),
   FHRemark varchar(200) not null default(''), FHStatusID int not null default(50), FHChecker1 varchar(50) not null default(''))
 create table FZPanDianEntry (FEID int not null default(0), FEIndex int not null default(0), FERow int not null default(0),
   FEItemNoID int not null default(0), FEPrice decimal(28,10) not null default(0), FEColorNoID int not null default(0),

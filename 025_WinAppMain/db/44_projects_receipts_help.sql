@@ -296,13 +296,15 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,NeedSave,Visi
   union all select 4,'FHStNo_FHName','仓库名称',1,0,1,1,'','FHName','' union all select 5,'FHStNo_FHStNoID','仓库ID',7,1,0,1,'','FID','0'
   union all select 20,'FBiller','制单人',1,1,1,1,'','','biller' union all select 21,'FID','内码',7,1,0,1,'','','0') h
  where t.FID in (10159,10167,10164,10163,10168,10166,10183)
+-- the pieces 码1..码5 are saved: a saved field keeps its value in the column after the first _ of its
+-- MapName (FEQtyEx_FEQtyEx_1: FEQtyEx_1), and 045 sums every line column named FEQtyEx_
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,NeedSave,Visible,FReadOnly,SelItemCls,SelFieldName,SelParentID,DValue)
  select t.FID,h.FPage,h.FIndex,h.MapName,h.HeadText,h.ColType,h.NeedSave,h.Visible,h.FReadOnly,'',h.SelFieldName,0,'0'
  from BsTransaction t, (select 0 FPage,10 FIndex,'FHQty' MapName,'条数' HeadText,2 ColType,1 NeedSave,1 Visible,1 FReadOnly,'' SelFieldName
   union all select 0,11,'FHAmount','金额',2,1,1,1,'' union all select 0,12,'FHInType','入库类型',7,1,0,1,''
-  union all select 1,20,'FEQtyEx_1','码1',2,0,1,0,'' union all select 1,21,'FEQtyEx_2','码2',2,0,1,0,''
-  union all select 1,22,'FEQtyEx_3','码3',2,0,1,0,'' union all select 1,23,'FEQtyEx_4','码4',2,0,1,0,''
-  union all select 1,24,'FEQtyEx_5','码5',2,0,1,0,'' union all select 1,25,'FERowQty','数量',2,1,1,1,''
+  union all select 1,20,'FEQtyEx_FEQtyEx_1','码1',2,1,1,0,'FEQtyEx_1' union all select 1,21,'FEQtyEx_FEQtyEx_2','码2',2,1,1,0,'FEQtyEx_2'
+  union all select 1,22,'FEQtyEx_FEQtyEx_3','码3',2,1,1,0,'FEQtyEx_3' union all select 1,23,'FEQtyEx_FEQtyEx_4','码4',2,1,1,0,'FEQtyEx_4'
+  union all select 1,24,'FEQtyEx_FEQtyEx_5','码5',2,1,1,0,'FEQtyEx_5' union all select 1,25,'FERowQty','数量',2,1,1,1,''
   union all select 1,26,'FERowTiaoShu','条数',7,1,1,1,'' union all select 1,28,'FEAmount','金额',2,1,1,1,''
   union all select 1,40,'FEID','单据',7,1,0,1,'' union all select 1,41,'FEIndex','行',7,1,0,1,'') h
  where t.FID in (10159,10167,10164)
@@ -326,7 +328,7 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,NeedSave,Visi
  (10166,0,6,'FHStNoIn','调入仓库',1,0,1,0,'919015','FNo',0,''),(10166,0,7,'FHStNoIn_FHName','调入仓库名称',1,0,1,1,'','FHName',0,''),
  (10166,0,8,'FHStNoIn_FHStNoInID','调入仓库ID',7,1,0,1,'','FID',0,'0'),(10166,0,9,'FHFInStorBillID','入库单ID',7,1,1,1,'','',0,'')
 update BsTemplate set FIsSum=2 where FType in (10159,10167,10164,10163,10168,10166,10183) and MapName in ('FERowQty','FERowTiaoShu','FEAmount','FEKCXZ_FEQty')
-update BsTemplate set FAction='FEQty,FEQtyEx_1,+,FEQtyEx_2|FEQty,FEQty,+,FEQtyEx_3|FEQty,FEQty,+,FEQtyEx_4|FEQty,FEQty,+,FEQtyEx_5'
+update BsTemplate set FAction='FEQty,FEQtyEx_FEQtyEx_1,+,FEQtyEx_FEQtyEx_2|FEQty,FEQty,+,FEQtyEx_FEQtyEx_3|FEQty,FEQty,+,FEQtyEx_FEQtyEx_4|FEQty,FEQty,+,FEQtyEx_FEQtyEx_5'
  where FType in (10159,10167) and MapName like 'FEQtyEx%'
 -- the stock pick is the pick list 919016 (a typed dye lot is not looked up)
 update BsTemplate set FHProperty='FHSelbillFromRpt^919016' where MapName='FEKCXZ'

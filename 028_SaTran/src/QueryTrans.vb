@@ -52,8 +52,8 @@ Public Class QueryTrans
             sql += "set @str1='create table #Temp (FYear int,FMonth int'" & vbCrLf
             sql += "set @i=1" & vbCrLf
             sql += "set @Str2=''" & vbCrLf
-            ' Each category appends +FHTypeN, giving FHHeJi=0+FHType1+FHType2 and so on. A month
-            ' with no row for a category keeps that column NULL, and then FHHeJi is NULL too.
+            ' Each category appends +isnull(FHTypeN,0), giving FHHeJi=0+FHType1+FHType2 and so on;
+            ' a month with no row for a category counts it as 0.
             sql += "set @str4='update #Temp set FHHeJi=0'" & vbCrLf
 
             ' Sums FChaiQiang over all rows of each month. The trailing line break separates it
@@ -64,7 +64,7 @@ Public Class QueryTrans
             sql += "set @str1=@str1+',FHType' + convert(varchar(2),@i) + ' decimal(18,8)'" & vbCrLf
 
 
-            sql += "set @str4=@str4+'+FHType' + convert(varchar(2),@i)" & vbCrLf
+            sql += "set @str4=@str4+'+isnull(FHType' + convert(varchar(2),@i) + ',0)'" & vbCrLf
             ' The T-SQL literal opened here runs on through the line break into the next VB line
             ' and closes before +convert. Keep the quotes balanced across both lines.
             sql += "set @str2=@str2+ CHAR(13) + CHAR(10)+'update a set a.FHType' + convert(varchar(2),@i)+'='+'b.FLAmount from #Temp a ," & vbCrLf
@@ -140,7 +140,7 @@ Public Class QueryTrans
             sql += "set @str1=@str1+',FHType' + convert(varchar(2),@i) + ' decimal(18,8)'" & vbCrLf
 
 
-            sql += "set @str4=@str4+'+FHType' + convert(varchar(2),@i)" & vbCrLf
+            sql += "set @str4=@str4+'+isnull(FHType' + convert(varchar(2),@i) + ',0)'" & vbCrLf
             sql += "set @str2=@str2+ CHAR(13) + CHAR(10)+'update a set a.FHType' + convert(varchar(2),@i)+'='+'b.FLAmount from #Temp a ," & vbCrLf
             sql += "yajinyueEx b where a.fyear=b.fyear and a.fmonth=b.fmonth and b.ftypeid=' +convert(varchar(10),@FID)  " & vbCrLf
 
@@ -503,9 +503,9 @@ Public Class QueryTrans
             sql += vbCrLf & "while @k<=@Count1"
             sql += vbCrLf & "begin"
             sql += vbCrLf & "select @FEID=FEID,@FIndex=FIndex from #ShouKuan where fid=@k"
-            ' Only month numbers are compared, not years. An entry from month 11 to month 2 gives
-            ' @EndMonth-@BMonth of -9 and fills no month.
-            sql += vbCrLf & "select @ShiShou=FEShiJiaoFei,@MianShou=FEMJIne ,@BMonth=month(FEJiaoFei),@EndMonth=month(FEJiaoFeiDDate),@FHYingShou=FEYingShou,@MianShouYuanYin=isnull(b.fname,'')"
+            ' Months are counted from the report year, so an entry from 2026-11 to 2027-02 gives
+            ' months 11 to 14 of 2026; months outside 1 to 12 fill no column.
+            sql += vbCrLf & "select @ShiShou=FEShiJiaoFei,@MianShou=FEMJIne ,@BMonth=(year(FEJiaoFei)-" & FYear & ")*12+month(FEJiaoFei),@EndMonth=(year(FEJiaoFeiDDate)-" & FYear & ")*12+month(FEJiaoFeiDDate),@FHYingShou=FEYingShou,@MianShouYuanYin=isnull(b.fname,'')"
             sql += vbCrLf & "from FiShouFeiEntry a left join bssubmessage b on a.femianshouid=b.fid where feid=@FEID and feindex=@FIndex"
             sql += vbCrLf & "set @j=0 "
             ' Months are filled backwards from @EndMonth. A month gets the full FHYingShou while

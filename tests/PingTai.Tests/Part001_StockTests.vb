@@ -292,6 +292,7 @@ Public Class Part001_StockTests
         f = OpenEdit(Of BaseTextDG)(10090, fid)
         Try
             Assert.Equal("5", f.DG.Rows(0).Cells("FESize_" & SizeM).Value.ToString)
+            Assert.Equal("5", f.GetHeadText("FHHeJi"))
             f.DG.Rows(0).Cells("FESize_" & SizeM).Value = 8
             Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
         Finally

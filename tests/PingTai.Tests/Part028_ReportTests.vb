@@ -42,19 +42,25 @@ Public Class Part028_ReportTests
 
     <Fact>
     Public Sub MonthlyDeposits_PivotTheCategoriesAMonth_AndACancelledFilterLeavesTheList()
-        For Each menu In {928101, 928102}
-            WithMenu(menu, Sub(list As BaseDGView)
-                               ' January to April: the three categories (拆墙, 水电, 物业 by FNo), their total and
-                               ' 拆墙款; April has no rows, so its columns and total stay NULL.
-                               Filter(Of SaTran.frmYuefilter)(list, Sub(d) Dates(d, New Date(2026, 1, 15), New Date(2026, 4, 15)))
-                               Dim shown = {"2026|1|1000|500|300|1800|1000", "2026|2|1000|500|600|2100|0", "2026|3|1000|300|600|1900|0", "2026|4|||||"}
-                               Assert.Equal(shown, Lines(list, "FHYear", "FHMonth", "FHType1", "FHType2", "FHType3", "FHHeJi", "FHChaiQiang"))
-                               Dim sql = list.DgView.m_SQL
-                               Filter(Of SaTran.frmYuefilter)(list, Sub(d) Dates(d, New Date(2026, 2, 1), New Date(2026, 2, 1)), False)
-                               Assert.Equal(shown, Lines(list, "FHYear", "FHMonth", "FHType1", "FHType2", "FHType3", "FHHeJi", "FHChaiQiang"))
-                               Assert.Equal(sql, list.DgView.m_SQL)
-                           End Sub)
-        Next
+        ' April has 水电 alone, May no row at all.
+        BaseFunction.ExecNoReturn("insert into yajinyueEx(FYear,FMonth,FTypeID,FLAmount,FChaiQiang) values(2026,4,18,250,0)")
+        Try
+            For Each menu In {928101, 928102}
+                WithMenu(menu, Sub(list As BaseDGView)
+                                   ' January to May: the three categories (拆墙, 水电, 物业 by FNo), their total and
+                                   ' 拆墙款; a category without a row is NULL and counts 0 in the total.
+                                   Filter(Of SaTran.frmYuefilter)(list, Sub(d) Dates(d, New Date(2026, 1, 15), New Date(2026, 5, 15)))
+                                   Dim shown = {"2026|1|1000|500|300|1800|1000", "2026|2|1000|500|600|2100|0", "2026|3|1000|300|600|1900|0", "2026|4||250||250|0", "2026|5||||0|"}
+                                   Assert.Equal(shown, Lines(list, "FHYear", "FHMonth", "FHType1", "FHType2", "FHType3", "FHHeJi", "FHChaiQiang"))
+                                   Dim sql = list.DgView.m_SQL
+                                   Filter(Of SaTran.frmYuefilter)(list, Sub(d) Dates(d, New Date(2026, 2, 1), New Date(2026, 2, 1)), False)
+                                   Assert.Equal(shown, Lines(list, "FHYear", "FHMonth", "FHType1", "FHType2", "FHType3", "FHHeJi", "FHChaiQiang"))
+                                   Assert.Equal(sql, list.DgView.m_SQL)
+                               End Sub)
+            Next
+        Finally
+            BaseFunction.ExecNoReturn("delete from yajinyueEx where FYear=2026 and FMonth=4")
+        End Try
     End Sub
 
     <Fact>
@@ -107,6 +113,14 @@ Public Class Part028_ReportTests
                              ' Arrears only: A01 is paid all year, A03 has no contract, B01 is A01's linked unit (联租).
                              Filter(Of SaTran.frmfilterQianfei)(list, Sub(d) YearGroup(d, "", True))
                              Assert.Equal({"A02|李四|20.00|50.00|50.00|空置免收||||||||"}, Lines(list, cols))
+                             ' A line from November to next February fills November and December of this year.
+                             BaseFunction.ExecNoReturn("insert into FiShouFeiEntry(FEID,FEIndex,FEItemID,FHDangKouID,FEJiaoFei,FEJiaoFeiDDate,FEYingShou,FEShiJiaoFei) values(3,2,69,928304,'2026-11-01','2027-02-28',40,160)")
+                             Try
+                                 Filter(Of SaTran.frmfilterQianfei)(list, Sub(d) YearGroup(d, ""))
+                                 Assert.Equal("B01|张三|40.00|40.00|40.00|40.00|40.00|40.00|||||40.00|40.00", Lines(list, cols).Last())
+                             Finally
+                                 BaseFunction.ExecNoReturn("delete from FiShouFeiEntry where FEID=3 and FEIndex=2")
+                             End Try
                          End Sub)
     End Sub
 

@@ -38,19 +38,27 @@ Public Class Part045_ReceiptTests
     Public Sub Receipt_LineAndHeadTotalsFollowThePieces()
         Dim f = OpenEdit(Of BaseTextDG)(10159, 0)
         Try
-            f.DG.Rows(0).Cells("FEQtyEx_1").Value = 12.3
-            f.DG.Rows(0).Cells("FEQtyEx_2").Value = 0
-            f.DG.Rows(0).Cells("FEQtyEx_3").Value = 8.25
+            f.DG.Rows(0).Cells("FEQtyEx_FEQtyEx_1").Value = 12.3
+            f.DG.Rows(0).Cells("FEQtyEx_FEQtyEx_2").Value = 0
+            f.DG.Rows(0).Cells("FEQtyEx_FEQtyEx_3").Value = 8.25
             f.DG.Rows(0).Cells("FEPrice").Value = 2
             Assert.Equal({20.55, 2, 41.1, 20.55}, {"FERowQty", "FERowTiaoShu", "FEAmount", "FEQty"}.Select(Function(c) Val(f.DG.GetGridCellValue(0, c))).ToArray())
             Assert.Equal(2, Val(f.GetHeadText("FHQty")))
             Assert.Equal(41.1, Val(f.GetHeadText("FHAmount")))
             ' Saved, the line is numbered: issues point at it by bill and line number.
             Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
-            Dim line = BaseFunction.GetDataTable("select FEIndex,FEQty from BPInStoreEntry where FEID=" & f.m_FID, "T").Rows.Cast(Of DataRow).Single()
-            Assert.Equal({1D, 20.55D}, {CDec(line(0)), CDec(line(1))})
+            Dim line = BaseFunction.GetDataTable("select FEIndex,FEQty,FEQtyEx_1,FEQtyEx_3 from BPInStoreEntry where FEID=" & f.m_FID, "T").Rows.Cast(Of DataRow).Single()
+            Assert.Equal({1D, 20.55D, 12.3D, 8.25D}, line.ItemArray.Select(Function(v) CDec(v)).ToArray())
         Finally
             ModalDriver.Boxes(Sub() f.Close())
+        End Try
+        ' Reopened, it shows its pieces, and a piece changed adds to the others.
+        Dim g = OpenEdit(Of BaseTextDG)(10159, f.m_FID)
+        Try
+            g.DG.Rows(0).Cells("FEQtyEx_FEQtyEx_2").Value = 5
+            Assert.Equal({25.55, 3, 51.1}, {"FERowQty", "FERowTiaoShu", "FEAmount"}.Select(Function(c) Val(g.DG.GetGridCellValue(0, c))).ToArray())
+        Finally
+            ModalDriver.Boxes(Sub() g.Close())
         End Try
     End Sub
 
@@ -58,7 +66,7 @@ Public Class Part045_ReceiptTests
     Public Sub Receipt_DyeLotTypedWhenSaved_IsKeptThroughTheNextSave()
         Dim f = OpenEdit(Of BaseTextDG)(10159, 0)
         Try
-            Part008_DefectTests.TypeInto(f.DG, 0, "FEQtyEx_1", "12")
+            Part008_DefectTests.TypeInto(f.DG, 0, "FEQtyEx_FEQtyEx_1", "12")
             Part008_DefectTests.TypeInto(f.DG, 0, "FEGangHao", "G009")
             Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
             ' The user moves on in the reloaded line and saves again.
