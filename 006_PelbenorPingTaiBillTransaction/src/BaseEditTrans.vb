@@ -164,6 +164,12 @@ Public Class BaseEditTrans
             End If
 
         End If
+        If m_Trans.m_Bill.m_TempID = -117 AndAlso m_Trans.m_Bill.m_ParCol IsNot Nothing Then
+            ' A new attachment belongs to the bill that opened the list.
+            For Each Key As String In {"FHTempID", "FHBillID"}
+                CType(m_Trans.m_Bill.DG, PelbeNorDataGridView).m_HeadCol(GetCtlIndex(CType(m_Trans.m_Bill.DG, PelbeNorDataGridView).m_HeadCol, Key))("DValue") = Val(m_Trans.m_Bill.m_ParCol(Key)).ToString
+            Next
+        End If
         If m_Trans.m_Bill.m_TempID = -123 Then
             ' Child rights are loaded only when FHParentID > 0. FInDb is the constant 1, and FID
             ' and FName are trimmed.

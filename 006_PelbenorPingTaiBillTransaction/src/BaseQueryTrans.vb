@@ -114,6 +114,13 @@ Public Class BaseQueryTrans
                 End If
                 m_Trans.m_Bill.AddButton("导出SQL", "ExSql")
             End If
+            If m_Trans.m_Bill.m_TempID = -117 AndAlso m_Trans.m_Bill.m_ParCol IsNot Nothing AndAlso m_Trans.m_Bill.m_ParCol.Contains("FHBillID") Then
+                ' The attachments of the bill that opened the list (its FHTempID/FHBillID), on every query.
+                m_Trans.m_Bill.m_FilterStringInside = " and a.FHTempID=" & Val(m_Trans.m_Bill.m_ParCol("FHTempID")) & " and a.FHBillID=" & Val(m_Trans.m_Bill.m_ParCol("FHBillID")) & " "
+                m_Trans.m_Bill.m_SQLOrg = m_Trans.m_Bill.m_SQLOrg & m_Trans.m_Bill.m_FilterStringInside
+                m_Trans.m_Bill.m_SQL = m_Trans.m_Bill.m_SQLOrg
+                m_Trans.m_Bill.Reflash()
+            End If
         Catch ex As Exception
             ShowMsgBox(ex.ToString)
         End Try

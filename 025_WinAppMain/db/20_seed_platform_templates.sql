@@ -135,9 +135,10 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,FEditType) values(1114,0,5,'FID','内码',7,0,0,1,1,1)
 
 -- -117: the attachment manager (附件) that the editors open through ClsPub.ShowFrom with the
--- bill's FHTempID/FHBillID: a list of BsFuJianGuanLi (the file itself, FHFile, is not listed).
-insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName,FHeadTable)
-  values(-117,'-117',-2,1,'附件','附件管理','BsFuJianGuanLi')
+-- bill's FHTempID/FHBillID: a list of BsFuJianGuanLi (the file itself, FHFile, is not listed);
+-- BaseQueryTrans lists that bill's rows, BaseEditTrans gives a new row its keys.
+insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName,FHeadTable,FTransPos,FTransName,FTransPosEdit,FTransNameEdit)
+  values(-117,'-117',-2,1,'附件','附件管理','BsFuJianGuanLi','Pelbenor.PingTai.BillTransaction.dll','Pelbenor.PingTai.BillTransaction.BaseQueryTrans','Pelbenor.PingTai.BillTransaction.dll','Pelbenor.PingTai.BillTransaction.BaseEditTrans')
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,1,'FHName','文件名',1,1,1,1,1)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,2,'FHDescription','说明',1,1,1,0,1)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,3,'FHSize','大小',1,1,1,1,1)

@@ -3,7 +3,7 @@ Imports Pelbenor.PingTai.SyroDor
 ''' <summary>
 ''' 007's editors opened as the program opens them (ClsPub.ShowEdit), over the SQL Server stand-in:
 ''' a bill's sum row shows the totals of its lines; a saved bill refilled keeps the line being edited;
-''' 附件 on a saved card opens the attachment manager (template -117), where a row is added.
+''' 附件 on a saved card opens the attachment manager (template -117) with the card's rows only, where a row is added as the card's.
 ''' </summary>
 <Collection("Database")>
 Public Class Part007_DefectTests
@@ -60,24 +60,38 @@ Public Class Part007_DefectTests
     End Sub
 
     <Fact>
-    Public Sub Card_FuJianOpensTheAttachmentManagerOfTheRecord()
-        BaseFunction.ExecNoReturn("create table T13Card(FID int primary key, FNo varchar(50), FName varchar(50))" & vbCrLf & "insert into T13Card(FID,FNo,FName) values(7,'C7','卡片')" & vbCrLf &
+    Public Sub Card_FuJianListsTheAttachmentsOfTheRecord_AndARowAddedThereIsItsOwn()
+        BaseFunction.ExecNoReturn("create table T13Card(FID int primary key, FNo varchar(50), FName varchar(50))" & vbCrLf & "insert into T13Card(FID,FNo,FName) values(7,'C7','卡片'),(8,'C8','卡片')" & vbCrLf &
             "insert into BsTransaction(FID,FNo,FType,FParentID,FFormName,FHeadTable) values(991312,'991312',-6,1,'卡片','T13Card')" & vbCrLf &
             "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991312,0,1,'FID','内码',7)" & vbCrLf &
             "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991312,0,2,'FNo','编号',1)")
-        Dim f = OpenEdit(Of BaseText)(991312, 7)
+        Dim OpenCard = Function(fid As Integer) OpenEdit(Of BaseText)(991312, fid)
+        Dim f = OpenCard(7)
         Try
-            Dim opened As Integer
             Assert.Empty(ClickInto(Of BaseDGView)(f.TS, "FuJian", Sub(list)
-                                                                    opened = list.m_TempID
-                                                                    ' 新增 then 保存: a row of its own.
+                                                                    Assert.Equal(-117, list.m_TempID)
+                                                                    Assert.Empty(list.DgView.m_Ds.Tables(0).Rows)
+                                                                    ' 新增 then 保存: a row of the card's own.
                                                                     Assert.Empty(ClickInto(Of BaseDG)(list.DgView.TS, "Add", Sub(d)
                                                                                                                              Part040_EventFunctionTests.TypeIntoCell(d.DG, 0, "FHDescription", "合同")
                                                                                                                              Assert.Equal({"保存成功"}, Click(d.TS, "Save"))
                                                                                                                          End Sub))
+                                                                    Assert.Single(list.DgView.m_Ds.Tables(0).Rows)
                                                                 End Sub))
-            Assert.Equal(-117, opened)
-            Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from BsFuJianGuanLi where FHDescription='合同' and FHDate is not null"))
+        Finally
+            f.Close()
+        End Try
+        Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from BsFuJianGuanLi where FHDescription='合同' and FHDate is not null and FHTempID=991312 and FHBillID=7"))
+        ' Reopened, the card counts it in its title; the other card's list does not show it.
+        f = OpenCard(7)
+        Try
+            Assert.EndsWith("|1附件", f.Text)
+        Finally
+            f.Close()
+        End Try
+        f = OpenCard(8)
+        Try
+            Assert.Empty(ClickInto(Of BaseDGView)(f.TS, "FuJian", Sub(list) Assert.Empty(list.DgView.m_Ds.Tables(0).Rows)))
         Finally
             f.Close()
         End Try
