@@ -274,6 +274,9 @@ Partial Public Class DgViewCtl
                     Next
                 End If
             End If
+            ' Under Mono the box shown again hosts a 0-1 px TextBox, which takes no click or typing.
+            Dim Box As ToolStripTextBox = FindButton("QuitFindItem")
+            If Box IsNot Nothing Then Box.TextBox.Width = Box.Width
         Catch ex As Exception
             ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try

@@ -1655,6 +1655,9 @@ Public Class TreeDgCtl
                     Next
                 End If
             End If
+            ' Under Mono the box shown again hosts a 0-1 px TextBox, which takes no click or typing.
+            Dim Box As ToolStripTextBox = TS.Items("QuitFindItem")
+            If Box IsNot Nothing Then Box.TextBox.Width = Box.Width
         Catch ex As Exception
             ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try
