@@ -127,6 +127,7 @@ Partial Public Class frmSelfDefAdd
                             RadioButton1.Enabled = False
                             ComboColDataType.Text = "字符"
                             TextBoxSelbill.Text = GetDsValue(m_DataSet, 0, "SelItemCls")
+                            TextBoxSelbill.Enabled = True
                             RadioSelBill.Checked = True
                             GroupBox3.Enabled = False
                             GroupBox5.Enabled = False

@@ -146,14 +146,9 @@ Partial Public Class frmSelfDefAdd
                 ' This comes after the main update in the batch, so in selection-bill mode it
                 ' replaces the SelItemCls computed above with TextBoxSelbill's value.
                 Fsql = Fsql + vbCrLf + "update bstemplate set SelItemCls='" + SqlStr(TextBoxSelbill.Text.Trim) + "' where fid=" + CStr(m_FID)
-                Dim FText As String
-                FText = AddCloumnForSelBill()
-                ' A result of -1 abandons the save before anything is executed.
-                If FText = "-1" Then
-                    Exit Sub
-                Else
-                    Fsql = Fsql + vbCrLf + FText
-                End If
+                ' Only a field saved as 选单类型 opens with this option (FillData), and its source
+                ' rows were added with it (Save); a source typed into the box gets its BsSelBills row.
+                Fsql = Fsql + vbCrLf + CreateSelectTemplateSql()
             End If
             If (m_DataDt.Rows(0).Item("ColType") = 1 Or m_DataDt.Rows(0).Item("ColType") = 3) AndAlso CheckBox8.Enabled = True Then
                 If CheckBox8.Checked = True Then

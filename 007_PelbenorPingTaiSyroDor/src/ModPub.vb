@@ -417,10 +417,11 @@ Public Module ModPub
                 LineDt.Columns.Add(Dest)
             End If
         Next
-        For Each Pair As String() In {New String() {"FHSourID", "FID"}, New String() {"FHSourTypeName_FHSourTypeID", ""}}
+        ' The source's id, number and type: its head row's column, or the default beside it.
+        For Each Pair As String() In {New String() {"FHSourID", "FID", "0"}, New String() {"FHSourNo", "FNo", ""}, New String() {"FHSourTypeName_FHSourTypeID", "", SourType.ToString}}
             Dim Ht As New Hashtable
             Ht("FiledName") = Pair(0)
-            Ht("FValue") = IIf(Pair(1) = "", SourType.ToString, If(HeadRow Is Nothing, "0", HeadRow("FID").ToString))
+            Ht("FValue") = If(HeadRow IsNot Nothing AndAlso HeadRow.Table.Columns.Contains(Pair(1)), HeadRow(Pair(1)).ToString, Pair(2))
             PreCol.Add(Ht)
         Next
         If EntryDs IsNot Nothing Then

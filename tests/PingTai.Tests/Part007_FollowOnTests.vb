@@ -32,6 +32,22 @@ Public Class Part007_FollowOnTests
         End Using
     End Sub
 
+    ' The 选单类型 field of the template reopened in the field editor (修改字段), its source box
+    ' enabled, and saved unchanged.
+    Private Shared Sub ResaveSelBillField(id As Integer)
+        Dim fid = CInt(BaseFunction.ExecReturnName("select FID from BsTemplate where FType=" & id & " and ColType=8", "FID"))
+        Using f As New Pelbenor.PingTai.BillTransaction.frmSelfDefAdd With {.m_FTempID = id, .m_FPage = 0, .m_FID = fid}
+            ModalDriver.RunModal(Of Pelbenor.PingTai.BillTransaction.frmSelfDefAdd)(
+                Sub(dlg)
+                    Assert.True(Ctl(Of TextBox)(dlg, "TextBoxSelbill").Enabled)
+                    Dim tb = Ctl(Of ToolBar)(dlg, "TB")
+                    Dim save = tb.Buttons.Cast(Of ToolBarButton).First(Function(b) b.Text = "保存")
+                    Dim click = GetType(Pelbenor.PingTai.BillTransaction.frmSelfDefAdd).GetMethod("TB_ButtonClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                    Assert.Equal({"保存成功"}, Boxes(Sub() click.Invoke(dlg, {tb, New ToolBarButtonClickEventArgs(save)})))
+                End Sub, Sub() f.ShowDialog())
+        End Using
+    End Sub
+
     ' The rows of the first page of the 联查 window that the list's button opens.
     Private Shared Function Linked(list As BaseDGView, button As String) As String()
         Dim fnos As String() = Nothing
@@ -50,6 +66,9 @@ Public Class Part007_FollowOnTests
         Part006_DesignerTests.AddField(b, 1, "品名", "FEPm", 0)
         Part006_DesignerTests.AddNumberField(b, 1, "数量", "FEQty")
         AddSelBillField(b, a)
+        ' Saved again, the field keeps one set of source fields.
+        ResaveSelBillField(b)
+        Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from BsTemplate where FType=" & b & " and MapName='FHSourNo'"))
         Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from BsSelBills where FHSourType=" & a & " and FHDestType=" & b))
         ' The pair chosen in the designer's 生成单据, its lines mapped field to field.
         BaseFunction.ExecNoReturn("update BsSelBills set FHSelected=1 where FHDestType=" & b & vbCrLf &
@@ -67,7 +86,7 @@ Public Class Part007_FollowOnTests
             SelectRow(orders, order)
             Assert.Empty(ClickInto(Of BaseTextDG)(orders.DgView.TS, "Create",
                 Sub(bill)
-                    Assert.Equal({order.ToString, a.ToString}, {bill.GetHeadText("FHSourID"), bill.GetHeadText("FHSourTypeName_FHSourTypeID")})
+                    Assert.Equal({order.ToString, "DD01", a.ToString}, {bill.GetHeadText("FHSourID"), bill.GetHeadText("FHSourNo"), bill.GetHeadText("FHSourTypeName_FHSourTypeID")})
                     Assert.Equal({"螺丝", "5"}, {CStr(bill.DG.GetGridCellValue(0, "FEPm")), CDec(bill.DG.GetGridCellValue(0, "FEQty")).ToString})
                     bill.SetHeadCtlText("FNo", "FH01")
                     Assert.Equal({"保存成功"}, Click(bill.TS, "Save"))
@@ -79,7 +98,7 @@ Public Class Part007_FollowOnTests
         Dim deliveries = OpenForm(Of BaseDGView)(b)
         Try
             Dim row = Rows(deliveries).Single()
-            Assert.Equal({order.ToString, a.ToString, "订单"}, {row("FHSourID").ToString, row("FHSourTypeName_FHSourTypeID").ToString, row("FHSourTypeName").ToString})
+            Assert.Equal({order.ToString, "DD01", a.ToString, "订单"}, {row("FHSourID").ToString, row("FHSourNo").ToString, row("FHSourTypeName_FHSourTypeID").ToString, row("FHSourTypeName").ToString})
             SelectRow(deliveries, "FNo", "FH01")
             Assert.Equal({"DD01"}, Linked(deliveries, "ViewUp"))
         Finally
