@@ -283,6 +283,9 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,NeedSave,Visi
  (1001107,0,11,'FHXMZFY','项目总费用',2,0,1,1,'','',0,''),(1001107,0,12,'FHXMSYKS','项目盈亏',2,0,1,1,'','',0,'')
 -- the report's own list (Refresh): the projects; its quick find fills the figures
 insert into BsSQL(FID,FKey,FFieldName,FSQL) values(1001107,'','','select a.FNo FHXMBH,a.FHName FHXMMC,b.FHName FHKHMC,a.FHKSSJ,a.FHJSSJ,a.FID from SSXMGL a left join bscust b on a.FHKHBHID=b.FID where 1=1')
+-- its filter (过滤): the fields a condition can name, each with the column it stands for in that query
+insert into BsSQL(FID,FKey,FFieldName,FSQL) values(1001107,'','FHXMBH','a.FNo'),(1001107,'','FHXMMC','a.FHName'),(1001107,'','FHKHMC','b.FHName'),
+ (1001107,'','FHKSSJ','a.FHKSSJ'),(1001107,'','FHJSSJ','a.FHJSSJ')
 update BsTemplate set FIsSum=2 where (FType=10120 and MapName='FEJHGS') or (FType=10121 and MapName in ('FEGZYS','FEJBSJ','FEAmount'))
 GO
 

@@ -61,6 +61,17 @@ Public Class Part039_ProfitGanttTests
     End Sub
 
     <Fact>
+    Public Sub ProfitQuery_FilterByProjectNumberListsThatProjectOnly()
+        Dim f = OpenForm(Of BaseDGView)(1001107)
+        Try
+            Part007_FormTests.FilterBy(f, "项目编号", "FHXMBH", 1, "P002")
+            Assert.Equal({"P002"}, f.DgView.m_Ds.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("FHXMBH"))).ToArray())
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Gantt_AProjectWithTwoTasksDrawsItsOwnRowAndOneRowOfBarsATask()
         ' 设计 is over and all its 40 h are logged: one bar, done. 施工 is half way through its
         ' plan with 20 of its 80 h logged: planned and actual bars.
