@@ -479,9 +479,11 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 GO
 
 -- toolbars where the default set does not fit: the receipt's Excel import (DaoRu), the BOM explosion
--- sheet (no table: lines only), the barcode editor (each scan saves itself)
+-- sheet (no table: lines only), the barcode editor (each scan saves itself), the kit requirement list
+-- (filled by its Filter only: no query of its own to refresh, as the rent reports)
 delete from bsbutton where FHType in (1006,10087,10101) and FHInQuery=2
 insert into bsbutton(FID,FHType,FHIndex,FHKey,FHName,FHItemType,FHInQuery) values
+  (917531,1001089,1,'Filter','过滤',1,1),(917532,1001089,2,'Exits','退出',1,1),
   (917501,1006,1,'Add','新增',1,2),(917502,1006,2,'Save','保存',1,2),(917503,1006,3,'Delete','删除',1,2),(917504,1006,4,'AddRow','增行',1,2),
   (917505,1006,5,'DaoRu','导入',1,2),(917506,1006,6,'Exits','退出',1,2),
   (917511,10087,1,'Add','新增',1,2),(917512,10087,2,'AddRow','增行',1,2),(917513,10087,3,'Delete','删除',1,2),(917514,10087,4,'Exits','退出',1,2),

@@ -15,6 +15,8 @@ Public Class Part024_KitTests
     Public Sub KitRequirement_OfFiveCakes_ListsThePartsOfEachLevelWithStock()
         Using desk As New SalesDesk
             Dim list = CType(desk.Open(917025), BaseDGView)
+            ' Filled by its Filter only: no 刷新 (it has no query of its own).
+            Assert.Equal({"Filter", "Exits"}, list.DgView.TS.Items.Cast(Of ToolStripItem)().Where(Function(i) TypeOf i Is ToolStripButton).Select(Function(i) i.Name).ToArray())
             ModalDriver.RunModal(Of Pelbenor.BomTrans.PeiTaoYongLiang)(
                 Sub(d)
                     d.Controls("TextBox1").Text = "BOM1001"
