@@ -96,6 +96,9 @@ Partial Public Class DgViewCtl
             Item.AutoSize = False
             Item.Width = 150
             AddHandler Item.KeyDown, AddressOf QuitFindItem_KeyDown
+            ' Under Mono the strip's layout (the box shown, or moved off the overflow) leaves the hosted
+            ' TextBox 0-1 px wide, taking no click or typing: it gets the item's width after each.
+            AddHandler TS.LayoutCompleted, Sub() Item.TextBox.Width = Item.Width
             AddButton(Item, "-1")
 
             m_FHHeadTextFromBaseItemTempID = FHHeadTextFromBaseItem(m_BsTemplateDs.Tables(0), m_FHHeadTextFromBaseItemMapName)
@@ -274,9 +277,6 @@ Partial Public Class DgViewCtl
                     Next
                 End If
             End If
-            ' Under Mono the box shown again hosts a 0-1 px TextBox, which takes no click or typing.
-            Dim Box As ToolStripTextBox = FindButton("QuitFindItem")
-            If Box IsNot Nothing Then Box.TextBox.Width = Box.Width
         Catch ex As Exception
             ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try

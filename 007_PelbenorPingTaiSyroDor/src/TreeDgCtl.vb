@@ -783,6 +783,9 @@ Public Class TreeDgCtl
             Item.AutoSize = False
             Item.Width = 150
             AddHandler Item.KeyDown, AddressOf Me.QuitFindItem_KeyDown
+            ' Under Mono the strip's layout (the box shown, or moved off the overflow) leaves the hosted
+            ' TextBox 0-1 px wide, taking no click or typing: it gets the item's width after each.
+            AddHandler TS.LayoutCompleted, Sub() Item.TextBox.Width = Item.Width
             Call AddButton(Item, "-1")
             Call SetQuitFind()
             Dim SQL As String
@@ -1655,9 +1658,6 @@ Public Class TreeDgCtl
                     Next
                 End If
             End If
-            ' Under Mono the box shown again hosts a 0-1 px TextBox, which takes no click or typing.
-            Dim Box As ToolStripTextBox = TS.Items("QuitFindItem")
-            If Box IsNot Nothing Then Box.TextBox.Width = Box.Width
         Catch ex As Exception
             ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try

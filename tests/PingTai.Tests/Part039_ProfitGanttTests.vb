@@ -36,8 +36,11 @@ Public Class Part039_ProfitGanttTests
             BaseFunction.SaveSettingIniFile(ini, key, "ShowQuitFindLuoJi", "等于")
             f.DgView.SetQuitFind()
             Dim box = CType(f.DgView.TS.Items("QuitFindItem"), ToolStripTextBox)
-            ' Shown, the box is as wide as its item, so it takes a click and typing.
+            ' Shown, and back on the strip after the window was too narrow for it, the box is as wide as
+            ' its item, so it takes a click and typing.
             Assert.True(box.Visible AndAlso box.TextBox.Width = box.Width)
+            f.Width = 300 : Application.DoEvents() : f.Width = 1400 : Application.DoEvents()
+            Assert.True(Not box.IsOnOverflow AndAlso box.TextBox.Width = box.Width)
             box.Text = "P001"
             Dim keyDown = GetType(ToolStripControlHost).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
             ModalDriver.Watch(Sub() keyDown.Invoke(box, {New KeyEventArgs(Keys.Enter)}))
