@@ -14,38 +14,39 @@ Public Class Part007_FollowOnTests
         CloseMainWindow(MainWindow(False, "PingTai"))
     End Sub
 
-    ' A head field of kind 单据关联 in the field editor as the designer opens it, its source typed
-    ' into the box beside 数据关联, saved (head and lines from the source: 否).
-    Private Shared Sub AddSelBillField(id As Integer, source As Integer)
-        Using f As New Pelbenor.PingTai.BillTransaction.frmSelfDefAdd With {.m_FTempID = id, .m_FPage = 0, .m_FID = 0}
-            ModalDriver.RunModal(Of Pelbenor.PingTai.BillTransaction.frmSelfDefAdd)(
-                Sub(dlg)
-                    Ctl(Of RadioButton)(dlg, "RadioSelBill").Checked = True
-                    Dim box = Ctl(Of TextBox)(dlg, "TextBoxSelbill")
-                    Assert.True(box.Visible AndAlso box.Enabled)
-                    box.Text = source.ToString
-                    Dim tb = Ctl(Of ToolBar)(dlg, "TB")
-                    Dim save = tb.Buttons.Cast(Of ToolBarButton).First(Function(b) b.Text = "保存")
-                    Dim click = GetType(Pelbenor.PingTai.BillTransaction.frmSelfDefAdd).GetMethod("TB_ButtonClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                    Assert.Equal({"选单数据只对应表头则选YES", "保存成功"}, Boxes(Sub() click.Invoke(dlg, {tb, New ToolBarButtonClickEventArgs(save)}), DialogResult.No))
-                End Sub, Sub() f.ShowDialog())
-        End Using
-    End Sub
-
-    ' The 选单类型 field of the template reopened in the field editor (修改字段), its source box
-    ' enabled, and saved unchanged.
-    Private Shared Sub ResaveSelBillField(id As Integer)
-        Dim fid = CInt(BaseFunction.ExecReturnName("select FID from BsTemplate where FType=" & id & " and ColType=8", "FID"))
+    ' The head field fid (0: a new one) of template id in the field editor as the designer opens it,
+    ' set by prepare, then saved; the boxes the save shows (a question answered 否).
+    Private Shared Function SaveHeadField(id As Integer, fid As Integer, prepare As Action(Of Form)) As List(Of String)
+        Dim shown As List(Of String) = Nothing
         Using f As New Pelbenor.PingTai.BillTransaction.frmSelfDefAdd With {.m_FTempID = id, .m_FPage = 0, .m_FID = fid}
             ModalDriver.RunModal(Of Pelbenor.PingTai.BillTransaction.frmSelfDefAdd)(
                 Sub(dlg)
-                    Assert.True(Ctl(Of TextBox)(dlg, "TextBoxSelbill").Enabled)
+                    prepare(dlg)
                     Dim tb = Ctl(Of ToolBar)(dlg, "TB")
                     Dim save = tb.Buttons.Cast(Of ToolBarButton).First(Function(b) b.Text = "保存")
                     Dim click = GetType(Pelbenor.PingTai.BillTransaction.frmSelfDefAdd).GetMethod("TB_ButtonClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                    Assert.Equal({"保存成功"}, Boxes(Sub() click.Invoke(dlg, {tb, New ToolBarButtonClickEventArgs(save)})))
+                    shown = Boxes(Sub() click.Invoke(dlg, {tb, New ToolBarButtonClickEventArgs(save)}), DialogResult.No)
                 End Sub, Sub() f.ShowDialog())
         End Using
+        Return shown
+    End Function
+
+    ' A head field of kind 单据关联, its source typed into the box beside 数据关联, saved (head and
+    ' lines from the source: 否).
+    Private Shared Sub AddSelBillField(id As Integer, source As Integer)
+        Assert.Equal({"选单数据只对应表头则选YES", "保存成功"}, SaveHeadField(id, 0,
+            Sub(dlg)
+                Ctl(Of RadioButton)(dlg, "RadioSelBill").Checked = True
+                Dim box = Ctl(Of TextBox)(dlg, "TextBoxSelbill")
+                Assert.True(box.Visible AndAlso box.Enabled)
+                box.Text = source.ToString
+            End Sub))
+    End Sub
+
+    ' The 选单类型 field of the template reopened (修改字段), its source box enabled, and saved unchanged.
+    Private Shared Sub ResaveSelBillField(id As Integer)
+        Dim fid = CInt(BaseFunction.ExecReturnName("select FID from BsTemplate where FType=" & id & " and ColType=8", "FID"))
+        Assert.Equal({"保存成功"}, SaveHeadField(id, fid, Sub(dlg) Assert.True(Ctl(Of TextBox)(dlg, "TextBoxSelbill").Enabled)))
     End Sub
 
     ' The rows of the first page of the 联查 window that the list's button opens.
