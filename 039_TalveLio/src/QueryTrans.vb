@@ -38,10 +38,11 @@ Public Class QueryTrans
                     ' keep their zero wage columns.
                     sql = sql + vbCrLf + "update a1 set a1.FHZGZSJ=a2.FHZGZSJ,a1.FHGZ=isnull(a2.FEAmount,0),a1.FHXMZFY=a1.FHXMZFY+isnull(a2.FEAmount,0)"
                     sql = sql + vbCrLf + "from #Temp a1,"
-                    sql = sql + vbCrLf + "(select b.fid, sum(FEGZYS+FEJBSJ) FHZGZSJ,sum(FESX+FEAmount) FEAmount " + _
+                    sql = sql + vbCrLf + "(select b.fid, sum(FEGZYS+FEJBSJ) FHZGZSJ,sum(FEAmount) FEAmount " + _
                                                 " from SSGZRZEntry a,#Temp b where a.FEXMBHID=b.fid group by b.fid) a2"
                     sql = sql + vbCrLf + "where(a1.fid = a2.fid)"
-                    sql = sql + vbCrLf + "update #Temp set FHXMSYKS=FHSRZE-FHXMZFY-FHGZ"
+                    ' FHXMZFY already holds the wages.
+                    sql = sql + vbCrLf + "update #Temp set FHXMSYKS=FHSRZE-FHXMZFY"
                     sql = sql + vbCrLf + "select * from #Temp order by FHXMBH"
                     sql = sql + vbCrLf + "drop table #Temp"
                     m_trans.m_Bill.FillDataToGrid(GetDataSet(sql, "DefaultTable"))

@@ -45,9 +45,8 @@ Public Class Part039_ProfitGanttTests
             Dim keyDown = GetType(ToolStripControlHost).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
             ModalDriver.Watch(Sub() keyDown.Invoke(box, {New KeyEventArgs(Keys.Enter)}))
             Dim r = f.DgView.DG.Rows(0)
-            ' income 20000; material 3000 and other costs 1500 (two expense bills); 6 h logged, wages FESX+FEAmount = 350
             Assert.Equal({"P001", "码头扩建", "华东船务"}, {r.Cells("FHXMBH").Value, r.Cells("FHXMMC").Value, r.Cells("FHKHMC").Value})
-            Assert.Equal({20000D, 3000D, 1500D, 6D, 350D, 4850D, 14800D}, {"FHSRZE", "FHCLF", "FHCBF", "FHZGZSJ", "FHGZ", "FHXMZFY", "FHXMSYKS"}.Select(Function(c) CDec(r.Cells(c).Value)).ToArray())
+            Assert.Equal(P001Figures, Figures(Function(c) r.Cells(c).Value))
         Finally
             f.Close()
         End Try
@@ -63,12 +62,22 @@ Public Class Part039_ProfitGanttTests
         End Try
     End Sub
 
+    ' P001 with a 6 h log at 50 (金额 300): income 20000; material 3000 and other costs 1500 (two expense
+    ' bills); 6 h; wages 300; costs with the wages 4800; profit 15200.
+    Private Shared ReadOnly P001Figures As Decimal() = {20000D, 3000D, 1500D, 6D, 300D, 4800D, 15200D}
+    Private Shared Function Figures(cell As Func(Of String, Object)) As Decimal()
+        Return {"FHSRZE", "FHCLF", "FHCBF", "FHZGZSJ", "FHGZ", "FHXMZFY", "FHXMSYKS"}.Select(Function(c) CDec(cell(c))).ToArray()
+    End Function
+
     <Fact>
-    Public Sub ProfitQuery_FilterByProjectNumberListsThatProjectOnly()
+    Public Sub ProfitQuery_FilterByProjectNumberListsThatProjectOnlyWithItsFigures()
+        Log(1, 6, 50)
         Dim f = OpenForm(Of BaseDGView)(1001107)
         Try
-            Part007_FormTests.FilterBy(f, "项目编号", "FHXMBH", 1, "P002")
-            Assert.Equal({"P002"}, f.DgView.m_Ds.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("FHXMBH"))).ToArray())
+            Part007_FormTests.FilterBy(f, "项目编号", "FHXMBH", 1, "P001")
+            Assert.Equal({"P001"}, f.DgView.m_Ds.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("FHXMBH"))).ToArray())
+            Dim row As DataRow = f.DgView.m_Ds.Tables(0).Rows(0)
+            Assert.Equal(P001Figures, Figures(Function(c) row(c)))
         Finally
             f.Close()
         End Try
