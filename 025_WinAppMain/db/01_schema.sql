@@ -118,7 +118,7 @@ create table BsFormu (FID int not null default(0), FBiller varchar(50) not null 
   FHTempID int not null default(0), FHMapName varchar(100) not null default(''), FHName varchar(100) not null default(''),
   FHNo varchar(50) not null default(''), FHValueField varchar(100) not null default(''), FHText varchar(1000) not null default(''),
   FHFormu varchar(2000) not null default(''), FHZXSX int not null default(0), FHXSZXGC varchar(2000) not null default(''))
-create table BsFuJianGuanLi (FID int identity(1,1) primary key, FHName varchar(300) not null default(''), FHDescription varchar(300) not null default(''),
+create table BsFuJianGuanLi (FID int not null default(0), FHName varchar(300) not null default(''), FHDescription varchar(300) not null default(''),
   FHTempID int not null default(0), FHBillID int not null default(0), FHSize varchar(20) not null default(''),
   FHDate datetime not null default(getdate()), FHFile image null)
 create table PTBaseFunction (FID int not null primary key, FNo varchar(50) not null default(''), FName varchar(100) not null default(''),

@@ -136,7 +136,8 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 
 -- -117: the attachment manager (附件) that the editors open through ClsPub.ShowFrom with the
 -- bill's FHTempID/FHBillID: a list of BsFuJianGuanLi (the file itself, FHFile, is not listed);
--- BaseQueryTrans lists that bill's rows, BaseEditTrans gives a new row its keys.
+-- BaseQueryTrans lists that bill's rows, BaseEditTrans gives a new row its keys. FInDb marks the stored
+-- rows (updated by FID); a new row takes its FID from BsMaxID (008 SetFIDRollUp).
 insert into BsTransaction(FID,FNo,FType,FParentID,FDescription,FFormName,FHeadTable,FTransPos,FTransName,FTransPosEdit,FTransNameEdit)
   values(-117,'-117',-2,1,'附件','附件管理','BsFuJianGuanLi','Pelbenor.PingTai.BillTransaction.dll','Pelbenor.PingTai.BillTransaction.BaseQueryTrans','Pelbenor.PingTai.BillTransaction.dll','Pelbenor.PingTai.BillTransaction.BaseEditTrans')
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,1,'FHName','文件名',1,1,1,1,1)
@@ -146,6 +147,8 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,5,'FHTempID','单据模板',7,0,0,1,1)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,6,'FHBillID','单据ID',7,0,0,1,1)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,FEditType) values(-117,0,7,'FID','内码',7,0,0,1,1,1)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-117,0,8,'FInDb','保存标志',7,0,0,1,0)
+insert into BsMaxID(FTable,FID) values('BsFuJianGuanLi',0)
 GO
 
 -- 1142: catalogue of event functions (PTBaseFunction; BaseManage: "导出" script of one row,

@@ -3,7 +3,8 @@ Imports Pelbenor.PingTai.SyroDor
 ''' <summary>
 ''' 007's editors opened as the program opens them (ClsPub.ShowEdit), over the SQL Server stand-in:
 ''' a bill's sum row shows the totals of its lines; a saved bill refilled keeps the line being edited;
-''' 附件 on a saved card opens the attachment manager (template -117) with the card's rows only, where a row is added as the card's.
+''' 附件 on a saved card opens the attachment manager (template -117) with the card's rows only, where a row is added as the card's
+''' (numbered apart from another card's) and changed in place.
 ''' </summary>
 <Collection("Database")>
 Public Class Part007_DefectTests
@@ -66,34 +67,37 @@ Public Class Part007_DefectTests
             "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991312,0,1,'FID','内码',7)" & vbCrLf &
             "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991312,0,2,'FNo','编号',1)")
         Dim OpenCard = Function(fid As Integer) OpenEdit(Of BaseText)(991312, fid)
-        Dim f = OpenCard(7)
-        Try
-            Assert.Empty(ClickInto(Of BaseDGView)(f.TS, "FuJian", Sub(list)
-                                                                    Assert.Equal(-117, list.m_TempID)
-                                                                    Assert.Empty(list.DgView.m_Ds.Tables(0).Rows)
-                                                                    ' 新增 then 保存: a row of the card's own.
-                                                                    Assert.Empty(ClickInto(Of BaseDG)(list.DgView.TS, "Add", Sub(d)
-                                                                                                                             Part040_EventFunctionTests.TypeIntoCell(d.DG, 0, "FHDescription", "合同")
-                                                                                                                             Assert.Equal({"保存成功"}, Click(d.TS, "Save"))
-                                                                                                                         End Sub))
-                                                                    Assert.Single(list.DgView.m_Ds.Tables(0).Rows)
-                                                                End Sub))
-        Finally
-            f.Close()
-        End Try
+        ' 附件 on card fid: the rows listed there, then 新增 (or 修改 of the row listed) with its 说明 and 保存.
+        Dim Attach = Sub(fid As Integer, button As String, text As String, listed As Integer)
+                         Dim f = OpenCard(fid)
+                         Try
+                             Assert.Empty(ClickInto(Of BaseDGView)(f.TS, "FuJian", Sub(list)
+                                                                                     Assert.Equal(-117, list.m_TempID)
+                                                                                     Assert.Equal(listed, list.DgView.m_Ds.Tables(0).Rows.Count)
+                                                                                     If listed > 0 Then list.DgView.DG.CurrentCell = list.DgView.DG.Rows(0).Cells("FHDescription")
+                                                                                     Assert.Empty(ClickInto(Of BaseDG)(list.DgView.TS, button, Sub(d)
+                                                                                                                                                Part040_EventFunctionTests.TypeIntoCell(d.DG, 0, "FHDescription", text)
+                                                                                                                                                Assert.Equal({"保存成功"}, Click(d.TS, "Save"))
+                                                                                                                                            End Sub))
+                                                                                     Assert.Single(list.DgView.m_Ds.Tables(0).Rows)
+                                                                                 End Sub))
+                         Finally
+                             f.Close()
+                         End Try
+                     End Sub
+        Attach(7, "Add", "合同", 0)
         Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from BsFuJianGuanLi where FHDescription='合同' and FHDate is not null and FHTempID=991312 and FHBillID=7"))
-        ' Reopened, the card counts it in its title; the other card's list does not show it.
-        f = OpenCard(7)
+        ' Reopened, the card counts it in its title.
+        Dim c = OpenCard(7)
         Try
-            Assert.EndsWith("|1附件", f.Text)
+            Assert.EndsWith("|1附件", c.Text)
         Finally
-            f.Close()
+            c.Close()
         End Try
-        f = OpenCard(8)
-        Try
-            Assert.Empty(ClickInto(Of BaseDGView)(f.TS, "FuJian", Sub(list) Assert.Empty(list.DgView.m_Ds.Tables(0).Rows)))
-        Finally
-            f.Close()
-        End Try
+        ' The other card's list does not show it, and that card's own attachment is stored beside it;
+        ' the first one, changed, keeps its one row.
+        Attach(8, "Add", "发票", 0)
+        Attach(7, "Edit", "合同二", 1)
+        Assert.Equal({"7 合同二", "8 发票"}, BaseFunction.GetDataSet("select FHBillID,FHDescription from BsFuJianGuanLi where FHTempID=991312 order by FHBillID").Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1)).ToArray())
     End Sub
 End Class
