@@ -376,16 +376,21 @@ Partial Public Class CSGroupBox
             Return True
         Else
             Dim FNo As String = GetHeadText("FNo").Trim
-            If m_FID = 0 And FNo <> "" Then
+            ' SetFNo runs before this (here and in the editors): it gives a new bill its m_FID and
+            ' sets m_FNo to the typed number, so the record stored under m_FID tells new from
+            ' reopened, and its number is the one to compare with.
+            Dim Stored As DataTable = GetDataTableParam("select FNo from " & m_TableName & " where FID=@FID", "@FID", m_FID)
+            Dim IsNew As Boolean = Stored.Rows.Count = 0
+            If IsNew And FNo <> "" Then
                 '如果是新建，只检查编号是否存在
                 If CheckFNo(m_TableName, FNo) <> 0 Then
                     ShowMsgBox("数据库已存在与此相同编号的记录，请重新录入", MsgBoxStyle.OkOnly)
                     Return False
                 End If
-            ElseIf m_FID <> 0 And FNo = "" Then
+            ElseIf Not IsNew And FNo = "" Then
                 ShowMsgBox("必须录入编号", MsgBoxStyle.OkOnly)
                 Return False
-            ElseIf m_FID <> 0 And FNo <> m_FNo Then
+            ElseIf Not IsNew AndAlso FNo <> CStr(Stored.Rows(0)("FNo")).Trim Then
                 If CheckFNo(m_TableName, FNo) <> 0 Then
                     ShowMsgBox("数据库已存在与此相同编号的记录，请重新录入", MsgBoxStyle.OkOnly)
                     Return False

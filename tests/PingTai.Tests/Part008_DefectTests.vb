@@ -5,7 +5,7 @@ Imports Pelbenor.PingTai.ElsaNix
 ''' 008's grid editor and head panel as users run them, over the SQL Server stand-in: approvers typed
 ''' into 多级审核's grid (-109) belong to their form's field; a salesperson's code typed into 041's grid
 ''' (10150) is looked up when the user moves on; a form picked for a menu item (-100) stays when the
-''' user leaves the field.
+''' user leaves the field; a bill's number already stored is refused for a new bill and for a reopened one changed to it.
 ''' </summary>
 <Collection("Database")>
 Public Class Part008_DefectTests
@@ -82,5 +82,38 @@ Public Class Part008_DefectTests
             f.Close()
         End Try
         Assert.Equal(1001, CInt(BaseFunction.ExecReturnName("select FTypeID from sysmanu where FParentID=991306", "FTypeID")))
+    End Sub
+
+    <Fact>
+    Public Sub Bill_NewWithAStoredNumberIsRefused_ReopenedSavesUnchangedButNotWithAnotherStoredNumber()
+        BaseFunction.ExecNoReturn("create table T34Bill(FID int primary key, FNo varchar(50))" & vbCrLf & "create table T34BillE(FEID int, FEIndex int, FEItem varchar(50))" & vbCrLf &
+            "insert into BsMaxID(FTable,FID) values('T34Bill',0)" & vbCrLf &
+            "insert into BsTransaction(FID,FNo,FType,FParentID,FFormName,FHeadTable,FEntryTable) values(991341,'991341',-4,1,'单据','T34Bill','T34BillE')" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991341,0,1,'FNo','单号',1)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(991341,0,2,'FID','内码',7,0)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991341,1,1,'FEItem','货品',1)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(991341,1,2,'FEID','单据',7,0)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(991341,1,3,'FEIndex','行号',7,0)")
+        ' A bill (new: fid 0) with the number typed into its box (Nothing: left as it is), saved.
+        Dim Save = Function(fid As Integer, no As String) As List(Of String)
+                       Dim f = OpenEdit(Of BaseTextDG)(991341, fid)
+                       Try
+                           If no IsNot Nothing Then f.SetHeadCtlText("FNo", no)
+                           If fid = 0 Then TypeInto(f.DG, 0, "FEItem", "A01")
+                           Return Click(f.TS, "Save")
+                       Finally
+                           Boxes(Sub() f.Close())
+                       End Try
+                   End Function
+        Const Refused As String = "数据库已存在与此相同编号的记录，请重新录入"
+        Assert.Equal({"保存成功"}, Save(0, "B1"))
+        Assert.Equal({Refused}, Save(0, "B1"))
+        Assert.Equal({"保存成功"}, Save(0, ""))   ' an empty box takes a new number
+        Dim saved = BaseFunction.GetDataSet("select FID,FNo from T34Bill order by FID").Tables(0).Rows
+        Assert.Equal(2, saved.Count)
+        Assert.NotEqual("B1", CStr(saved(1)("FNo")))
+        Assert.Equal({"保存成功"}, Save(CInt(saved(0)("FID")), Nothing))
+        Assert.Equal({Refused}, Save(CInt(saved(0)("FID")), CStr(saved(1)("FNo"))))
+        Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from T34Bill where FNo='B1'"))
     End Sub
 End Class
