@@ -34,6 +34,7 @@ Partial Public Class BaseTextDG
             Else
                 EntrySQL = DG.GetInsertSQL(m_FID)
             End If
+            If EntrySQL = "-1" Then Exit Sub
             Dim SQL As String = HeadSQL
             If Not WasNew Then
                 Dim Back As String = CheckUpdateStoreQty("-", "", True)

@@ -45,7 +45,7 @@ Partial Public Class GalriFen
 
         MustInput = CheckMustInput(True)
         If ((MustInput <> 0) AndAlso (MustInput <> 1)) Then
-            Return ""
+            Return "-1"
         End If
 
         If (Me.m_TableName = "") Then

@@ -374,17 +374,18 @@ Partial Public Class GalriFen
             If i = 0 Then
 
                 ' CheckMustInput results 0 and 1 both pass Rows.Count - 2 here, unlike
-                ' GetInsertUpdateSQL. Any other result yields an empty string.
+                ' GetInsertUpdateSQL. Any other result (and an error) yields "-1", which stops the
+                ' bill's save; "" is a bill with no lines.
                 GetInsertSQL = GetEntrySql(Me.Rows.Count - 2)
             ElseIf i = 1 Then
                 GetInsertSQL = GetEntrySql(Me.Rows.Count - 2)
             Else
-                GetInsertSQL = ""
+                GetInsertSQL = "-1"
             End If
 
 
         Catch ex As Exception
-            GetInsertSQL = ""
+            GetInsertSQL = "-1"
         End Try
     End Function
 

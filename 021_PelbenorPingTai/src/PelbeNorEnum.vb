@@ -90,7 +90,7 @@ Public Class PelbeNorEnum
         ListGrid = 2
         GridList = 1 ' BaseTab (FType -12) wants DgViewCtl list pages: GetControlCSGridView finds only those
         BaseText = 1 ' BaseTextTab (FType -10) links DgViewCtl list pages to its head (FillRelationData, 032 TextTabl)
-        Seven = 4
+        Seven = 2 ' BaseTabToolStrip edits its record in DataGridViewList pages (CsTab.Save, GetGridListCellText)
         TabControl = 1 ' BaseTreeDgTab (FType -11) fills DgViewCtl list pages from the tree's row
     End Enum
 
@@ -247,7 +247,7 @@ Public Class PelbeNorEnum
         AdvancedComboxCls = 3
         AdvancedComboxItem = 3
         基础资料 = 3
-        下拉或编辑列 = 3
+        下拉或编辑列 = 1 ' 008 CheckMustInput: text line columns (1) and dropdowns (3) are missing when empty
         编码下拉或编辑列 = 3
         choiceid = 4
         d_mulselect = 4

@@ -116,4 +116,53 @@ Public Class Part008_DefectTests
         Assert.Equal({Refused}, Save(CInt(saved(0)("FID")), CStr(saved(1)("FNo"))))
         Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from T34Bill where FNo='B1'"))
     End Sub
+
+    <Fact>
+    Public Sub Bill_ARequiredTextLineWithTextSaves_ARefusedLineCheckWritesNothing()
+        BaseFunction.ExecNoReturn("create table T37Bill(FID int primary key, FNo varchar(50))" & vbCrLf & "create table T37BillE(FEID int, FEIndex int, FEItem varchar(50), FEQty decimal(18,2))" & vbCrLf &
+            "insert into BsMaxID(FTable,FID) values('T37Bill',0)" & vbCrLf &
+            "insert into BsTransaction(FID,FNo,FType,FParentID,FFormName,FHeadTable,FEntryTable) values(991371,'991371',-4,1,'单据','T37Bill','T37BillE')" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991371,0,1,'FNo','单号',1)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(991371,0,2,'FID','内码',7,0)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,FMustInput) values(991371,1,1,'FEItem','货品',1,1)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991371,1,2,'FEQty','数量',2)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(991371,1,3,'FEID','单据',7,0)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(991371,1,4,'FEIndex','行号',7,0)")
+        Dim Lines = Function() BaseFunction.GetDataSet("select FEItem from T37BillE order by FEIndex").Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("FEItem"))).ToArray()
+        ' A new bill whose line has text in the required 货品 is saved with it.
+        Dim f = OpenEdit(Of BaseTextDG)(991371, 0)
+        Try
+            f.SetHeadCtlText("FNo", "B1")
+            TypeInto(f.DG, 0, "FEItem", "A01")
+            Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
+        Finally
+            Boxes(Sub() f.Close())
+        End Try
+        Assert.Equal({"A01"}, Lines())
+        Dim fid = CInt(BaseFunction.ExecReturnName("select FID from T37Bill", "FID"))
+        ' Reopened, a second line without its 货品: refused, the stored lines stay and the editor keeps both.
+        f = OpenEdit(Of BaseTextDG)(991371, fid)
+        Try
+            TypeInto(f.DG, 1, "FEQty", "5")
+            f.DG.EndEdit()
+            TypeInto(f.DG, 2, "FEItem", "A03")
+            Assert.Equal({"必须录入第2行的:货品"}, Click(f.TS, "Save"))
+            Assert.Equal("A01|5", f.DG.GetGridCellValue(0, "FEItem") & "|" & f.DG.GetGridCellValue(1, "FEQty"))
+        Finally
+            Boxes(Sub() f.Close())
+        End Try
+        Assert.Equal({"A01"}, Lines())
+        ' A new bill refused the same way is not stored at all.
+        f = OpenEdit(Of BaseTextDG)(991371, 0)
+        Try
+            f.SetHeadCtlText("FNo", "B2")
+            TypeInto(f.DG, 0, "FEQty", "5")
+            f.DG.EndEdit()
+            TypeInto(f.DG, 1, "FEItem", "A02")
+            Assert.Equal({"必须录入第1行的:货品"}, Click(f.TS, "Save"))
+        Finally
+            Boxes(Sub() f.Close())
+        End Try
+        Assert.Equal(1, BaseFunction.ExecReturnRowCount("select * from T37Bill"))
+    End Sub
 End Class
