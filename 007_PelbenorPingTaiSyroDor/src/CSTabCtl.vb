@@ -562,18 +562,23 @@ Public Class CSTabCtl
             End If
         Next
 
-        If m_FID = 0 And FNo <> "" Then
+        ' Save runs SetFNo first: it gives a new record its m_FID and sets m_FNo to the typed
+        ' number, so the record stored under m_FID tells new from reopened, and its number is the
+        ' one to compare with.
+        Dim Stored As DataTable = GetDataTableParam("select FNo from " & m_BsTransactionDs.Tables(0).Rows(0)("FHeadTable") & " where FID=@FID", "@FID", m_FID)
+        Dim IsNew As Boolean = Stored.Rows.Count = 0
+        If IsNew And FNo <> "" Then
             If CheckFNo(m_BsTransactionDs.Tables(0).Rows(0)("FHeadTable"), FNo) <> 0 Then
                 ShowMsgBox("数据库已存在与此相同编号的记录，请重新录入", MsgBoxStyle.OkOnly)
                 Return False
             End If
         End If
 
-        If m_FID <> 0 And FNo = "" Then
+        If Not IsNew And FNo = "" Then
             ShowMsgBox("必须录入编号", MsgBoxStyle.OkOnly)
             Return False
         End If
-        If m_FID <> 0 And FNo <> m_FNo Then  '号码改变了
+        If Not IsNew AndAlso FNo <> CStr(Stored.Rows(0)("FNo")).Trim Then  '号码改变了
             If CheckFNo(m_BsTransactionDs.Tables(0).Rows(0)("FHeadTable"), FNo) <> 0 Then
                 ShowMsgBox("数据库已存在与此相同编号的记录，请重新录入", MsgBoxStyle.OkOnly)
                 Return False

@@ -104,12 +104,12 @@ Public Class DataGridViewList
                 End If
                 Select Case m_HeadColData(i + 1)("ColType")
                     Case ColumnType.d_decimal, ColumnType.d_memo, ColumnType.d_string
-                        Me.Rows(i).Cells("FHValue") = New DataGridViewTextBoxCell
+                        SetValueCell(i, New DataGridViewTextBoxCell)
                     Case ColumnType.d_select, ColumnType.d_mulselect
                         Dim col As New DataGridViewComboBoxCell
                         col.DataSource = m_DsCombo.Tables(m_HeadColData(i + 1)("MapName").ToString())
                         col.DisplayMember = "FName"
-                        Me.Rows(i).Cells("FHValue") = col
+                        SetValueCell(i, col)
                     Case ColumnType.d_check
                         Dim checkColumn As New DataGridViewCheckBoxCell
                         With checkColumn
@@ -119,11 +119,11 @@ Public Class DataGridViewList
                             .ThreeState = False
                             .Value = 0
                         End With
-                        Me.Rows(i).Cells("FHValue") = checkColumn
+                        SetValueCell(i, checkColumn)
                     Case ColumnType.d_datetime
 
                         Dim colDataTime As New Pelbenor.PingTai.DataGridViewDateTime.DataGridViewDateTimeCell
-                        Me.Rows(i).Cells("FHValue") = colDataTime
+                        SetValueCell(i, colDataTime)
 
                 End Select
             Next
@@ -133,6 +133,13 @@ Public Class DataGridViewList
         Catch ex As Exception
             MsgBox(ex.ToString())
         End Try
+    End Sub
+
+    ' Row i's value cell: Mono's cell collection inserts the cell it is set to, so the one it moved
+    ' on is taken out.
+    Private Sub SetValueCell(ByVal i As Integer, ByVal Cell As DataGridViewCell)
+        Me.Rows(i).Cells("FHValue") = Cell
+        If Me.Rows(i).Cells.Count > Me.ColumnCount Then CType(Me.Rows(i).Cells, IList).RemoveAt(Me.Columns("FHValue").Index + 1)
     End Sub
 
     Private Sub SetAlternateChoicesUsingDataSource()

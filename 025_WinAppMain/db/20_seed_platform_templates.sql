@@ -10,7 +10,7 @@
 -- 13 picture). A lookup field is <Field> (SelItemCls = template id, or -105 with SelParentID =
 -- bssubmessage list) plus rows <Field>_<Column> whose SelFieldName is the picked row's column.
 
-delete from BsTemplate where FType in (-105,-108,-109,-117,-118,-123,1111,1114,1142,1143,10020)
+delete from BsTemplate where FType in (-105,-108,-109,-117,-120,-118,-123,1111,1114,1142,1143,10020)
 delete from BsTransaction where FID in (-101,-115,-119,-105,-108,-109,-117,-118,-123,1111,1114,1142,1143,10020)
 GO
 
@@ -134,6 +134,12 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisi
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(1114,0,4,'FText','内容',1,1,1,1,1)
 insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave,FEditType) values(1114,0,5,'FID','内码',7,0,0,1,1,1)
 
+-- -120: the columns of 008 DataGridViewList, the property grid of the tab editor (007 CSTabCtl list
+-- pages): one row a field of the record, its title beside its value.
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-120,0,1,'FHProperty','属性',1,1,1,1,0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-120,0,2,'FHValue','值',1,1,1,0,0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-120,0,3,'FHMapName','字段',1,0,0,1,0)
+insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible,FVisibleEdit,FReadOnly,NeedSave) values(-120,0,4,'FHIndex','序号',7,0,0,1,0)
 -- -117: the attachment manager (附件) that the editors open through ClsPub.ShowFrom with the
 -- bill's FHTempID/FHBillID: a list of BsFuJianGuanLi (the file itself, FHFile, is not listed);
 -- BaseQueryTrans lists that bill's rows, BaseEditTrans gives a new row its keys. FInDb marks the stored

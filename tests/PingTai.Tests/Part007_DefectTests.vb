@@ -100,4 +100,36 @@ Public Class Part007_DefectTests
         Attach(7, "Edit", "合同二", 1)
         Assert.Equal({"7 合同二", "8 发票"}, BaseFunction.GetDataSet("select FHBillID,FHDescription from BsFuJianGuanLi where FHTempID=991312 order by FHBillID").Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1)).ToArray())
     End Sub
+
+    <Fact>
+    Public Sub TreeTabEditor_NewRecordWithAStoredNumberIsRefused_WithNoNumberItTakesANewOne()
+        BaseFunction.ExecNoReturn("create table T37Tab(FID int primary key, FNo varchar(50), FHName varchar(50), FHNamePingYin varchar(50), FParentID int)" & vbCrLf &
+            "insert into T37Tab values(1,'A1','甲','',991381)" & vbCrLf & "insert into BsMaxID(FTable,FID) values('T37Tab',1)" & vbCrLf &
+            "insert into tgroup(FID,FNo,FName,FType,FParentID,FVisible) values(991381,'G1','一组',99138,0,1)")
+        Part007_FormTests.Template(99138, -1, "T37Tab", "", {"0|FID|内码|7", "0|FNo|编号|1", "0|FHName|名称|1", "0|FParentID|组|7"})
+        ' 编辑方式 (set in the designer's -103) other than 0, -140 and -141: 新增 opens the tab editor.
+        BaseFunction.ExecNoReturn("update BsTransaction set FTreeText='全部',FGroupType=99138,FHBillTypeID=1 where FID=99138")
+        Dim f As BaseTreeDG = Part006_DefectTests.OpenTreeAt(99138, 991381)
+        ' A new record, its number and name typed into the editor's fields, saved.
+        Dim AddNew = Function(no As String, name As String) As List(Of String)
+                         Dim shown As List(Of String) = Nothing
+                         Assert.Empty(ClickInto(Of BaseTabToolStrip)(f.TS, "Add",
+                             Sub(t)
+                                 Dim tab = Descendants(t).OfType(Of CSTabCtl)().Single()
+                                 tab.SetGridCellText("FNo", no)
+                                 tab.SetGridCellText("FHName", name)
+                                 shown = Click(t.TS, "Save")
+                             End Sub))
+                         Return shown
+                     End Function
+        Try
+            Assert.Equal({"数据库已存在与此相同编号的记录，请重新录入"}, AddNew("A1", "乙"))
+            Assert.Equal({"保存成功"}, AddNew("", "丙"))
+        Finally
+            f.Close()
+        End Try
+        Dim rows = BaseFunction.GetDataSet("select FNo,FHName from T37Tab order by FID").Tables(0).Rows
+        Assert.Equal({"甲", "丙"}, rows.Cast(Of DataRow)().Select(Function(r) CStr(r("FHName"))).ToArray())
+        Assert.NotEqual("", CStr(rows(1)("FNo")))
+    End Sub
 End Class
