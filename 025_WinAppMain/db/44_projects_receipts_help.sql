@@ -292,7 +292,9 @@ insert into BsSQL(FID,FKey,FFieldName,FSQL) values(1001107,'','','select a.FNo F
  left join (select FEXMBHID,sum(FEGZYS+FEJBSJ) FHZGZSJ,sum(FEAmount) FHGZ from SSGZRZEntry group by FEXMBHID) d on d.FEXMBHID=a.FID where 1=1')
 -- its filter (过滤): the fields a condition can name, each with the column it stands for in that query
 insert into BsSQL(FID,FKey,FFieldName,FSQL) values(1001107,'','FHXMBH','a.FNo'),(1001107,'','FHXMMC','a.FHName'),(1001107,'','FHKHMC','b.FHName'),
- (1001107,'','FHKSSJ','a.FHKSSJ'),(1001107,'','FHJSSJ','a.FHJSSJ')
+ (1001107,'','FHKSSJ','a.FHKSSJ'),(1001107,'','FHJSSJ','a.FHJSSJ'),(1001107,'','FHSRZE','isnull(c.FHSRZE,0)'),(1001107,'','FHCBF','isnull(c.FHCBF,0)'),
+ (1001107,'','FHCLF','isnull(c.FHCLF,0)'),(1001107,'','FHGZ','isnull(d.FHGZ,0)'),(1001107,'','FHZGZSJ','isnull(d.FHZGZSJ,0)'),
+ (1001107,'','FHXMZFY','isnull(c.FHXMZFY,0)+isnull(d.FHGZ,0)'),(1001107,'','FHXMSYKS','isnull(c.FHSRZE,0)-isnull(c.FHXMZFY,0)-isnull(d.FHGZ,0)')
 update BsTemplate set FIsSum=2 where (FType=10120 and MapName='FEJHGS') or (FType=10121 and MapName in ('FEGZYS','FEJBSJ','FEAmount'))
 GO
 

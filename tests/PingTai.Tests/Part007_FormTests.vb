@@ -127,13 +127,13 @@ Partial Public Class Part007_FormTests
 
     ' In the list's modal filter dialog the user writes 并且 <headText> 等于 <value> in the first
     ' line (the field picked from its list) and confirms.
-    Friend Shared Sub FilterBy(list As BaseDGView, headText As String, mapName As String, colType As Integer, value As String)
+    Friend Shared Sub FilterBy(list As BaseDGView, headText As String, mapName As String, colType As Integer, value As String, Optional relation As String = "等于")
         ModalDriver.RunModal(Of Filter)(
             Sub(dlg)
                 Dim grid = CType(dlg.Controls.Find("DG", True)(0), DataGridEdit.GalriFen)
                 ' The logic and relation cells hold the name picked from their lists.
                 grid.Rows(0).Cells("FLuoJi").Value = "并且"
-                grid.Rows(0).Cells("FRe").Value = "等于"
+                grid.Rows(0).Cells("FRe").Value = relation
                 grid.SetGridCellText(0, "HeadText", headText)
                 grid.SetGridCellText(0, "FValue", value)
                 grid.SetGridCellText(0, "MapName", mapName)

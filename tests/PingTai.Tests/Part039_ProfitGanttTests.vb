@@ -70,7 +70,7 @@ Public Class Part039_ProfitGanttTests
     End Function
 
     <Fact>
-    Public Sub ProfitQuery_FilterByProjectNumberListsThatProjectOnlyWithItsFigures()
+    Public Sub ProfitQuery_FilterByProjectNumberOrByAFigureListsThatProjectOnlyWithItsFigures()
         Log(1, 6, 50)
         Dim f = OpenForm(Of BaseDGView)(1001107)
         Try
@@ -78,6 +78,9 @@ Public Class Part039_ProfitGanttTests
             Assert.Equal({"P001"}, f.DgView.m_Ds.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("FHXMBH"))).ToArray())
             Dim row As DataRow = f.DgView.m_Ds.Tables(0).Rows(0)
             Assert.Equal(P001Figures, Figures(Function(c) row(c)))
+            ' A condition on a figure: only P001 has an income over 10000.
+            Part007_FormTests.FilterBy(f, "收入总额", "FHSRZE", 2, "10000", "大于")
+            Assert.Equal({"P001"}, f.DgView.m_Ds.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("FHXMBH"))).ToArray())
         Finally
             f.Close()
         End Try
