@@ -55,6 +55,7 @@ Public Class Part010_MailTests
     Private ReadOnly m_Mail As MailServerFixture
     Private m_Main As frmMain
     Private ReadOnly m_Context As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
+    Private ReadOnly m_AutoInstall As Boolean = WindowsFormsSynchronizationContext.AutoInstall
 
     Public Sub New(db As DatabaseFixture, mail As MailServerFixture)
         m_Mail = mail
@@ -67,6 +68,7 @@ Public Class Part010_MailTests
             m_Main.Dispose()
         End If
         Threading.SynchronizationContext.SetSynchronizationContext(m_Context)
+        WindowsFormsSynchronizationContext.AutoInstall = m_AutoInstall
         MyBase.Dispose()
     End Sub
 
@@ -77,10 +79,37 @@ Public Class Part010_MailTests
             "@fid", fid, "@name", account & "@pingtai.local", "@pop", m_Mail.Pop3Port, "@acc", account, "@pwd", password, "@smtp", m_Mail.SmtpPort)
     End Sub
 
+    ' The program's UI thread context (WindowsFormsSynchronizationContext) for the test's thread. Mono's posts through
+    ' one control made on the thread that first used that class, which need not be the test's; this one posts through
+    ' a control of the test's thread, so the test's DoEvents runs the job's end as the program's message loop does.
+    ' Mono puts its own in place whenever a control is made, unless AutoInstall is off.
+    Private Class TestThreadContext
+        Inherits Threading.SynchronizationContext
+        Private ReadOnly m_Control As New Control()
+
+        Public Sub New()
+            m_Control.CreateControl()
+            Dim unused = m_Control.Handle
+        End Sub
+
+        Public Overrides Sub Post(d As Threading.SendOrPostCallback, state As Object)
+            m_Control.BeginInvoke(d, state)
+        End Sub
+
+        Public Overrides Sub Send(d As Threading.SendOrPostCallback, state As Object)
+            m_Control.Invoke(d, state)
+        End Sub
+
+        Public Overrides Function CreateCopy() As Threading.SynchronizationContext
+            Return Me
+        End Function
+    End Class
+
     ' The main window as a plain login builds it; its menu item 邮件 opens the mail screen. As on the program's
     ' UI thread, the mail jobs report back through this thread's message loop (not the test runner's threads).
     Private Function OpenMailScreen() As MailListForm
-        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        WindowsFormsSynchronizationContext.AutoInstall = False
+        Threading.SynchronizationContext.SetSynchronizationContext(New TestThreadContext())
         m_Main = MainWindow(False)
         Dim item = FindItem(m_Main.Menu.MenuItems, "920001")
         Assert.Equal("邮件", item.Text)
