@@ -283,18 +283,17 @@ insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,NeedSave,Visi
  (1001107,0,11,'FHXMZFY','项目总费用',2,0,1,1,'','',0,''),(1001107,0,12,'FHXMSYKS','项目盈亏',2,0,1,1,'','',0,'')
 -- the report's own list (Refresh, 过滤): the projects with the figures its quick find gives (the same sums of
 -- the expense lines and the work logs, per project)
-insert into BsSQL(FID,FKey,FFieldName,FSQL) values(1001107,'','','select a.FNo FHXMBH,a.FHName FHXMMC,b.FHName FHKHMC,a.FHKSSJ,a.FHJSSJ,
+insert into BsSQL(FID,FKey,FFieldName,FSQL) values(1001107,'','','select * from (select a.FNo FHXMBH,a.FHName FHXMMC,b.FHName FHKHMC,a.FHKSSJ,a.FHJSSJ,
  isnull(c.FHSRZE,0) FHSRZE,isnull(c.FHCBF,0) FHCBF,isnull(c.FHCLF,0) FHCLF,isnull(d.FHZGZSJ,0) FHZGZSJ,isnull(d.FHGZ,0) FHGZ,
  isnull(c.FHXMZFY,0)+isnull(d.FHGZ,0) FHXMZFY,isnull(c.FHSRZE,0)-isnull(c.FHXMZFY,0)-isnull(d.FHGZ,0) FHXMSYKS,a.FID
  from SSXMGL a left join bscust b on a.FHKHBHID=b.FID
  left join (select FHXMBHID,sum(FHInQty) FHSRZE,sum(FHOutQty) FHXMZFY,sum(case when FHFYLXID=1000003 then 0 else FHOutQty end) FHCBF,
   sum(case when FHFYLXID=1000003 then FHOutQty else 0 end) FHCLF from SSJYLSXMFYD group by FHXMBHID) c on c.FHXMBHID=a.FID
- left join (select FEXMBHID,sum(FEGZYS+FEJBSJ) FHZGZSJ,sum(FEAmount) FHGZ from SSGZRZEntry group by FEXMBHID) d on d.FEXMBHID=a.FID where 1=1')
--- its filter (过滤): the fields a condition can name, each with the column it stands for in that query
-insert into BsSQL(FID,FKey,FFieldName,FSQL) values(1001107,'','FHXMBH','a.FNo'),(1001107,'','FHXMMC','a.FHName'),(1001107,'','FHKHMC','b.FHName'),
- (1001107,'','FHKSSJ','a.FHKSSJ'),(1001107,'','FHJSSJ','a.FHJSSJ'),(1001107,'','FHSRZE','isnull(c.FHSRZE,0)'),(1001107,'','FHCBF','isnull(c.FHCBF,0)'),
- (1001107,'','FHCLF','isnull(c.FHCLF,0)'),(1001107,'','FHGZ','isnull(d.FHGZ,0)'),(1001107,'','FHZGZSJ','isnull(d.FHZGZSJ,0)'),
- (1001107,'','FHXMZFY','isnull(c.FHXMZFY,0)+isnull(d.FHGZ,0)'),(1001107,'','FHXMSYKS','isnull(c.FHSRZE,0)-isnull(c.FHXMZFY,0)-isnull(d.FHGZ,0)')
+ left join (select FEXMBHID,sum(FEGZYS+FEJBSJ) FHZGZSJ,sum(FEAmount) FHGZ from SSGZRZEntry group by FEXMBHID) d on d.FEXMBHID=a.FID) t where 1=1')
+-- its filter (过滤): the fields a condition can name, each with its column in that query
+insert into BsSQL(FID,FKey,FFieldName,FSQL) values(1001107,'','FHXMBH','t.FHXMBH'),(1001107,'','FHXMMC','t.FHXMMC'),(1001107,'','FHKHMC','t.FHKHMC'),
+ (1001107,'','FHKSSJ','t.FHKSSJ'),(1001107,'','FHJSSJ','t.FHJSSJ'),(1001107,'','FHSRZE','t.FHSRZE'),(1001107,'','FHCBF','t.FHCBF'),(1001107,'','FHCLF','t.FHCLF'),
+ (1001107,'','FHGZ','t.FHGZ'),(1001107,'','FHZGZSJ','t.FHZGZSJ'),(1001107,'','FHXMZFY','t.FHXMZFY'),(1001107,'','FHXMSYKS','t.FHXMSYKS')
 update BsTemplate set FIsSum=2 where (FType=10120 and MapName='FEJHGS') or (FType=10121 and MapName in ('FEGZYS','FEJBSJ','FEAmount'))
 GO
 

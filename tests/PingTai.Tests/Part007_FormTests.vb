@@ -125,7 +125,7 @@ Partial Public Class Part007_FormTests
         End Try
     End Sub
 
-    ' In the list's modal filter dialog the user writes 并且 <headText> 等于 <value> in the first
+    ' In the list's modal filter dialog the user writes 并且 <headText> <relation> <value> in the first
     ' line (the field picked from its list) and confirms.
     Friend Shared Sub FilterBy(list As BaseDGView, headText As String, mapName As String, colType As Integer, value As String, Optional relation As String = "等于")
         ModalDriver.RunModal(Of Filter)(

@@ -84,16 +84,22 @@ Public Class Part008_DefectTests
         Assert.Equal(1001, CInt(BaseFunction.ExecReturnName("select FTypeID from sysmanu where FParentID=991306", "FTypeID")))
     End Sub
 
+    ' Bill template <id> over tables <table>/<table>E, numbered from BsMaxID: head 单号; lines 货品 (必录 text) and 数量.
+    Private Shared Sub SeedBill(id As Integer, table As String)
+        BaseFunction.ExecNoReturn("create table " & table & "(FID int primary key, FNo varchar(50))" & vbCrLf & "create table " & table & "E(FEID int, FEIndex int, FEItem varchar(50), FEQty decimal(18,2))" & vbCrLf &
+            "insert into BsMaxID(FTable,FID) values('" & table & "',0)" & vbCrLf &
+            "insert into BsTransaction(FID,FNo,FType,FParentID,FFormName,FHeadTable,FEntryTable) values(" & id & ",'" & id & "',-4,1,'单据','" & table & "','" & table & "E')" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(" & id & ",0,1,'FNo','单号',1)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(" & id & ",0,2,'FID','内码',7,0)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,FMustInput) values(" & id & ",1,1,'FEItem','货品',1,1)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(" & id & ",1,2,'FEQty','数量',2)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(" & id & ",1,3,'FEID','单据',7,0)" & vbCrLf &
+            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(" & id & ",1,4,'FEIndex','行号',7,0)")
+    End Sub
+
     <Fact>
     Public Sub Bill_NewWithAStoredNumberIsRefused_ReopenedSavesUnchangedButNotWithAnotherStoredNumber()
-        BaseFunction.ExecNoReturn("create table T34Bill(FID int primary key, FNo varchar(50))" & vbCrLf & "create table T34BillE(FEID int, FEIndex int, FEItem varchar(50))" & vbCrLf &
-            "insert into BsMaxID(FTable,FID) values('T34Bill',0)" & vbCrLf &
-            "insert into BsTransaction(FID,FNo,FType,FParentID,FFormName,FHeadTable,FEntryTable) values(991341,'991341',-4,1,'单据','T34Bill','T34BillE')" & vbCrLf &
-            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991341,0,1,'FNo','单号',1)" & vbCrLf &
-            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(991341,0,2,'FID','内码',7,0)" & vbCrLf &
-            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991341,1,1,'FEItem','货品',1)" & vbCrLf &
-            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(991341,1,2,'FEID','单据',7,0)" & vbCrLf &
-            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(991341,1,3,'FEIndex','行号',7,0)")
+        SeedBill(991341, "T34Bill")
         ' A bill (new: fid 0) with the number typed into its box (Nothing: left as it is), saved.
         Dim Save = Function(fid As Integer, no As String) As List(Of String)
                        Dim f = OpenEdit(Of BaseTextDG)(991341, fid)
@@ -119,15 +125,7 @@ Public Class Part008_DefectTests
 
     <Fact>
     Public Sub Bill_ARequiredTextLineWithTextSaves_ARefusedLineCheckWritesNothing()
-        BaseFunction.ExecNoReturn("create table T37Bill(FID int primary key, FNo varchar(50))" & vbCrLf & "create table T37BillE(FEID int, FEIndex int, FEItem varchar(50), FEQty decimal(18,2))" & vbCrLf &
-            "insert into BsMaxID(FTable,FID) values('T37Bill',0)" & vbCrLf &
-            "insert into BsTransaction(FID,FNo,FType,FParentID,FFormName,FHeadTable,FEntryTable) values(991371,'991371',-4,1,'单据','T37Bill','T37BillE')" & vbCrLf &
-            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991371,0,1,'FNo','单号',1)" & vbCrLf &
-            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(991371,0,2,'FID','内码',7,0)" & vbCrLf &
-            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,FMustInput) values(991371,1,1,'FEItem','货品',1,1)" & vbCrLf &
-            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType) values(991371,1,2,'FEQty','数量',2)" & vbCrLf &
-            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(991371,1,3,'FEID','单据',7,0)" & vbCrLf &
-            "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,ColType,Visible) values(991371,1,4,'FEIndex','行号',7,0)")
+        SeedBill(991371, "T37Bill")
         Dim Lines = Function() BaseFunction.GetDataSet("select FEItem from T37BillE order by FEIndex").Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("FEItem"))).ToArray()
         ' A new bill whose line has text in the required 货品 is saved with it.
         Dim f = OpenEdit(Of BaseTextDG)(991371, 0)
