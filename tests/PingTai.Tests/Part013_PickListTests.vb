@@ -285,9 +285,12 @@ Friend Module ModalDriver
                                   If Not card.IsDisposed AndAlso card.Visible Then card.Close()
                               End Sub
         tick.Start()
+        ' As in RunModal: a click that open makes through Boxes leaves the awaited form to this tick.
+        m_Awaited.Add(GetType(T))
         Try
             open()
         Finally
+            m_Awaited.Remove(GetType(T))
             tick.Dispose()
         End Try
         If failure IsNot Nothing Then Throw New Exception("in the " & GetType(T).Name, failure)
