@@ -2,6 +2,7 @@ using System;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
+using System.Text.RegularExpressions;
 using Kingthy.Mail;
 
 namespace Pelbenor.PingTai.GarneVan
@@ -179,7 +180,24 @@ namespace Pelbenor.PingTai.GarneVan
                 lstAttachment.Visible = false;
             }
             lblSubject.Text = m_MailMessage.Subject;
-            br.DocumentText = m_MailMessage.GetBody("text/html");
+            br.DocumentText = StripActiveContent(m_MailMessage.GetBody("text/html"));
+        }
+
+        private static string StripActiveContent(string html)
+        {
+            if (string.IsNullOrEmpty(html))
+            {
+                return html;
+            }
+            html = Regex.Replace(html, @"<(script|object|applet|iframe)\b[\s\S]*?</\1\s*>", string.Empty, RegexOptions.IgnoreCase);
+            html = Regex.Replace(html, @"</?(script|object|embed|applet|iframe|frame|frameset)\b[^>]*>", string.Empty, RegexOptions.IgnoreCase);
+            // Handlers, script addresses and CSS expressions are taken out of the markup only, so the mail's text stays as written.
+            return Regex.Replace(html, @"<style\b[\s\S]*?</style\s*>|<[^>]*>", markup =>
+            {
+                string tag = Regex.Replace(markup.Value, @"\s+on\w+\s*=\s*(""[^""]*""|'[^']*'|[^\s>]+)", string.Empty, RegexOptions.IgnoreCase);
+                tag = Regex.Replace(tag, @"(java|vb)script\s*:", string.Empty, RegexOptions.IgnoreCase);
+                return Regex.Replace(tag, @"expression\s*\(", "(", RegexOptions.IgnoreCase);
+            }, RegexOptions.IgnoreCase);
         }
 
         private string CreateFakeFile(string fileName)
