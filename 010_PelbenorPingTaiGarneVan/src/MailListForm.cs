@@ -113,9 +113,12 @@ namespace Pelbenor.PingTai.GarneVan
 			Util.AddButton(tsMain, "删除", "delmail", PelbeNorEnum.PelbeNorStripButton.DropNull, String.Empty,"delete.bmp");
 			Util.AddButton(tsMain, "邮箱设置", "mailaddr", PelbeNorEnum.PelbeNorStripButton.DropNull, String.Empty,"configure.bmp");
 		}
+		//邮件列表来源节点
+		TreeNode m_headerNode = null;
 		//选择邮箱
 		void tvMailAddr_AfterSelect(object sender, TreeViewEventArgs e)
 		{
+			if (!(e.Node is MailAddrTreeNode)) m_headerNode = e.Node;
 			RefreshMailHeader(e.Node);
 		}
 		//刷新邮件list
@@ -193,7 +196,12 @@ namespace Pelbenor.PingTai.GarneVan
 				var sql = "delete from t_MailBody where FID = {0}\n delete from t_RecvMail_Data where FID = {0} \n delete from t_MailAttachment where FID = {0} ";
  				sql = string.Format(sql,key);
  				BaseFunction.ExecNoReturn(sql);
- 				RefreshMailHeader(tvMailAddr.SelectedNode);	
+ 				if (m_headerNode != null && m_headerNode.TreeView == tvwCust)
+ 					tvwCust_AfterSelect(tvwCust, new TreeViewEventArgs(m_headerNode));
+ 				else if (m_headerNode != null && m_headerNode.TreeView == tvMailAddr)
+ 					RefreshMailHeader(m_headerNode);
+ 				else
+ 					RefreshMailHeader(tvMailAddr.SelectedNode);	
 			}
 		}
 		//获取选择的邮件
@@ -305,6 +313,7 @@ namespace Pelbenor.PingTai.GarneVan
 			// Top-level customer nodes load nothing. Folder nodes read the address from the
 			// parent's DataRow tag.
 			if (e.Node.Parent == null) return;
+			m_headerNode = e.Node;
 			var parentData = e.Node.Parent.Tag as DataRow;
 			var strMailAddress = Util.ToC(parentData["FHMail"]);
 			if (e.Node.Name == "接收"){
