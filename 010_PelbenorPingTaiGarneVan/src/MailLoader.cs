@@ -107,7 +107,7 @@ namespace Pelbenor.PingTai.GarneVan
                 // The customer IDs from the first query are used as parent IDs. The left join
                 // drops customers already recorded as sent (flag 1) for this mail. Customers with
                 // no mail address are skipped.
-                sqlReadAll = string.Format(@"select t1.FID,t1.FHName,t1.FHMail from bsCust t1 
+                sqlReadAll = string.Format(@"select t1.FID,t1.FNo,t1.FHName,t1.FHMail from bsCust t1 
  LEFT JOIN t_mailbcclist t2 on t1.FID = t2.FCustID and t2.FSendFlag = 1 and t2.FID = {1} 
  where t2.FID is null and t1.FParentID in ({0}) and t1.FHMail <> '' ", inSQL, mailID);
 

@@ -95,7 +95,7 @@ namespace Pelbenor.PingTai.GarneVan
                                         }
                                         // A batch is sent once it holds 26 addresses, or at the
                                         // last row so the remainder is not lost.
-                                        if (bccAddrList.Count > 25 || i == (bccList.Rows.Count - 1))
+                                        if (bccAddrList.Count > 0 && (bccAddrList.Count > 25 || i == (bccList.Rows.Count - 1)))
                                         {
                                             ReportNormalStatus(10 + ((int)(((float)index / (float)sendMail.Rows.Count) * 80)), string.Format("正发送第{0}封邮件,共{1}封.群发{2} - {3}客户", index, sendMail.Rows.Count, lastProcessIndex + 1, i + 1));
 

@@ -211,6 +211,34 @@ Public Class Part010_MailTests
     End Sub
 
     <Fact>
+    Public Sub Mail_to_a_customer_group_with_no_valid_address_reports_the_customer_and_sends_no_copy()
+        BaseFunction.ExecNoReturn("insert into tgroup(FID,FNo,FName,FType,FParentID) values(920011,'02','退信',1001,0)" & vbCrLf &
+            "insert into bscust(FID,FNo,FHName,FParentID,FHMail) values(920003,'M003','客户丙',920011,'kehu3')")
+        Try
+            Dim screen = OpenMailScreen()
+            Pick(screen, "sales@pingtai.local")
+            Dim tsMain = Part(Of ToolStrip)(screen, "tsMain")
+            RunTask(tsMain, "sycmail")
+            ModalDriver.Watch(Sub() Press(tsMain, "newmail"))
+            Dim compose = Application.OpenForms.OfType(Of SendMailForm)().Single()
+            ModalDriver.RunModal(Of SelectCustTreeListForm)(
+                Sub(dlg)
+                    Part(Of TreeView)(dlg, "tvwCust").Nodes.Cast(Of TreeNode)().Single(Function(n) n.Text = "02(退信)").Checked = True
+                    Press(Part(Of ToolStrip)(dlg, "toolStrip1"), "select")
+                End Sub, Sub() Press(Part(Of ToolStrip)(compose, "TS"), "CustList"))
+            Part(Of CaptionTextBox)(compose, "txtMailSubject").Text = "通知 " & Guid.NewGuid().ToString("N").Substring(0, 8)
+            Part(Of Control)(compose, "txtBody").Text = "<p>放假。</p>"
+            Dim lines = RunTask(Part(Of ToolStrip)(compose, "TS"), "Send")
+            Assert.Contains("发送邮件任务失败,邮箱sales@pingtai.local: 客户:M003(客户丙)的emailkehu3无效.", lines)
+            Assert.Contains(lines, Function(l) l.StartsWith("发送邮件任务完成,邮箱sales@pingtai.local"))
+            ' The group mail's 收件人 is the mailbox itself: with no blind copy left, nothing goes out, not even to it.
+            Assert.Contains("收取邮件任务完成,邮箱sales@pingtai.local: 没有新邮件", RunTask(tsMain, "sycmail"))
+        Finally
+            BaseFunction.ExecNoReturn("delete from bscust where FID=920003" & vbCrLf & "delete from tgroup where FID=920011")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Mail_already_received_is_skipped_by_its_UID()
         AddMailbox(920101, "kehu1", "kehu1")
         Dim subject = "对账 " & Guid.NewGuid().ToString("N").Substring(0, 8)
