@@ -72,14 +72,14 @@ namespace Pelbenor.PingTai.GarneVan
 
 
             // The queue is read on the worker thread and filled from the UI thread through AddTask
-            // without any locking.
+            // under a lock on the queue.
             while (m_taskQueue.Count > 0)
             {
                 // 先检测是否取消
                 if (Worker.CancellationPending)
                 {
                     // clear queue
-                    m_taskQueue.Clear();
+                    lock (m_taskQueue) { m_taskQueue.Clear(); }
                     // A cancel drops every queued task, not just the current one, and marks the
                     // run as cancelled.
                     e.Cancel = true;
@@ -87,7 +87,8 @@ namespace Pelbenor.PingTai.GarneVan
                 }
 
                 // 开始工作啦
-                ITaskRunner task = m_taskQueue.Dequeue();
+                ITaskRunner task;
+                lock (m_taskQueue) { task = m_taskQueue.Dequeue(); }
                 // Tasks run one after another on the same thread, so a long mail job holds up
                 // every task after it.
                 task.DoTask(Worker, e);
@@ -109,7 +110,7 @@ namespace Pelbenor.PingTai.GarneVan
         public void AddTask(ITaskRunner taskRunner)
         {
             // 添加到queue里面, 工作线程从queue里面取任务
-            m_taskQueue.Enqueue(taskRunner);
+            lock (m_taskQueue) { m_taskQueue.Enqueue(taskRunner); }
         }
 
         /// <summary>
