@@ -24,6 +24,7 @@ namespace FlowCtl
             Bitmap bitmap = new Bitmap(image);
 
             Color transparentColor = bitmap.GetPixel(1, 1);
+            bitmap.Dispose();
 
             ColorMap colorMap = new ColorMap();
 
@@ -39,6 +40,7 @@ namespace FlowCtl
             // The source rectangle uses the destination size, so nothing is scaled. A width larger
             // than the image reads beyond its edge instead of stretching it.
             g.DrawImage(image, destRect, 0, 0, width, height, GraphicsUnit.Pixel, attributes);
+            attributes.Dispose();
         }
     }
 }
