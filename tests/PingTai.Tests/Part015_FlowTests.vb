@@ -3,10 +3,14 @@ Imports FlowCtl
 
 ''' <summary>
 ''' 015 FlowCtl: the flow designer opened from the show control, and clicks on the tiles shown.
-''' No database: the tiles live in the show control's collection (LoadFromDB/ShowFlow/Save need
-''' the SQL Server stand-in).
+''' The tiles live in the show control's collection; LoadFromDB and the designer's 保存 use the
+''' SQL Server stand-in (t_subFunc).
 ''' </summary>
+<Collection("Database")>
 Public Class Part015_FlowTests
+    Public Sub New(db As DatabaseFixture)
+        PelbeNorEnum.g_ConnString = db.ConnString
+    End Sub
 
     ' Opens the designer from the show control as frmFlowChar's button does, runs work on it
     ' once it is up, and closes it.
@@ -122,5 +126,25 @@ Public Class Part015_FlowTests
                              Press(f, "toolBefore")
                          End Sub)
         Assert.Equal(New Integer() {0, 1}, {b.index, a.index})
+    End Sub
+
+    <Fact>
+    Public Sub Saving_a_moved_tile_keeps_the_stored_order_of_the_group()
+        BaseFunction.ExecNoReturn("delete from t_subFunc where FGroupID=991501" & vbCrLf &
+            "insert into t_subFunc(FID,FName,FLeft,FTop,FWidth,FHeight,FFontName,FFontSize,FGroupID,FIndex) values(newid(),'下单',20,20,160,20,'宋体',10,991501,1)" & vbCrLf &
+            "insert into t_subFunc(FID,FName,FLeft,FTop,FWidth,FHeight,FFontName,FFontSize,FGroupID,FIndex) values(newid(),'发货',20,100,160,20,'宋体',10,991501,2)")
+        Dim show As New FlowShow()
+        show.LoadFromDB(PelbeNorEnum.g_ConnString, 991501)
+        InDesigner(show, Sub(f)
+                             Dim pic As Control = Find(f, "picFlow")
+                             Mouse(pic, "OnMouseDown", 30, 105)
+                             Mouse(pic, "OnMouseMove", 60, 145)
+                             Mouse(pic, "OnMouseUp", 60, 145)
+                             Press(f, "toolSave")
+                         End Sub)
+        ' Both tiles are saved (selecting one marks it too): the moved one at its new place, each in its stored order.
+        Dim saved = BaseFunction.GetDataTable("select FIndex,FTop from t_subFunc where FGroupID=991501 order by FTop").Rows.Cast(Of DataRow)()
+        Assert.Equal({1, 2}, saved.Select(Function(r) CInt(r("FIndex"))).ToArray())
+        Assert.Equal(140, CInt(saved.Last()("FTop")))
     End Sub
 End Class

@@ -95,6 +95,7 @@ namespace FlowCtl
             subFunc.dbStatus = ENU_DBStatus.NoChanged;
             subFunc.Name = (string)subFuncRow["FName"];
             subFunc.MenuID = (int)subFuncRow["FMenuID"];
+            subFunc.index = (int)subFuncRow["FIndex"];
 
             // A null image column leaves Image unset. Bytes that cannot be decoded are only
             // logged, and the tile still loads with no picture.
