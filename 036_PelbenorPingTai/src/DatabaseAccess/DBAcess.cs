@@ -322,9 +322,8 @@ namespace Pelbenor.PingTai.DatabaseAccess
             myConn = new System.Data.SqlClient.SqlConnection(myConnection);
             myDataAdapter = new System.Data.SqlClient.SqlDataAdapter();
             myDataAdapter.SelectCommand = new System.Data.SqlClient.SqlCommand(mySelectQuery, myConn);
+            System.Data.SqlClient.SqlCommandBuilder myCommandBuilder = new System.Data.SqlClient.SqlCommandBuilder(myDataAdapter);
             myConn.Open();
-            myDataSet = new System.Data.DataSet();
-            myDataAdapter.Fill(myDataSet);
             myDataAdapter.Update(myDataSet, myTableName);
             myConn.Close();
             return myDataSet;
