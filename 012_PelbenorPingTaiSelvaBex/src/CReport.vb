@@ -69,11 +69,11 @@ Public Class CReport
         End If
     End Sub
 
-    ' Amounts (column types 2 and 4) rounded to FDec places, dates (6) as yyyy-MM-dd, the rest as they are.
+    ' Amounts (decimal text and dropdown columns) rounded to FDec places, dates as yyyy-MM-dd, the rest as they are.
     Private Function CellText(ByVal FValue As Object, ByVal ColType As Object, ByVal FDec As Object) As Object
         If FValue Is Nothing OrElse FValue.ToString = "" Then Return ""
-        If Val(ColType) = 2 Or Val(ColType) = 4 Then Return RoundDec(Val(FValue.ToString), Val(FDec))
-        If Val(ColType) = 6 AndAlso IsDate(FValue) Then Return Format(CDate(FValue), "yyyy-MM-dd")
+        If Val(ColType) = PelbeNorEnum.ColumnType.TextBoxDecimal Or Val(ColType) = PelbeNorEnum.ColumnType.ComBoxDecimal Then Return RoundDec(Val(FValue.ToString), Val(FDec))
+        If Val(ColType) = PelbeNorEnum.ColumnType.DatePick AndAlso IsDate(FValue) Then Return Format(CDate(FValue), "yyyy-MM-dd")
         Return FValue
     End Function
 
