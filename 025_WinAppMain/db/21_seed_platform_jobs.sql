@@ -1,4 +1,4 @@
--- Rows the jobs of the built parts need on a new data file (issue 15).
+-- Rows the jobs of the built parts need on a new data file.
 -- 040 event functions: the catalogue PTBaseFunction of 1142 (tree groups tgroup FType 1142) holds
 -- both the functions of CalsaVan.PublicEventFunction.EventFunction (FHFuncName) and the events the
 -- 007 forms raise (FNo = event name); a PTBaseFunctionExec row (1143) names one of each by FID.
