@@ -104,7 +104,7 @@ Namespace Global.CalsaVan.PingTai.SoftTools
             Select Case FType
                 Case -1
                     ListEvent = "BaseTreeDGEvnet"
-                    EditEvent = IIf(FHBillTypeID = -141, "BaseTextEvent", IIf(FHBillTypeID = -140 Or FHBillTypeID = 0, "BaseDGEvent", "BaseTextEvent"))
+                    EditEvent = IIf(FHBillTypeID = -140 Or FHBillTypeID = 0, "BaseDGEvent", "BaseTextEvent")
                 Case -2
                     ListEvent = "BaseDGViewEvent" : EditEvent = "BaseDGEvent"
                 Case -3
