@@ -93,10 +93,10 @@ Public Class BaseDGViewEvent
                     End If
 
                     Dim f As New frmSizeColor
-                    ' The grid row index is used directly as the m_Ds row index, so both only line
-                    ' up while the grid shows rows in table order.
-                    f.m_FID = CInt(m_trans.m_Bill.m_Ds.Tables(0).Rows(m_trans.m_Bill.DG.CurrentCell.RowIndex)("FItemNoID"))
-                    f.m_FStID = CInt(m_trans.m_Bill.m_Ds.Tables(0).Rows(m_trans.m_Bill.DG.CurrentCell.RowIndex)("FStNoID"))
+                    ' The ids are read from the current grid row's cells, so they follow the
+                    ' grid's sort and filter.
+                    f.m_FID = CInt(m_trans.m_Bill.DG.GetGridCurrentRowCellValue("FItemNoID"))
+                    f.m_FStID = CInt(m_trans.m_Bill.DG.GetGridCurrentRowCellValue("FStNoID"))
                     f.ShowDialog()
                 End If
             End If
@@ -128,7 +128,7 @@ Public Class BaseDGViewEvent
 
                 '冲销 出的
                 StrSql += vbCrLf + "update a set a.FQty=a.FQty-b.FEQty, a.FAmount=a.FAmount-b.FAmout from fzstoreqty a,"
-                StrSql += vbCrLf + "(select c.FHStNoID,d.FEItemNoID,d.FESize,d.FEColorNoID,sum(d.FEQty) FEQty,sum(d.FEQty*d.FEPrice) FAmout  from FZPanDian a,FZPanDianEntry b,FZOutStoreEx c,FZOutStoreExEntry d"
+                StrSql += vbCrLf + "(select c.FHStNoID,d.FEItemNoID,d.FESize,d.FEColorNoID,sum(d.FEQty) FEQty,sum(d.FEQty*d.FEStPrice) FAmout  from FZPanDian a,FZPanDianEntry b,FZOutStoreEx c,FZOutStoreExEntry d"
                 StrSql += vbCrLf + "where(a.fid = b.feid And a.fid =  #FID# And c.fid = d.feid And c.FHStNoID = a.FHStNoID And b.FEItemNoID = d.FEItemNoID And b.FESize = d.FESize And b.FEColorNoID = d.FEColorNoID)"
                 StrSql += vbCrLf + "group by c.FHStNoID,d.FEItemNoID,d.FESize,d.FEColorNoID) b where a.fid=b.FEItemNoID and a.FStID=b.FHStNoID and a.FSizeID=b.FESize and a.FColorID=b.FEColorNoID "
 
