@@ -52,9 +52,14 @@ Public Class TextDgEvent
                     ' and 2 give 10.
                     m_trans.m_Bill.SetHeadCtlText("FHHeJi", BaseFunction.RoundDec(AllQty, 0))
                    
-                    ' The amount is the quantity times the header price, to 2 decimals. For
+                    ' Except on the transfer bill, which sums its FEXSJE column, the amount is the
+                    ' quantity times the header price, to 2 decimals. For
                     ' example, 10 × 12.5 = 125.00. A price that Val cannot read counts as 0.
-                    m_trans.m_Bill.SetHeadCtlText("FHAmount", BaseFunction.RoundDec(AllQty * Val(m_trans.m_Bill.GetHeadText("FHItemNo_FHPrice")), 2))
+                    If m_trans.m_Bill.m_TempID = 10100 Then
+                        m_trans.m_Bill.SetHeadCtlText("FHAmount", m_trans.m_Bill.Dg.SumOneColumnData("FEXSJE").ToString)
+                    Else
+                        m_trans.m_Bill.SetHeadCtlText("FHAmount", BaseFunction.RoundDec(AllQty * Val(m_trans.m_Bill.GetHeadText("FHItemNo_FHPrice")), 2))
+                    End If
 
                 End If
             End If
@@ -398,8 +403,8 @@ Public Class TextDgEvent
                             End If
                             
                         Next
-                        m_trans.m_Bill.Dg.SetGridCurrentRowCellText("FEXXJ", TotalQty.ToString)
-                        m_trans.m_Bill.Dg.SetGridCurrentRowCellText("FEXSJE", (TotalQty * Val(m_trans.m_Bill.Dg.GetGridCurrentRowCellValue("FEXSDJ"))).ToString)
+                        m_trans.m_Bill.Dg.SetGridCellText(e.RowIndex, "FEXXJ", TotalQty.ToString)
+                        m_trans.m_Bill.Dg.SetGridCellText(e.RowIndex, "FEXSJE", (TotalQty * Val(m_trans.m_Bill.Dg.GetGridCellValue(e.RowIndex, "FEXSDJ"))).ToString)
 
                         
                         m_trans.m_Bill.SetHeadCtlText("FHHeJi", BaseFunction.RoundDec(AllQty, 0))
@@ -452,7 +457,7 @@ Public Class TextDgEvent
                     End If
                 End If
             End If
-            ' The row quantity comes from the edited row but is written to the current row. The
+            ' The row quantity comes from the edited row and is written back to that row. The
             ' amount uses the row price FEItemNo_FEPrice rounded to whole units, and the header
             ' amount keeps 2 decimals.
             If m_trans.m_Bill.m_TempID = 10090 Or m_trans.m_Bill.m_TempID = 10222 Then
@@ -466,8 +471,8 @@ Public Class TextDgEvent
                             AllQty += m_trans.m_Bill.Dg.GetGridCellValue(e.RowIndex, m_trans.m_Bill.Dg.m_HeadCol(j)("MapName"))
                         End If
                     Next
-                    m_trans.m_Bill.Dg.SetGridCurrentRowCellText("FEXJQty", RoundDec(AllQty, 0).ToString)
-                    m_trans.m_Bill.Dg.SetGridCurrentRowCellText("FEAmount", RoundDec(AllQty * Val(m_trans.m_Bill.Dg.GetGridCurrentRowCellValue("FEItemNo_FEPrice")), 0).ToString)
+                    m_trans.m_Bill.Dg.SetGridCellText(e.RowIndex, "FEXJQty", RoundDec(AllQty, 0).ToString)
+                    m_trans.m_Bill.Dg.SetGridCellText(e.RowIndex, "FEAmount", RoundDec(AllQty * Val(m_trans.m_Bill.Dg.GetGridCellValue(e.RowIndex, "FEItemNo_FEPrice")), 0).ToString)
 
                     '计算出明细币
 

@@ -204,6 +204,29 @@ Public Class Part001_StockTests
     End Sub
 
     <Fact>
+    Public Sub TransferLineDeleted_HeadAmountIsTheSumOfTheRemainingLineAmounts()
+        Dim f = OpenEdit(Of BaseTextDG)(10100, 0)
+        Try
+            SetStore(f, "FHStNoChu", "FHStNoIDChu", S01)
+            ' Two lines at 10 each, typed in: 4 red M (40) and 2 black L (20).
+            Line(f, 0, FZ001, Red)
+            Line(f, 1, FZ001, Black)
+            Part008_DefectTests.TypeInto(f.DG, 0, "FEXSDJ", "10")
+            Part008_DefectTests.TypeInto(f.DG, 0, "FESize_" & SizeM, "4")
+            Part008_DefectTests.TypeInto(f.DG, 1, "FEXSDJ", "10")
+            Part008_DefectTests.TypeInto(f.DG, 1, "FESize_" & SizeL, "2")
+            ModalDriver.Watch(Sub() f.DG.CurrentCell = f.DG.Rows(1).Cells("FEColorNo"))
+            Assert.Equal(60, Val(f.GetHeadText("FHAmount")))
+            ' The black line is deleted: the head keeps the red line's pieces and amount.
+            Click(f.TS, "Delete")
+            Assert.Equal("4", f.GetHeadText("FHHeJi"))
+            Assert.Equal(40, Val(f.GetHeadText("FHAmount")))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ColourPick_OffersOnlyTheItemsColours()
         Dim f = OpenEdit(Of BaseTextDG)(10100, 0)
         Try
