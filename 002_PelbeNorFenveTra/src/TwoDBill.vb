@@ -203,6 +203,7 @@ Public Class TwoDBill
             ' them.
             Dim FSql1 As String = "delete from PelbeNorHPSCDEntry where feid=" & FID & " delete from PelbeNorHPSCD where fid=" & FID
             ExecNoReturn(FSql1 & vbCrLf & FSql)
+            m_Trans.m_Bill.m_FID = FID
             m_Trans.m_Bill.m_IsNewRecord = False
             ShowMsgBox("保存成功", MsgBoxStyle.OkOnly)
         Catch ex As System.Exception
@@ -229,7 +230,7 @@ Public Class TwoDBill
                         ' This only updates existing entry rows, keyed by the row's FEID, item
                         ' and customer. A customer or item with no entry row from the first
                         ' save matches nothing and is not written.
-                        FSql = FSql & vbCrLf & "update PelbeNorHPSCDEntry set FEQty=" & Val(AllCol(i)("FECust_" & m_CustDt.Tables(0).Rows(j)("FID"))) & ",FEHeJi=" & Val(AllCol(i)("FEHeJi")) & " where FEID=" & Val(AllCol(i)("FEID")) & " and FEItemNoID=" & Val(AllCol(i)("FEItemNo_FEItemNoID")) & " and FECustID=" & m_CustDt.Tables(0).Rows(j)("FID")
+                        FSql = FSql & vbCrLf & "update PelbeNorHPSCDEntry set FEQty=" & Val(AllCol(i)("FECust_" & m_CustDt.Tables(0).Rows(j)("FID"))) & ",FEHeJi=" & Val(AllCol(i)("FEHeJi")) & " where FEID=" & m_Trans.m_Bill.m_FID & " and FEItemNoID=" & Val(AllCol(i)("FEItemNo_FEItemNoID")) & " and FECustID=" & m_CustDt.Tables(0).Rows(j)("FID")
                     Next
                 End If
             Next

@@ -110,6 +110,30 @@ Public Class Part002_DistributionTests
         End Using
     End Sub
     <Fact>
+    Public Sub Plan_ChangedAndSavedAgainInTheSameForm_KeepsTheChange()
+        Using desk As New SalesDesk
+            Dim list = CType(desk.Open(917017), BaseDGView)
+            SalesDesk.Edit(Of BaseTextDG)(list, "Add", Sub(f)
+                                                          Pick(Combo(f, "FHBanCi_FName"), "早班")
+                                                          Pick(Combo(f, "FHProType_FName"), "蛋糕")
+                                                          Type(f.DG, 0, "FECust_917301", 10)
+                                                          Type(f.DG, 0, "FECust_917302", 20)
+                                                          Type(f.DG, 0, "FECust_917303", 5)
+                                                          Type(f.DG, 1, "FECust_917302", 70)
+                                                          Assert.Equal({"保存成功"}, ModalDriver.Click(f.TS, "Save"))
+                                                          ' Without closing the bill, C01's quantity of the first cake is changed and saved again.
+                                                          Type(f.DG, 0, "FECust_917301", 45)
+                                                          Assert.Equal({"保存成功"}, ModalDriver.Click(f.TS, "Save"))
+                                                      End Sub)
+            Dim fid = CInt(BaseFunction.ExecReturnName("select max(FID) FID from PelbeNorHPSCD where FID<917000", "FID"))
+            ' The new bill holds the changed quantity.
+            Dim qty = CDec(BaseFunction.ExecReturnName("select FEQty from PelbeNorHPSCDEntry where FEID=" & fid & " and FEItemNoID=917201 and FECustID=917301", "FEQty"))
+            BaseFunction.ExecNoReturn("delete from PelbeNorHPSCDEntry where FEID=" & fid & " delete from PelbeNorHPSCD where FID=" & fid)
+            Assert.Equal(45D, qty)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SalesMenu_EveryItemOpensItsForm()
         Using desk As New SalesDesk
             For Each menu In BaseFunction.GetDataTable("select a.FID,b.FTypeID from tgroup a,sysmanu b where a.FID=b.FParentID and a.FParentID=917001 order by a.FNo", "T").Rows.Cast(Of DataRow)()
