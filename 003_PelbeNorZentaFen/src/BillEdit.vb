@@ -381,7 +381,7 @@ Public Class BillEdit
                         End If
 
                     Next
-                    m_Trans.m_Bill.SetHeadCtlText("FHJIFen", (Val(m_Trans.m_Bill.GetHeadText("FHSCJF")) + RoundDec(FheTotalAmount * m_ZheSuan, 0)).ToString - RoundDec(Val(m_Trans.m_Bill.GetHeadText("FHJFDH")) / m_PelbenorXiaoFeiJiFenDuiJinE, 0))
+                    m_Trans.m_Bill.SetHeadCtlText("FHJIFen", (Val(m_Trans.m_Bill.GetHeadText("FHSCJF")) + RoundDec(FheTotalAmount * m_ZheSuan, 0)).ToString - If(m_PelbenorXiaoFeiJiFenDuiJinE = 0, 0, RoundDec(Val(m_Trans.m_Bill.GetHeadText("FHJFDH")) / m_PelbenorXiaoFeiJiFenDuiJinE, 0)))
 
                 End If
                 FSaveSql = ""
@@ -734,6 +734,9 @@ Public Class BillEdit
     Private Sub Edit_FHQTZK(ByVal FText As String)
         Try
             Dim strs As Integer = FText.IndexOf("*")
+            If strs = -1 Then
+                Exit Sub
+            End If
             Dim s As String = FText.Substring(strs + 1)
             s = RoundDec(Val(s), 4)
 
@@ -748,6 +751,9 @@ Public Class BillEdit
     Private Sub EditPrice(ByVal FText As String)
         Try
             Dim strs As Integer = FText.IndexOf("*")
+            If strs = -1 Then
+                Exit Sub
+            End If
             Dim s As String = RoundDec(Val(FText.Substring(strs + 1)), 4)
             If m_Trans.m_Bill.DG.CurrentCell Is Nothing Then
                 Exit Sub
@@ -768,6 +774,9 @@ Public Class BillEdit
     Private Sub EditZheKou(ByVal FText As String)
         Try
             Dim strs As Integer = FText.IndexOf("*")
+            If strs = -1 Then
+                Exit Sub
+            End If
             Dim s As String = RoundDec(Val(FText.Substring(strs + 1)) / 100, 4)
             If m_Trans.m_Bill.DG.CurrentCell Is Nothing Then
                 Exit Sub
@@ -1005,7 +1014,7 @@ Public Class BillEdit
 
 
         Catch ex As Exception
-
+            ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
         End Try
     End Sub
     Private Sub DeleteRows()
@@ -1091,8 +1100,8 @@ Public Class BillEdit
             frm.Run()
             frm.DgView.FillDataToGrid(GetDataSet(FSQL, "DefaultTable"))
             frm.DgView.TS.Visible = False
-            frm.ShowDialog()
             frm.StartPosition = FormStartPosition.CenterScreen
+            frm.ShowDialog()
         Catch ex As Exception
             ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
         End Try
@@ -1170,14 +1179,12 @@ Public Class BillEdit
                     FSql &= vbCrLf & "update a set a.fqty=a.fqty+b.feqty,a.famount=a.famount+b.feamount from ststoreqty a,"
                     FSql &= vbCrLf & "(select feitemnoid,isnull(FEBatchNo,'') FEBatchNo,FEStNoID,sum(feqty) FEQty,sum(FEAmount) FEAmount from PelbeNorXiaoFeiEntry where FESizeID=0 and FEKBWLID<>FEItemNoID " & FStr & " group by feitemnoid,FEStNoID,isnull(FEBatchNo,'')) b"
                     FSql &= vbCrLf & "where(a.fid = b.feitemnoid And a.FStID = b.FEStNoID And a.FBatchNo = b.FEBatchNo)"
-                    FSql &= vbCrLf & "update a set a.FHXiaoFeiTimes=a.FHXiaoFeiTimes-1,a.FHLeiJiAmount=a.FHLeiJiAmount-b.FHHeji,a.FHJIFen=a.FHJIFen-round(b.FHHeji*" & m_ZheSuan & ",0)+round(b.FHJFDH/" & m_PelbenorXiaoFeiJiFenDuiJinE & ",0),a.FHYue=a.FHYue+b.FHYue   "
+                    FSql &= vbCrLf & "update a set a.FHXiaoFeiTimes=a.FHXiaoFeiTimes-1,a.FHLeiJiAmount=a.FHLeiJiAmount-b.FHHeji,a.FHJIFen=a.FHJIFen-round(b.FHHeji*" & m_ZheSuan & ",0)" & If(m_PelbenorXiaoFeiJiFenDuiJinE = 0, "", "+round(b.FHJFDH/" & m_PelbenorXiaoFeiJiFenDuiJinE & ",0)") & ",a.FHYue=a.FHYue+b.FHYue   "
 
                     FSql &= vbCrLf & "from PelbeNorHuiYuan a,PelbeNorXiaoFei b where a.fid=b.FHKaNOID  and b.FTransSourID=" & m_Trans.m_Bill.m_FID & " AND b.FHBranchID=" & g_BranchID
 
                     ExecNoReturn(FSql, m_Connstring)
 
-                    m_Trans.m_Bill.SetHeadCtlText("FHZuoFei_FName", "已作废")
-                    ShowMsgBox("作废成功", MsgBoxStyle.OkOnly)
                     FStr = "and FID=" & m_Trans.m_Bill.m_FID
 
                     FSql = "update  PelbeNorXiaoFei set FHZuoFeiID=57 where FHZuoFeiID=56 " & FStr
@@ -1190,6 +1197,8 @@ Public Class BillEdit
                     FSql &= vbCrLf & "(select feitemnoid,isnull(FEBatchNo,'') FEBatchNo,FEStNoID,sum(feqty) FEQty,sum(FEAmount) FEAmount from PelbeNorXiaoFeiEntry where FESizeID=0 and FEKBWLID<>FEItemNoID " & FStr & " group by feitemnoid,FEStNoID,isnull(FEBatchNo,'')) b"
                     FSql &= vbCrLf & "where(a.fid = b.feitemnoid And a.FStID = b.FEStNoID And a.FBatchNo = b.FEBatchNo)"
                     ExecNoReturn(FSql)
+                    m_Trans.m_Bill.SetHeadCtlText("FHZuoFei_FName", "已作废")
+                    ShowMsgBox("作废成功", MsgBoxStyle.OkOnly)
                 Else
                     FStr = "and FID=" & m_Trans.m_Bill.m_FID
                     dts = GetDataSet("select * from PelbeNorXiaoFei where FHZuoFeiID=57 " & FStr, g_ConnString, "aa")
