@@ -48,6 +48,7 @@ Public Class TreeManage
                     objFrom.m_FType = PelbeNorPublicEnum.KaGuanLiFlag.HuanKa
                     objFrom.m_FKaNo = strKaHao
                     objFrom.ShowDialog()
+                    objFrom.Dispose()
                 End If
 
                 If e.ClickedItem.Name = "GuaShi" Then
@@ -55,6 +56,7 @@ Public Class TreeManage
                     objFrom.m_FType = PelbeNorPublicEnum.KaGuanLiFlag.GuaShi
                     objFrom.m_FKaNo = strKaHao
                     objFrom.ShowDialog()
+                    objFrom.Dispose()
                 End If
             End If
         Catch ex As Exception
