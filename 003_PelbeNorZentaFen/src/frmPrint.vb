@@ -74,6 +74,7 @@ Public Class frmPrint
             ' Preview runs the same PrintPage handler.
             PPD.ShowDialog()
         Catch ex As Exception
+            m_intCurrentChar = 0
             MsgBox("有错误发生！不能预览！")
         End Try
     End Sub
@@ -94,9 +95,12 @@ Public Class frmPrint
         Try
             Dim pd As New PrintDialog
             pd.Document = PrintText
-            PrintText.Print()
+            If pd.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                PrintText.Print()
+            End If
         Catch ex As Exception
-
+            m_intCurrentChar = 0
+            MsgBox("有错误发生！不能打印！")
         End Try
     End Sub
     ''' <summary>
