@@ -88,7 +88,7 @@ Public Class BaseEditTrans
 
 
         Catch ex As Exception
-
+            PingTai.BaseFunction.ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
         End Try
 
     End Sub
@@ -130,15 +130,15 @@ Public Class BaseEditTrans
                             If m_trans.m_Bill.m_ParCol("FType") = 0 Then
                                 m_trans.m_Bill.SetHeadCtlText("FHShouRu", PingTai.BaseFunction.RoundDec(dr("FHHeJi"), 2))
                                 ' With a last balance of 500 and FHHeJi of 120.456, income shows
-                                ' 120.46 but the balance becomes 620.456, because the sum is not
-                                ' rounded.
-                                m_trans.m_Bill.SetHeadCtlText("FHYuE", Val(PingTai.BaseFunction.GetDsValue(ds, 0, "FHYuE")) + Val(dr("FHHeJi")))
+                                ' 120.46 and the balance becomes 620.46, because the same rounded
+                                ' total is added.
+                                m_trans.m_Bill.SetHeadCtlText("FHYuE", Val(PingTai.BaseFunction.GetDsValue(ds, 0, "FHYuE")) + Val(PingTai.BaseFunction.RoundDec(dr("FHHeJi"), 2)))
                             Else
                                 m_trans.m_Bill.SetHeadCtlText("FHYuE", Val(PingTai.BaseFunction.GetDsValue(ds, 0, "FHYuE")))
                             End If
                         Else
                             m_trans.m_Bill.SetHeadCtlText("FHShouRu", PingTai.BaseFunction.RoundDec(dr("FHHeJi"), 2))
-                            m_trans.m_Bill.SetHeadCtlText("FHYuE", Val(PingTai.BaseFunction.GetDsValue(ds, 0, "FHYuE")) + Val(dr("FHHeJi")))
+                            m_trans.m_Bill.SetHeadCtlText("FHYuE", Val(PingTai.BaseFunction.GetDsValue(ds, 0, "FHYuE")) + Val(PingTai.BaseFunction.RoundDec(dr("FHHeJi"), 2)))
                         End If
 
                         ' FHYuE1 keeps the balance as it stood before this receipt.
