@@ -49,9 +49,10 @@ Public Class BaseQueryTrans
             dg.m_FNo = FNo
             dg.m_FType = FType
             dg.m_IsCopy = FisCopy
-            ' Exceptions from the dialog are ignored without a message.
+            ' Exceptions from the dialog are shown in a message.
             dg.ShowDialog()
         Catch ex As Exception
+            ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
         End Try
     End Sub
 
@@ -83,22 +84,21 @@ Public Class BaseQueryTrans
 
     Private Sub CreateView(ByVal FID As Integer, ByVal FIsSum As Integer)
         Dim i As Integer
-        Dim fstr, str As String
+        Dim fstr, str, dstr As String
         Dim ds As DataSet
         Try
 
-            ' The old view is dropped first so that create view does not fail when the view
+            ' The old view is dropped just before create view so that create view does not fail when the view
             ' already exists.
-            fstr = "if exists(select * from dbo.sysobjects where id = object_id(N'[dbo].[view" & FID.ToString & "]') and OBJECTPROPERTY(id, N'IsView') = 1)" & vbCrLf & _
+            dstr = "if exists(select * from dbo.sysobjects where id = object_id(N'[dbo].[view" & FID.ToString & "]') and OBJECTPROPERTY(id, N'IsView') = 1)" & vbCrLf & _
           "drop view view" & FID.ToString
-            Call ExecNoReturn(fstr)
 
             fstr = GetSelectSQLByTemplateIDEx(FID, 0, Nothing)
             If FIsSum = 1 Then
                 str = "select * from bstemplate where visible=1 and coltype in(2,7,4) and needsave=1  and  ftype=" & FID
                 ds = GetDataSet(str, "DefaultTable")
-                ' At this point the view has already been dropped, so an empty column list leaves
-                ' no view behind.
+                ' At this point the view has not been dropped yet, so an empty column list leaves
+                ' the old view in place.
                 If ds Is Nothing Then Exit Sub
                 If ds.Tables(0).Rows.Count = 0 Then Exit Sub
                 str = ""
@@ -124,6 +124,7 @@ Public Class BaseQueryTrans
                 fstr = "create view  view" & FID.ToString & " as " & vbCrLf & fstr
             End If
 
+            Call ExecNoReturn(dstr)
             Call ExecNoReturn(fstr)
 
         Catch ex As Exception
