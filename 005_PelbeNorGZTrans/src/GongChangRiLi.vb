@@ -12,6 +12,7 @@ Public Class GongChangRiLi
             DG.InitRun()
             FillData()
         Catch ex As Exception
+            MsgBox(ex.ToString)
 
         End Try
 
