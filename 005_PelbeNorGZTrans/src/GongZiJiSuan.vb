@@ -17,6 +17,8 @@ Public Class GongZiJiSuan
             m_Section = Me.Name
         End If
         SetInitSetting()
+        If TextBox1.Text = "" Then TextBox1.Text = Now.Year
+        If TextBox2.Text = "" Then TextBox2.Text = Now.Month
     End Sub
     Private Sub SetInitSetting()
         TextBox1.Text = GetIniFileInfo(m_Path, m_Section, "TextBox1")
@@ -73,19 +75,23 @@ Public Class GongZiJiSuan
             '写入计算日志开始
             objStreamWriter.WriteLine("开始计算工资,时间:" + Format(Now, "yyyy-MM-dd").ToString + "   计算月份:" & MM)
             '取公式
-            strSQL = "select fid,fno,fhname,FHGongShi from BsZhiYuan where FHGongShi<>'' and FDeleted=-150"
+            strSQL = "select fid,fno,fhname,FHGongShi from BsZhiYuan a where FHGongShi<>'' and FDeleted=-150" + strFHEmpNoWhere
 
             m_dsFormu = GetDataSet(strSQL, "DefaultTable")
             i = 0
             strSQL = ""
-            ExecNoReturn("delete from BsGongZi where FHYear=" + YY.ToString + " and FHMonth=" + MM.ToString)
+            If strFHEmpNoWhere = "" Then
+                ExecNoReturn("delete from BsGongZi where FHYear=" + YY.ToString + " and FHMonth=" + MM.ToString)
+            Else
+                ExecNoReturn("delete from BsGongZi where FHYear=" + YY.ToString + " and FHMonth=" + MM.ToString + " and FHEmpNoID in (select a.fid from BsZhiYuan a where 1=1" + strFHEmpNoWhere + ")")
+            End If
 
             FID2 = ExecReturnName("SELECT MAX(FID) A FROM BsGongZi", "A")
 
 
             If FID2 = "" Then FID2 = "0"
             strSQL = "insert into BsGongZi(fid,FHYear,FHMonth,FHEmpNoID)"
-            strSQL += vbNewLine & "select fid+" & FID2 & "," & YY & "," & MM & ",fid from BsZhiYuan where FDeleted=-150"
+            strSQL += vbNewLine & "select fid+" & FID2 & "," & YY & "," & MM & ",fid from BsZhiYuan a where FDeleted=-150" & strFHEmpNoWhere
             ExecNoReturn(strSQL)
             If m_dsFormu IsNot Nothing AndAlso m_dsFormu.Tables(0).Rows.Count <> 0 Then
                 For i = 0 To m_dsFormu.Tables(0).Rows.Count - 1
