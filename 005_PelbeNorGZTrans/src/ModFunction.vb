@@ -61,10 +61,10 @@ Module ModFunction
             ' "1=1" lets callers append further conditions, each starting with " and ".
             Return strFrom & "  where 1=1 "
         Catch ex As Exception
-            ' On any error the user sees the message, and the caller gets an empty string instead
-            ' of a FROM clause.
+            ' On any error the user sees the message, and the error is passed on to the caller
+            ' instead of a FROM clause.
             ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
-            Return ""
+            Throw
         End Try
     End Function
 End Module
