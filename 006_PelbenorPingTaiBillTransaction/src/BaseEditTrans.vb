@@ -211,14 +211,14 @@ Public Class BaseEditTrans
             Next
             ' The check compares every value against every later one across all rows and all
             ' cells, with no trimming. For example, "A,B" and "B" repeat B and cancel the save.
-            ' Two blank cells also produce two equal empty strings.
+            ' Blank values are skipped, so empty cells never count as repeats.
             strArry = strValue.Split(",")
             If strArry.Length = 0 Then
                 Exit Sub
             End If
             For i = 0 To strArry.Length - 1
                 For j = i + 1 To strArry.Length - 1
-                    If strArry(i) = strArry(j) Then
+                    If strArry(i) <> "" AndAlso strArry(i) = strArry(j) Then
                         bCancel = True
                         ShowMsgBox(strArry(i) + "重复定义，请检查", MsgBoxStyle.OkOnly)
                         Exit Sub
