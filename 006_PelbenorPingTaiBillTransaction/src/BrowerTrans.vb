@@ -114,6 +114,7 @@ Public Class BrowerTrans
                         If Not CheckRight(m_ModifyRight, True) Then Exit Sub
                         If m_Trans.m_Bill.TV.SelectedNode Is Nothing Then Exit Sub
                         If Val(m_Trans.m_Bill.TV.SelectedNode.Tag) = 0 Then Exit Sub
+                        If m_BsTransaction Is Nothing Then Exit Sub
 
                         If m_BsTransaction.Tables(0).Rows(0)("FType") = -5 Or _
                         m_BsTransaction.Tables(0).Rows(0)("FType") = -14 Then
@@ -155,6 +156,7 @@ Public Class BrowerTrans
                     Case "Button"
                         EditButton()
                     Case "Double"
+                        If m_BsTransaction Is Nothing Then Exit Sub
                         If m_BsTransaction.Tables(0).Rows(0)("FType") = -5 Or m_BsTransaction.Tables(0).Rows(0)("FType") = -2 Then
                             Edit1111()
                         End If
@@ -205,10 +207,12 @@ Public Class BrowerTrans
                             Edit_116()
                         End If
                     Case "TransactionCompile"
+                        If m_Trans.m_Bill.TV.SelectedNode Is Nothing Then Exit Sub
                         Dim frm As New CalsaVan.PingTai.SoftTools.TransactionCompileTools
                         frm.m_TempID = Val(m_Trans.m_Bill.TV.SelectedNode.Tag)
                         frm.Show()
                     Case "EventFunction"
+                        If m_Trans.m_Bill.TV.SelectedNode Is Nothing Then Exit Sub
                         Dim oCls As New SyroDor.ClsPub
                         Dim ht As New Hashtable
                         ht("TempID") = Val(m_Trans.m_Bill.TV.SelectedNode.Tag)
@@ -329,7 +333,7 @@ Public Class BrowerTrans
         Try
             If m_Trans.m_Bill.m_TempID = -102 Then
                 bCancel = True
-                If m_Trans.m_Bill.DG.CurrentCell Is Nothing Then EditTemplate(0) : Exit Sub
+                If m_Trans.m_Bill.DGB.CurrentCell Is Nothing Then EditTemplate(0) : Exit Sub
                 EditTemplate(Val(m_Trans.m_Bill.DGB.GetGridCurrentRowCellValue("FID")))
             End If
             If m_Trans.m_Bill.m_TempID = -108 Then
@@ -690,7 +694,7 @@ Public Class BrowerTrans
             If ShowDelMsg() = MsgBoxResult.No Then Exit Sub
             strSql = "delete from bstemplate where fid=" & FID & vbCrLf
             strSql += "update  bstemplate set FGroupBoxName='' where ftype=" & FTempid & " and FGroupBoxName='" & Replace(FMapName, "'", "''") & "'" & vbCrLf
-            strSql += "delete from bstemplate where mapname like '" & Replace(FMapName, "'", "''") & "_%' and fpage=" & FPage & " and ftype=" & FTempid & vbCrLf
+            strSql += "delete from bstemplate where mapname like '" & Replace(FMapName, "'", "''") & "[_]%' and fpage=" & FPage & " and ftype=" & FTempid & vbCrLf
             If FMapName = "FHSelBills" Then
                 strSql += "delete from bstemplate where mapname like 'FHSour%' and fpage=" & FPage & " and ftype=" & FTempid & vbCrLf
                 strSql += "delete from bstemplate where mapname like 'FESour%' and fpage=" & FPage & " and ftype=" & FTempid & vbCrLf
