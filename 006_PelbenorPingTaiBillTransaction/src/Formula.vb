@@ -426,8 +426,9 @@ Public Class Formula
 
     Private Sub Button12_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button12.Click
         Try
-            Dim f As New FormulaIFHelp
-            f.ShowDialog()
+            Using f As New FormulaIFHelp
+                f.ShowDialog()
+            End Using
         Catch ex As Exception
         End Try
     End Sub
