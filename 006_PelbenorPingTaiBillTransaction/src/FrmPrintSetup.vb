@@ -28,18 +28,25 @@ Public Class frmPrintSetup
 
     End Sub
 
+    Private Function GetHeadFPage(ByVal MapName As Object) As Object
+        For j As Integer = 1 To HeadCol.Count
+            If HeadCol(j).Item("Visible") <> 0 AndAlso Object.Equals(HeadCol(j).Item("MapName"), MapName) Then Return HeadCol(j).Item("FPage")
+        Next
+        Return Nothing
+    End Function
+
     Private Sub SaveSetToInitFile()
         Dim i As Integer
         Dim mSQL As String
         Try
             For i = 0 To lvHead.Items.Count - 1
-                ' Keeps HeadCol(i + 1) from reading past the end of the collection.
+                ' Keeps the list position within the size of the collection.
                 If i >= HeadCol.Count Then
                 Else
                     ' One statement per visible item, sent as a single batch; the list position
                     ' becomes findex. Quotes in HeadText are doubled, and FType always comes from
                     ' the first HeadCol entry, so HeadCol must not be empty.
-                    mSQL = mSQL + "update bstemplate set findex=" & i & " where HeadText='" & Replace(lvHead.Items(i).Text, "'", "''") & "' and Ftype=" & HeadCol.Item(1).Item("FType") & " and fpage=" & HeadCol(i + 1).Item("FPage") & vbCrLf
+                    mSQL = mSQL + "update bstemplate set findex=" & i & " where HeadText='" & Replace(lvHead.Items(i).Text, "'", "''") & "' and Ftype=" & HeadCol.Item(1).Item("FType") & " and fpage=" & GetHeadFPage(lvHead.Items(i).Tag) & vbCrLf
                 End If
             Next
             ' Hidden columns get findex 10000 so they sort after every visible one.
