@@ -6,6 +6,7 @@ Public Class FrmSelData
     ''' </summary>
     Public m_TempID As Int32
     Public m_SQL As String
+    Private m_Saved As Boolean
 
     Private Sub FRun()
         Try
@@ -184,6 +185,7 @@ Public Class FrmSelData
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Save()
+        If Not m_Saved Then Exit Sub
         SaveProfileToDb()
         ShowMsgBox("保存成功", MsgBoxStyle.OkOnly)
     End Sub
@@ -193,6 +195,7 @@ Public Class FrmSelData
         Dim sqlHead As String
         Dim sqlRow As String
         Dim strHead As String
+        m_Saved = False
         Try
             sqlHead = ""
             sqlRow = ""
@@ -236,7 +239,7 @@ Public Class FrmSelData
             sqlHead &= ")"
             ' The old template for m_TempID is deleted before the copy, so saving again replaces
             ' the template instead of adding to it.
-            strHead = "delete from BsTemplate where ftype=" & m_TempID
+            strHead = "delete from BsTemplate where ftype=" & m_TempID & vbCrLf
             sqlRow = strHead
             sqlRow &= "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,FReadOnly,ColType,Visible,DValue,FDec,NeedSave,SelFieldName,SelItemCls,FEditType,FIsSum,FAction,FNo,FParentID,FMustInput,CtlTop,CtlLeft,CtlHeight,CtlWidth,LabelTop,LabelLeft,LabelHeight,LabelWidth,FMutiLine,FIsFilter,FVisibleEdit,FDispName,SelParentID)" & vbCrLf
             ' Each copied row gets the new FType and FPage 0. Underscores are removed from
@@ -262,7 +265,7 @@ Public Class FrmSelData
             ' CreateSQL reads the grid, not the database, so it gives the same result whether it
             ' runs before or after the template batch.
             m_SQL = CreateSQL(DateField)
-            sqlRow = "delete from bssql where fid=" & m_TempID
+            sqlRow = "delete from bssql where fid=" & m_TempID & vbCrLf
             sqlRow &= "insert into bssql(FID,FSQL) values(" & m_TempID & ",'" & Replace(m_SQL, "'", "''") & "')"
             ExecNoReturn(sqlRow)
             sqlRow = "delete from BsFilter where fid=" & m_TempID & vbCrLf
@@ -272,6 +275,7 @@ Public Class FrmSelData
             sqlRow &= "select FType,MapName,'a.'+MapName,0,0,'','',0,HeadText,ColType from bstemplate where ftype=" & m_TempID & vbCrLf
             sqlRow &= "update BsFilter set FMustInput=1 where MapName in ('FHYear','FHMonth') and fid=" & m_TempID
             ExecNoReturn(sqlRow)
+            m_Saved = True
         Catch ex As Exception
             ShowMsgBox(ex.ToString(), MsgBoxStyle.OkOnly)
         End Try
@@ -418,7 +422,7 @@ Public Class FrmSelData
             ElseIf RadioButton4.Checked Then
                 FHSumType = "4"
             End If
-            sql = "delete from BsRptProfile where fid=" & m_TempID
+            sql = "delete from BsRptProfile where fid=" & m_TempID & vbCrLf
             ' FHRptType stores the checkbox as 1 or 0, and InitData reads it back the same way.
             sql &= "insert into BsRptProfile(FID,FHDataSource,FHField,FHSumType,FHRptType) values(" & m_TempID & ",'" & Replace(FHDataSource, "'", "''") & "','" & Replace(FHField, "'", "''") & "'," & FHSumType & "," & IIf(Me.CheckBox1.Checked, 1, 0) & ")"
             ExecNoReturn(sql)
@@ -459,6 +463,7 @@ Public Class FrmSelData
             sqlIn = sqlIn & ")"
             sql = "SELECT * FROM BSTRANSACTION where fid in " & sqlIn
             ds2 = GetDataSet(sql, "DefaultTable")
+            DGS.m_DataTable = ds2.Tables(0)
             FillDataToGrid()
             FillDataToCombobox()
             FField = ds.Tables(0).Rows(0)("FHField")
