@@ -565,7 +565,7 @@ Public Class TextEditTrans
             If m_Trans.m_Bill.m_IsNewRecord Then
                 ' The clock shown on a new message moves with g_SystemTime. Saved messages are
                 ' left alone.
-                m_Trans.m_Bill.SetHeadCtlText("FHCDate", Format(g_SystemTime, "yyyy-MM-dd hh:mm:ss"))
+                m_Trans.m_Bill.SetHeadCtlText("FHCDate", Format(g_SystemTime, "yyyy-MM-dd HH:mm:ss"))
             End If
         End If
     End Sub
@@ -682,9 +682,10 @@ Public Class TextEditTrans
                 ' FHText is stored as RTF bytes and decoded with the system's default code page.
                 ' The RichTextBox then strips the formatting so only plain text is shown.
                 tem = Encoding.Default.GetString(bTempBuffer, 0, bTempBuffer.Length)
-                Dim uRTB As New RichTextBox
-                uRTB.Rtf = tem
-                m_Trans.m_Bill.SetHeadCtlText("FHBZSM", uRTB.Text)
+                Using uRTB As New RichTextBox
+                    uRTB.Rtf = tem
+                    m_Trans.m_Bill.SetHeadCtlText("FHBZSM", uRTB.Text)
+                End Using
             End If
         Catch ex As Exception
             MsgBox(ex.ToString)
@@ -746,7 +747,9 @@ Public Class TextEditTrans
 
             If IO.File.Exists(GetAppPath() & "\Pic\" & FFileName & ".JPG") Then
                 ' Image.FromFile keeps the file open until the image is disposed.
+                Dim FOldImage As Image = FpcbBox.Image
                 FpcbBox.Image = Image.FromFile(GetAppPath() & "\Pic\" & FFileName & ".JPG")
+                If FOldImage IsNot Nothing Then FOldImage.Dispose()
             Else
                 If FpcbBox.Image IsNot Nothing Then
                     FpcbBox.Image.Dispose()
