@@ -9,10 +9,10 @@ Public Class frmFlowChar
 
     Private Sub frmFlowChar_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
-            ' Load errors are swallowed, leaving the chart empty.
+            ' Load errors are reported to the user; the chart stays empty.
             Me.FlowShow1.LoadFromDB(g_ConnString, Me.m_GroupID)
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 
@@ -20,7 +20,7 @@ Public Class frmFlowChar
         Try
             Me.FlowShow1.ShowDesinger()
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 End Class
