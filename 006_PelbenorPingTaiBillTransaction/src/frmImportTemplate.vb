@@ -116,7 +116,7 @@ Public Class frmImportTemplate
             str = str & ")"
             ' The target's old rows are deleted before the ticked rows are copied in, so the
             ' template is replaced, not merged.
-            str1 = "delete from BsTemplate where ftype=" & m_TempID
+            str1 = "delete from BsTemplate where ftype=" & m_TempID & vbNewLine
             str1 = str1 & "insert into BsTemplate(FType,FPage,FIndex,MapName,HeadText,FReadOnly,ColType,Visible,DValue,FDec,NeedSave,SelFieldName,SelItemCls,FEditType,FIsSum,FAction,FNo,FParentID,FMustInput,CtlTop,CtlLeft,CtlHeight,CtlWidth,LabelTop,LabelLeft,LabelHeight,LabelWidth,FMutiLine,FIsFilter,FVisibleEdit,FDispName,SelParentID)" & vbNewLine
             ' The copies take m_TempID as FType and page 0 but keep their source FIndex, so the
             ' column order follows the source.
