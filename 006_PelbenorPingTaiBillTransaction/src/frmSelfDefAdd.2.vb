@@ -41,27 +41,27 @@ Partial Public Class frmSelfDefAdd
                 MsgBox("必须录入字段名称 ", MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
-            If Trim(TxtColName.Text).IndexOf("_") > 0 Then
+            If Trim(TxtColName.Text).IndexOf("_") >= 0 Then
                 MsgBox("不允许有特别符号 _", MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
-            If Trim(TxtColName.Text).IndexOf("(") > 0 Then
+            If Trim(TxtColName.Text).IndexOf("(") >= 0 Then
                 MsgBox("不允许有特别符号 （", MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
-            If Trim(TxtColName.Text).IndexOf(")") > 0 Then
+            If Trim(TxtColName.Text).IndexOf(")") >= 0 Then
                 MsgBox("不允许有特别符号 )", MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
-            If Trim(TxtColName.Text).IndexOf("*") > 0 Then
+            If Trim(TxtColName.Text).IndexOf("*") >= 0 Then
                 MsgBox("不允许有特别符号 *", MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
-            If Trim(TxtColName.Text).IndexOf("#") > 0 Then
+            If Trim(TxtColName.Text).IndexOf("#") >= 0 Then
                 MsgBox("不允许有特别符号 #", MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
-            If Trim(TxtColName.Text).IndexOf("$") > 0 Then
+            If Trim(TxtColName.Text).IndexOf("$") >= 0 Then
                 MsgBox("不允许有特别符号 $", MsgBoxStyle.OkOnly)
                 Exit Sub
             End If
@@ -205,9 +205,9 @@ Partial Public Class frmSelfDefAdd
 
             Dim FType As Long
             If CheckBox1.Checked Then
-                ' Not applies before Or, so this is True for every m_FType except -5. The Else
-                ' branch only runs for -5.
-                If Not (m_FType = -5) Or m_FType = -7 Then
+                ' Not applies to both tests, so this is True for every m_FType except -5 and -7.
+                ' The Else branch only runs for -5 and -7.
+                If Not (m_FType = -5 Or m_FType = -7) Then
                     If ComboColDataType.SelectedIndex = 0 Then
                         FType = 3 ''保存的时候述值改用备注
                     Else
