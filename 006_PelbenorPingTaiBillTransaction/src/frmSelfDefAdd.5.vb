@@ -219,7 +219,7 @@ Partial Public Class frmSelfDefAdd
 
             ExecNoReturn(Fsql)
             ' The next save reads ColType from Rows(0) of this reloaded table.
-            Fsql = "select * from bstemplate where ftype= " + CStr(m_FTempID) + " and (coltype=2 or coltype=5) and  FEditType=0 order by fid"
+            Fsql = "select * from bstemplate where fid=" + CStr(m_FID)
             m_DataDt = GetDataTable(Fsql, "DefaultTable")
             ShowMsgBox("保存成功", MsgBoxStyle.OkOnly)
         Catch ex As Exception
