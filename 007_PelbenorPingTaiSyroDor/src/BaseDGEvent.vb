@@ -176,6 +176,7 @@ Public Class BaseDGEvent
     Public Sub ImportDataShowEnd()
         Dim bCancel As Boolean
         Call ModPub.ExecEventFunction("ImportDataShowEnd", Me.m_EventDt, Nothing, Nothing, Me.m_Bill, Nothing, bCancel)
+        If bCancel = True Then Exit Sub
         RaiseEvent AEvImportDataShowEnd()
     End Sub
     '列表选择开始
