@@ -34,7 +34,7 @@ Public Class BaseDG
             End If
 
             If Not DG.ReadOnly Then
-                CtlIndex = GetCtlIndex(DG.m_HeadCol, "FHStatus_FHStatusID")
+                CtlIndex = GetCtlIndex(DG.m_HeadCol, "FHZuoFei_FHZuoFeiID")
                 If CtlIndex <> -1 Then
                     If GetDsValue(m_DataSet, 0, "FHZuoFei_FHZuoFeiID") = "57" Then
                         DG.ReadOnly = True
@@ -419,7 +419,9 @@ Public Class BaseDG
             sql = ""
             sql = m_SaveSqlBefore1
             sqlAfter = m_SaveSqlAfter1
-            If m_SaveSqlBefore1 = "" And m_SaveSqlAfter1 = "" Then Exit Sub
+            If sql = "-1" Then sql = ""
+            If sqlAfter = "-1" Then sqlAfter = ""
+            If sql = "" And sqlAfter = "" Then Exit Sub
             sql = sql & vbCrLf & sqlAfter
             If sql <> "" Then
                 ' This replaces "#FID" with the current row's FID, so "where fid=#FID" with FID 12
