@@ -507,7 +507,11 @@ Public Class BaseForm
 
             Dim FParameter As String
 
-            FParameter = CStr(Me.Width) + "," + CStr(Me.Height)
+            If Me.WindowState = FormWindowState.Minimized Then
+                FParameter = CStr(Me.RestoreBounds.Width) + "," + CStr(Me.RestoreBounds.Height)
+            Else
+                FParameter = CStr(Me.Width) + "," + CStr(Me.Height)
+            End If
 
             SaveSettingIniFile(Me.m_Path, m_Section, Me.Name + m_TempID.ToString, FParameter)
         Catch ex As Exception
@@ -518,7 +522,7 @@ Public Class BaseForm
     ''' Ctrl+S, Ctrl+D, Ctrl+A, Ctrl+E and Ctrl+Q raise AEVTsItemClicked for the items named save,
     ''' delete, add, edit and exits, in any case. They fire only when that item is visible and
     ''' enabled. Each shortcut fires the first matching item and then returns. F1 opens help for
-    ''' m_TempID. Errors are swallowed.
+    ''' m_TempID. Errors are shown in a message box.
     ''' </summary>
     Private Sub BaseForm_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
         Try
@@ -584,6 +588,7 @@ Public Class BaseForm
                 ShowSystemHelp(m_TempID, 0, "0", Nothing)
             End If
         Catch ex As Exception
+            BaseFunction.ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try
     End Sub
 
