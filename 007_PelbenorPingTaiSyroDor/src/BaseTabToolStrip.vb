@@ -189,6 +189,7 @@ Partial Public Class BaseTabToolStrip
         End If
 
         m_PrintObj = New Pelbenor.PingTai.SelvaBex.TaoDaWord
+        Try
 
         m_PrintObj.m_TemLateName = m_FTaoDaFileName
         m_PrintObj.OpenWord()
@@ -203,6 +204,14 @@ Partial Public Class BaseTabToolStrip
         Else
             m_PrintObj.PrintDoc()
         End If
+        Catch
+            Try
+                m_PrintObj.QuitWord()
+            Catch
+            End Try
+            m_PrintObj = Nothing
+            Throw
+        End Try
 
     End Sub
 
@@ -248,7 +257,7 @@ Partial Public Class BaseTabToolStrip
     Private Sub BaseTabToolStrip_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         Try
             Dim m_FormInfo As String
-            m_FormInfo = Me.Width & "," & Me.Height
+            m_FormInfo = IIf(Me.WindowState = FormWindowState.Minimized, Me.RestoreBounds.Width & "," & Me.RestoreBounds.Height, Me.Width & "," & Me.Height)
             BaseFunction.SaveSettingIniFile(m_Path, m_Section, Me.Name & m_TempID.ToString, m_FormInfo)
             CsTab.SaveDGColWidth(Me.Name & m_TempID.ToString, m_Section)
         Catch ex As Exception
