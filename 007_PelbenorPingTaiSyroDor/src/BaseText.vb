@@ -604,13 +604,16 @@ lll:    Select Case e.ClickedItem.Name
         ' disposed after printing or preview.
         m_Param("PrintRows") = 0
         m_Param("BeginRow") = 0  '从第一行开始打印
-        m_ClsTaoDaExcel.PrintByExcelEx(m_ds, Nothing, m_HeadCol, Nothing, m_Param, "")
-        If FType = 0 Then
-            m_ClsTaoDaExcel.Print()
-        Else
-            m_ClsTaoDaExcel.PrintPreview()
-        End If
-        m_ClsTaoDaExcel.DisposeExcel()
+        Try
+            m_ClsTaoDaExcel.PrintByExcelEx(m_ds, Nothing, m_HeadCol, Nothing, m_Param, "")
+            If FType = 0 Then
+                m_ClsTaoDaExcel.Print()
+            Else
+                m_ClsTaoDaExcel.PrintPreview()
+            End If
+        Finally
+            m_ClsTaoDaExcel.DisposeExcel()
+        End Try
 
     End Sub
     Public Sub Run()
@@ -684,6 +687,7 @@ lll:    Select Case e.ClickedItem.Name
                 Me.GB.m_FID = Me.m_FID
                 Me.GB.m_ParCol = m_ParCol
                 GB.Run()
+                m_InitCtl = True
             End If
 
 
@@ -713,7 +717,7 @@ lll:    Select Case e.ClickedItem.Name
                             End If
                         End If
                         If Not m_LockBill Then
-                            If BaseFunction.GetCtlIndex(m_HeadCol, "FHStatus_FHStatusID") <> -1 Then
+                            If BaseFunction.GetCtlIndex(m_HeadCol, "FHZuoFei_FHZuoFeiID") <> -1 Then
                                 If BaseFunction.GetDsValue(m_ds, 0, "FHZuoFei_FHZuoFeiID") = "57" Then
                                     lockbill(True)
                                 End If
