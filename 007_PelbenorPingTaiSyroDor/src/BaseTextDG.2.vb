@@ -146,6 +146,7 @@ Partial Public Class BaseTextDG
                 ' passes.
                 If e.ClickedItem.Name = "Exits" Then
                     Me.Close()
+                    Exit Sub
                 ElseIf (PelbeNorEnum.g_LeaveTime > 0) Then
                     ' Session timeout check. With the last update at 10:00 and g_LeaveTime 30, a
                     ' click at 10:31 deletes this station's bsdenglu row and refuses the action,
@@ -346,8 +347,8 @@ Partial Public Class BaseTextDG
             m_bEnter = False
             m_ActiveCtl = 0
             ' A tool window is opened only when FHToolWindowTempID is non-zero.
-            If m_BsTransactionDs.Tables(0).Rows(0)("FHToolWindowTempID") <> 0 Then
-                m_ToolWindow = ShowToolWindow(m_BsTransactionDs.Tables(0).Rows(0)("FHToolWindowTempID"))
+            If dsLoad.Tables(0).Rows(0)("FHToolWindowTempID") <> 0 Then
+                m_ToolWindow = ShowToolWindow(dsLoad.Tables(0).Rows(0)("FHToolWindowTempID"))
             End If
             ' FormLoadEnd comes after the plug-in init and tool window, so it sees both.
             m_Trans.FormLoadEnd()
