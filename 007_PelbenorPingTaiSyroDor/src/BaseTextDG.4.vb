@@ -172,6 +172,8 @@ Partial Public Class BaseTextDG
                 Else
                     Exit Sub
                 End If
+            Else
+                Exit Sub
             End If
             BaseFunction.ShowMsgBox("审核成功", MsgBoxStyle.OkOnly)
             ' Only a bill that is still unlocked gets locked and gets the approver name and status
@@ -453,7 +455,7 @@ Partial Public Class BaseTextDG
                         If BaseFunction.ExecReturnRowCount(sql1) > 0 Then
                             Return UpdateStoreQty(op, m_TableNameEntry, m_FID)
                         Else
-                            Return UpdateStoreQty(op, m_TableNameEntry, m_FID)
+                            Return ""
                         End If
 
                     Else
