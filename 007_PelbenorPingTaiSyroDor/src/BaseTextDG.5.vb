@@ -113,6 +113,7 @@ Partial Public Class BaseTextDG
                     DoActionEx(GB.m_Headcol(InnerIndex)("MapName"), GB.m_Headcol(InnerIndex)("FAction"))
                     bCancel = True
                 Catch ex As Exception
+                    ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
 
                 Finally
                     m_DoActioning = False
@@ -129,7 +130,7 @@ Partial Public Class BaseTextDG
             If m_FormulaMapName = "" And m_FormulaDt.Rows.Count > 0 Then
                 Dim i As Integer
                 For i = 0 To m_FormulaDt.Rows.Count - 1
-                    If m_FormulaMapName.IndexOf(m_FormulaDt.Rows(i)("FHName")) = -1 Then
+                    If m_FormulaMapName.IndexOf("[" & m_FormulaDt.Rows(i)("FHName") & "]") = -1 Then
                         m_FormulaMapName = m_FormulaMapName & ",[" & m_FormulaDt.Rows(i)("FHName") & "]"
                     End If
                 Next
