@@ -59,6 +59,7 @@ Public Class BaseTextTab
             ' m_TempID and m_FID must be set before Run.
             FTitleNo = BaseFunction.ExecReturnName("select count(*) A from BsFuJianGuanLi where FHTempID=" & m_TempID & " and FHBillID=" & m_FID, "A")
             Text = m_BsTransactionDs.Tables(0).Rows(0).Item("FFormName") & "|" & FTitleNo & "附件"
+            m_FDescription = Text
             m_RightTempID = m_TempID
             InitRun()
 
@@ -524,9 +525,9 @@ Public Class BaseTextTab
 
                 ' The type is compared by its full name string. Grids get their table cleared, and
                 ' any other control gets AddNew.
-                If FControl.GetType.ToString = "Pelbenor.PingTai.SyroDor.DgViewCtl" Then
+                If Not FControl Is Nothing AndAlso FControl.GetType.ToString = "Pelbenor.PingTai.SyroDor.DgViewCtl" Then
                     FControl.DG.m_DataTable = Nothing
-                Else
+                ElseIf Not FControl Is Nothing Then
                     FControl.AddNew()
                 End If
             End If
@@ -644,11 +645,11 @@ Public Class BaseTextTab
                 m_PrintObj.OpenDoc(False)
             End If
             m_PrintObj.FillDate(GB.m_Ds, m_HeadCol)
-            If FType = 1 Then
-                m_PrintObj.PrintPreview()
-            Else
-                m_PrintObj.PrintDoc()
-            End If
+        End If
+        If FType = 1 Then
+            m_PrintObj.PrintPreview()
+        Else
+            m_PrintObj.PrintDoc()
         End If
 
     End Sub
@@ -933,9 +934,9 @@ Public Class BaseTextTab
 
                         Dim FControl As Object = CsTab.GetControlCSGridView(TempID)
 
-                        If FControl.GetType.ToString = "Pelbenor.PingTai.SyroDor.DgViewCtl" Then
+                        If Not FControl Is Nothing AndAlso FControl.GetType.ToString = "Pelbenor.PingTai.SyroDor.DgViewCtl" Then
                             FControl.DG.m_DataTable = Nothing
-                        Else
+                        ElseIf Not FControl Is Nothing Then
                             FControl.FillData(Nothing, 0)
                         End If
                     End If
@@ -987,7 +988,7 @@ Public Class BaseTextTab
                 ' TempID counts every template row from row 1, so tab k pairs with template row
                 ' k+1 even when SelFieldName is empty.
                 Dim FControl As Object = CsTab.GetControlCSGridView(TempID)
-                If FControl.GetType.ToString = "Pelbenor.PingTai.SyroDor.DgViewCtl" Then
+                If Not FControl Is Nothing AndAlso FControl.GetType.ToString = "Pelbenor.PingTai.SyroDor.DgViewCtl" Then
                     If Not FControl Is Nothing Then
                         Dim ColIndex As Integer = BaseFunction.GetCtlIndex(FControl.DG.m_HeadCol, FsqlTable)
                         If ColIndex = -1 Then
@@ -1025,11 +1026,11 @@ Public Class BaseTextTab
                             FControl.FillData(PackageFilter)
                         End If
                     End If
-                Else
+                ElseIf Not FControl Is Nothing Then
 
                     ' An empty link value skips the query, so that tab keeps whatever it showed
                     ' before.
-                    If FFieldValue <> "" Then
+                    If FFieldValue <> "" And FsqlTable <> "" Then
                         ' The link value is quoted with its quotes doubled. FControl.m_SQL must
                         ' already contain a WHERE clause, because " and ..." is appended.
                         Dim ds As DataSet = BaseFunction.GetDataSet(FControl.m_SQL & " and a." & FsqlTable & "='" & Replace(FFieldValue, "'", "''") & "'", "DefaultTable")
