@@ -102,7 +102,7 @@ Public Class BaseTreeBill
                 TV.SelectedNode.Remove()
             End If
         Catch ex As Exception
-
+            ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -185,7 +185,7 @@ Public Class BaseTreeBill
                 TV.SelectedNode.Expand()
             End If
         Catch ex As Exception
-
+            ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -225,10 +225,10 @@ Public Class BaseTreeBill
                 If lNode IsNot Nothing Then
                     lNode = FindNode(lNode, Ds.Tables(0).Rows(i).Item("FID").ToString)
                     If lNode IsNot Nothing Then
+                        TV.SelectedNode = lNode
                         If Not lNode.Checked Then
                             FillTreeNodes()
                         End If
-                        TV.SelectedNode = lNode
                     End If
                 End If
             Next
@@ -334,6 +334,7 @@ Public Class BaseTreeBill
             End If
             If TV.SelectedNode Is Nothing Then
                 ShowMsgBox("没有当前节点", MsgBoxStyle.OkOnly)
+                Return
             End If
             AddTreeNode(Ds.Tables(0), TV.SelectedNode, 0)
             TV.SelectedNode.Expand()
@@ -526,7 +527,7 @@ Public Class BaseTreeBill
                     ExecDataBaseSQL(m_TempID, e.ClickedItem.Name)
             End Select
         Catch ex As Exception
-
+            ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
         Finally
             m_Trans.ButtonClickEnd(sender, e, bCancel)
         End Try
@@ -860,7 +861,6 @@ Public Class BaseTreeBill
             Dim sSQl As String = ""
             Dim sAfterSQL As String = ""
             Dim DsNew As New DataSet
-            m_SaveSqlAfter1 = "FHAfterSql"
             ' The key is quoted with doubled apostrophes. Before and after SQL are joined into one
             ' batch.
             Dim dS As DataSet = GetDataSet("select * from bsbutton where fhtype=" & CStr(FType) & " and FHKey='" & Replace(FKey, "'", "''") & "'", "DefaultTable")
