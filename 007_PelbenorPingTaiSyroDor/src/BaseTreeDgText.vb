@@ -74,7 +74,7 @@ Public Class BaseTreeDgText
             TreeDg.run()
 
         Catch ex As Exception
-
+            ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try
     End Sub
 
