@@ -2,9 +2,8 @@ Imports System.Windows.Forms
 Imports System.Data
 
 ''' <summary>
-''' Opens template windows. Every helper reports exceptions in a message box and returns Nothing,
-''' except ShowFilter and ShowEdit, which swallow them silently. Modeless windows are returned to
-''' the caller.
+''' Opens template windows. Every helper reports exceptions in a message box and returns Nothing.
+''' Modeless windows are returned to the caller.
 ''' </summary>
 Public Class ClsPub
 
@@ -532,7 +531,7 @@ Public Class ClsPub
             myform.ShowDialog()
             ' A Hashtable created here is local, so the filter results reach the caller only when
             ' it passes its own ParCol. Results are written after the modal dialog closes. The
-            ' function always returns Nothing, and errors are swallowed without a message.
+            ' function always returns Nothing, and errors are shown in a message box.
             If ParCol Is Nothing Then ParCol = New Hashtable
             ParCol.Item("FilterOK") = myform.m_OK
             ParCol.Item("ShowPartData") = myform.m_ShowpartData
@@ -540,13 +539,13 @@ Public Class ClsPub
             ParCol.Item("Order") = myform.m_OrderCol
 
         Catch ex As Exception
-
+            BaseFunction.ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try
     End Function
 
     ''' <summary>
-    ''' Opens the edit window for record FID. No right is checked. Unlike most helpers here, errors
-    ''' are swallowed without a message and Nothing is returned.
+    ''' Opens the edit window for record FID. No right is checked. Errors are shown in a message
+    ''' box and Nothing is returned.
     ''' </summary>
     Public Function ShowEdit(ByVal FrmName As String, ByVal FTempID As Integer, ByVal FID As Integer, Optional ByVal ParCol As Hashtable = Nothing) As Object
         Try
@@ -646,6 +645,7 @@ Public Class ClsPub
                 Return Nothing
             End If
         Catch ex As Exception
+            BaseFunction.ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
             Return Nothing
         End Try
     End Function
