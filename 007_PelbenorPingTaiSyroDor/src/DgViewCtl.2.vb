@@ -50,10 +50,18 @@ Partial Public Class DgViewCtl
                                 ReStr = ReStr & FilterColl(I)!FLuoJi & FilterColl(I)!FKuoHao & "year(" & Fstr & ")*12 +month(" & Fstr & ") >" & Year(FilterColl(I)!FValue) * 12 + Month(FilterColl(I)!FValue) & FilterColl(I)!FFanKuoHao
                             Case "-310"
                                 ReStr = ReStr & FilterColl(I)!FLuoJi & FilterColl(I)!FKuoHao & "year(" & Fstr & ")*12 +month(" & Fstr & ") <" & Year(FilterColl(I)!FValue) * 12 + Month(FilterColl(I)!FValue) & FilterColl(I)!FFanKuoHao
+                            Case "-311"
+                                ReStr = ReStr & FilterColl(I)!FLuoJi & FilterColl(I)!FKuoHao & "year(" & Fstr & ")*12 +month(" & Fstr & ") <>" & Year(FilterColl(I)!FValue) * 12 + Month(FilterColl(I)!FValue) & FilterColl(I)!FFanKuoHao
+                            Case "-312"
+                                ReStr = ReStr & FilterColl(I)!FLuoJi & FilterColl(I)!FKuoHao & Fstr & " like " & DataTypeStr & "%" & QuoteFilterValue(FilterColl(I)!FValue, DataTypeStr) & "%" & DataTypeStr & FilterColl(I)!FFanKuoHao
+                            Case "-313"
+                                ReStr = ReStr & FilterColl(I)!FLuoJi & FilterColl(I)!FKuoHao & Fstr & " not like " & DataTypeStr & "%" & QuoteFilterValue(FilterColl(I)!FValue, DataTypeStr) & "%" & DataTypeStr & FilterColl(I)!FFanKuoHao
+                            Case "-314"
+                                ReStr = ReStr & FilterColl(I)!FLuoJi & FilterColl(I)!FKuoHao & Fstr & " is null " & FilterColl(I)!FFanKuoHao
+                            Case "-315"
+                                ReStr = ReStr & FilterColl(I)!FLuoJi & FilterColl(I)!FKuoHao & Fstr & " is not null " & FilterColl(I)!FFanKuoHao
                             Case Else
-                                ' Unknown codes fall back to month equality. This includes -311 to
-                                ' -315, so not-equal, like and null checks are never applied to
-                                ' these columns.
+                                ' Unknown codes fall back to month equality.
                                 ReStr = ReStr & FilterColl(I)!FLuoJi & FilterColl(I)!FKuoHao & "year(" & Fstr & ")*12 +month(" & Fstr & ") =" & Year(FilterColl(I)!FValue) * 12 + Month(FilterColl(I)!FValue) & FilterColl(I)!FFanKuoHao
                         End Select
                     Else
