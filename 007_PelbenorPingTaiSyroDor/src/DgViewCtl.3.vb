@@ -114,7 +114,7 @@ Partial Public Class DgViewCtl
                 Fid = Val(Fids(i).ToString.Replace("#", ""))
                 ' Any row without row-level rights ends the whole deletion without a refresh. Rows
                 ' already deleted stay deleted.
-                If CheckRightRowEdit(m_Ds.Tables(0).Rows(Val(DG.SelectedRows(i).HeaderCell.Value) - 1), m_TempID, m_BsTemplateDs, m_RightDataRow, Nothing) = False Then
+                If CheckRightRowEdit(m_Ds.Tables(0).Select("FID=" & Fid)(0), m_TempID, m_BsTemplateDs, m_RightDataRow, Nothing) = False Then
                     ShowMsgBox("没有行授权,不能删除当前单据", MsgBoxStyle.OkOnly)
                     Exit Sub
                 End If
@@ -168,7 +168,7 @@ Partial Public Class DgViewCtl
             Next
             If Flag = True Then
                 If ColAns = -1 Then
-                    ShowMsgBox("审核完成,但是第:" & i.ToString & "行审核失败", MsgBoxStyle.OkOnly)
+                    ShowMsgBox("审核完成,但是第:" & DG.SelectedRows(i).HeaderCell.Value & "行审核失败", MsgBoxStyle.OkOnly)
                 Else
                     ShowMsgBox("审核完成,但是单号:" & DG.SelectedRows(i).Cells("FNo").Value & "审核失败", MsgBoxStyle.OkOnly)
                 End If
@@ -407,10 +407,6 @@ Partial Public Class DgViewCtl
 
             '设置分割的点
             Dim Hts As New Hashtable, NewHt As Hashtable
-            If m_BsSelBillsDs Is Nothing Then
-                Dim FilterStr As String = "select a.*,c.FType FSourBillType,b.FDescription,b.FType FDestBillType from BsSelBills a,bstransaction b,bstransaction c where a.FHDestType=b.fid and a.FHSourType=c.fid and a.FHDestType=" & m_TempID & " and a.FHSelected=1"
-                m_BsSelBillsDs = GetDataSet(FilterStr, "DefaultTable")
-            End If
             NewHt = New Hashtable
             Dim FilterCol As Collection
 
@@ -487,7 +483,7 @@ Partial Public Class DgViewCtl
             Next
             If Flag = True Then
                 If ColAns = -1 Then
-                    ShowMsgBox("反审核完成,但是第:" & i.ToString & "行反审核失败", MsgBoxStyle.OkOnly)
+                    ShowMsgBox("反审核完成,但是第:" & DG.SelectedRows(i).HeaderCell.Value & "行反审核失败", MsgBoxStyle.OkOnly)
                 Else
                     ShowMsgBox("反审核完成,但是单号:" & DG.SelectedRows(i).Cells("FNo").Value & "反审核失败", MsgBoxStyle.OkOnly)
                 End If
