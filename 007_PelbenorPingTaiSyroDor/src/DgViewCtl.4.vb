@@ -55,14 +55,14 @@ Partial Public Class DgViewCtl
             If CancelF = True Then
                 If FType = 0 Then
                     If SelIndex = -1 Then
-                        BaseFunction.ShowMsgBox("关闭完成,但是第:" & index.ToString & "行关闭失败", MsgBoxStyle.OkOnly)
+                        BaseFunction.ShowMsgBox("关闭完成,但是第:" & DG.SelectedRows.Item(index).HeaderCell.Value & "行关闭失败", MsgBoxStyle.OkOnly)
                     Else
                         BaseFunction.ShowMsgBox("关闭完成，但是单号:" & DG.SelectedRows.Item(index).Cells("FNo").Value & "关闭失败", MsgBoxStyle.OkOnly)
                     End If
 
                 Else
                     If SelIndex = -1 Then
-                        BaseFunction.ShowMsgBox("反关闭完成,但是第:" & index.ToString & "行反关闭失败", MsgBoxStyle.OkOnly)
+                        BaseFunction.ShowMsgBox("反关闭完成,但是第:" & DG.SelectedRows.Item(index).HeaderCell.Value & "行反关闭失败", MsgBoxStyle.OkOnly)
                     Else
                         BaseFunction.ShowMsgBox("反关闭完成，但是单号:" & DG.SelectedRows.Item(index).Cells("FNo").Value & "反关闭失败", MsgBoxStyle.OkOnly)
                     End If
@@ -228,6 +228,7 @@ Partial Public Class DgViewCtl
                     File.AppendAllText(BaseFunction.GetAppPath() & "\DeleteErrorLog.txt", vbCrLf & "-----------" & Now.ToString & vbCrLf & sql)
                     BaseFunction.ExecNoReturn("insert into bslog(FRithtID,FUserName,FText) values('','Admin','系统计算库存错误')")
                     BaseFunction.ShowMsgBox(ex1.ToString, MsgBoxStyle.OkOnly)
+                    Return False
                 End Try
 
 
@@ -427,8 +428,10 @@ Partial Public Class DgViewCtl
             Dim a As String = ""
             a = m_SaveSqlBefore1
             sql2 = m_SaveSqlAfter1
+            If a = "-1" Then a = ""
+            If sql2 = "-1" Then sql2 = ""
             ' Nothing runs unless at least one of the two scripts is set.
-            If m_SaveSqlBefore1 = "" And m_SaveSqlAfter1 = "" Then
+            If a = "" And sql2 = "" Then
                 Exit Sub
             End If
             a = a & vbCrLf & sql2
