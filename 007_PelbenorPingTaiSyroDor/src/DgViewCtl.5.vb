@@ -143,13 +143,13 @@ Partial Public Class DgViewCtl
                 ReplaceChar = New Hashtable()
                 If FType = 0 Then
                     If GetCtlIndex(DG.m_HeadCol, "FNo") <> -1 Then
-                        Msg.SaveMsg(FID, m_TempID, TempMsg.BillClosed, DG.GetGridCurrentRowCellValue("FNo"), m_FDescription, ReplaceChar)
+                        Msg.SaveMsg(FID, m_TempID, TempMsg.BillClosed, FNo, m_FDescription, ReplaceChar)
                     Else
                         Msg.SaveMsg(FID, m_TempID, TempMsg.BillClosed, "内码：" & FID.ToString, m_FDescription, ReplaceChar)
                     End If
                 Else
                     If GetCtlIndex(DG.m_HeadCol, "FNo") <> -1 Then
-                        Msg.SaveMsg(FID, m_TempID, TempMsg.unBillClosed, DG.GetGridCurrentRowCellValue("FNo"), m_FDescription, ReplaceChar)
+                        Msg.SaveMsg(FID, m_TempID, TempMsg.unBillClosed, FNo, m_FDescription, ReplaceChar)
                     Else
                         Msg.SaveMsg(FID, m_TempID, TempMsg.unBillClosed, "内码：" & FID.ToString, m_FDescription, ReplaceChar)
                     End If
@@ -204,6 +204,14 @@ Partial Public Class DgViewCtl
                     ShowMsgBox("已审核不允许作废或反作废", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical)
                     Exit Sub
                 End If
+            End If
+            If (GetDsValue(sqlDs, 0, "FHZuoFeiID").ToString = "57") = (FType = 0) Then
+                If FType = 0 Then
+                    ShowMsgBox("没有需要作废的数据")
+                Else
+                    ShowMsgBox("没有需要反作废的数据")
+                End If
+                Exit Sub
             End If
 
 
@@ -328,8 +336,8 @@ Partial Public Class DgViewCtl
             If FTempID = 0 Then Return ""
 
             If m_FUpdateStoreQty = 1 Then '审核时更新库存
-                ' With multi-level approval the stock SQL is built whether or not FIsSave is
-                ' set, and whatever the level lookup finds.
+                ' With multi-level approval the stock SQL is built only for the last level's
+                ' field, whether or not FIsSave is set.
                 If m_FMutiCheck = 1 Then '多级审批
                     Dim sql As String
                     sql = "select * from BsMutiCheck where fmapname='" & Replace(FieldName, "'", "''") & "' and flevel=(select max(flevel) from BsMutiCheck where ftype=" & Me.m_TempID & ")"
@@ -337,7 +345,7 @@ Partial Public Class DgViewCtl
                         Return (UpdateStoreQty(op, m_TableNameEntry, FTempID))
 
                     Else
-                        Return (UpdateStoreQty(op, m_TableNameEntry, FTempID))
+                        Return ""
 
                     End If
                 Else
