@@ -111,10 +111,10 @@ Partial Public Class DgViewCtl
                                                 FilterCol.Add(SonHt)
                                             Else
                                                 IsExistsFilter = True
-                                                SonHt = PackageFilter(.Rows(j)("HeadText"), ">=", Type, .Rows(j)("MapName"), .Rows(j)("ColType"), "", .Rows(j)("SelParentID"), .Rows(j)("SelFieldName"), "", "(", "")
+                                                SonHt = PackageFilter(.Rows(j)("HeadText"), ">=", Type, .Rows(j)("MapName"), .Rows(j)("ColType"), "", .Rows(j)("SelParentID"), .Rows(j)("SelFieldName"), "", "((", "")
                                                 FilterCol.Add(SonHt)
                                             End If
-                                            Type = Val(sender.text) & "-12-31"
+                                            Type = Val(findtexts(iFindText).Trim()) & "-12-31"
                                             ' The upper bound closes the bracket opened by the
                                             ' matching ">=" condition.
                                             SonHt = PackageFilter(.Rows(j)("HeadText"), "<=", Type, .Rows(j)("MapName"), .Rows(j)("ColType"), "", .Rows(j)("SelParentID"), .Rows(j)("SelFieldName"), " and ", "", ")")
@@ -136,7 +136,7 @@ Partial Public Class DgViewCtl
                                                         FilterCol.Add(SonHt)
                                                     Else
                                                         IsExistsFilter = True
-                                                        SonHt = PackageFilter(.Rows(j)("HeadText"), ">=", Type, .Rows(j)("MapName"), .Rows(j)("ColType"), "", .Rows(j)("SelParentID"), .Rows(j)("SelFieldName"), "", "(", "")
+                                                        SonHt = PackageFilter(.Rows(j)("HeadText"), ">=", Type, .Rows(j)("MapName"), .Rows(j)("ColType"), "", .Rows(j)("SelParentID"), .Rows(j)("SelFieldName"), "", "((", "")
                                                         FilterCol.Add(SonHt)
                                                     End If
                                                     ' The first of the month plus one month minus one
@@ -158,7 +158,7 @@ Partial Public Class DgViewCtl
                         ' Sets the closing bracket on the last condition added for this word,
                         ' ending the group opened by its first condition, so each word's column
                         ' tests stay together.
-                        If Not SonHt Is Nothing Then SonHt.Item("FFanKuoHao") = ")"
+                        If Not SonHt Is Nothing Then SonHt.Item("FFanKuoHao") = SonHt.Item("FFanKuoHao") & ")"
 
                         SonHt = Nothing
                     Next
@@ -195,7 +195,7 @@ Partial Public Class DgViewCtl
                     cancel = False
                     For i = 0 To m_BsFilterDs.Tables(0).Rows.Count - 1
                         If HeadText = GetDsValue(m_BsFilterDs, i, "HeadText") Then
-                            SonHt("MapName") = GetDsValue(m_BsFilterDs, i, "MapName")
+                            If Not SonHt Is Nothing Then SonHt("MapName") = GetDsValue(m_BsFilterDs, i, "MapName")
                             cancel = True
                             Exit For
                         End If
@@ -245,6 +245,11 @@ Partial Public Class DgViewCtl
             m_objFilter = Nothing
             Return Per
         Catch ex As Exception
+            If Not m_objFilter Is Nothing Then
+                Dim tmpFilter As Filter = m_objFilter
+                m_objFilter = Nothing
+                tmpFilter.Close()
+            End If
             ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try
         ' Callers get Nothing when building the filter fails.
@@ -346,6 +351,7 @@ Partial Public Class DgViewCtl
                 PublicFunction.ShowSystemHelp(m_TempID, 0, "0", Nothing)
             End If
         Catch ex As Exception
+            ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try
     End Sub
 #End Region
@@ -387,22 +393,25 @@ Partial Public Class DgViewCtl
                 ' Missing or non-numeric settings give 0 through Val.
                 TitleRows = Val(GetSysItem("QueryPrintTitle", m_TempID))
                 PrintRows = Val(GetSysItem("QueryPrintRows", m_TempID))
-                If FType = 0 Then
-                    If File.Trim() <> "" Then
-                        Report.m_TempFileName = File
-                    End If
-                    ' With no title rows configured, the plain print is used; otherwise title rows
-                    ' and rows per page are applied.
-                    If TitleRows = 0 Then
-                        Report.PrintDoc(m_Ds, GetHeadColVisible(DG.m_HeadCol, DG))
+                Try
+                    If FType = 0 Then
+                        If File.Trim() <> "" Then
+                            Report.m_TempFileName = File
+                        End If
+                        ' With no title rows configured, the plain print is used; otherwise title rows
+                        ' and rows per page are applied.
+                        If TitleRows = 0 Then
+                            Report.PrintDoc(m_Ds, GetHeadColVisible(DG.m_HeadCol, DG))
+                        Else
+                            Report.PrintDoc(m_Ds, GetHeadColVisible(DG.m_HeadCol, DG), TitleRows, PrintRows, Nothing)
+                        End If
                     Else
-                        Report.PrintDoc(m_Ds, GetHeadColVisible(DG.m_HeadCol, DG), TitleRows, PrintRows, Nothing)
+                        Report.PrintPreviewDoc(m_Ds, GetHeadColVisible(DG.m_HeadCol, DG))
                     End If
-                Else
-                    Report.PrintPreviewDoc(m_Ds, GetHeadColVisible(DG.m_HeadCol, DG))
-                End If
-                ' Runs after both print and preview.
-                Report.DisposeExcel()
+                Finally
+                    ' Runs after both print and preview.
+                    Report.DisposeExcel()
+                End Try
             End If
         Catch ex As Exception
             ShowMsgBox(ex.ToString)
@@ -435,8 +444,8 @@ Partial Public Class DgViewCtl
             Word.FillDate(m_Ds, DG.m_HeadCol)
         Else
             SQL = ReplaceglobalPar(SQL, m_TempID)
-            ' #FID# takes m_FID, the current entry number.
-            SQL = Replace(SQL, "#FID#", m_FID)
+            ' #FID# takes FID, the requested row's number.
+            SQL = Replace(SQL, "#FID#", FID)
 
             Word.FillDate(GetDataTable(SQL, "DefaultTable"), PackageHeadTextEx(GetDataSet(FHBeforeSQL, "DefaultTable")))
         End If
