@@ -109,7 +109,11 @@ Partial Public Class DgViewCtl
                 Case "Exits"
                 Case "Edit"
                     ' Val turns an empty FID cell into 0.
-                    Edit(1, Val(DG.GetGridCellValue(DG.CurrentCell.RowIndex, "FID")), m_FType)
+                    If DG.CurrentCell Is Nothing Then
+                        ShowMsgBox("请选中要修改的行", MsgBoxStyle.OkOnly)
+                    Else
+                        Edit(1, Val(DG.GetGridCellValue(DG.CurrentCell.RowIndex, "FID")), m_FType)
+                    End If
                 Case "Add"
                     Edit(0, 0, m_FType)
                 Case "Save"
@@ -273,8 +277,8 @@ Partial Public Class DgViewCtl
                             ' on the main table being aliased a.
                             DsTmp = GetDataSet(GetSelectSQLByTemplateIDEx(m_TempID, 0, ParCol) & " and a.fid=" & FID, "DefaultTable")
                             DgView.m_Ds = DsTmp
-                            If Not m_Ds Is Nothing Then
-                                If CheckRightRowEdit(m_Ds.Tables(0).Rows(0), m_TempID, Me.m_BsTemplateDs, Nothing, Nothing) = False Then
+                            If Not DsTmp Is Nothing AndAlso DsTmp.Tables(0).Rows.Count > 0 Then
+                                If CheckRightRowEdit(DsTmp.Tables(0).Rows(0), m_TempID, Me.m_BsTemplateDs, Nothing, Nothing) = False Then
                                     DG.ReadOnly = True
                                 End If
                             End If
@@ -389,7 +393,7 @@ Partial Public Class DgViewCtl
                     If ParCol.Item("Filter") Is Nothing Then
                         If ExecReturnName("select FKey from BsSQL where fid=" & CStr(m_TempID), "FKey") <> "1" Then Exit Sub
                     End If
-                    If CType(ParCol.Item("Filter"), Collection).Count = 0 Then
+                    If ParCol.Item("Filter") IsNot Nothing AndAlso CType(ParCol.Item("Filter"), Collection).Count = 0 Then
                         If ExecReturnName("select FKey from BsSQL where fid=" & CStr(m_TempID), "FKey") <> "1" Then Exit Sub
                     End If
                     ParCol.Item("Order") = PackageYQSFilterOrderProfile()
