@@ -312,9 +312,15 @@ Partial Public Class Filter
                 If m_FillDs Is Nothing Then
 
                     If m_FilterInDb = False Then
-                        sSql = "select  SelParentID, case when len(SelFieldName)>2 then  HeadText else HeadText end HeadText" _
+                        If m_CreateFilteType = CreateFilterTypeEnum.Select_Type_Query Then
+                            sSql = "select  SelParentID, case when len(SelFieldName)>2 then  HeadText else HeadText end HeadText" _
+            & ",'' FValue,MapName,ColType,SelFieldName,SelItemCls from bstemplate" _
+            & " where  ftype=" & m_TempID & " order by fpage,findex ,fid"
+                        Else
+                            sSql = "select  SelParentID, case when len(SelFieldName)>2 then  HeadText else HeadText end HeadText" _
             & ",'' FValue,MapName,ColType,SelFieldName,SelItemCls from bstemplate" _
             & " where fedittype=0 and ftype=" & m_TempID & " and Visible=1 order by fpage,findex ,fid"
+                        End If
 
                     Else
                         sSql = "select b.*,b.FHeadText HeadText from  bsfilter b " _
@@ -471,10 +477,9 @@ Partial Public Class Filter
                 RaiseEvent AEvFindItem(m_DsFindItem.Tables(0).Rows(m_FindItemIndex).Item("FParentID"), m_DsFindItem.Tables(0).Rows(m_FindItemIndex).Item("FNo"))
             Else '删除过滤保存的方案
 
-                ' The order-profile delete has no FHType condition, so it removes order rows for
-                ' this user and template under every filter type.
+                ' The order-profile delete is limited to this filter type, user and template.
                 m_SaveFilterSQL = "delete from TALTEVOFilterProfile where FHType=" & m_CreateFilteType & " and fhuserid=" & g_UserFID & " and FHTempID=" & m_TempID _
-                                 & " delete from TALTEVOFilterOrderProfile where fhuserid= " & g_UserFID & " and FHTempID=" & m_TempID
+                                 & " delete from TALTEVOFilterOrderProfile where FHType=" & m_CreateFilteType & " and fhuserid= " & g_UserFID & " and FHTempID=" & m_TempID
                 ExecNoReturn(m_SaveFilterSQL)
 
 
