@@ -180,7 +180,7 @@ Partial Public Class Filter
             ElseIf FCtlIndex = 9 Then
                 Label9.Visible = True
                 ComboBox9.Visible = True
-                InitComboCtl(ComboBox9, Label8, Ds, Frowindex)
+                InitComboCtl(ComboBox9, Label9, Ds, Frowindex)
             End If
 
         Catch ex As Exception
@@ -228,7 +228,7 @@ Partial Public Class Filter
             ElseIf FCtlIndex = 9 Then
                 Label9.Visible = True
                 ComboBox9.Visible = True
-                InitCheckboxCtl(ComboBox9, Label8, Ds, Frowindex)
+                InitCheckboxCtl(ComboBox9, Label9, Ds, Frowindex)
             End If
 
         Catch ex As Exception
