@@ -62,7 +62,7 @@ Partial Public Class Filter
 
                         ClsID = m_TextTempDs.Tables(0).Rows(i).Item("ColType")
 
-                        If ClsID = ColumnType.DateTimeCol Then
+                        If ClsID = ColumnType.DateTimeCol AndAlso CsFilter.GetHeadText(Map).Trim <> "" Then
                             s4 = Format(CDate(CsFilter.GetHeadText(Map).Trim), "yyyy-MM-dd")
                         Else
                             s4 = CsFilter.GetHeadText(Map).Trim
@@ -459,6 +459,9 @@ Partial Public Class Filter
                 BaseFunction.SaveSettingIniFile(m_Path, m_Section, "ComboBox4", ComboBox4.SelectedIndex)
                 BaseFunction.SaveSettingIniFile(m_Path, m_Section, "ComboBox5", ComboBox5.SelectedIndex)
                 BaseFunction.SaveSettingIniFile(m_Path, m_Section, "ComboBox6", ComboBox6.SelectedIndex)
+                BaseFunction.SaveSettingIniFile(m_Path, m_Section, "ComboBox7", ComboBox7.SelectedIndex)
+                BaseFunction.SaveSettingIniFile(m_Path, m_Section, "ComboBox8", ComboBox8.SelectedIndex)
+                BaseFunction.SaveSettingIniFile(m_Path, m_Section, "ComboBox9", ComboBox9.SelectedIndex)
 
                 Return True
             End If
