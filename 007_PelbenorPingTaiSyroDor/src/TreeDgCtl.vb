@@ -399,7 +399,7 @@ Public Class TreeDgCtl
                 EditTextGroup(FID, m_BsTransactionDs.Tables(0).Rows(0).Item("FHGroupTempID"))
             End If
         Catch ex As Exception
-
+            ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try
     End Sub
 #End Region
@@ -491,13 +491,19 @@ Public Class TreeDgCtl
                 Case "Print"
                     If CheckRightEx(m_PrintRight, m_RightListDs, m_RightGrandDs) = False Then Exit Sub
                     Dim rp As New SelvaBex.CReport
-                    rp.PrintDoc(m_Ds, GetHeadColVisible(DG.m_HeadCol, DG))
-                    rp.DisposeExcel()
+                    Try
+                        rp.PrintDoc(m_Ds, GetHeadColVisible(DG.m_HeadCol, DG))
+                    Finally
+                        rp.DisposeExcel()
+                    End Try
                 Case "PrintPreView"
                     If CheckRightEx(m_PrintRight, m_RightListDs, m_RightGrandDs) = False Then Exit Sub
                     Dim Rp As New SelvaBex.CReport
-                    Rp.PrintPreviewDoc(m_Ds, GetHeadColVisible(DG.m_HeadCol, DG))
-                    Rp.DisposeExcel()
+                    Try
+                        Rp.PrintPreviewDoc(m_Ds, GetHeadColVisible(DG.m_HeadCol, DG))
+                    Finally
+                        Rp.DisposeExcel()
+                    End Try
                 Case "Setup"
                     FormSetUpEx(Me.Name & Me.m_TempID, DG.m_HeadCol, m_TempID, Nothing)
                     DG.SetGDColIndex(Me.Name & Me.m_TempID)
@@ -1125,7 +1131,7 @@ Public Class TreeDgCtl
                 End If
             End If
         Catch ex As Exception
-
+            ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try
 
     End Sub
@@ -1170,14 +1176,20 @@ Public Class TreeDgCtl
                 If ShowMsgBox("您确认需要将全部数据导出吗？如果数据量很大，导出将会非常慢！", MsgBoxStyle.YesNo) = MsgBoxResult.No Then Exit Sub
                 Ep = New SelvaBex.ExportToExcel
                 Ep.m_FSaveKey = Me.Name & m_TempID
-                Ep.ExportToExcel(GetDataSet(m_SQL & " order by a.fparentid, a.fno"), DG.m_HeadCol, "", False)
-                Ep.DisposeExcel()
+                Try
+                    Ep.ExportToExcel(GetDataSet(m_SQL & " order by a.fparentid, a.fno"), DG.m_HeadCol, "", False)
+                Finally
+                    Ep.DisposeExcel()
+                End Try
             Else
                 Dim Ep1 As SelvaBex.ExportToExcel
                 Ep1 = New SelvaBex.ExportToExcel
                 Ep1.m_FSaveKey = Me.Name & m_TempID
-                Ep1.ExportToExcel(m_Ds, DG.m_HeadCol, "", False)
-                Ep1.DisposeExcel()
+                Try
+                    Ep1.ExportToExcel(m_Ds, DG.m_HeadCol, "", False)
+                Finally
+                    Ep1.DisposeExcel()
+                End Try
             End If
         Catch ex As Exception
             ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
@@ -1330,11 +1342,10 @@ Public Class TreeDgCtl
                     If Nd IsNot Nothing Then
                         Nd = FindNode(Nd, Ds.Tables(0).Rows(i).Item("FID").ToString)
                         If Nd IsNot Nothing Then
+                            TV.SelectedNode = Nd
                             If Nd.Checked = False Then
                                 FillTreeNodes()
                             End If
-
-                            TV.SelectedNode = Nd
                         End If
                     End If
                 Next
