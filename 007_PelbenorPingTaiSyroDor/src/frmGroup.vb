@@ -139,16 +139,16 @@ Public Class frmGroup
             End If
             Dim strSql As String
             If FParentNo <> "" Then
-                ' Takes the numeric two-character suffixes of codes that start with the parent
-                ' code, leaving out the parent code itself.
+                ' Takes the numeric suffixes after the parent code of this group's direct children,
+                ' leaving out the parent code itself.
                 strSql = "select top 1 * from (select convert(int,fno) fno from(" & vbCrLf & _
-            "select right(fno,2) fno from " & FTable & " where ftype =" & m_FType & "  and fno<>'" & SqlText(FParentNo) & "' and " & _
+            "select substring(rtrim(fno)," & (FParentNo.Trim.Length + 1) & ",len(fno)) fno from " & FTable & " where ftype =" & m_FType & "  and fno<>'" & SqlText(FParentNo) & "' and fparentid=" & m_FParentID & " and " & _
                         " fno like '" & SqlText(FParentNo.Trim) & "%') t1 where isnumeric(fno)=1 ) t2 order by fno desc"
             Else
                 ' With no parent code, only top-level rows (fparentid=0) of this ftype are
                 ' numbered.
                 strSql = "select top 1 * from (select convert(int,fno) fno from(" & vbCrLf & _
-                    "select right(fno,2) fno from " & FTable & " where ftype =" & m_FType & " and  fparentid=0) t1 where isnumeric(fno)=1 ) t2 order by fno desc"
+                    "select rtrim(fno) fno from " & FTable & " where ftype =" & m_FType & " and  fparentid=0) t1 where isnumeric(fno)=1 ) t2 order by fno desc"
             End If
             Dim strResult As String
             strResult = BaseFunction.ExecReturnName(strSql, "fno")
@@ -157,7 +157,7 @@ Public Class frmGroup
                 '获取本组第一个编号
                 strResult = FParentNo & ConvertToZeroString(1) & "1"
             Else
-                ' Only the last two characters of sibling codes are compared. Under parent "01":
+                ' The whole suffix after the parent code is compared. Under parent "01":
                 ' max 7 gives "0108", max 9 gives "0110", and max 99 gives the three-digit
                 ' "01100".
                 Dim newLen As Integer

@@ -219,6 +219,26 @@ Public Class Part006_DefectTests
     End Sub
 
     <Fact>
+    Public Sub MenuManager_NewGroupAfterCode100_IsProposedTheNextFreeCode()
+        ' 平台管理 (9701) already has sub-groups 970199 and 9701100: a new one is proposed 9701101.
+        BaseFunction.ExecNoReturn("insert into tgroup(FID,FNo,FName,FType,FParentID) values(991401,'970199','组99',-100,-33),(991402,'9701100','组100',-100,-33)")
+        Dim auto As Integer = PelbeNorEnum.g_BaseItemNoAutoCreate
+        PelbeNorEnum.g_BaseItemNoAutoCreate = 1   ' proposed codes on (setting 0102)
+        Dim f As BaseTreeDG = OpenTreeAt(-100, -32, -33)
+        Try
+            Dim proposed As String = Nothing
+            Assert.Empty(ModalDriver.RunModal(Of frmGroup, List(Of String))(
+                Sub(g) proposed = Ctl(Of TextBox)(g, "TextBox1").Text,
+                Function() Click(f.TS, "AddGroup")))
+            Assert.Equal("9701101", proposed)
+        Finally
+            f.Close()
+            PelbeNorEnum.g_BaseItemNoAutoCreate = auto
+            BaseFunction.ExecNoReturn("delete from tgroup where FID in (991401,991402)")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MenuManager_NodeWithoutAForm_IsLinkedThroughItsEmptyRow()
         BaseFunction.ExecNoReturn("insert into tgroup(FID,FNo,FName,FType,FParentID) values(991304,'991304','新菜单',-100,-33)")
         ' A node with a form (单据定义) first, then the new node; its list has only the empty row.
