@@ -97,7 +97,7 @@ Partial Public Class CSGroupBox
                                 ' The grid position here is counted by j over all entries, not
                                 ' only visible ones. X and CTop are not reset afterwards, so rows
                                 ' used here push the default grid of the field pass further down.
-                                If (j + 1) Mod Row = 1 Then
+                                If (j - 1) Mod Row = 0 Or CTop < 0 Then
                                     X = 8
                                     CTop = CTop + 28
                                 Else
@@ -130,7 +130,7 @@ Partial Public Class CSGroupBox
                     If Row > 0 Then
                         ' n counts only those entries, so fields not shown leave no gaps: with Row
                         ' = 4, n = 0, 4, 8 start new rows.
-                        If (n + 1) Mod Row = 1 Then
+                        If n Mod Row = 0 Then
                             X = 8
                             CTop = CTop + 28
                         Else
