@@ -187,7 +187,7 @@ Partial Public Class CSGroupBox
             If m_FormulaMapName = "" And m_FormulaDt.Rows.Count > 0 Then
                 Dim i As Integer
                 For i = 0 To m_FormulaDt.Rows.Count - 1
-                    If m_FormulaMapName.IndexOf(m_FormulaDt.Rows(i)("FHName")) = -1 Then
+                    If m_FormulaMapName.IndexOf("[" & m_FormulaDt.Rows(i)("FHName") & "]") = -1 Then
                         m_FormulaMapName = m_FormulaMapName & ",[" & m_FormulaDt.Rows(i)("FHName") & "]"
                     End If
                 Next
@@ -253,6 +253,7 @@ Partial Public Class CSGroupBox
             dlg = New frmImage
             dlg.Pict.Image = CType(sender, PictureBox).Image
             dlg.ShowDialog()
+            dlg.Dispose()
         End If
     End Sub
 
