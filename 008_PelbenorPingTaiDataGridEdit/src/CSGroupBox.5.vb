@@ -64,12 +64,13 @@ Partial Public Class CSGroupBox
                     Cb.Items.Add("")
                     Dim i As Integer
                     For i = 0 To cmbTable.Rows.Count - 1
-                        Cb.Items.Add(Trim(cmbTable.Rows(i)("FName")))
+                        Cb.Items.Add(Trim(cmbTable.Rows(i)("FName").ToString))
                     Next i
                 End If
             End If
 
         Catch ex As Exception
+            ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
         End Try
     End Sub
 
@@ -293,8 +294,16 @@ Partial Public Class CSGroupBox
         End Try
     End Function
 
+    Private m_SaveMsgHt As Hashtable
+    Private m_PicSaveFailed As Boolean
+
     Public Function SaveNoSuccessMsg(ByVal Ht As Hashtable) As Boolean
-        Return SavePrivate(False)
+        m_SaveMsgHt = Ht
+        Try
+            Return SavePrivate(False)
+        Finally
+            m_SaveMsgHt = Nothing
+        End Try
     End Function
 
     Public Function Save() As Boolean
@@ -305,7 +314,7 @@ Partial Public Class CSGroupBox
     Public Function SavePrivate(ByVal ShowSaveMsg As Boolean) As Boolean
 
         Try
-            Dim Ht As Hashtable = New Hashtable
+            Dim Ht As Hashtable = IIf(m_SaveMsgHt Is Nothing, New Hashtable, m_SaveMsgHt)
 
             '先把文本框的值赋到DataGridView的Cell值中
 
@@ -323,8 +332,6 @@ Partial Public Class CSGroupBox
                 End If
                 ExecNoReturn(FSaveSql)
 
-                If ShowSaveMsg Then ShowMsgBox("保存成功", MsgBoxStyle.OkOnly)
-
                 Dim m_Msg As Pelbenor.PingTai.DormeZo.Msg = New Pelbenor.PingTai.DormeZo.Msg
 
                 If m_IsNewRecord Then
@@ -336,9 +343,11 @@ Partial Public Class CSGroupBox
 
                 SavePicToDb()
 
+                If ShowSaveMsg And Not m_PicSaveFailed Then ShowMsgBox("保存成功", MsgBoxStyle.OkOnly)
+
                 m_Ds = GetDataSet(m_SQL & " and a.fid=" & m_FID, m_TableName)
 
-                SavePrivate = True
+                SavePrivate = Not m_PicSaveFailed
             Else
                 SavePrivate = False
 
@@ -353,6 +362,7 @@ Partial Public Class CSGroupBox
     End Function
 
     Public Sub SavePicToDb()
+        m_PicSaveFailed = False
         Try
             Dim i As Integer
 
@@ -361,11 +371,13 @@ Partial Public Class CSGroupBox
                 If m_Headcol.Item(i)("ColType") = PelbeNorEnum.ColumnType.Picture Then
                     If SaveFileToDb(GetHeadControl(m_Headcol.Item(i)("MapName")).Tag, m_FID, m_Headcol.Item(i)("MapName")) = -1 Then
                         ShowMsgBox("保存图片失败", MsgBoxStyle.OkOnly)
+                        m_PicSaveFailed = True
                         Exit Sub
                     End If
                 End If
             Next
         Catch ex As Exception
+            m_PicSaveFailed = True
             ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
         End Try
     End Sub
