@@ -117,6 +117,7 @@ Partial Public Class CSGroupBox
                          "(FHName, FHDescription,FHTempID,FHBillID,FHSize,FHDate,FHFile) " & _
                          "Values(@FHName, @FHDescription, @FHTempID, @FHBillID, @FHSize, @FHDate, @FHFile)"
                 MyTakeConn = New SqlClient.SqlConnection
+                Try
                 MyTakeConn.ConnectionString = BaseFunction.GetConnString()
                 MyTakeConn.Open()
                 MyTakeCom = MyTakeConn.CreateCommand
@@ -131,21 +132,24 @@ Partial Public Class CSGroupBox
                 ' Size label bands: under 1024 bytes gives e.g. "500byte", up to 1048576 gives
                 ' kilobytes (2048 -> "2kb"), and above that gives megabytes (3000000 -> "3M").
                 ' CInt rounds, so 1535 gives "1kb" and 1537 gives "2kb".
-                If MyStream.GetBuffer.Length < 1024 Then
-                    MyTakeCom.Parameters.Add("@FHSize", SqlDbType.VarChar, 20).Value = MyStream.GetBuffer.Length.ToString & "byte"
-                ElseIf MyStream.GetBuffer.Length >= 1024 And MyStream.GetBuffer.Length <= 1048576 Then
-                    MyTakeCom.Parameters.Add("@FHSize", SqlDbType.VarChar, 20).Value = CInt(CType(MyStream.GetBuffer.Length.ToString, Double) / 1024) & "kb"
+                If MyStream.Length < 1024 Then
+                    MyTakeCom.Parameters.Add("@FHSize", SqlDbType.VarChar, 20).Value = MyStream.Length.ToString & "byte"
+                ElseIf MyStream.Length >= 1024 And MyStream.Length <= 1048576 Then
+                    MyTakeCom.Parameters.Add("@FHSize", SqlDbType.VarChar, 20).Value = CInt(CType(MyStream.Length.ToString, Double) / 1024) & "kb"
                 Else
-                    MyTakeCom.Parameters.Add("@FHSize", SqlDbType.VarChar, 20).Value = CInt(CType(MyStream.GetBuffer.Length.ToString, Double) / 1048576) & "M"
+                    MyTakeCom.Parameters.Add("@FHSize", SqlDbType.VarChar, 20).Value = CInt(CType(MyStream.Length.ToString, Double) / 1048576) & "M"
                 End If
 
                 ' Formatting to a date string and converting back drops the time of day, so only
                 ' the day is stored.
                 MyTakeCom.Parameters.Add("@FHDate", SqlDbType.DateTime).Value = CDate(Format(PelbeNorEnum.g_SystemTime, "yyyy-MM-dd"))
-                MyTakeCom.Parameters.Add("@FHFile", SqlDbType.Image).Value = MyStream.GetBuffer
+                MyTakeCom.Parameters.Add("@FHFile", SqlDbType.Image).Value = MyStream.ToArray
 
                 MyTakeCom.ExecuteNonQuery()
                 Return 0
+                Finally
+                    MyTakeConn.Dispose()
+                End Try
             End If
 
         Catch ex As Exception
@@ -187,6 +191,7 @@ Partial Public Class CSGroupBox
             ar = RsSet.Tables(0).Rows(0).Item("FHFile")
             fs = New MemoryStream
             fs.Write(ar, 0, ar.Length)
+            fs.Position = 0
 
             obj.Image = Image.FromStream(fs)
             obj.tag = FHName
@@ -343,10 +348,10 @@ Partial Public Class CSGroupBox
                                 '调整新父容器相对位置
                                 m_EditObj.m_ctrl.Parent = MyCtrl
                                 ' Snaps to an 8-pixel grid relative to the new group. For example,
-                                ' Left 173 and group Left 40 give 133/8 = 16.625, which rounds to
-                                ' 17, so Left becomes 136.
-                                m_EditObj.m_ctrl.Left = CInt((m_EditObj.m_ctrl.Left - MyCtrl.Left) / 8) * 8
-                                m_EditObj.m_ctrl.Top = CInt((m_EditObj.m_ctrl.Top - MyCtrl.Top) / 8) * 8
+                                ' a field 173 from this box's left and group Left 40 give 133/8 = 16.625,
+                                ' which rounds to 17, so Left becomes 136.
+                                m_EditObj.m_ctrl.Left = CInt(MyCtrl.PointToClient(MyPoint).X / 8) * 8
+                                m_EditObj.m_ctrl.Top = CInt(MyCtrl.PointToClient(MyPoint).Y / 8) * 8
                                 HasFound = True
                                 Exit For
                             End If
@@ -517,6 +522,8 @@ Partial Public Class CSGroupBox
                     Img.DrawLine(Pen, MX, MY, MX + 0.1F, MY)
                 Next
             Next
+            Pen.Dispose()
+            Img.Dispose()
         End If
     End Sub
 
@@ -537,6 +544,8 @@ Partial Public Class CSGroupBox
                     Img.DrawLine(Pen, MX, MY, MX + 0.1F, MY)
                 Next
             Next
+            Pen.Dispose()
+            Img.Dispose()
         End If
     End Sub
 
