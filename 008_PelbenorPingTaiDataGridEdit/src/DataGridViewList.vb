@@ -369,7 +369,7 @@ Public Class DataGridViewList
         Try
             m_DisableSetDValue = True
             m_FID = 0
-            For i As Integer = 1 To m_HeadColData.Count() - 1
+            For i As Integer = 1 To m_HeadColData.Count()
                 SetGridListCellText(m_HeadColData(i)("MapName"), "")
             Next
             SetDefaultValue()
@@ -742,6 +742,7 @@ Public Class DataGridViewList
             End If
             RaiseEvent AEvDGCellValueChangedEnd(sender, e, bCancel)
         Catch ex As Exception
+            ShowMsgBox(ex.ToString, MsgBoxStyle.Critical)
         Finally
             m_DoActioning = False
         End Try
@@ -754,6 +755,11 @@ Public Class DataGridViewList
         ' and key handlers.
         If e.Control.GetType().ToString() = "System.Windows.Forms.DataGridViewTextBoxEditingControl" Then
             Dim MyText As DataGridViewTextBoxEditingControl = e.Control
+            RemoveHandler MyText.KeyDown, AddressOf MyText_KeyDown
+            RemoveHandler MyText.KeyPress, AddressOf mytext_keypress
+            RemoveHandler MyText.Enter, AddressOf mytext_Enter
+            RemoveHandler MyText.DoubleClick, AddressOf mytext_DoubleClick
+            RemoveHandler MyText.TextChanged, AddressOf mytext_TextChanged
             AddHandler MyText.KeyDown, AddressOf MyText_KeyDown
             AddHandler MyText.KeyPress, AddressOf mytext_keypress
             AddHandler MyText.Enter, AddressOf mytext_Enter
@@ -771,6 +777,7 @@ Public Class DataGridViewList
             If (IsDate(Me.CurrentCell.Value) = True) Then
                 CType(CalenEditCtrl, DateTimePicker).Value = CDate(Me.CurrentCell.Value)
             End If
+            RemoveHandler CalenEditCtrl.KeyDown, AddressOf MyDt_KeyDow
             AddHandler CalenEditCtrl.KeyDown, AddressOf MyDt_KeyDow
 
         End If
