@@ -46,10 +46,11 @@ Partial Public Class GalriFen
                 m_DsCombo = GetDataSet(mnuSql, "DefaultTable")
                 For i As Integer = 1 To m_HeadCol.Count
 
-                    If m_HeadCol(i)("SelParentID") = -1000117 Or m_HeadCol(i)("SelParentID") = -1000118 Or m_HeadCol(i)("SelParentID") = -1000119 Or m_HeadCol(i)("SelParentID") = -1000105 Then
-                        Continue For
-                    End If
                     If m_HeadCol(i)("ColType") = ColumnType.ClsSelectItem Or m_HeadCol(i)("ColType") = ColumnType.MapCol Then
+                        FHnu = GetCtlIndex(m_HeadCol, GetTextNo(CStr(m_HeadCol(i)("MapName")), "_"))
+                        If m_HeadCol(FHnu)("SelParentID") = -1000117 Or m_HeadCol(FHnu)("SelParentID") = -1000118 Or m_HeadCol(FHnu)("SelParentID") = -1000119 Or m_HeadCol(FHnu)("SelParentID") = -1000105 Then
+                            Continue For
+                        End If
                         ' GetDataSet returns one table per appended select, in query order. This
                         ' loop must pick the same columns in the same order as the query loop, or
                         ' tables get the wrong MapName.
@@ -119,6 +120,7 @@ Partial Public Class GalriFen
             RaiseEvent AEvDGCellEnter(sender, e, bCancel)
 
         Catch ex As Exception
+            MsgBox(ex.ToString)
         End Try
 
 
