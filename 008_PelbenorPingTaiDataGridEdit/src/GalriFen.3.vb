@@ -186,7 +186,7 @@ Partial Public Class GalriFen
                     '获取到第一级公式结果MapName存入m_FormulaMapName
                     If m_FormulaMapName = "" And m_FormulaDt.Rows.Count > 0 Then
                         For I = 0 To m_FormulaDt.Rows.Count - 1
-                            If m_FormulaMapName.IndexOf(m_FormulaDt.Rows(I)("FHName")) = -1 Then
+                            If m_FormulaMapName.IndexOf("[" & m_FormulaDt.Rows(I)("FHName") & "]") = -1 Then
                                 m_FormulaMapName = m_FormulaMapName & ",[" & m_FormulaDt.Rows(I)("FHName") & "]"
                             End If
                         Next
