@@ -67,6 +67,12 @@ Partial Public Class GalriFen
             '显示文本框
             If e.Control.GetType.ToString = "System.Windows.Forms.DataGridViewTextBoxEditingControl" Then
                 Dim mytext As System.Windows.Forms.DataGridViewTextBoxEditingControl = e.Control
+                RemoveHandler mytext.KeyDown, AddressOf MyText_KeyDown
+                RemoveHandler mytext.KeyUp, AddressOf MyText_KeyUp
+                RemoveHandler mytext.KeyPress, AddressOf mytext_keypress
+                RemoveHandler mytext.Enter, AddressOf mytext_Enter
+                RemoveHandler mytext.DoubleClick, AddressOf mytext_DoubleClick
+                RemoveHandler mytext.TextChanged, AddressOf mytext_TextChanged
                 AddHandler mytext.KeyDown, AddressOf MyText_KeyDown
                 AddHandler mytext.KeyUp, AddressOf MyText_KeyUp
                 AddHandler mytext.KeyPress, AddressOf mytext_keypress
@@ -92,6 +98,7 @@ Partial Public Class GalriFen
                 Else
                     Dt.Value = Now
                 End If
+                RemoveHandler Dt.KeyDown, AddressOf MyDt_KeyDow
                 AddHandler Dt.KeyDown, AddressOf MyDt_KeyDow
             End If
         Catch ex As Exception
@@ -169,7 +176,10 @@ Partial Public Class GalriFen
             If Fsel = 0 Then Exit Sub
             RaiseEvent AEvDGSelectItemEnd(sender, e, SelData, IsCancel)
             If IsCancel Then Exit Sub
-            If obj.GetType.ToString = "Microsoft.VisualBasic.Collection" Then
+            If obj Is Nothing Then
+                m_PreCellValue = ""
+                sender.text = ""
+            ElseIf obj.GetType.ToString = "Microsoft.VisualBasic.Collection" Then
                 NextRow = Me.CurrentCell.RowIndex
                 If Not obj Is Nothing Then
                     If CType(obj, Collection).Count > 0 Then
