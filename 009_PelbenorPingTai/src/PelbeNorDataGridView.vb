@@ -540,7 +540,7 @@ Partial Public Class PelbeNorDataGridView
             Next
             ' In read-only mode the last record is taken as the totals row. Its zero values in
             ' numeric columns without FIsSum = 2 become blank.
-            If bHaveNumOne = True And Me.ReadOnly Then
+            If bHaveNumOne = True And Me.ReadOnly And FRow = Me.m_DT.Rows.Count - 1 Then
                 For i As Integer = 0 To Me.Columns.Count - 1
                     If Me.m_HeadCol(i + 1)("FIsSum") <> 2 And (Me.m_HeadCol(i + 1)("ColType") = ColumnType.choiceid Or Me.m_HeadCol(i + 1)("ColType") = ColumnType.Amount) Then
                         If Val(Me.Rows(Me.m_DT.Rows.Count - 1).Cells(i).Value) = 0 Then
@@ -1164,7 +1164,7 @@ Partial Public Class PelbeNorDataGridView
                     End If
                     If j = FDisplayCol Then
                         '已经存在冻结
-                        Columns(j - 1).Frozen = True
+                        Columns(i).Frozen = True
                         Exit For
                     End If
                 Next
@@ -1834,6 +1834,7 @@ Partial Public Class PelbeNorDataGridView
                 Finally
                     ' Pens and brushes are disposed on every header paint, even when drawing
                     ' throws.
+                    If FGraphics IsNot Nothing Then FGraphics.Dispose()
                     FSymbolgridPen.Dispose()
                     FSymbolBrush.Dispose()
                     FPen.Dispose()
@@ -1898,6 +1899,7 @@ Partial Public Class PelbeNorDataGridView
             Dim j As Integer
             Dim k As Integer
             Dim FDokTxt As String = ""
+            m_DokCell.Clear()
             If m_HeadCol.Count = 0 Then Exit Sub
             ' Reached only when m_DoubleTitle is True, which the m_DokHeadCol setter sets only for
             ' a non-empty collection.
@@ -1915,16 +1917,16 @@ Partial Public Class PelbeNorDataGridView
                 '只取存在mapname的列，不考虑单层title在dok的小标题字符串中，
                 'dok中无则列表头为单层
                 If m_HeadCol(i)("MapName") <> "" Then
-                    ' IndexOf is a substring test on the joined FHGuanLian text. A MapName that
-                    ' occurs inside another listed name also counts as grouped.
-                    If FGuanLian.IndexOf(m_HeadCol(i)("MapName")) <> -1 Then
+                    ' IndexOf looks for the whole comma-delimited MapName in the joined
+                    ' FHGuanLian text.
+                    If ("," & FGuanLian & ",").IndexOf("," & m_HeadCol(i)("MapName") & ",") <> -1 Then
                         '检查是否存在大表头，如 “f1,f2,f3,f4”与“f3的合理,f4的合理”的索引号
                         FDokHead = ""
                         FnewBand.Add(CType(m_HeadCol(i), Hashtable).Clone)
                         '保存第一个列的关联属性，直到在列存在
                         For j = 1 To m_DokHeadCol.Count
                             '取第一个存在guanlian的列取其dokhead信息，即小标题列
-                            If m_DokHeadCol(j)("FHGuanLian").ToString.IndexOf(m_HeadCol(i)("MapName")) <> -1 Then
+                            If ("," & m_DokHeadCol(j)("FHGuanLian").ToString & ",").IndexOf("," & m_HeadCol(i)("MapName") & ",") <> -1 Then
                                 FDokHead = m_DokHeadCol(j)("FHGuanLian")
                                 FDokTxt = m_DokHeadCol(j)("FHHeadText")
                                 '处理只存在一个存在guanlian的小标题，当当前是第一个列时，不应该跳过，即中间存在不定期的小表头列
