@@ -127,6 +127,7 @@ Public Class PelbeNorTreeView
             End If
 
         Catch ex As Exception
+            ShowMsgBox(ex.ToString)
         End Try
     End Sub
     ''' <summary>
@@ -180,12 +181,12 @@ Public Class PelbeNorTreeView
                 If Not nd Is Nothing Then
                     nd = FindNode(nd, ds.Tables(0).Rows(i).Item("FID").ToString)
                     If Not nd Is Nothing Then
-                        If nd.Checked = False Then
-                            FillTreeNodes()
-                        End If
                         ' Selecting raises AfterSelect, which loads this node's children so the
                         ' next FindNode can search them.
                         TV.SelectedNode = nd
+                        If nd.Checked = False Then
+                            FillTreeNodes()
+                        End If
                     End If
                 End If
             Next
@@ -275,6 +276,7 @@ Public Class PelbeNorTreeView
 
     End Function
     Public Sub CutGroup()
+        If TV.SelectedNode Is Nothing Then Exit Sub
         m_JianFID = TV.SelectedNode.Tag
     End Sub
     Public Sub Past()
