@@ -101,7 +101,7 @@ Public Class Msg
             FSQL = Replace(FSQL, "#billerid#", BaseFunction.GetUserFID)
             Return BaseFunction.ReplaceglobalPar(Replace(FSQL, "#FID#", FID.ToString), 0L)
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
     Private Sub SendAllUserMsg(ByVal FMsg As String, ByVal FRec As Integer, ByVal FHBillID As Integer, ByVal FHTempID As Integer, ByVal FHFuGai As Integer, ByVal FHUnSendBiller As Integer)
