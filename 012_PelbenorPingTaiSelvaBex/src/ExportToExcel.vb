@@ -48,20 +48,27 @@ Public Class ExportToExcel
             End If
             If rHeadCol Is Nothing Then
                 MsgBox("没有选定要导出的列")
+                DisposeExcel()
                 Exit Function
             End If
             If rHeadCol.Count = 0 Then
                 MsgBox("没有选定要导出的列")
+                DisposeExcel()
                 Exit Function
             End If
             FillGridHead(Ds, rHeadCol)
             FillGridBody(Ds, rHeadCol)
 
             xlApp.DisplayAlerts = True
-            xlApp.ActiveWorkbook.SaveAs(SaveName)
+            If Path.Length = 0 AndAlso saveasDlg.FilterIndex = 2 Then
+                xlApp.ActiveWorkbook.SaveAs(SaveName, Excel.XlFileFormat.xlText)
+            Else
+                xlApp.ActiveWorkbook.SaveAs(SaveName)
+            End If
             DisposeExcel()
         Catch ee As Exception
             MsgBox(ee.ToString)
+            DisposeExcel()
         End Try
     End Function
     ''' <summary>The name 007's tree list (TreeDgCtl) calls Expor2xls by.</summary>
@@ -187,19 +194,22 @@ Public Class ExportToExcel
         End Try
     End Function
     Public Function ExportExcelByDG(ByVal dgv As DataGridView, ByVal IsOnlyVisible As Boolean) As Boolean
+        ' This local xlApp hides the field, so DisposeExcel never touches this instance; it is
+        ' closed and quit by this function instead.
+        Dim xlApp As New Excel.Application
         Try
             Dim maxdisplayindex As Integer
             Dim i, j, n As Integer
-            ' This local xlApp hides the field, so DisposeExcel never touches this instance; it is
-            ' closed and quit at the end instead.
-            Dim xlApp As New Excel.Application
 
             Dim saveasDlg As New SaveFileDialog
             saveasDlg.Filter = "Excel文件（*.xls)|*.xls|文本文件(制表符分隔)(*.txt)|*.txt|所有文件(*.*)|*.*"
 
             saveasDlg.ShowDialog()
             Dim SaveName As String = saveasDlg.FileName.ToString()
-            If SaveName.Trim.Length = 0 Then Exit Function
+            If SaveName.Trim.Length = 0 Then
+                xlApp.Quit()
+                Exit Function
+            End If
 
             xlApp.Workbooks.Open(GetAppPath() & "\book1.xls")
             n = 1
@@ -213,32 +223,44 @@ Public Class ExportToExcel
                 For j = 0 To dgv.ColumnCount - 1
                     If dgv.Columns(j).DisplayIndex = i Then
                         ' Visible-only export packs columns next to each other through n;
-                        ' otherwise each column lands at j + 1, its collection position.
+                        ' otherwise all columns are packed the same way through n.
                         If IsOnlyVisible = True Then
                             If dgv.Columns(j).Visible = True Then
                                 xlApp.Cells(1, n) = dgv.Columns(j).HeaderText
                                 For k As Integer = 0 To dgv.RowCount - 1
-                                    xlApp.Cells(k + 2, n) = dgv.Rows(k).Cells(j).Value.ToString
+                                    xlApp.Cells(k + 2, n) = Convert.ToString(dgv.Rows(k).Cells(j).Value)
                                 Next
                                 n = n + 1
                             End If
                         Else
-                            xlApp.Cells(1, j + 1) = dgv.Columns(j).HeaderText
+                            xlApp.Cells(1, n) = dgv.Columns(j).HeaderText
                             For k As Integer = 0 To dgv.RowCount - 1
-                                xlApp.Cells(k + 2, j + 1) = dgv.Rows(k).Cells(j).Value.ToString
+                                xlApp.Cells(k + 2, n) = Convert.ToString(dgv.Rows(k).Cells(j).Value)
                             Next
+                            n = n + 1
                         End If
                     End If
                 Next
             Next
             xlApp.Visible = False
             xlApp.DisplayAlerts = True
-            xlApp.ActiveWorkbook.SaveAs(saveasDlg.FileName.ToString())
+            If saveasDlg.FilterIndex = 2 Then
+                xlApp.ActiveWorkbook.SaveAs(saveasDlg.FileName.ToString(), Excel.XlFileFormat.xlText)
+            Else
+                xlApp.ActiveWorkbook.SaveAs(saveasDlg.FileName.ToString())
+            End If
             xlApp.Workbooks.Close()
             xlApp.Quit()
             xlApp = Nothing
+            Return True
         Catch ee As Exception
             ' Errors go back to the caller here, whereas Expor2xls shows them in a message box.
+            Try
+                xlApp.DisplayAlerts = False
+                xlApp.Workbooks.Close()
+                xlApp.Quit()
+            Catch
+            End Try
             Throw ee
         End Try
     End Function

@@ -72,6 +72,31 @@ namespace Microsoft.Office.Interop.Excel
             FullName = name;
         }
 
+        /// <summary>
+        /// Saves as SaveAs(Filename) does, except that xlText writes the active sheet's shown cell texts, one line a
+        /// row with tabs between the cells, in the system's code page.
+        /// </summary>
+        public void SaveAs(object Filename, object FileFormat)
+        {
+            if (!Equals(FileFormat, XlFileFormat.xlText))
+            {
+                SaveAs(Filename);
+                return;
+            }
+            var text = new System.Text.StringBuilder();
+            var formatter = new DataFormatter();
+            ISheet sheet = ActiveSheet.Sheet;
+            for (int r = 0; r <= sheet.LastRowNum; r++)
+            {
+                IRow row = sheet.GetRow(r);
+                var cells = new List<string>();
+                for (int c = 0; row != null && c < row.LastCellNum; c++)
+                    cells.Add(formatter.FormatCellValue(row.GetCell(c)));
+                text.Append(string.Join("\t", cells)).Append("\r\n");
+            }
+            File.WriteAllText(Convert.ToString(Filename), text.ToString(), System.Text.Encoding.Default);
+        }
+
         /// <summary>Prints the workbook as it stands now (see PrintSpool).</summary>
         public void PrintOut()
         {
@@ -155,5 +180,10 @@ namespace Microsoft.Office.Interop.Excel
                 return new Range(this, firstRow, firstCol, lastRow, lastCol, RangeKind.Cells);
             }
         }
+    }
+
+    public enum XlFileFormat
+    {
+        xlText = -4158
     }
 }
