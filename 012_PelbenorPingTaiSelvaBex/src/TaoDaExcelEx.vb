@@ -56,7 +56,7 @@ Public Class TaoDaExcelEx
                 If strMu = "#PrintDate#" Then
                     PrintDataCol.Add(PackagePrintData(FRow, FCol, 0, 0, "#PrintDate#", 1, 0, Format(g_SystemTime, "yyyy-MM-dd")))
                 ElseIf strMu = "#PrintTime#" Then
-                    PrintDataCol.Add(PackagePrintData(FRow, FCol, 0, 0, "#PrintTime#", 1, 0, Format(g_SystemTime, "yyyy-MM-dd hh:mm:ss")))
+                    PrintDataCol.Add(PackagePrintData(FRow, FCol, 0, 0, "#PrintTime#", 1, 0, Format(g_SystemTime, "yyyy-MM-dd HH:mm:ss")))
                 ElseIf strMu = "#PrintPage#" Then
                     PrintDataCol.Add(PackagePrintData(FRow, FCol, 0, 0, "#PrintPage#", 1, 0, "0"))
                 ElseIf strMu.Substring(0, 1) = "#" And strMu.Substring(strMu.Length - 1, 1) = "#" Then
@@ -87,7 +87,7 @@ Public Class TaoDaExcelEx
                                         MinBodyRowIndex = FRow
                                     End If
                                     maxBodyRowIndex = FRow
-                                    PrintDataCol.Add(PackagePrintData(FRow, FCol, 0, 1, hsText("MapName"), hsText("ColType"), 0, ""))
+                                    PrintDataCol.Add(PackagePrintData(FRow, FCol, 1, 0, hsText("MapName"), hsText("ColType"), 0, ""))
                                 End If
                             End If
                         End If
@@ -116,7 +116,7 @@ Public Class TaoDaExcelEx
                         Else
                             hsText = GetMapNameByText(strMu, HeadColBody)
                             If Not hsText Is Nothing Then
-                                PrintDataCol.Add(PackagePrintData(FRow, FCol, 0, 1, hsText("MapName"), hsText("ColType"), hsText("FDec"), ""))
+                                PrintDataCol.Add(PackagePrintData(FRow, FCol, 1, 1, hsText("MapName"), hsText("ColType"), hsText("FDec"), ""))
                             Else
                                 hsText = GetMapNameByText(strMu, DtHead)
                                 If Not hsText Is Nothing Then
@@ -124,7 +124,7 @@ Public Class TaoDaExcelEx
                                 Else
                                     hsText = GetMapNameByText(strMu, DtBody)
                                     If Not hsText Is Nothing Then
-                                        PrintDataCol.Add(PackagePrintData(FRow, FCol, 0, 1, hsText("MapName"), hsText("ColType"), 0, ""))
+                                        PrintDataCol.Add(PackagePrintData(FRow, FCol, 1, 1, hsText("MapName"), 2, 2, ""))
                                     End If
                                 End If
                             End If
@@ -163,12 +163,12 @@ Public Class TaoDaExcelEx
             '第一行数据新
             If TempRow = -1 Then
               TempRow = PrintDataCol(i)("FRow")
-              PrintDataCol(i)("FValue") = GetCellValue(GetDsValue(DtBody, TempRowCount, hsText("MapName")), hsText("ColType"), hsText("FDec"))
+              PrintDataCol(i)("FValue") = GetCellValue(GetDsValue(DtBody, TempRowCount, hsText("MapName")), hsText("ColType"), hsText("FDec"), hsText("DaXie"))
             Else
               If TempRow = PrintDataCol(i)("FRow") Then
                 '同行数据
                 If TempRowCount <= DtBody.Rows.Count() - 1 Then
-                  PrintDataCol(i)("FValue") = GetCellValue(GetDsValue(DtBody, TempRowCount, hsText("MapName")), hsText("ColType"), hsText("FDec"))
+                  PrintDataCol(i)("FValue") = GetCellValue(GetDsValue(DtBody, TempRowCount, hsText("MapName")), hsText("ColType"), hsText("FDec"), hsText("DaXie"))
                 Else
                   PrintDataCol(i)("FValue") = ""
                 End If
@@ -180,12 +180,12 @@ Public Class TaoDaExcelEx
                   If TempRowCount <= DtBody.Rows.Count() - 1 Then
                     ' This adds the data row that is being left, before moving on. The first row
                     ' of a page is therefore counted when the second template row starts.
-                    SumTotal = SumTotal + GetCellValue(DtBody.Rows(TempRowCount)(SumString), 2, 4)
+                    SumTotal = SumTotal + GetCellValue(DtBody.Rows(TempRowCount)(SumString).ToString, 2, 4)
                   End If
                 End If
                 TempRowCount = TempRowCount + 1
                 If TempRowCount <= DtBody.Rows.Count() - 1 Then
-                  PrintDataCol(i)("FValue") = GetCellValue(GetDsValue(DtBody, TempRowCount, hsText("MapName")), hsText("ColType"), hsText("FDec"))
+                  PrintDataCol(i)("FValue") = GetCellValue(GetDsValue(DtBody, TempRowCount, hsText("MapName")), hsText("ColType"), hsText("FDec"), hsText("DaXie"))
                 Else
                   PrintDataCol(i)("FValue") = ""
                 End If
@@ -197,7 +197,12 @@ Public Class TaoDaExcelEx
           If TempRowCount <= DtBody.Rows.Count() - 1 Then
             ' This adds the last data row of the page, which the loop above never left. Data
             ' amounts of 10, 20 and 30.5 give a page subtotal of 60.5.
-            SumTotal = SumTotal + GetCellValue(DtBody.Rows(TempRowCount)(SumString), 2, 4)
+            SumTotal = SumTotal + GetCellValue(DtBody.Rows(TempRowCount)(SumString).ToString, 2, 4)
+          End If
+          If (MinBodyRowIndex <> -1) And (MinBodyRowIndex = maxBodyRowIndex) Then
+            For k = TempRowCount + 1 To DtBody.Rows.Count() - 1
+              SumTotal = SumTotal + GetCellValue(DtBody.Rows(k)(SumString).ToString, 2, 4)
+            Next
           End If
         End If
         If SumString <> "" Then
@@ -209,7 +214,11 @@ Public Class TaoDaExcelEx
           Next
         End If
         ' Next then adds 1, so the next page starts at the same data row as TempRowCount.
-        FDtRowIndex = TempRowCount
+        If TempRow = -1 Then
+          FDtRowIndex = DtBody.Rows.Count() - 1
+        Else
+          FDtRowIndex = TempRowCount
+        End If
         TempRowCount = TempRowCount + 1
         TempRow = -1
         ' The subtotal covers one page only and is not carried forward.
@@ -319,7 +328,7 @@ Public Class TaoDaExcelEx
         For j = 1 To DataCol.Count
           If DataCol(j).Item("FRow") = MinBodyRowIndex Then
             For i = 0 To DtBody.Rows.Count - 1
-              xlApp.Cells(DataCol(j).Item("FRow") + i, DataCol(j).Item("FCol")).value = (GetCellValue(GetDsValue(DtBody, i, DataCol(j).Item("MapName")), DataCol(j).Item("ColType"), DataCol(j).Item("FDec")))
+              xlApp.Cells(DataCol(j).Item("FRow") + i, DataCol(j).Item("FCol")).value = (GetCellValue(GetDsValue(DtBody, i, DataCol(j).Item("MapName")), DataCol(j).Item("ColType"), DataCol(j).Item("FDec"), DataCol(j).Item("DaXie")))
             Next
           End If
         Next
