@@ -75,7 +75,7 @@ Public Class TaoDaWord
             ' Each pass jumps back to the start of the main text and replaces one match, so at
             ' most Time matches change; a pass that finds none ends the loop.
             For m = 1 To Time
-                mysel.HomeKey(Unit:=Word.WdStoryType.wdMainTextStory)
+                mysel.HomeKey(Unit:=Word.WdUnits.wdStory)
                 Rep = mysel.Find.Execute(Replace:=Word.WdReplace.wdReplaceOne)
                 If Rep = False Then Exit For
             Next

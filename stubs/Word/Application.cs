@@ -116,18 +116,8 @@ namespace Microsoft.Office.Interop.Word
         wdReplaceAll = 2
     }
 
-    public enum WdStoryType
+    public enum WdUnits
     {
-        wdMainTextStory = 1,
-        wdFootnotesStory = 2,
-        wdEndnotesStory = 3,
-        wdCommentsStory = 4,
-        wdTextFrameStory = 5,
-        wdEvenPagesHeaderStory = 6,
-        wdPrimaryHeaderStory = 7,
-        wdEvenPagesFooterStory = 8,
-        wdPrimaryFooterStory = 9,
-        wdFirstPageHeaderStory = 10,
-        wdFirstPageFooterStory = 11
+        wdStory = 6
     }
 }
