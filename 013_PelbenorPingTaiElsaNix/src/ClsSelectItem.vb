@@ -65,7 +65,9 @@ Public Class ClsSelectItem
             ' m_OK maps to 1 or 0. If an exception is raised before this line, FSelected keeps the
             ' value the caller passed in, and the function returns Nothing.
             FSelected = IIf(SelectItem.m_OK, 1, 0)
-            Return SelectItem.m_SelDataCol
+            Dim SelDataCol As Microsoft.VisualBasic.Collection = SelectItem.m_SelDataCol
+            SelectItem.Dispose()
+            Return SelDataCol
         Catch ex As Exception
             ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
         End Try
@@ -88,7 +90,9 @@ Public Class ClsSelectItem
             End If
             SelectItem.ShowDialog()
             FSelected = IIf(SelectItem.m_OK, 1, 0)
-            Return SelectItem.m_SelDataCol
+            Dim SelDataCol As Microsoft.VisualBasic.Collection = SelectItem.m_SelDataCol
+            SelectItem.Dispose()
+            Return SelDataCol
         Catch ex As Exception
             ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
         End Try
