@@ -145,7 +145,7 @@ Public Class ItemSelect
 
     Public Sub MoveNext()
         Try
-            If DG.SelectedRows Is Nothing Then
+            If DG.SelectedRows.Count = 0 Then
                 DG.Rows(0).Selected = True
             End If
             If DG.SelectedRows(0).Index = DG.Rows.Count - 1 Then
@@ -159,7 +159,7 @@ Public Class ItemSelect
 
     Public Sub MovePrew()
         Try
-            If DG.SelectedRows Is Nothing Then
+            If DG.SelectedRows.Count = 0 Then
                 DG.Rows(0).Selected = True
             End If
             If DG.SelectedRows(0).Index = 0 Then
@@ -178,7 +178,7 @@ Public Class ItemSelect
                 m_SelDataRow = Nothing
                 Exit Sub
             End If
-            If DG.SelectedRows Is Nothing = False Then
+            If DG.SelectedRows.Count > 0 Then
                 m_SelDataRow = m_Ds.Tables(0).Rows(Val(DG.SelectedRows(0).HeaderCell.Value) - 1)
             Else
                 m_SelDataRow = Nothing
@@ -220,13 +220,20 @@ Public Class ItemSelect
 
     Private Sub txtFilter_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtFilter.KeyPress
         Try
-            If sender.text.ToString.Length < 1 Then
+            Me.BeginInvoke(New MethodInvoker(AddressOf FilterByText))
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    Private Sub FilterByText()
+        Try
+            If txtFilter.Text.Length < 1 Then
                 Exit Sub
             End If
             If m_FilterMapName = "" Then
-                m_FilterP = " and a.FHNamePingYIn like '%" & Replace(sender.text.trim & e.KeyChar, "'", "''") & "%'"
+                m_FilterP = " and a.FHNamePingYIn like '%" & Replace(txtFilter.Text.Trim, "'", "''") & "%'"
             Else
-                m_FilterP = " and " & m_FilterMapName & " like '%" & Replace(sender.text.trim & e.KeyChar, "'", "''") & "%'"
+                m_FilterP = " and " & m_FilterMapName & " like '%" & Replace(txtFilter.Text.Trim, "'", "''") & "%'"
             End If
             m_DsP = GetDataSet("select top 100  * from ( " & m_SQL & m_FilterP & " )  a ", "DefaultTable")
             DG.m_DataTable = m_DsP.Tables(0)
@@ -234,6 +241,7 @@ Public Class ItemSelect
                 DG.Rows(0).Selected = True
             End If
         Catch ex As Exception
+            ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
         End Try
 
     End Sub
