@@ -97,13 +97,13 @@ Friend Class ClsPub
                 End If
             Else
                 frmSel.m_HeadCol = PackageHeadTextEx(FKey)
-                Filter = ExecReturnName("select * from BsSelBills where FHDestType=" & FKey & " and FHSelected=1 and FHSourType='" & Replace(CStr(Ht("FHSourType")), "'", "''") & "'", "FHFilter")
+                Filter = ExecReturnName("select * from BsSelBills where FHDestType=" & FKey & " and FHSelected=1 and FHSourType='" & Replace(FKey, "'", "''") & "'", "FHFilter")
                 frmSel.m_SQL = GetSelectSQLByTemplateIDEx(Val(FKey), 0, Nothing) & Filter
                 frmSel.m_FSettingName = "" '设置名称
             End If
             ' 1 enables multi-select, so the result comes from m_SelDataCol, not a single row.
             frmSel.m_MutiSelect = 1
-            frmSel.ShowDialog() : SelectBill = frmSel.m_SelDataCol
+            frmSel.ShowDialog() : SelectBill = frmSel.m_SelDataCol : frmSel.Dispose()
         Catch Err As Exception : ShowMsgBox(Err.ToString, MsgBoxStyle.OkOnly) : End Try
     End Function
 #End Region
@@ -193,6 +193,7 @@ Friend Class ClsPub
             If g_UseSelectedBsItem = -1 Then
                 If Val(GetSysItem("UseSelectedBsItem", 0)) = 1 Then g_UseSelectedBsItem = 1 Else g_UseSelectedBsItem = 0
             End If
+            If Ht Is Nothing Then SelItemTreeViewList = Nothing : Exit Function
             If Ht.Contains("BsTransactionDs") Then
                 ' For transaction FID 11 with the setting on, a single dialog instance is kept in
                 ' g_SelectedBsItem. The first call creates and configures it. Later calls only
