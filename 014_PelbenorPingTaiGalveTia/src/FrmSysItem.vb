@@ -101,6 +101,7 @@ Public Class FrmSysItem
             End If
             CSLG.FillData(m_Ds) '输入明细表数据
         Catch ex As Exception
+            ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
         End Try
 
     End Sub
