@@ -268,6 +268,8 @@ Public Class frmRight
                 End If
 
             Catch ex As Exception
+                m_UserNo = ""
+                ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
             End Try
         Finally
             m_IsChecking = False
@@ -316,13 +318,13 @@ Public Class frmRight
                         If GetTextName(e.Node.Tag, "_") = "001" Then
                             StrSql = "insert into " & m_RightGrandTableName & "(FUserID,FRightID) values('" & SqlText(Trim(m_UserNo)) & "','" & SqlText(Trim(e.Node.Tag)) & "')"
                         Else
-                            StrSql = "insert into " & m_RightGrandTableName & "(FUserID,FRightID) select '" & SqlText(Trim(m_UserNo)) & "',fid from bsrightlist where fid like '" & SqlText(GetTextNo(Trim(e.Node.Tag), "_")) & "_%' and FID<>'" & SqlText(GetTextNo(Trim(e.Node.Tag), "_")) & "_001'"
+                            StrSql = "insert into " & m_RightGrandTableName & "(FUserID,FRightID) select '" & SqlText(Trim(m_UserNo)) & "',fid from bsrightlist where fid like '" & SqlText(GetTextNo(Trim(e.Node.Tag), "_")) & "[_]%' and FID<>'" & SqlText(GetTextNo(Trim(e.Node.Tag), "_")) & "_001'"
                         End If
                     Else
                         If GetTextName(e.Node.Tag, "_") = "001" Then
                             StrSql = "delete from " & m_RightGrandTableName & " where fuserid='" & SqlText(m_UserNo) & "' and FRightID='" & SqlText(Trim(e.Node.Tag)) & "'"
                         Else
-                            StrSql = "delete from " & m_RightGrandTableName & " where fuserid='" & SqlText(m_UserNo) & "' and FRightID like '" & SqlText(GetTextNo(Trim(e.Node.Tag), "_")) & "_%' and FRightID<>'" & SqlText(GetTextNo(Trim(e.Node.Tag), "_")) & "_001'"
+                            StrSql = "delete from " & m_RightGrandTableName & " where fuserid='" & SqlText(m_UserNo) & "' and FRightID like '" & SqlText(GetTextNo(Trim(e.Node.Tag), "_")) & "[_]%' and FRightID<>'" & SqlText(GetTextNo(Trim(e.Node.Tag), "_")) & "_001'"
                         End If
                     End If
                     ExecNoReturn(StrSql)
