@@ -121,6 +121,7 @@ Public Class frmUserManu
             ExecNoReturn(str)
         Catch ex As Exception
             ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
+            Throw
         End Try
     End Sub
 
