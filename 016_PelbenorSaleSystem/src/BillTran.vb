@@ -46,6 +46,9 @@ Public Class BillTran
                 tsql = "select b.* from bsitem a,PelbeNorFDYPPrice b where a.fid=b.FHItemNoID and b.fhmenzenID=" & g_BranchID & " and a.fno='" & m_Trans.m_Bill.DG.GetGridCellValueAsString(e.RowIndex, e.ColumnIndex).Trim.Replace("'", "''") & "'"
                 tValue = ExecReturnName(tsql, "FHPrice")
                 m_Trans.m_Bill.DG.SetGridCurrentRowCellText("FEItemNo_FEItemprice", tValue)
+                If m_StoreDs Is Nothing Then
+                    m_StoreDs = GetDataSet("select * from bsstore where FHBuMenID=" & g_BranchID)
+                End If
                 If m_StoreDs.Tables(0).Rows.Count > 0 Then
                     m_Trans.m_Bill.DG.SetGridCurrentRowCellText("FEStNo", m_StoreDs.Tables(0).Rows(0).Item("FNo"))
                     m_Trans.m_Bill.DG.SetGridCurrentRowCellText("FEStNo_FEStName", m_StoreDs.Tables(0).Rows(0).Item("FHName"))
@@ -275,6 +278,10 @@ Public Class BillTran
             ' m_FDec is the number of decimals set on the FEPrice column. It is used when rounding
             ' store prices.
             m_FDec = m_Trans.m_Bill.DG.m_HeadCol(GetCtlIndex(m_Trans.m_Bill.DG.m_HeadCol, "FEPrice"))("FDec")
+        End If
+        If m_Trans.m_Bill.m_TempID = 1006 Or m_Trans.m_Bill.m_TempID = 1047 Or m_Trans.m_Bill.m_TempID = 1048 Then
+            m_FEItemRowIndex = GetCtlIndex(m_Trans.m_Bill.DG.m_HeadCol, "FEitemNo") - 1
+            m_FEItemIDRowIndex = GetCtlIndex(m_Trans.m_Bill.DG.m_HeadCol, "FEItemNo_FEItemNoID") - 1
         End If
         If m_Trans.m_Bill.m_TempID = 1049 Or m_Trans.m_Bill.m_TempID = 1045 Then
             m_FEItemRowIndex = GetCtlIndex(m_Trans.m_Bill.DG.m_HeadCol, "FEitemNo") - 1
@@ -584,7 +591,7 @@ Public Class BillTran
             If Not strNo = "" And Not BillNoHead = "" Then
                 ' New bills get the selected store's FHDJBHQZ put in front of FNo unless FNo
                 ' already starts with it. Example: prefix "A" and FNo "0012" give "A0012".
-                If Not strNo.Substring(0, BillNoHead.Length) = BillNoHead Then
+                If Not strNo.StartsWith(BillNoHead, StringComparison.Ordinal) Then
                     m_Trans.m_Bill.SetHeadCtlText("FNo", BillNoHead & strNo)
                 End If
             End If
@@ -647,9 +654,9 @@ Public Class BillTran
             ' quantity is 0.
             tYl = "select c.fno FEItemNo,c.fhname FEItemNo_FEItemName,c.fid FEItemNo_FEItemNoID ,case when f.FQty=0 then 0 else f.FAmount/f.FQty end FEPrice,c.FHUnit FEItemNo_FEUnit"
             ' Quantities scale with the head FHQty. A BOM made for 10 with a line of 4 gives 10
-            ' when FHQty is 25. FESTQty takes the summed FAmount, and FESTQtyDiff is that value
+            ' when FHQty is 25. FESTQty takes the summed FQty, and FESTQtyDiff is that value
             ' minus the scaled quantity.
-            tYl = tYl & vbCrLf & "," & tPro & "*(b.FEQty/a.FHQty) FEQty," & tPro & "*(case when f.FQty=0 then 0 else f.FAmount/f.FQty end)*(b.FEQty/a.FHQty) FEAmount,f.FAmount FESTQty,f.FAmount-" & tPro & "*(b.FEQty/a.FHQty) FESTQtyDiff"
+            tYl = tYl & vbCrLf & "," & tPro & "*(b.FEQty/a.FHQty) FEQty," & tPro & "*(case when f.FQty=0 then 0 else f.FAmount/f.FQty end)*(b.FEQty/a.FHQty) FEAmount,f.FQty FESTQty,f.FQty-" & tPro & "*(b.FEQty/a.FHQty) FESTQtyDiff"
             tYl = tYl & vbCrLf & " from BsBom a inner join BsBomEntry b on a.fid=b.feid"
             tYl = tYl & vbCrLf & " inner join bsitem c  on b.FEItemNoID=c.fid"
             tYl = tYl & vbCrLf & " inner join bsitem d on a.FHItemNoID=d.fid "
