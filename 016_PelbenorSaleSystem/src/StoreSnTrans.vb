@@ -18,6 +18,7 @@ Public Class StoreSnTrans
     Private intEnd As Integer
     Private m_TimerStop As Boolean
     Private m_FItemNo As String
+    Private m_FStKey As String
     Private m_FItemID As Integer
     Private m_FHQty As Integer = 1
     Private m_FHPrice As Double
@@ -170,9 +171,9 @@ Public Class StoreSnTrans
             ' when m_SnLenth < intEnd.
             StrBh = StrBh.Substring(intStar, intEnd - intStar)
             ' The item lookup, ststoreqty row creation and price are cached. They are redone only
-            ' when the item number changes, so repeated scans of one item reuse m_FItemID and
+            ' when the item number or a store changes, so repeated scans of one item reuse m_FItemID and
             ' m_FHPrice.
-            If m_FItemNo <> StrBh Then
+            If m_FItemNo <> StrBh Or m_FStKey <> StoreKey() Then
                 SqlBh = "select * from bsitem where fno='" & StrBh.Trim.Replace("'", "''") & "'"
                 dt = GetDataTable(SqlBh, "DefaultTable")
                 If dt.Rows.Count = 0 Then
@@ -205,6 +206,7 @@ Public Class StoreSnTrans
                         m_FHPrice = Val(RoundDec(GetItemStorePrice(m_FItemID, Val(m_Trans.m_Bill.GetHeadText("FHStNoChu_FHStNoChuID"))), 2).ToString)
                         m_Trans.m_Bill.SetHeadCtlText("FHPrice", m_FHPrice.ToString)
                     End If
+                    m_FStKey = StoreKey()
                 End If
             End If
 
@@ -220,7 +222,7 @@ Public Class StoreSnTrans
                 SqlBh = m_Trans.m_Bill.GB.CreateSaveSQL
                 SqlBh = SqlBh & vbCrLf & "update ststoreqty set fqty=fqty+1,FAmount=FAmount+" & m_FHPrice.ToString & " where fid=" & m_FItemID & " and fstid= " & Val(m_Trans.m_Bill.GetHeadText("FHStNo_FHStNoID"))
             ElseIf m_Trans.m_Bill.m_ParCol("TMEDITTYPE") = "ChuKu" Then
-                SqlBh = "select * from TMRuKu where fno='" & m_Trans.m_Bill.GetHeadText("FNo").Trim.Replace("'", "''") & "' and FHStNoID=" & Val(m_Trans.m_Bill.GetHeadText("FHStNoChu_FHStNoChuID"))
+                SqlBh = "select * from TMRuKu where fno='" & m_Trans.m_Bill.GetHeadText("FNo").Trim.Replace("'", "''") & "' and FHStNoID=" & Val(m_Trans.m_Bill.GetHeadText("FHStNoChu_FHStNoChuID")) & " order by FHYiChuKu"
                 dt1 = GetDataTable(SqlBh, "DefaultTable")
                 If dt1.Rows.Count > 0 Then
                     ' Only the first matching row is checked for FHYiChuKu.
@@ -236,7 +238,7 @@ Public Class StoreSnTrans
                 ' Removes one unit at the cached price from the source store.
                 SqlBh = SqlBh & vbCrLf & "update ststoreqty set fqty=fqty-1,FAmount=FAmount-" & m_FHPrice.ToString & " where fid=" & m_FItemID & " and fstid= " & Val(m_Trans.m_Bill.GetHeadText("FHStNoChu_FHStNoChuID"))
             ElseIf m_Trans.m_Bill.m_ParCol("TMEDITTYPE") = "DiaoBo" Then
-                SqlBh = "select * from TMRuKu where fno='" & m_Trans.m_Bill.GetHeadText("FNo").Trim.Replace("'", "''") & "' and FHStNoID=" & Val(m_Trans.m_Bill.GetHeadText("FHStNoChu_FHStNoChuID"))
+                SqlBh = "select * from TMRuKu where fno='" & m_Trans.m_Bill.GetHeadText("FNo").Trim.Replace("'", "''") & "' and FHStNoID=" & Val(m_Trans.m_Bill.GetHeadText("FHStNoChu_FHStNoChuID")) & " order by FHYiChuKu"
                 dt1 = GetDataTable(SqlBh, "DefaultTable")
                 If dt1.Rows.Count > 0 Then
                     If dt1.Rows(0)("FHYiChuKu") = 1 Then
@@ -337,6 +339,10 @@ Public Class StoreSnTrans
             ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
         End Try
     End Sub
+
+    Private Function StoreKey() As String
+        Return Val(m_Trans.m_Bill.GetHeadText("FHStNo_FHStNoID")).ToString & "," & Val(m_Trans.m_Bill.GetHeadText("FHStNoChu_FHStNoChuID")).ToString
+    End Function
 
     Private Sub m_Trans_AEvHeadTextboxLeaveEnd(ByVal sender As Object, ByVal e As System.EventArgs, ByRef bCancel As Boolean) Handles m_Trans.AEvHeadTextboxLeaveEnd
         m_Trans.m_Bill.m_ValueChanged = False

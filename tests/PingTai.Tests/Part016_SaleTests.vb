@@ -216,4 +216,27 @@ Public Class Part016_SaleTests
             Assert.Equal(q0, qty())
         End Using
     End Sub
+
+    <Fact>
+    Public Sub Barcodes_StoreChangedBetweenScansOfOneItem_StockGoesToTheNewStore()
+        Try
+            Using desk As New SalesDesk
+                Dim list = CType(desk.Open(917024), BaseDGView)
+                ' One serial of the bread into store 01, then the user switches to store 02 and scans another serial of it.
+                SalesDesk.Edit(Of BaseText)(list, "RuKu", Sub(f)
+                                                             For Each scan In {({"01", "SN1002A011", "917401"}), ({"02", "SN1002A012", "917402"})}
+                                                                 f.SetHeadCtlText("FHStNo", scan(0)) : ModalDriver.Leave(f, "FHStNo")
+                                                                 f.SetHeadCtlText("FNo", scan(1))
+                                                                 WaitFor(Function() BaseFunction.ExecReturnRowCount("select * from TMRuKu where FNo='" & scan(1) & "' and FHItemNoID=917202 and FHStNoID=" & scan(2)) = 1)
+                                                             Next
+                                                         End Sub)
+            End Using
+            ' Store 02 now holds the second serial.
+            Assert.Equal("1|0", Stock(917202, 917402))
+        Finally
+            BaseFunction.ExecNoReturn("update ststoreqty set FQty=FQty-(select count(*) from TMRuKu where FNo='SN1002A011' and FHStNoID=917401) where FID=917202 and FStID=917401" & vbCrLf &
+                                      "delete from ststoreqty where FID=917202 and FStID=917402" & vbCrLf &
+                                      "delete from TMRuKu where FNo in ('SN1002A011','SN1002A012')")
+        End Try
+    End Sub
 End Class
