@@ -96,7 +96,7 @@ Public Class frmSN
             If GB.Controls("FHFHSMSN").Text.Trim <> "" Then
                 mStrSn = GB.Controls("FHFHSMSN").Text.Trim
 
-                If mStrSn.Length <> M_SnChangDu Then
+                If M_SnChangDu > 0 And mStrSn.Length <> M_SnChangDu Then
                     DG1.SetGridCellText(m_Row1, "FHCuoWuSn", GB.Controls("FHFHSMSN").Text.Trim)
                     ' Save reads the serial from the scan box and the counts from FHChongFu and
                     ' FHSCQty. It must run before the box is cleared and before m_Row1 is bumped,
@@ -114,7 +114,7 @@ Public Class frmSN
                 End If
 
                 ' The range test compares strings, so it matches numeric order only when all
-                ' serials have equal length, which the length check above enforces. If several
+                ' serials have equal length, which the length check above enforces when SnChangDu is set. If several
                 ' orders match, the first row returned is used.
                 mStrSQL = "select * from GongDan where FHSN<='" + mStrSn.Replace("'", "''") + "' and  FHEndSN>='" + mStrSn.Replace("'", "''") + "'"
                 DS = GetDataSet(mStrSQL, "DefaultTable")
@@ -148,6 +148,7 @@ Public Class frmSN
                 ' Reloaded from the database on each scan, so the next grid row follows the stored
                 ' count rather than the local counter.
                 m_Row = Val(GB.Controls("FHYIShengChan").Text)
+                GB.Controls("FHSCQty").Text = m_Row.ToString
                 GB.Controls("FHWeiSheng").Text = Val(GB.Controls("FHQty").Text) - m_Row
 
                 ' Reset to this order's error count, so later error rows go below that order's
