@@ -87,11 +87,13 @@ Public Class HelpEdit
     Private Sub Save()
         Try
             Dim sqlComm As SqlCommand
-            Dim sqlConn As New SqlConnection(PelbeNorEnum.g_ConnString)
+            Using sqlConn As New SqlConnection(PelbeNorEnum.g_ConnString)
             sqlConn.Open()
+            Dim sqlTran As SqlTransaction = sqlConn.BeginTransaction()
             sqlComm = New SqlCommand
             With sqlComm
                 .Connection = sqlConn
+                .Transaction = sqlTran
                 .CommandType = CommandType.Text
             End With
             sqlComm.CommandText = "insert into  PelbeNorECKFCont(FID,FNo,FHFile) values(@FID,@FNo,@FHFile)"
@@ -112,10 +114,13 @@ Public Class HelpEdit
             ' The old row is deleted before the insert so each FID keeps one row. The viewer reads
             ' only the first row it finds.
             strSql = "delete from  PelbeNorECKFCont where fid=" & m_FID
-            BaseFunction.ExecNoReturn(strSql)
+            Dim delComm As New SqlCommand(strSql, sqlConn, sqlTran)
+            delComm.ExecuteNonQuery()
 
 
             sqlComm.ExecuteNonQuery()
+            sqlTran.Commit()
+            End Using
             ' Set only after the insert succeeds. If any step throws, m_OK keeps its earlier value
             ' and the caller leaves its pane unchanged.
             m_OK = True
