@@ -63,11 +63,11 @@ Public Class PelbeNorListGrid
             Col.ReadOnly = m_ReadOnly
             Me.DG.Columns.Add(Col)
 
-            ' These columns are named only when m_GridHeadText1 is empty. FillDataEx, SetGridCtl
-            ' and GetAllGridData find cells by these names.
+            ' These columns are always named; the remark header is set only when m_GridHeadText1
+            ' is empty. FillDataEx, SetGridCtl and GetAllGridData find cells by these names.
             Col = New DataGridViewTextBoxColumn
+            Col.Name = "FHRemark"
             If m_GridHeadText1 = "" Then
-                Col.Name = "FHRemark"
                 Col.HeaderText = "说明"
             End If
             Col.ReadOnly = True
@@ -77,36 +77,28 @@ Public Class PelbeNorListGrid
             Me.DG.Columns.Add(Col)
 
             Col = New DataGridViewTextBoxColumn
-            If m_GridHeadText1 = "" Then
-                Col.Name = "FNo"
-            End If
+            Col.Name = "FNo"
             Col.DefaultCellStyle.NullValue = ""
             Col.SortMode = DataGridViewColumnSortMode.NotSortable
             Col.Visible = False
             Me.DG.Columns.Add(Col)
 
             Col = New DataGridViewTextBoxColumn
-            If m_GridHeadText1 = "" Then
-                Col.Name = "FHRealValue"
-            End If
+            Col.Name = "FHRealValue"
             Col.DefaultCellStyle.NullValue = ""
             Col.SortMode = DataGridViewColumnSortMode.NotSortable
             Col.Visible = False
             Me.DG.Columns.Add(Col)
 
             Col = New DataGridViewTextBoxColumn
-            If m_GridHeadText1 = "" Then
-                Col.Name = "FHColTypeID"
-            End If
+            Col.Name = "FHColTypeID"
             Col.DefaultCellStyle.NullValue = ""
             Col.SortMode = DataGridViewColumnSortMode.NotSortable
             Col.Visible = False
             Me.DG.Columns.Add(Col)
 
             Col = New DataGridViewTextBoxColumn
-            If m_GridHeadText1 = "" Then
-                Col.Name = "FHListValue"
-            End If
+            Col.Name = "FHListValue"
             Col.DefaultCellStyle.NullValue = ""
             Col.SortMode = DataGridViewColumnSortMode.NotSortable
             Col.Visible = False
@@ -152,9 +144,10 @@ Public Class PelbeNorListGrid
                 DG.Rows(I - 1).Cells("FHRealValue").Value = Hs("FHRealValue")
                 ' Typed rows lock the text cell, so their value changes only through the overlay
                 ' editor, which SetCtlVisible writes back.
-                If (Hs("FHColTypeID") = PelbeNorListGrid.ColumnType.ComBoxYseNo) Or _
+                If Not IsDBNull(Hs("FHColTypeID")) AndAlso _
+                    ((Hs("FHColTypeID") = PelbeNorListGrid.ColumnType.ComBoxYseNo) Or _
                     (Hs("FHColTypeID") = PelbeNorListGrid.ColumnType.ComBoxString) Or _
-                    (Hs("FHColTypeID") = PelbeNorListGrid.ColumnType.DatePick) Then
+                    (Hs("FHColTypeID") = PelbeNorListGrid.ColumnType.DatePick)) Then
                     DG.Rows(I - 1).Cells("FHValue").ReadOnly = True
                 End If
             Next I
@@ -210,7 +203,7 @@ Public Class PelbeNorListGrid
             ' was opened on even if the current cell has moved since.
             obj.tag = DG.CurrentCell.RowIndex
             Dim Top As Integer = Me.DG.GetCellDisplayRectangle(DG.CurrentCell.ColumnIndex, DG.CurrentCell.RowIndex, False).Y
-            obj.Top = DG.Location.X + Top
+            obj.Top = DG.Location.Y + Top
             obj.Left = DG.Left + DG.Columns(0).Width + DG.RowHeadersWidth
             If (obj.GetType.ToString = "System.Windows.Forms.ComboBox") And (obj.name = "CB") Then
                 Dim strCBList As String = DG.Rows(DG.CurrentCell.RowIndex).Cells("FHListValue").Value
@@ -270,9 +263,10 @@ Public Class PelbeNorListGrid
                     Dim strCBList As String = DG.Rows(I).Cells("FHListValue").Value
                     Dim arrValue() As String = strCBList.Split("|")
                     Dim ArrText() As String = arrValue(0).Split(",")
+                    Dim Idx As Integer = -1
                     For j As Integer = 0 To ArrText.Length - 1
                         If DG.Rows(I).Cells("FHValue").Value = ArrText(j) Then
-                            Hs("FHRealValue") = j
+                            Idx = j
                             Exit For
                         End If
                     Next
@@ -281,7 +275,7 @@ Public Class PelbeNorListGrid
                     ' "Red,Blue|R,B", a cell showing "Blue" matches index 1 and returns "B".
                     ' Without a "|" part, arrValue(1) throws and the whole call returns Nothing
                     ' after the message box.
-                    Hs("FHRealValue") = ArrText(Hs("FHRealValue"))
+                    If Idx >= 0 Then Hs("FHRealValue") = ArrText(Idx) Else Hs("FHRealValue") = ""
                 ElseIf Val(DG.Rows(I).Cells("FHColTypeID").Value) = ColumnType.ComBoxYseNo Then
                     ' Any text other than "是", including an empty cell, returns 0.
                     If DG.Rows(I).Cells("FHValue").Value = "是" Then

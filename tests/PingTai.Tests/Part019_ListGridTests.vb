@@ -56,4 +56,34 @@ Public Class Part019_ListGridTests
             Assert.Equal("2025-06-07", data(4)("FHValue"))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub List_row_with_no_choice_made_reads_back_empty_and_other_rows_still_come_back()
+        ' A list row whose shown text is none of its choices (here empty) reads back with an
+        ' empty stored value; the call still returns every row and reports no error.
+        Dim dt As New DataTable
+        For Each n As String In {"FHeadText", "FHValue", "FNo", "FHListValue", "FHRealValue"}
+            dt.Columns.Add(n)
+        Next
+        dt.Columns.Add("FHColTypeID", GetType(Integer))
+        dt.Rows.Add("名称", "张三", "1", "", "", -100)
+        dt.Rows.Add("颜色", "", "2", "红,蓝|R,B", "", -101)
+        Dim ds As New DataSet
+        ds.Tables.Add(dt)
+
+        Using host As New Form
+            Dim lg As New PelbeNorListGrid With {.Dock = DockStyle.Fill}
+            host.Controls.Add(lg)
+            host.Show()
+            lg.InitRun()
+            lg.FillData(ds)
+
+            Dim data As Collection = Nothing
+            Assert.Empty(ModalDriver.Boxes(Sub() data = lg.GetAllGridData()))
+            Assert.NotNull(data)
+            Assert.Equal(2, data.Count)
+            Assert.Equal("张三", data(1)("FHRealValue"))
+            Assert.Equal("", data(2)("FHRealValue"))
+        End Using
+    End Sub
 End Class
