@@ -113,7 +113,7 @@ Public Class WebFunction
             Next
             For i = 0 To htBody.Count - 1
                 If htBody(i)("FEIndex") = 0 Then
-                    htBody(i)("FEIndex") = bZero + i
+                    htBody(i)("FEIndex") = bZero + i + IIf(bZero > 0, 1, 0)
                 End If
             Next
             For j = 0 To htBody.Count - 1
@@ -166,6 +166,7 @@ Public Class WebFunction
         If strSql <> "" Then
             BaseFunction.ExecNoReturn(strSql)
         End If
+        Return strSql
     End Function
     '填充控件的值
     Public Shared Sub FillDataToControl(ByVal FTempID As Integer, _
