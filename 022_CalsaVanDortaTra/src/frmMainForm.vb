@@ -120,6 +120,7 @@ Public Class frmMainForm
     End Sub
 
     Private Sub TreeManu_NodeMouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles TreeManu.NodeMouseClick
+        Dim bLoadingChildren As Boolean = False
         Try
             ' The favourites menu opens only on a right-click of a leaf node.
             If e.Node.ImageKey = "DefaultPanel.ico" And e.Button = MouseButtons.Right Then
@@ -139,6 +140,7 @@ Public Class frmMainForm
             ' first click.
             If e.Node.Checked = False Then
                 e.Node.Checked = True
+                bLoadingChildren = True
                 For j = 0 To m_ManuDs.Tables(0).Rows.Count - 1
                     If g_UserID.ToLower() <> "admin" And (m_ManuDs.Tables(0).Rows(j).Item("FID") = -13 Or m_ManuDs.Tables(0).Rows(j).Item("FID") = -12 Or m_ManuDs.Tables(0).Rows(j).Item("FID") = -27) Then Continue For
                     If m_ManuDs.Tables(0).Rows(j).Item("FParentID") = Val(e.Node.Name) Then
@@ -189,6 +191,7 @@ Public Class frmMainForm
                     End If
                 Next
                 e.Node.Expand()
+                bLoadingChildren = False
 
             End If
             ' Help for a node with FTransID is looked up by that template id with group 0. Help
@@ -208,7 +211,11 @@ Public Class frmMainForm
             Next
 
         Catch ex As Exception
-
+            If bLoadingChildren Then
+                e.Node.Nodes.Clear()
+                e.Node.Checked = False
+            End If
+            ShowMsgBox(ex.ToString(), MsgBoxStyle.OkOnly)
         End Try
 
     End Sub
@@ -346,7 +353,8 @@ Public Class frmMainForm
                 Me.FlowCtl1.ShowFlow()
             End If
         Catch ex As Exception
-
+            m_FlowGroupID = 0
+            ShowMsgBox(ex.ToString(), MsgBoxStyle.OkOnly)
         End Try
 
 
