@@ -23,6 +23,7 @@ Public Class BillFormFormat
     Dim m_FType As Integer
     Dim FFormHeight As Integer
     Dim FGBHeight As Integer
+    Dim m_IniKey As String = ""
     Private Sub TS_ItemClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles TS.ItemClicked
         Select Case e.ClickedItem.Name
             Case "Exits"
@@ -76,7 +77,7 @@ Public Class BillFormFormat
             Dim value As String = Me.Width & "," & Me.Height
             ' The key is the form name followed by the template id, so each template keeps its own
             ' window size.
-            SaveSettingIniFile(SettingFileTmpIniFile, Section, Me.Name & m_TempID.ToString, value)
+            SaveSettingIniFile(SettingFileTmpIniFile, Section, If(m_IniKey <> "", m_IniKey, Me.Name & m_TempID.ToString), value)
         Catch ex As Exception
         End Try
     End Sub
@@ -99,7 +100,8 @@ Public Class BillFormFormat
             If m_InitCtl = False Then
                 Dim SettingFileTmpIniFile As String = GetAppPath() + "\FormFormatSeting.ini"
                 Dim Section As String = "Form"
-                Dim TmpValue As String = GetIniFileInfo(SettingFileTmpIniFile, Section, Me.Name & m_TempID.ToString)
+                m_IniKey = Me.Name & m_TempID.ToString
+                Dim TmpValue As String = GetIniFileInfo(SettingFileTmpIniFile, Section, m_IniKey)
                 Dim TmpValue1 As Double
                 If TmpValue <> "" Then
                     TmpValue1 = Val(GetTextNo(TmpValue, ","))
