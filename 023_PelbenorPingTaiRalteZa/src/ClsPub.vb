@@ -17,6 +17,7 @@ Public Class ClsPub
             Else
                 BillFormFormat1.Run()
                 BillFormFormat1.ShowDialog()
+                BillFormFormat1.Dispose()
             End If
         Catch ex As System.Exception
             MsgBox(ex.ToString)
