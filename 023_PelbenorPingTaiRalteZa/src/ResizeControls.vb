@@ -36,6 +36,7 @@ Public Class ResizeControls
             ' A press more than 10 pixels from both right and bottom edges means a move;
             ' nearer either edge means a resize. X=95 on a 100-wide control gives 5, so
             ' resize.
+            IsMoving = False
             If (m_ctrl.Width - e.X) > 10 And (m_ctrl.Height - e.Y) > 10 Then
                 IsMoving = True
                 Exit Sub
