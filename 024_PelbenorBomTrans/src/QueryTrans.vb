@@ -19,8 +19,7 @@ Public Class QueryTrans
     End Sub
     Private Sub showPeiTaoYongLiangFilter()
         Try
-            Dim frm As PeiTaoYongLiang
-            frm = New PeiTaoYongLiang
+            Using frm As New PeiTaoYongLiang
             frm.ShowDialog()
             ' Closing with Cancel or the window's close box leaves m_Ok False, so nothing is
             ' queried.
@@ -39,6 +38,7 @@ Public Class QueryTrans
                     m_Trans.m_Bill.FillDataToGrid(GetDataSet(strSQL, "DefaultTable"))
                 End If
             End If
+            End Using
         Catch ex As Exception
             ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
         End Try
