@@ -106,6 +106,8 @@ Public Class frmCBPrice
             End If
         Catch ex As Exception
             ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
+        Finally
+            Cursor = Cursors.Default
         End Try
     End Sub
 
