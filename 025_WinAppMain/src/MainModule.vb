@@ -36,8 +36,8 @@ Module MainModule
             Else
                 str = str & vbNewLine & "update bsmaxid set fid=isnull((select max(fid) from BsSubmessage where fid>=1000000),1000001) where ftable='BsSubmessage'"
                 str = str & vbNewLine & "update bsmaxid set fid=isnull((select max(fid) from BsTransaction where fid>1000000),1000001) where ftable='BsTransaction'"
-                str = str & vbNewLine & "update bsmaxid set fid=isnull((select max(fid) from Tgroup where fid>100000),1000001) where ftable='Tgroup'"
-                str = str & vbNewLine & "update bsmaxid set fid=isnull((select max(fid) from SysManu where fid>100000),1000001) where ftable='SysManu'"
+                str = str & vbNewLine & "update bsmaxid set fid=isnull((select max(fid) from Tgroup where fid>1000000),1000001) where ftable='Tgroup'"
+                str = str & vbNewLine & "update bsmaxid set fid=isnull((select max(fid) from SysManu where fid>1000000),1000001) where ftable='SysManu'"
                 ExecNoReturn(str)
             End If
             SetSystemProfile("LoginSystemType", LoginText, "")
@@ -57,7 +57,7 @@ Module MainModule
                 If ExecReturnRowCount("select * from tgroup where FType=-100 and fparentid=0 and fvisible=1 and fid<>-10 and fid<>-31  and fid<>-32  ") = 0 Then
                     str = str & vbNewLine & "select top 1 @FPID=fid from tgroup where FType=-100   and fname='" & Replace(LoginText, "'", "''") & "' and fid<>-10  and fid<>-32 "
                 Else
-                    str = str & vbNewLine & "select top 1 @FPID=fid from tgroup where FType=-100 and fparentid=0 and fvisible=1 and fid<>-10  and fid<>-32 "
+                    str = str & vbNewLine & "select top 1 @FPID=fid from tgroup where FType=-100 and fparentid=0 and fvisible=1 and fid<>-10 and fid<>-31  and fid<>-32 "
                 End If
 
                 str = str & vbNewLine & "insert into #TBom(FID,Expend)  "
@@ -260,7 +260,7 @@ Module MainModule
             ' today the 12th means it waits.
             str = str & vbNewLine & "delete from #Temp where FHPinLvID=10044 and day(FHDate)>day(getdate())"
             str = str & vbNewLine & "delete from #Temp where FHPinLvID=10044 and fid in (select FHTiXingID from BsMsg  where FHAccManID=" & _
-                                    g_UserFID & " and month(FHDate)=month(getdate()) and FHTiXingID>0)"
+                                    g_UserFID & " and year(FHDate)=year(getdate()) and month(FHDate)=month(getdate()) and FHTiXingID>0)"
 
             ' Moves FHDate into the current year before comparing. A month-8 date is still ahead
             ' while today is in month 5, so the row waits.
