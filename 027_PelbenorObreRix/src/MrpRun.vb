@@ -24,6 +24,7 @@ Public Class MrpRun
                         " where a.FHItemID =b.fhitemnoid and fhzhuangtaiid=7"
             BaseFunction.ExecNoReturn(Sql)
             SaveMrpMsg(Ht("FNo"), Ht("FDate"), "计算需求来源完成")
+            Return Ht
         Catch ex As Exception
             BaseFunction.ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
         End Try
@@ -146,7 +147,7 @@ Public Class MrpRun
             XuQiuSql = XuQiuSql & vbCrLf & "delete from PuOrder where fid=@FID delete from PuOrderEntry where feid=@FID"
             BaseFunction.ExecNoReturn(XuQiuSql)
             XuQiuSql = "" '根据行的行的需求料源获得需求
-            XuQiuSql = "select a.*,b.FHDanJia from MrpMaoXuQiu a,bsitem b where a.fhitemid=b.fid and a.fhbillid=" & Dt.Rows(i)("fhbillid") & " and b.fhsuppnoid=" & Dt.Rows(i)("fhsuppid")
+            XuQiuSql = "select a.*,b.FHDanJia from MrpMaoXuQiu a,bsitem b where a.fhitemid=b.fid and a.fhbillid=" & Dt.Rows(i)("fhbillid") & " and b.fhsuppnoid=" & Dt.Rows(i)("fhsuppid") & " and a.FPTypeID=0 and a.FHTempID=" & Dt.Rows(i)("FHTempID")
             XuQiudt = BaseFunction.GetDataSet(XuQiuSql, "DefaultTable").Tables(0)
             FID = BaseFunction.GetMaxID("PuOrder", 1) '获得主表的FID
             For j = 0 To XuQiudt.Rows.Count - 1
@@ -176,9 +177,9 @@ Public Class MrpRun
         SaveSql = "select a.*,b.fhdeptid,c.FHTiQianQi  from MrpMaoXuQiu a,bsbom b,bsitem c where a.fhitemid=b.fhitemnoid and b.fhzhuangtaiid=7 and FPTypeID>0 and a.fhitemid=c.fid"
         Dt = BaseFunction.GetDataSet(SaveSql, "DefaultTable").Tables(0)
         For i = 0 To Dt.Rows.Count - 1
-            ' Earlier tasks for the same sales order line are removed before the new one is
+            ' Earlier tasks for the same sales order line and item are removed before the new one is
             ' written.
-            SaveSql = "delete from WorkRenWu where FHSaOrderID=" & Dt.Rows(i)("fhbillid") & " and FHSaEntryID=" & Dt.Rows(i)("FHEntryID")
+            SaveSql = "delete from WorkRenWu where FHSaOrderID=" & Dt.Rows(i)("fhbillid") & " and FHSaEntryID=" & Dt.Rows(i)("FHEntryID") & " and FHItemNoID=" & Dt.Rows(i)("FHItemID")
             BaseFunction.ExecNoReturn(SaveSql)
             SaveSql = "" '根据行的行的需求料源获得需求  
             FID = BaseFunction.GetMaxID("WorkRenWu", 1)
@@ -202,10 +203,15 @@ Public Class MrpRun
             Return
         End If
         ' The order matters. Sources feed gross requirements, and both purchase orders and work
-        ' orders read the gross requirements. The later steps' results are not checked, because
-        ' each step shows its own error.
-        JiSuanXuQiuLiaYuan(Ht)
-        JiSuanMaoXuQiu(Ht)
+        ' orders read the gross requirements. The run stops if either of the first two steps
+        ' fails; the later steps' results are not checked, because each step shows its own error.
+        If JiSuanXuQiuLiaYuan(Ht) Is Nothing Then
+            Return
+        End If
+        Dim MaoHt As Hashtable = JiSuanMaoXuQiu(Ht)
+        If MaoHt Is Nothing OrElse "" & MaoHt("Result") <> "True" Then
+            Return
+        End If
         CreatePuOrder(Ht)
         CreateWorkOrder(Ht)
         BaseFunction.ShowMsgBox("计算完成", MsgBoxStyle.OkOnly)
