@@ -179,7 +179,7 @@ Public Class QueryTrans
             sql += "select a.fyear,a.fmonth, (case when a.fhtypeid=7 then FInamount else 0 end) FHShouCaQiang, (case when a.fhtypeid=7 then FOutamount else 0 end) FHTuiChaiQiang" & vbCrLf
             sql += ",(case when a.fhtypeid=18 then FInamount else 0 end) FHShouShuiDian, (case when a.fhtypeid=18 then FOutamount else 0 end) FHTuiShuiDian" & vbCrLf
             sql += ",(case when a.fhtypeid=19 then FInamount else 0 end) FHShouWuYe, (case when a.fhtypeid=19 then FOutamount else 0 end) FHTuiWuYe" & vbCrLf
-            sql += ",(case when b.fhtypeid=4 then FInamount else 0 end) FHShouGuanLi, (case when a.fhtypeid=5 then FOutamount else 0 end) FHTuiGuianLi" & vbCrLf
+            sql += ",(case when a.fhtypeid=4 then FInamount else 0 end) FHShouGuanLi, (case when a.fhtypeid=5 then FOutamount else 0 end) FHTuiGuianLi" & vbCrLf
             sql += "from" & vbCrLf
             sql += "(select year(fhdate) fyear,month(fhdate) fmonth, a.fhtypeid, sum(isnull(fhjine,0)) FInamount,sum(isnull(fhtuiamount,0)) FOutamount from fiyajin a " & vbCrLf
             sql += "group by  year(fhdate),month(fhdate),a.fhtypeid  ) a left outer join " & vbCrLf

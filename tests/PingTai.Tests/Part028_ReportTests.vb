@@ -67,10 +67,10 @@ Public Class Part028_ReportTests
     Public Sub DepositAndManagementFeeDetail_SumsTheLedgerAMonth()
         WithMenu(928103, Sub(list As BaseDGView)
                              Filter(Of SaTran.frmMingXi)(list, Sub(d) Dates(d, New Date(2026, 1, 1), New Date(2026, 3, 31)))
-                             ' January: 拆墙 1000, 水电 500, 物业 300 in; 收管理 is the month's deposits in (1800)
-                             ' when the month has a management fee (GuanLiFei type 4), as the SQL joins by month.
+                             ' January: 拆墙 1000, 水电 500, 物业 300 in; 收管理 is the month's management fees in
+                             ' (fiyajin type 4), none here, whatever GuanLiFei holds for the month.
                              ' February: 物业 300 in. March: 水电 200 out, management refund (type 5) 100; in 0.
-                             Assert.Equal({"2026-1|1000|0|500|0|300|0|1800|0", "2026-2|0|0|0|0|300|0|300|0", "2026-3|0|0|0|200|0|0|0|100"},
+                             Assert.Equal({"2026-1|1000|0|500|0|300|0|0|0", "2026-2|0|0|0|0|300|0|0|0", "2026-3|0|0|0|200|0|0|0|100"},
                                           Lines(list, "FHDate", "FHShouCaQiang", "FHTuiChaiQiang", "FHShouShuiDian", "FHTuiShuiDian", "FHShouWuYe", "FHTuiWuYe", "FHShouGuanLi", "FHTuiGuianLi"))
                          End Sub)
     End Sub
