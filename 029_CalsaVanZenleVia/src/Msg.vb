@@ -6,9 +6,9 @@ Public Class Msg
     ''' </summary>
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Try
-            Dim c As SendMsg
-            c = New SendMsg()
-            c.ShowDialog()
+            Using c As New SendMsg()
+                c.ShowDialog()
+            End Using
         Catch ex As Exception
 
         End Try
@@ -16,9 +16,9 @@ Public Class Msg
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         Try
-            Dim c As CustSendMsg
-            c = New CustSendMsg()
-            c.ShowDialog()
+            Using c As New CustSendMsg()
+                c.ShowDialog()
+            End Using
         Catch ex As Exception
 
         End Try
