@@ -30,6 +30,8 @@ Public Class MsgSever
     End Sub
 
     Private Sub m_trans_AEvBillClosed(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_trans.AEvBillClosed
+        m_Timer1.Stop()
+        m_Timer1.Dispose()
         Try
             ' Errors are ignored because the modem may never have been connected.
             Sms_Disconnection()
@@ -60,8 +62,8 @@ Public Class MsgSever
                     ShowMsgBox("必须选择Com口才能启动程序", MsgBoxStyle.OkOnly)
                     Exit Sub
                 End If
-                ' Only the last character of FHCom becomes the port number, so "COM3" gives 3.
-                FLen = CInt(m_trans.m_Bill.GetHeadText("FHCom").Trim().Substring(m_trans.m_Bill.GetHeadText("FHCom").Trim().Length - 1))
+                ' The trailing digits of FHCom become the port number, so "COM10" gives 10.
+                FLen = CInt(System.Text.RegularExpressions.Regex.Match(m_trans.m_Bill.GetHeadText("FHCom").Trim(), "\d+$").Value)
                 ' A nonzero result means connected; the port box and start button are then locked
                 ' against a second connection.
                 If Sms_Connection(Copyright, FLen, 9600, Mobile_Type, CopyRightToCOM) <> 0 Then
@@ -92,7 +94,7 @@ Public Class MsgSever
             sql = "select top 1 * from OutBox order by SendTime"
             dt = GetDataTable(sql, "DefaultTable")
             If dt.Rows.Count > 0 Then
-                ' A row failing this check stays in OutBox and is read again on the next tick.
+                ' A row failing this check can never be sent, so it is removed from OutBox.
                 If dt.Rows(0).Item("Mbno").ToString.Trim.Length = 11 And dt.Rows(0).Item("Msg").ToString.Trim.Length > 0 Then
                     Dim str1 As String = dt.Rows(0).Item("Mbno").ToString.Trim
                     Dim str2 As String = dt.Rows(0).Item("Msg").ToString.Trim
@@ -113,11 +115,12 @@ Public Class MsgSever
                     End If
                 Else
                     m_trans.m_Bill.SetHeadCtlText("FHZhuangTAi", "短信发送失败,手机号码:" & dt.Rows(0).Item("Mbno").ToString.Trim & ",内容:" & dt.Rows(0).Item("Msg").ToString.Trim)
+                    ExecParam("delete from OutBox where id=@id", "@id", dt.Rows(0).Item("id"))
                 End If
 
             End If
         Catch ex As Exception
-
+            m_trans.m_Bill.SetHeadCtlText("FHZhuangTAi", "服务运行出错:" & ex.Message)
         End Try
     End Sub
 
