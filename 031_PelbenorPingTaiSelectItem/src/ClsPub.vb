@@ -108,7 +108,7 @@ Public Class ClsPub
                 aFm.m_HeadCol = PackageHeadTextEx(CType(FKey, Integer))
 
                 Filter = ExecReturnName("select * from BsSelBills where FHDestType=" & FKey & " and FHSelected=1 and " & _
-                 "FHSourType='" & Ht("FHSourType") & "'", "FHFilter")
+                 "FHSourType='" & Replace(FKey, "'", "''") & "'", "FHFilter")
                 aFm.m_SQL = GetSelectSQLByTemplateIDEx(CInt(Val(FKey)), 0, Nothing) & Filter
                 aFm.m_FSettingName = ""
             End If
@@ -197,7 +197,7 @@ Public Class ClsPub
             End If
         Else
             Select Case FKey
-                Case "BsEmployee"
+                Case "BsEmployee", "BsEmp"
                     GetSelectSQL = "select * from BsEmployee where FNo "
                 Case "STStoreQty"
                     GetSelectSQL = "select * from STStoreQty where FNo "
