@@ -281,7 +281,9 @@ Public Class ClsSelectItem
             ' after the user has finished.
             ItemSel.ShowDialog()
             Selected = ItemSel.m_Selected
-            Return ItemSel.m_SelDataRow
+            Dim SelRow As DataRow = ItemSel.m_SelDataRow
+            ItemSel.Dispose()
+            Return SelRow
         Catch ex As Exception
             ShowMsgBox(ex.ToString)
         End Try
