@@ -118,7 +118,7 @@ Partial Public Class ItemSelect
 
     Public Sub MoveNext()
         Try
-            If Me.DG.DG.SelectedRows Is Nothing Then
+            If Me.DG.DG.SelectedRows.Count = 0 Then
                 Me.DG.DG.Rows(0).Selected = True
             End If
             If Me.DG.DG.SelectedRows.Item(0).Index = Me.DG.DG.Rows.Count - 1 Then Exit Sub
@@ -129,7 +129,7 @@ Partial Public Class ItemSelect
     End Sub
     Public Sub MovePrew()
         Try
-            If Me.DG.DG.SelectedRows Is Nothing Then
+            If Me.DG.DG.SelectedRows.Count = 0 Then
                 Me.DG.DG.Rows(0).Selected = True
             End If
             If Me.DG.DG.SelectedRows.Item(0).Index = 0 Then Exit Sub
@@ -145,7 +145,7 @@ Partial Public Class ItemSelect
                 Me.m_SelDataRow = Nothing
                 Exit Sub
             End If
-            If Me.DG.DG.SelectedRows IsNot Nothing Then
+            If Me.DG.DG.SelectedRows.Count > 0 Then
                 Me.m_SelDataRow = Me.m_Ds.Tables(0).Rows(Me.DG.DG.SelectedRows.Item(0).Index)
             Else
                 Me.m_SelDataRow = Nothing
@@ -176,12 +176,24 @@ Partial Public Class ItemSelect
 
     Private Sub txtFilter_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtFilter.KeyPress
         Try
-            If sender.text.ToString.Length >= 1 Then
+            Dim s As String = sender.text.ToString
+            Dim st As Integer = sender.SelectionStart
+            Dim sl As Integer = sender.SelectionLength
+            If e.KeyChar = ControlChars.Back Then
+                If sl > 0 Then
+                    s = s.Remove(st, sl)
+                ElseIf st > 0 Then
+                    s = s.Remove(st - 1, 1)
+                End If
+            ElseIf Not Char.IsControl(e.KeyChar) Then
+                s = s.Remove(st, sl).Insert(st, e.KeyChar.ToString)
+            End If
+            If s.Length >= 1 Then
 
                 If Me.m_FilterMapName = "" Then
-                    Me.m_FilterP = " and a.FHNamePingYIn like '%" & Replace(CStr(sender.text.trim & e.KeyChar), "'", "''") & "%'"
+                    Me.m_FilterP = " and a.FHNamePingYIn like '%" & Replace(s.Trim, "'", "''") & "%'"
                 Else
-                    Me.m_FilterP = " and " & Me.m_FilterMapName & " like '%" & Replace(CStr(sender.text.trim & e.KeyChar), "'", "''") & "%'"
+                    Me.m_FilterP = " and " & Me.m_FilterMapName & " like '%" & Replace(s.Trim, "'", "''") & "%'"
                 End If
 
 
@@ -193,7 +205,7 @@ Partial Public Class ItemSelect
                 End If
             End If
         Catch ex As Exception
-
+            BaseFunction.ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
         End Try
     End Sub
 End Class
