@@ -21,7 +21,7 @@ Public Class FilterRateReporter
             For ii = 0 To d.Tables(0).Rows.Count - 1
                 ' Counts rows flagged with the check mark; every row also gets the total row count
                 ' in FHZS.
-                If d.Tables(0).Rows(ii).Item("FHSFYLXYX") = "√" Then
+                If d.Tables(0).Rows(ii).Item("FHSFYLXYX").ToString() = "√" Then
                     j = j + 1
                 End If
 
