@@ -57,6 +57,7 @@ Public Class QueryTrans
             End If
 
         Catch ex As Exception
+            MsgBox(ex.ToString())
         End Try
     End Sub
 
