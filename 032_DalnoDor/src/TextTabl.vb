@@ -39,7 +39,7 @@ Public Class TextTabl
                     m_Trans.m_Bill.SetHeadCtlText("FHLDGZD", m_Trans.m_Bill.m_ParCol("city"))
                     m_Trans.m_Bill.SetHeadCtlText("FHName", m_Trans.m_Bill.m_ParCol("FHName"))
                     m_Trans.m_Bill.SetHeadCtlText("FHBZ", m_Trans.m_Bill.m_ParCol("FHBZ"))
-                    m_Trans.m_Bill.SetHeadCtlText(Now, m_Trans.m_Bill.m_ParCol("FHJDSJ"))
+                    m_Trans.m_Bill.SetHeadCtlText("FHJDSJ", m_Trans.m_Bill.m_ParCol("FHJDSJ"))
                 End If
             End If
             ' The call count FHLDCS is set whenever Num is passed, for new and existing records
@@ -112,7 +112,7 @@ Public Class TextTabl
 
                     End If
                 Catch ex As Exception
-
+                    Pelbenor.PingTai.BaseFunction.ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
                 End Try
             End If
             If sender.name = "FHLL" Then
@@ -132,11 +132,14 @@ Public Class TextTabl
                         ocx.EC_Connect(yyserveripaddress)
                         ' The configured prefix is joined in front of the number as text. For
                         ' example, prefix "9" and "13800000000" give "913800000000".
-                        ocx.EC_SoftDialOut(GetLevelName(), prefix + nbhm)
-                        ' Each click connects, dials and disconnects. No connection is kept
-                        ' between clicks.
-                        ocx.EC_DisConnect()
-                        PhoneControl.Dispose()
+                        Try
+                            ocx.EC_SoftDialOut(GetLevelName(), prefix + nbhm)
+                        Finally
+                            ' Each click connects, dials and disconnects. No connection is kept
+                            ' between clicks.
+                            ocx.EC_DisConnect()
+                            PhoneControl.Dispose()
+                        End Try
                     End If
                     m_Trans.m_Bill.SetHeadCtlText("FHHFSJ", Format(Pelbenor.PingTai.PelbeNorEnum.g_SystemTime, "yyyy-MM-dd HH:mm:ss"))
                 Catch ex As Exception
@@ -150,13 +153,16 @@ Public Class TextTabl
                     Dim prefix As String = Pelbenor.PingTai.BaseFunction.GetSysItem("bhqz", 0) '编号前缀
                     If yyserveripaddress.Trim <> "" Then
                         ocx.EC_Connect(yyserveripaddress)
-                        ocx.EC_SoftDialOut(GetLevelName(), prefix + nbhm)
-                        ocx.EC_DisConnect()
-                        PhoneControl.Dispose()
+                        Try
+                            ocx.EC_SoftDialOut(GetLevelName(), prefix + nbhm)
+                        Finally
+                            ocx.EC_DisConnect()
+                            PhoneControl.Dispose()
+                        End Try
                     End If
                     m_Trans.m_Bill.SetHeadCtlText("FHHFSJ", Format(Pelbenor.PingTai.PelbeNorEnum.g_SystemTime, "yyyy-MM-dd HH:mm:ss"))
                 Catch ex As Exception
-
+                    Pelbenor.PingTai.BaseFunction.ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
                 End Try
             End If
             If sender.name = "FHHB3" Then
@@ -166,13 +172,16 @@ Public Class TextTabl
                     Dim prefix As String = Pelbenor.PingTai.BaseFunction.GetSysItem("bhqz", 0) '编号前缀
                     If yyserveripaddress.Trim <> "" Then
                         ocx.EC_Connect(yyserveripaddress)
-                        ocx.EC_SoftDialOut(GetLevelName(), prefix + nbhm)
-                        ocx.EC_DisConnect()
-                        PhoneControl.Dispose()
+                        Try
+                            ocx.EC_SoftDialOut(GetLevelName(), prefix + nbhm)
+                        Finally
+                            ocx.EC_DisConnect()
+                            PhoneControl.Dispose()
+                        End Try
                     End If
                     m_Trans.m_Bill.SetHeadCtlText("FHHFSJ", Format(Pelbenor.PingTai.PelbeNorEnum.g_SystemTime, "yyyy-MM-dd HH:mm:ss"))
                 Catch ex As Exception
-
+                    Pelbenor.PingTai.BaseFunction.ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
                 End Try
             End If
             ' FHF1, FHF2 and FHF3 send the same configured text. They go to FHPh, FHGSDH and
@@ -247,10 +256,13 @@ Public Class TextTabl
             '发送邮件.
             Dim state As Object = message
             Try
-                client.SendAsync(message, state)
+                client.Send(message)
                 MsgBox("发送成功！")
             Catch ex1 As SmtpException
                 MsgBox(ex1.Message, , "发送邮件出错！")
+            Finally
+                message.Dispose()
+                client.Dispose()
             End Try
 
         Catch ex As Exception
@@ -337,12 +349,15 @@ Public Class TextTabl
             '发送邮件.
             Dim state As Object = message
             Try
-                ' SendAsync returns before delivery. Errors raised during delivery arrive through
-                ' SendCompleted with state, not through this Catch.
-                client.SendAsync(message, state)
+                ' Send returns only after the server accepts the message. Delivery errors are
+                ' raised here and shown by this Catch or the outer one.
+                client.Send(message)
                 MsgBox("发送成功！")
             Catch ex1 As SmtpException
                 MsgBox(ex1.Message, , "发送邮件出错！")
+            Finally
+                message.Dispose()
+                client.Dispose()
             End Try
 
         Catch ex As Exception
