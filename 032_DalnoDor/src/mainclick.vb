@@ -10,8 +10,9 @@ Public Class mainclick
             If Not CheckRightEx(str, b, td) Then
                 Exit Sub
             End If
-            Dim u As New bohao
-            u.ShowDialog()
+            Using u As New bohao
+                u.ShowDialog()
+            End Using
         End If
 
 
