@@ -64,7 +64,7 @@ Public Class txtbutton
                     If ds.Tables(0).Rows.Count > 0 Then
                         ' Only the first matching bscust row is used, and the editor opens only
                         ' when its FHJGID is 0. Any other value ends the branch with no message. A
-                        ' null FHJGID fails the comparison, and the empty Catch swallows it.
+                        ' null FHJGID fails the comparison, and the Catch shows the error.
                         If ds.Tables(0).Rows(0)("FHJGID") = 0 Then
                             entityPub.ShowEdit(1001, ds.Tables(0).Rows(0)("FID"), hashPar)
                         End If
@@ -72,6 +72,7 @@ Public Class txtbutton
                         MsgBox("没有联系人", MsgBoxStyle.Information)
                     End If
                 Catch ex As Exception
+                    ShowMsgBox(ex.ToString)
                 End Try
             End If
             ' In the toolbar, FHLL dials the same field as FHHB3 (FHKHDH3).
@@ -88,15 +89,18 @@ Public Class txtbutton
                         ' The area prefix from system item bhqz is joined to the phone text with
                         ' no separator. For example, prefix "0" and "12345678" are dialed as
                         ' "012345678", so neither value may carry its own separator.
-                        ocx.EC_SoftDialOut(GetLevelName(), strAreaCode & strCusTel)
-
-                        ' A connection is opened and closed around every single dial. No
-                        ' connection is kept between calls.
-                        ocx.EC_DisConnect()
-                        PhoneControl.Dispose()
+                        Try
+                            ocx.EC_SoftDialOut(GetLevelName(), strAreaCode & strCusTel)
+                        Finally
+                            ' A connection is opened and closed around every single dial. No
+                            ' connection is kept between calls.
+                            ocx.EC_DisConnect()
+                            PhoneControl.Dispose()
+                        End Try
                     End If
                     m_Trans.m_Bill.SetHeadCtlText("FHHFSJ", Format(g_SystemTime, "yyyy-MM-dd HH:mm:ss"))
                 Catch ex As Exception
+                    ShowMsgBox(ex.ToString)
                 End Try
 
             End If
@@ -110,15 +114,15 @@ Public Class txtbutton
                     strAreaCode = GetSysItem("bhqz", 0)
                     If strCusName.Trim <> "" Then
                         ocx.EC_Connect(strCusName)
-                        ocx.EC_SoftDialOut(GetLevelName(), strAreaCode & strCusTel)
-
-                        ocx.EC_DisConnect()
-                        PhoneControl.Dispose()
+                        Try
+                            ocx.EC_SoftDialOut(GetLevelName(), strAreaCode & strCusTel)
+                        Finally
+                            ocx.EC_DisConnect()
+                            PhoneControl.Dispose()
+                        End Try
                     End If
                     m_Trans.m_Bill.SetHeadCtlText("FHHFSJ", Format(g_SystemTime, "yyyy-MM-dd HH:mm:ss"))
                 Catch ex As Exception
-                    ' Only the FHHB1 branch shows the exception. The other dial branches swallow
-                    ' errors silently.
                     ShowMsgBox(ex.ToString)
                 End Try
 
@@ -133,13 +137,16 @@ Public Class txtbutton
                     strAreaCode = GetSysItem("bhqz", 0)
                     If strCusName.Trim <> "" Then
                         ocx.EC_Connect(strCusName)
-                        ocx.EC_SoftDialOut(GetLevelName(), strAreaCode & strCusTel)
-
-                        ocx.EC_DisConnect()
-                        PhoneControl.Dispose()
+                        Try
+                            ocx.EC_SoftDialOut(GetLevelName(), strAreaCode & strCusTel)
+                        Finally
+                            ocx.EC_DisConnect()
+                            PhoneControl.Dispose()
+                        End Try
                     End If
                     m_Trans.m_Bill.SetHeadCtlText("FHHFSJ", Format(g_SystemTime, "yyyy-MM-dd HH:mm:ss"))
                 Catch ex As Exception
+                    ShowMsgBox(ex.ToString)
                 End Try
 
             End If
@@ -154,13 +161,17 @@ Public Class txtbutton
                     strAreaCode = GetSysItem("bhqz", 0)
                     If strCusName.Trim <> "" Then
                         ocx.EC_Connect(strCusName)
-                        ocx.EC_SoftDialOut(GetLevelName(), strAreaCode & strCusTel)
-                        ocx.EC_DisConnect()
-                        PhoneControl.Dispose()
+                        Try
+                            ocx.EC_SoftDialOut(GetLevelName(), strAreaCode & strCusTel)
+                        Finally
+                            ocx.EC_DisConnect()
+                            PhoneControl.Dispose()
+                        End Try
                     End If
                     m_Trans.m_Bill.SetHeadCtlText("FHHFSJ", Format(g_SystemTime, "yyyy-MM-dd HH:mm:ss"))
 
                 Catch ex As Exception
+                    ShowMsgBox(ex.ToString)
                 End Try
 
             End If
@@ -242,7 +253,7 @@ Public Class txtbutton
                     m_Trans.m_Bill.SetHeadCtlText("FHSXBH", CStr(m_Trans.m_Bill.m_ParCol("FHSXBH")))
                     m_Trans.m_Bill.SetHeadCtlText("FHSXBH_FHName", CStr(m_Trans.m_Bill.m_ParCol("FHSXBH_FHName")))
                     m_Trans.m_Bill.SetHeadCtlText("FHSXBH_FHSXBHID", CStr(m_Trans.m_Bill.m_ParCol("FHSXBH_FHSXBHID")))
-                    m_Trans.m_Bill.SetHeadCtlText(Now(), CStr(m_Trans.m_Bill.m_ParCol("FHJDSJ")))
+                    m_Trans.m_Bill.SetHeadCtlText("FHJDSJ", CStr(m_Trans.m_Bill.m_ParCol("FHJDSJ")))
                 End If
                 '添加接待次数
                 If m_Trans.m_Bill.m_ParCol IsNot Nothing AndAlso m_Trans.m_Bill.m_ParCol.Contains("Num") Then
@@ -317,6 +328,7 @@ Public Class txtbutton
                         MsgBox("没有联系人", MsgBoxStyle.Information)
                     End If
                 Catch ex As Exception
+                    ShowMsgBox(ex.ToString)
                 End Try
 
             End If
@@ -335,9 +347,12 @@ Public Class txtbutton
                     strAreaCode = GetSysItem("bhqz", 0)
                     If strCusName.Trim <> "" Then
                         ocx.EC_Connect(strCusName)
-                        ocx.EC_SoftDialOut(GetLevelName(), strAreaCode & strCusTel)
-                        ocx.EC_DisConnect()
-                        PhoneControl.Dispose()
+                        Try
+                            ocx.EC_SoftDialOut(GetLevelName(), strAreaCode & strCusTel)
+                        Finally
+                            ocx.EC_DisConnect()
+                            PhoneControl.Dispose()
+                        End Try
                     End If
                     m_Trans.m_Bill.SetHeadCtlText("FHHFSJ", Format(g_SystemTime, "yyyy-MM-dd HH:mm:ss"))
                 Catch ex As Exception
@@ -353,12 +368,16 @@ Public Class txtbutton
                     strAreaCode = GetSysItem("bhqz", 0)
                     If strCusName.Trim <> "" Then
                         ocx.EC_Connect(strCusName)
-                        ocx.EC_SoftDialOut(GetLevelName(), strAreaCode & strCusTel)
-                        ocx.EC_DisConnect()
-                        PhoneControl.Dispose()
+                        Try
+                            ocx.EC_SoftDialOut(GetLevelName(), strAreaCode & strCusTel)
+                        Finally
+                            ocx.EC_DisConnect()
+                            PhoneControl.Dispose()
+                        End Try
                     End If
                     m_Trans.m_Bill.SetHeadCtlText("FHHFSJ", Format(g_SystemTime, "yyyy-MM-dd HH:mm:ss"))
                 Catch ex As Exception
+                    ShowMsgBox(ex.ToString)
                 End Try
 
             End If
@@ -371,12 +390,16 @@ Public Class txtbutton
                     strAreaCode = GetSysItem("bhqz", 0)
                     If strCusName.Trim <> "" Then
                         ocx.EC_Connect(strCusName)
-                        ocx.EC_SoftDialOut(GetLevelName(), strAreaCode & strCusTel)
-                        ocx.EC_DisConnect()
-                        PhoneControl.Dispose()
+                        Try
+                            ocx.EC_SoftDialOut(GetLevelName(), strAreaCode & strCusTel)
+                        Finally
+                            ocx.EC_DisConnect()
+                            PhoneControl.Dispose()
+                        End Try
                     End If
                     m_Trans.m_Bill.SetHeadCtlText("FHHFSJ", Format(g_SystemTime, "yyyy-MM-dd HH:mm:ss"))
                 Catch ex As Exception
+                    ShowMsgBox(ex.ToString)
                 End Try
 
             End If
@@ -534,16 +557,16 @@ Public Class txtbutton
             Dim client As New System.Net.Mail.SmtpClient
             client.Credentials = New System.Net.NetworkCredential(YJ, PassWord) '用户名，密码
             client.Host = smtp '邮件服务器
-            Dim userState As Object = msg
             Try
-                ' SendAsync returns as soon as the send is started, so the inner Catch only sees
-                ' errors raised while starting it. The success box therefore means the message was
-                ' handed off, not delivered. Delivery errors arrive later through SendCompleted,
-                ' which nothing here handles.
-                client.SendAsync(msg, userState) '发送邮件
+                ' Send returns only after the server has accepted the message, so the success box
+                ' means the hand-off to the server finished, and SMTP errors reach the inner Catch.
+                client.Send(msg) '发送邮件
                 MsgBox("发送成功！")
             Catch sex As System.Net.Mail.SmtpException
                 MsgBox(sex.Message, MsgBoxStyle.OkOnly, "发送邮件出错！")
+            Finally
+                msg.Dispose()
+                client.Dispose()
             End Try
         Catch ex As Exception
             MsgBox(ex.ToString)
