@@ -177,7 +177,7 @@ Public Class LiuShuiZhang
                         SqlStr = "select top 1 * from BsShouKuanDan where FHZhanDianNoID=(select fid from BsAccNo where fno='" & m_trans.m_Bill.GetHeadText("FHZHChu").Replace("'", "''") & "') order by FID desc"
                         Dim FHYue As Double
                         FHYue = Val(ExecReturnName(SqlStr, "FHYuE"))
-                        m_trans.m_Bill.SetHeadCtlText("FHYuEChu", RoundDec(FHYue - Val(m_trans.m_Bill.GetHeadText("FHShouRu")), 2))
+                        m_trans.m_Bill.SetHeadCtlText("FHYuEChu", RoundDec(FHYue - Val(m_trans.m_Bill.GetHeadText("FHZhiChu")), 2))
                         m_trans.m_Bill.SetHeadCtlText("FHYuE1Chu", RoundDec(FHYue, 2))
                     End If
                 End If
@@ -283,7 +283,7 @@ Public Class LiuShuiZhang
                 SqlStr = SqlStr & vbCrLf & "insert into BsShouKuanDan(FID,FNo,FBiller,FParentID,FHZhanDianNoID,FHShouZhiTypeID,FHShouRu,FHZhiChu,FHYuE,FHTuoYunDanHao,FHYuE1,FHCustName,FHRemark,FHDate,FHSourTypeID,FHSourID,FHSourNo,FHBranchID,FHHuiLv)"
                 SqlStr = SqlStr & vbCrLf & "values(" & MinFID & ",'" & TmpBillNo.Replace("'", "''") & "','" & GetUserName().Replace("'", "''") & "',0," & SqlNum(m_trans.m_Bill.GetHeadText("FHZHChu_FHZHChuID")) & "," & SqlNum(m_trans.m_Bill.GetHeadText("FHShouZhiType_FHShouZhiTypeID")) & ",0," & SqlNum(m_trans.m_Bill.GetHeadText("FHZhiChu")) & "," & SqlNum(m_trans.m_Bill.GetHeadText("FHYuEChu")) & ",'',"
                 SqlStr = SqlStr & SqlNum(m_trans.m_Bill.GetHeadText("FHYuE1Chu")) & ",'','" & m_trans.m_Bill.GetHeadText("FHRemark").Trim.Replace("'", "''") & "','" & Format(CDate(m_trans.m_Bill.GetHeadText("FHDate")), "yyyy-MM-dd") & "',1067," & m_trans.m_Bill.m_FID & ",'" & m_trans.m_Bill.GetHeadText("FNo").Replace("'", "''") & "',0," & SqlNum(m_trans.m_Bill.GetHeadText("FHHuiLv")) & ")"
-                SqlStr = SqlStr & vbCrLf & "update a set a.FHBranchID=b.FHBranchID from BsShouKuanDan a,BsAccNo b where a.FHZhanDianNoID=b.fid and a.fid=" & m_trans.m_Bill.m_FID
+                SqlStr = SqlStr & vbCrLf & "update a set a.FHBranchID=b.FHBranchID from BsShouKuanDan a,BsAccNo b where a.FHZhanDianNoID=b.fid and a.fid=" & (MinFID - 1)
                 ' FHBranchID is copied from the row's BsAccNo account.
                 SqlStr = SqlStr & vbCrLf & " update a set a.FHBranchID=b.FHBranchID from BsShouKuanDan a,BsAccNo b where a.FHZhanDianNoID=b.fid and a.fid=" & MinFID
 
@@ -300,7 +300,7 @@ Public Class LiuShuiZhang
                 SqlStr = "declare @FID int"
                 SqlStr = SqlStr & vbCrLf & "declare @FYue decimal(18,2)"
                 SqlStr = SqlStr & vbCrLf & "declare @FAmount decimal(18,2)"
-                SqlStr = SqlStr & vbCrLf & "set @FID=" & m_trans.m_Bill.m_FID
+                SqlStr = SqlStr & vbCrLf & "set @FID=" & (m_trans.m_Bill.m_FID - 1)
                 SqlStr = SqlStr & vbCrLf & "select top 1 @FID=fid, @FYue=FHYue from BsShouKuanDan where fid< " & m_trans.m_Bill.m_FID & " and FHZhanDianNoID=" & SqlNum(m_trans.m_Bill.GetHeadText("FHZhanDianNo_FHZhanDianNoID")) & " order by fid desc"
                 SqlStr = SqlStr & vbCrLf & "if @FYue is null  set @FYue=0"
                 SqlStr = SqlStr & vbCrLf & "while exists(select * from BsShouKuanDan where fid>@FID and FHZhanDianNoID=" & SqlNum(m_trans.m_Bill.GetHeadText("FHZhanDianNo_FHZhanDianNoID")) & ")"

@@ -124,6 +124,31 @@ Public Class Part034_CashTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub JournalList_EditOfAnAccountsFirstEntryRecomputesItAndLaterBalances()
+        BaseFunction.ExecNoReturn("insert into BsAccNo(FID,FNo,FHName,FHBiBieID) values(918990,'T0342','测试户二',918421)" & vbCrLf &
+            "insert into BsShouKuanDan(FID,FNo,FHDate,FHZhanDianNoID,FHShouZhiTypeID,FHShouRu,FHZhiChu,FHYuE1,FHYuE) values(918991,'E1','2026-01-05',918990,918131,100,0,0,100)" & vbCrLf &
+            "insert into BsShouKuanDan(FID,FNo,FHDate,FHZhanDianNoID,FHShouZhiTypeID,FHShouRu,FHZhiChu,FHYuE1,FHYuE) values(918992,'E2','2026-01-06',918990,918131,50,0,100,150)")
+        Try
+            ' The account's first entry is opened from the list and its income raised from 100 to 200.
+            WithMenu(918031, Sub(list As BaseDGView)
+                                 SelectRow(list, "FNo", "E1")
+                                 ModalDriver.InModal(Of BaseText)(ModalDriver.Clicking(list.DgView.TS, "Edit"),
+                                     Sub(card)
+                                         Assert.Equal(918991, card.m_FID)
+                                         card.GB.GetHeadControl("FHShouRu").Text = "200"
+                                         Assert.DoesNotContain(ModalDriver.Click(card.TS, "Save"), Function(s) s.Contains("Exception"))
+                                     End Sub)
+                             End Sub)
+            ' Its balance is 200, and the next entry continues from it: 200 + 50 = 250.
+            Dim e1 = BaseFunction.GetDataTable("select * from BsShouKuanDan where FID=918991", "T").Rows(0)
+            Dim e2 = BaseFunction.GetDataTable("select * from BsShouKuanDan where FID=918992", "T").Rows(0)
+            Assert.Equal({0D, 200D, 200D, 250D}, {CDec(e1("FHYuE1")), CDec(e1("FHYuE")), CDec(e2("FHYuE1")), CDec(e2("FHYuE"))})
+        Finally
+            BaseFunction.ExecNoReturn("delete from BsShouKuanDan where FHZhanDianNoID=918990" & vbCrLf & "delete from BsAccNo where FID=918990")
+        End Try
+    End Sub
+
     ' The generating run for January 2026 from the list's 自动生成, then the selected row offset with 自动核销.
     Private Shared Sub CreateAndOffset(menuFID As Integer, sourceNo As String)
         WithMenu(menuFID, Sub(list As BaseDGView)
