@@ -214,7 +214,7 @@ Partial Public Class BaseFunction
             End If
             Return FTableName
         Catch ex As Exception
-
+            ShowMsgBox(ex.ToString, MsgBoxStyle.OkOnly)
             Return ""
         End Try
     End Function
