@@ -57,7 +57,7 @@ Partial Public Class BaseFunction
                     NodeTemp = RNode.Nodes.Add(Text)
                     NodeTemp.Tag = Dt.Rows(i).Item("FID")
                 Next
-                NodeTemp.ExpandAll()
+                RNode.ExpandAll()
             End If
         Catch ex As Exception
             MsgBox(ex.ToString, , GetCustName())
@@ -252,7 +252,7 @@ Partial Public Class BaseFunction
                                 DataTyeStr = objBaseFunCom.GetDataTyepStr(m_HeadColB, i)
                                 If m_HeadColB.Item(i)("ColType") <> ColumnType.Date_ Then
                                     If Not IsFirst Then
-                                        FBSql = FBSql & GetTextName(Key, "_")
+                                        FBSql = FBSql & Key
                                         ValueSql = ValueSql & DataTyeStr & QuoteSqlValue(Trim(CStr(m_DsB.Tables(0).Rows(j).Item(Key))), DataTyeStr) & DataTyeStr
                                         IsFirst = True
                                     Else
