@@ -96,6 +96,14 @@ Partial Public Class BaseFunction
                                 Else
                                     FieldSql &= "," & dt.GetTextName(ColName, "_") & "=" & Val(MyChar & GetDsValue(Ds, j, MapName)) & MyChar
                                 End If
+                            Else
+                                If IsF = False Then
+                                    FieldSql = "update " & TableName & " set " & _
+                                    dt.GetTextName(ColName, "_") & "=" & MyChar & SqlText(Trim(GetDsValue(Ds, j, MapName))) & MyChar
+                                    IsF = True
+                                Else
+                                    FieldSql &= "," & dt.GetTextName(ColName, "_") & "=" & MyChar & SqlText(GetDsValue(Ds, j, MapName)) & MyChar
+                                End If
                             End If
                         Else
                             Dim MyChar As String
@@ -130,7 +138,9 @@ Partial Public Class BaseFunction
                         End If
                     End If
                 Next
-                UpdateSql &= "" & vbCrLf & FieldSql & " where fid= " & Ds.Tables(0).Rows(j).Item("FID")
+                If IsF Then
+                    UpdateSql &= "" & vbCrLf & FieldSql & " where fid= " & Ds.Tables(0).Rows(j).Item("FID")
+                End If
             End If
         Next
         Return UpdateSql
@@ -197,7 +207,7 @@ ByVal FTable As String) As String
             k = Ds.Tables(0).Columns.Count
             Dim DeleteSql As String = ""
             Dim TableIdstr As String = ExecReturnName("select  name from syscolumns where id =object_id('" & FTable & "')  and colstat & 1 = 1  ", "name")
-            If TableIdstr <> "" Then
+            If TableIdstr <> "" AndAlso Ds.Tables(0).Columns.Contains(TableIdstr.Trim) Then
                 k = Ds.Tables(0).Columns.Count - 1
             End If
 
