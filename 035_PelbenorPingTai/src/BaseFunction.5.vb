@@ -76,7 +76,7 @@ Partial Public Class BaseFunction
         sqlSTR = sqlSTR & "if  @FID<>0" & vbCrLf
         sqlSTR = sqlSTR & "begin" & vbCrLf
         sqlSTR = sqlSTR & "update fiaccountdate set FLastAmount=@FLastAmount+FDaiFang-FJieFang " & vbCrLf
-        sqlSTR = sqlSTR & "where fid=(select top 1 FID FROM fiaccountdate WHERE FID>@FID)" & vbCrLf
+        sqlSTR = sqlSTR & "where fid=(select top 1 FID FROM fiaccountdate WHERE FID>@FID order by FID)" & vbCrLf
         sqlSTR = sqlSTR & "End" & vbCrLf
         sqlSTR = sqlSTR & "WHILE @@FETCH_STATUS = 0" & vbCrLf
         sqlSTR = sqlSTR & "begin" & vbCrLf
@@ -84,7 +84,7 @@ Partial Public Class BaseFunction
         sqlSTR = sqlSTR & "if  @FID<>0" & vbCrLf
         sqlSTR = sqlSTR & "begin" & vbCrLf
         sqlSTR = sqlSTR & "update fiaccountdate set FLastAmount=@FLastAmount+FDaiFang-FJieFang " & vbCrLf
-        sqlSTR = sqlSTR & "where fid=(select top 1 FID FROM fiaccountdate WHERE FID>@FID)" & vbCrLf
+        sqlSTR = sqlSTR & "where fid=(select top 1 FID FROM fiaccountdate WHERE FID>@FID order by FID)" & vbCrLf
         sqlSTR = sqlSTR & "End" & vbCrLf
         sqlSTR = sqlSTR & "End" & vbCrLf
         sqlSTR = sqlSTR & "CLOSE MyCrsrRef1" & vbCrLf
@@ -307,6 +307,7 @@ Partial Public Class BaseFunction
             ' the caller can close it. Errors are swallowed.
             If ShowDialog Then
                 frmHelpText.ShowDialog()
+                frmHelpText.Dispose()
             Else
                 frmHelpText.Show()
                 Return frmHelpText
@@ -326,6 +327,7 @@ Partial Public Class BaseFunction
             frmHelpText.m_FRtf = ExecReturnName("select * from PelbeNorECKFCont where fid=" & FID, "FHFile")
             If ShowDialog Then
                 frmHelpText.ShowDialog()
+                frmHelpText.Dispose()
             Else
                 frmHelpText.Show()
             End If
