@@ -14,9 +14,9 @@ Public Class PublicFunction
     End Structure
 
     Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hWnd As Integer, ByVal Msg As Integer, ByVal wParam As Integer, ByRef lParam As COPYDATASTRUCT) As Integer
-    Public Declare Function ShowWindow Lib "user32" (ByVal hwnd As Long, ByVal nCmdShow As Long) As Long
-    Public Declare Function SetActiveWindow Lib "user32" (ByVal hwnd As Long) As Long
-    Public Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As Long) As Long
+    Public Declare Function ShowWindow Lib "user32" (ByVal hwnd As Integer, ByVal nCmdShow As Integer) As Integer
+    Public Declare Function SetActiveWindow Lib "user32" (ByVal hwnd As Integer) As Integer
+    Public Declare Function SetForegroundWindow Lib "user32" (ByVal hwnd As Integer) As Integer
     Public Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As Integer
 
     Private Const WM_COPYDATA = &H4A
@@ -146,7 +146,7 @@ Public Class PublicFunction
                 End If
             End If
         End If
-        ReDim ReturnNo(FNumber)
+        ReDim ReturnNo(FNumber - 1)
         If g_BaseItemNoAutoCreate = 0 Then
             Return ReturnNo
         End If
@@ -253,14 +253,12 @@ Public Class PublicFunction
             MaxBuffer = 30
             For i = 1 To g_SelectedTemplateCol.Count
                 If g_SelectedTemplateCol(i)("TempID") = TempID Then
-                    For FoundIt = 1 To i
-                        If g_SelectedTemplateCol(FoundIt)("FIndex") < i Then
+                    For FoundIt = 1 To g_SelectedTemplateCol.Count
+                        If FoundIt <> i AndAlso g_SelectedTemplateCol(FoundIt)("FIndex") < g_SelectedTemplateCol(i)("FIndex") Then
                             g_SelectedTemplateCol(FoundIt)("FIndex") = g_SelectedTemplateCol(FoundIt)("FIndex") + 1
                         End If
-                        If g_SelectedTemplateCol(FoundIt)("FIndex") = i Then
-                            g_SelectedTemplateCol(FoundIt)("FIndex") = 1
-                        End If
                     Next
+                    g_SelectedTemplateCol(i)("FIndex") = 1
                     Return i
                 End If
             Next
@@ -268,6 +266,11 @@ Public Class PublicFunction
             If g_SelectedTemplateCol.Count = MaxBuffer Then
                 For FoundIt = 1 To MaxBuffer
                     If g_SelectedTemplateCol(FoundIt)("FIndex") = MaxBuffer Then
+                        For i = 1 To MaxBuffer
+                            If g_SelectedTemplateCol(i)("FIndex") < MaxBuffer Then
+                                g_SelectedTemplateCol(i)("FIndex") = g_SelectedTemplateCol(i)("FIndex") + 1
+                            End If
+                        Next
                         g_SelectedTemplateCol(FoundIt)("FIndex") = 1
                         g_SelectedTemplateCol(FoundIt)("BsTransaction") = GetBsTransaction(TempID)
                         g_SelectedTemplateCol(FoundIt)("BsTemplate") = GetBsTemplate(TempID)
@@ -278,6 +281,9 @@ Public Class PublicFunction
                     End If
                 Next
             Else
+                For i = 1 To g_SelectedTemplateCol.Count
+                    g_SelectedTemplateCol(i)("FIndex") = g_SelectedTemplateCol(i)("FIndex") + 1
+                Next
                 Ht = New Hashtable
                 Ht.Item("FIndex") = 1
                 Ht.Item("BsTransaction") = GetBsTransaction(TempID)
