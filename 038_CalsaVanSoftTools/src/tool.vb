@@ -9,6 +9,7 @@ Public Class tool
 
             If TextBox1.Text.Trim = "" And TextBox3.Text.Trim = "" Then
                 MsgBox("请输入表名")
+                Return False
             End If
 
             ' The output is cleared once here so both generated blocks stay in the box.
@@ -86,7 +87,7 @@ Public Class tool
             ' ColCount becomes the number of columns actually emitted, so the last one closes the
             ' parentheses. For example, 5 columns with one identity gives 4, and the fourth
             ' emitted column gets ")".
-            If IncrField <> "" Then
+            If IncrField <> "" AndAlso Ds.Tables(0).Columns.Contains(IncrField.Trim) Then
                 ColCount = Ds.Tables(0).Columns.Count - 1
             End If
 
@@ -103,10 +104,10 @@ Public Class tool
                         ' shift the closing position.
                         If Tmp = ColCount Then
                             Str = Str & Trim(Field.ColumnName) & ")"
-                            Str1 = Str1 & TypeStr & Trim(GetDsValue(Ds, I, Field.ColumnName)) & TypeStr & ")"
+                            Str1 = Str1 & TypeStr & Trim(GetDsValue(Ds, I, Field.ColumnName)).Replace("'", "''") & TypeStr & ")"
                         Else
                             Str = Str & Trim(Field.ColumnName) & ","
-                            Str1 = Str1 & TypeStr & Trim(GetDsValue(Ds, I, Field.ColumnName)) & TypeStr & ","
+                            Str1 = Str1 & TypeStr & Trim(GetDsValue(Ds, I, Field.ColumnName)).Replace("'", "''") & TypeStr & ","
                         End If
                     End If
                 Next
