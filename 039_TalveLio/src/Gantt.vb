@@ -58,9 +58,9 @@ Public Class Gantt
                             If (ChangDu > 31) Then
                                 ChangDu = 31
                             End If
-                            ' Assigning to Integer rounds the result. For example, 7 gives 16.8,
-                            ' stored as 17.
-                            Hours = (Fdt.Rows(0)("JiHuaJinDu") Mod 10) * 0.1 * 24
+                            ' Int drops the part of an hour. For example, 7 gives 16.8,
+                            ' stored as 16.
+                            Hours = Int((Fdt.Rows(0)("JiHuaJinDu") Mod 10) * 0.1 * 24)
                             ' The longer bar is always added first in both branches, and both bars
                             ' get the same index i.
                             colors.Add(New BarInformation(barName, New DateTime(2007, 1, 1), New DateTime(2007, 1, ChangDu, Hours, 0, 0), System.Drawing.Color.Blue, System.Drawing.Color.Khaki, i, Dt.Rows(i)))
@@ -68,7 +68,7 @@ Public Class Gantt
                             If (ChangDu > 31) Then
                                 ChangDu = 31
                             End If
-                            Hours = (Fdt.Rows(0)("ShiJiJinDu") Mod 10) * 0.1 * 24
+                            Hours = Int((Fdt.Rows(0)("ShiJiJinDu") Mod 10) * 0.1 * 24)
                             colors.Add(New BarInformation(barName, New DateTime(2007, 1, 1), New DateTime(2007, 1, ChangDu, Hours, 0, 0), System.Drawing.Color.Aqua, System.Drawing.Color.Khaki, i, Dt.Rows(i)))
                         ElseIf (Dt.Rows(i)("JiHuaJinDu") = Dt.Rows(i)("ShiJiJinDu") And Dt.Rows(i)("ShiJiJinDu") = 100) Then
                             colors.Add(New BarInformation(barName, New DateTime(2007, 1, 1), New DateTime(2007, 1, 11), System.Drawing.Color.GreenYellow, System.Drawing.Color.Khaki, i, Dt.Rows(i)))
@@ -77,14 +77,14 @@ Public Class Gantt
                             If (ChangDu > 31) Then
                                 ChangDu = 31
                             End If
-                            Hours = (Fdt.Rows(0)("ShiJiJinDu") Mod 10) * 0.1 * 24
+                            Hours = Int((Fdt.Rows(0)("ShiJiJinDu") Mod 10) * 0.1 * 24)
                             colors.Add(New BarInformation(barName, New DateTime(2007, 1, 1), New DateTime(2007, 1, ChangDu, Hours, 0, 0), System.Drawing.Color.Aqua, System.Drawing.Color.Khaki, i, Dt.Rows(i)))
 
                             ChangDu = (Fdt.Rows(0)("JiHuaJinDu") - (Fdt.Rows(0)("JiHuaJinDu") Mod 10)) / 10 + 1
                             If (ChangDu > 31) Then
                                 ChangDu = 31
                             End If
-                            Hours = (Fdt.Rows(0)("JiHuaJinDu") Mod 10) * 0.1 * 24
+                            Hours = Int((Fdt.Rows(0)("JiHuaJinDu") Mod 10) * 0.1 * 24)
                             colors.Add(New BarInformation(barName, New DateTime(2007, 1, 1), New DateTime(2007, 1, ChangDu, Hours, 0, 0), System.Drawing.Color.Blue, System.Drawing.Color.Khaki, i, Dt.Rows(i)))
 
 
@@ -98,6 +98,7 @@ Public Class Gantt
                 End With
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -239,13 +240,13 @@ Public Class Gantt
                             If (ChangDu > 31) Then
                                 ChangDu = 31
                             End If
-                            Hours = (Dt.Rows(i)("JiHuaJinDu") Mod 10) * 0.1 * 24
+                            Hours = Int((Dt.Rows(i)("JiHuaJinDu") Mod 10) * 0.1 * 24)
                             colors.Add(New BarInformation(barName, New DateTime(2007, 1, 1), New DateTime(2007, 1, ChangDu, Hours, 0, 0), System.Drawing.Color.Blue, System.Drawing.Color.Khaki, i, Dt.Rows(i)))
                             ChangDu = (Dt.Rows(i)("ShiJiJinDu") - (Dt.Rows(i)("ShiJiJinDu") Mod 10)) / 10 + 1
                             If (ChangDu > 31) Then
                                 ChangDu = 31
                             End If
-                            Hours = (Dt.Rows(i)("ShiJiJinDu") Mod 10) * 0.1 * 24
+                            Hours = Int((Dt.Rows(i)("ShiJiJinDu") Mod 10) * 0.1 * 24)
                             colors.Add(New BarInformation(barName, New DateTime(2007, 1, 1), New DateTime(2007, 1, ChangDu, Hours, 0, 0), System.Drawing.Color.Aqua, System.Drawing.Color.Khaki, i, Dt.Rows(i)))
                         ElseIf (Dt.Rows(i)("JiHuaJinDu") = Dt.Rows(i)("ShiJiJinDu") And Dt.Rows(i)("ShiJiJinDu") = 100) Then
                             colors.Add(New BarInformation(barName, New DateTime(2007, 1, 1), New DateTime(2007, 1, 11), System.Drawing.Color.GreenYellow, System.Drawing.Color.Khaki, i, Dt.Rows(i)))
@@ -254,14 +255,14 @@ Public Class Gantt
                             If (ChangDu > 31) Then
                                 ChangDu = 31
                             End If
-                            Hours = (Dt.Rows(i)("ShiJiJinDu") Mod 10) * 0.1 * 24
+                            Hours = Int((Dt.Rows(i)("ShiJiJinDu") Mod 10) * 0.1 * 24)
                             colors.Add(New BarInformation(barName, New DateTime(2007, 1, 1), New DateTime(2007, 1, ChangDu, Hours, 0, 0), System.Drawing.Color.Aqua, System.Drawing.Color.Khaki, i, Dt.Rows(i)))
 
                             ChangDu = (Dt.Rows(i)("JiHuaJinDu") - (Dt.Rows(i)("JiHuaJinDu") Mod 10)) / 10 + 1
                             If (ChangDu > 31) Then
                                 ChangDu = 31
                             End If
-                            Hours = (Dt.Rows(i)("JiHuaJinDu") Mod 10) * 0.1 * 24
+                            Hours = Int((Dt.Rows(i)("JiHuaJinDu") Mod 10) * 0.1 * 24)
                             colors.Add(New BarInformation(barName, New DateTime(2007, 1, 1), New DateTime(2007, 1, ChangDu, Hours, 0, 0), System.Drawing.Color.Blue, System.Drawing.Color.Khaki, i, Dt.Rows(i)))
 
                         End If
@@ -272,7 +273,7 @@ Public Class Gantt
                 End With
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
