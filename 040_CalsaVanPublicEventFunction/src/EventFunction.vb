@@ -517,6 +517,15 @@ Public Class EventFunction
             ' The key here is built from a fixed prefix and the form's m_TempID.
             Ret = ClsSelectItem.SelectItem(Col, SQL, "SelectItem_Text" & ObjForm.m_TempID.ToString, SelButton)
             If SelButton = 1 Then
+                If Ret Is Nothing Then
+                    For i = 0 To ArrFrom.Length - 1
+                        ArrTemp = ArrFrom(i).Split(",")
+                        If GetCtlIndex(ObjForm.m_HeadCol, ArrTemp(0)) <> -1 Then
+                            ObjForm.SetHeadCtlText(ArrTemp(0), "")
+                        End If
+                    Next
+                    Return
+                End If
                 '从选择行的每一列遍历到界面上
                 For i = 0 To Ret.Table.Columns.Count - 1
                     If GetCtlIndex(ObjForm.m_HeadCol, Ret.Table.Columns(i).ColumnName) <> -1 Then
