@@ -73,7 +73,7 @@ Public Class Functions
                 ColIndex = GetCtlIndex(Col, FiledNames(FiledIndex))
                 Dim dblColtype As Integer
                 dblColtype = Col.Item(ColIndex)("ColType")
-                If FiledIndex <> 0 Then
+                If Not Sql.EndsWith("(") AndAlso Array.IndexOf(New Integer() {ColumnType.Numeric, ColumnType.SumUpText, ColumnType.Decimal, ColumnType.DecimalSumText, ColumnType.Text, ColumnType.PopedomText}, CInt(dblColtype)) >= 0 Then
                     Sql = Sql + ","
                     InsertSql = InsertSql + ","
                     TempColNames = TempColNames + ","
@@ -110,16 +110,22 @@ Public Class Functions
             InsertSql = InsertSql + ")"
             TempColNames = TempColNames + " from #Temp group by " + ColNames
             For i As Integer = 0 To RecordString.Length - 1
+                If RecordString(i).Trim() = "" Then Continue For
                 Dim RecordArray = RecordString(i).Split(",")
                 Dim Instr = InsertSql
-                ' Value n goes to field n of CanShu2, so a record must not hold more values than
-                ' there are fields.
-                For FiledIndex = 0 To RecordArray.Length - 1
-                    Dim FieldValue As String = RecordArray(FiledIndex)
+                ' Value n goes to field n of CanShu2; values beyond the fields are ignored and
+                ' missing values are left empty.
+                For FiledIndex = 0 To FiledNames.Length - 1
+                    Dim FieldValue As String = ""
+                    If FiledIndex < RecordArray.Length Then FieldValue = RecordArray(FiledIndex)
                     If NumericFields.Contains(FiledNames(FiledIndex)) Then
                         ' Parsing with the invariant culture rewrites the value, e.g. "1.5e2"
                         ' becomes "150". Non-numeric text throws and aborts the whole import.
-                        FieldValue = Decimal.Parse(FieldValue, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture).ToString(Globalization.CultureInfo.InvariantCulture)
+                        If FieldValue.Trim() = "" Then
+                            FieldValue = "NULL"
+                        Else
+                            FieldValue = Decimal.Parse(FieldValue, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture).ToString(Globalization.CultureInfo.InvariantCulture)
+                        End If
                     Else
                         ' Doubling quotes keeps the value inside its literal, e.g. O'Neil becomes
                         ' O''Neil.
@@ -196,10 +202,11 @@ Public Class Functions
 
 
         Try
-            Dim Form As New frmShowHeadText()
+            Using Form As New frmShowHeadText()
             Form.m_TempID = CType(Canshu.ObjForm, Object).m_TempID
             Form.CanShu = Canshu
             Form.ShowDialog()
+            End Using
         Catch ex As Exception
             ShowMsgBox(ex.ToString)
         End Try
