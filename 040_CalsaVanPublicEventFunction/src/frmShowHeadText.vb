@@ -74,11 +74,15 @@ Public Class frmShowHeadText
                 cmdtxt = "select * from bstemplate where ftype=" + m_TempID.ToString + "  and mapname in ('" + Dt.Rows(0).Item("FHCanShu2").ToString.Replace(",", "','") + "')"
                 Dt = GetDataTable(cmdtxt, "DefaultTable")
                 Dim i As Integer
+                Dim names() As String = str.Split(","c)
+                Dim parts() As String = str.Split(","c)
                 For i = 0 To Dt.Rows.Count - 1
-                    ' Each mapping name is replaced inside the saved string, so the separators and
-                    ' the saved order are kept.
-                    str = str.Replace(Dt.Rows(i).Item("MapName"), Dt.Rows(i).Item("HeadText"))
-                    TextBox1.Text = str
+                    ' Each saved entry equal to a mapping name is replaced by its heading, so the
+                    ' separators and the saved order are kept.
+                    For j As Integer = 0 To names.Length - 1
+                        If names(j) = Dt.Rows(i).Item("MapName").ToString Then parts(j) = Dt.Rows(i).Item("HeadText").ToString
+                    Next
+                    TextBox1.Text = String.Join(",", parts)
                 Next
 
             End If
