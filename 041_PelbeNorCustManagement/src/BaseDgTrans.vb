@@ -39,8 +39,9 @@ Public Class BaseDgTrans
                 End If
             End If
         Catch ex As Exception
-            ' A failure still cancels the default save.
+            ' A failure is reported and still cancels the default save.
             bCancel = True
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 End Class
