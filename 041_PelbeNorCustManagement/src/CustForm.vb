@@ -263,10 +263,12 @@ Public Class TextTab
                         If m_trans.m_Bill.m_ParCol("FCustID") > 0 Then
                             m_trans.m_Bill.FillData(m_trans.m_Bill.m_ParCol("FCustID"))
                         Else
+                            m_trans.m_Bill.FillData(0)
                             m_trans.m_Bill.GB.SetHeadCtlText("FHPh", m_trans.m_Bill.m_ParCol("LaiDianNum"))
                             m_trans.m_Bill.m_ParentID = m_trans.m_Bill.m_ParCol("FParentID")
                             m_trans.m_Bill.SetHeadCtlText("FParentID", m_trans.m_Bill.m_ParentID)
                         End If
+                        Exit Sub
                     End If
                 End If
                 m_trans.m_Bill.FillData(0)
