@@ -190,7 +190,7 @@ Public Class QueryTrans
     ''' </summary>
     Public Sub SendMail()
         Try
-            Dim message As System.Net.Mail.MailMessage = New System.Net.Mail.MailMessage()
+            Using message As System.Net.Mail.MailMessage = New System.Net.Mail.MailMessage()
             message.[To].Add("recipient1@mail.example")
             message.[To].Add("recipient2@mail.example")
             message.[To].Add("sender@mail.example")
@@ -209,14 +209,16 @@ Public Class QueryTrans
             client.Host = "smtp.126.com"
             message.Attachments.Add(New System.Net.Mail.Attachment("D:\文档\所有权变更协议.doc"))
             message.Attachments.Add(New System.Net.Mail.Attachment("D:\客户账套备份\201101\D_SampleCustomer_20110105.rar"))
-            Dim userState As Object = message
             Try
                 ' Send blocks until the server has accepted or rejected the message.
                 client.Send(message)
                 MsgBox("发送成功")
             Catch exception As System.Net.Mail.SmtpException
                 MsgBox(exception.Message, MsgBoxStyle.Critical)
+            Finally
+                client.Dispose()
             End Try
+            End Using
         Catch ex As Exception
             MsgBox(ex.ToString())
         End Try
