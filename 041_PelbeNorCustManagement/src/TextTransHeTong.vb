@@ -23,12 +23,12 @@ Public Class TextTransHeTong
                         m_Trans.m_Bill.CopyBill()
 
                         ' AddMonths clamps to the month's last day, so Jan 31 becomes Feb 28 or
-                        ' 29. An empty or invalid date makes CDate throw before the remaining
+                        ' 29. An empty or invalid date is left as it is while the remaining
                         ' dates are moved.
-                        m_Trans.m_Bill.SetHeadCtlText("FHBDate", CDate(m_Trans.m_Bill.GetHeadText("FHBDate")).AddMonths(1).ToString)
-                        m_Trans.m_Bill.SetHeadCtlText("FHEDate", CDate(m_Trans.m_Bill.GetHeadText("FHEDate")).AddMonths(1).ToString)
-                        m_Trans.m_Bill.SetHeadCtlText("FHGuiDangDate", CDate(m_Trans.m_Bill.GetHeadText("FHGuiDangDate")).AddMonths(1).ToString)
-                        m_Trans.m_Bill.SetHeadCtlText("FHHTDate", CDate(m_Trans.m_Bill.GetHeadText("FHHTDate")).AddMonths(1).ToString)
+                        If IsDate(m_Trans.m_Bill.GetHeadText("FHBDate")) Then m_Trans.m_Bill.SetHeadCtlText("FHBDate", CDate(m_Trans.m_Bill.GetHeadText("FHBDate")).AddMonths(1).ToString)
+                        If IsDate(m_Trans.m_Bill.GetHeadText("FHEDate")) Then m_Trans.m_Bill.SetHeadCtlText("FHEDate", CDate(m_Trans.m_Bill.GetHeadText("FHEDate")).AddMonths(1).ToString)
+                        If IsDate(m_Trans.m_Bill.GetHeadText("FHGuiDangDate")) Then m_Trans.m_Bill.SetHeadCtlText("FHGuiDangDate", CDate(m_Trans.m_Bill.GetHeadText("FHGuiDangDate")).AddMonths(1).ToString)
+                        If IsDate(m_Trans.m_Bill.GetHeadText("FHHTDate")) Then m_Trans.m_Bill.SetHeadCtlText("FHHTDate", CDate(m_Trans.m_Bill.GetHeadText("FHHTDate")).AddMonths(1).ToString)
 
                         If ts.IndexOf("_") = -1 Then
                             m_Trans.m_Bill.SetHeadCtlText("FNo", ts & "_1")
@@ -91,18 +91,18 @@ Public Class TextTransHeTong
                     sSql &= vbCrLf & " and FHKeHu='" & m_Trans.m_Bill.GetHeadText("FHKeHu").Trim().Replace("'", "''") & "' order by fno"
                     Dim tRow As DataRow = ClsSelectItem.SelectItem(col, GetDataSet(sSql, "DefaultTable"), "KeHu10193", itemIndex)
                     ' Fields are filled only when the picker sets itemIndex to 1 and returns a
-                    ' row. A null column makes CStr throw.
+                    ' row. A null column is filled as empty text.
                     If itemIndex = 1 AndAlso tRow IsNot Nothing Then
 
-                        m_Trans.m_Bill.SetHeadCtlText("FHKeHu", CStr(tRow("FHKeHu")))
-                        m_Trans.m_Bill.SetHeadCtlText("FHKHSFZ", CStr(tRow("FHKHSFZ")))
-                        m_Trans.m_Bill.SetHeadCtlText("FHKHDH", CStr(tRow("FHKHDH")))
-                        m_Trans.m_Bill.SetHeadCtlText("FHKHDZ", CStr(tRow("FHKHDZ")))
-                        m_Trans.m_Bill.SetHeadCtlText("FHZhongBaoRen", CStr(tRow("FHZhongBaoRen")))
-                        m_Trans.m_Bill.SetHeadCtlText("FHZBRSFZ", CStr(tRow("FHZBRSFZ")))
+                        m_Trans.m_Bill.SetHeadCtlText("FHKeHu", tRow("FHKeHu").ToString)
+                        m_Trans.m_Bill.SetHeadCtlText("FHKHSFZ", tRow("FHKHSFZ").ToString)
+                        m_Trans.m_Bill.SetHeadCtlText("FHKHDH", tRow("FHKHDH").ToString)
+                        m_Trans.m_Bill.SetHeadCtlText("FHKHDZ", tRow("FHKHDZ").ToString)
+                        m_Trans.m_Bill.SetHeadCtlText("FHZhongBaoRen", tRow("FHZhongBaoRen").ToString)
+                        m_Trans.m_Bill.SetHeadCtlText("FHZBRSFZ", tRow("FHZBRSFZ").ToString)
 
-                        m_Trans.m_Bill.SetHeadCtlText("FHZBRDZ", CStr(tRow("FHZBRDZ")))
-                        m_Trans.m_Bill.SetHeadCtlText("FHZBRDH", CStr(tRow("FHZBRDH")))
+                        m_Trans.m_Bill.SetHeadCtlText("FHZBRDZ", tRow("FHZBRDZ").ToString)
+                        m_Trans.m_Bill.SetHeadCtlText("FHZBRDH", tRow("FHZBRDH").ToString)
                     End If
 
 
