@@ -125,16 +125,17 @@ Public Class BaseTextTrans
         Dim Mybyte() As Byte
         Dim dr As DataRow
         Dim sql As String
+        Dim tran As SqlTransaction
+        Dim delCmd As SqlCommand
 
 
         Try
             ' With no path, nothing is deleted or written, and any stored file stays as it is.
             If FPath = "" Then Exit Function
 
-            ' Removes earlier rows for this document first, so each FID keeps a single stored
-            ' file.
+            ' Removes earlier rows for this document in the same transaction as the insert, so
+            ' each FID keeps a single stored file.
             sql = "delete from SSWenDangBody where fid=" & FID
-            ExecNoReturn(sql)
 
             If FPath = "" Then Exit Function
 
@@ -168,7 +169,15 @@ Public Class BaseTextTrans
             dr("FHDate") = Format(g_SystemTime, "yyyy-MM-dd")
             dr("FHFile") = Mybyte
             ds.Tables("SSWenDangBody").Rows.Add(dr)
+            MyAdapter.InsertCommand = fsb.GetInsertCommand
+            dbConn.Open()
+            tran = dbConn.BeginTransaction()
+            delCmd = New SqlCommand(sql, dbConn, tran)
+            delCmd.ExecuteNonQuery()
+            MyAdapter.SelectCommand.Transaction = tran
+            MyAdapter.InsertCommand.Transaction = tran
             MyAdapter.Update(ds, "SSWenDangBody")
+            tran.Commit()
 
             dbConn.Close()
             fs.Close()
@@ -179,6 +188,9 @@ Public Class BaseTextTrans
             ' Any failure while storing the file cancels the save.
             bCancel = True
 
+        Finally
+            If Not fs Is Nothing Then fs.Close()
+            If Not dbConn Is Nothing Then dbConn.Close()
         End Try
     End Function
 End Class
