@@ -55,7 +55,7 @@ Public Class BillTrans
                         bCancel = True
                         Return
                     End If
-                    If sFHJHJSSJ < sJS Then
+                    If sFHJHJSSJ < CDate(sJS).Date Then
                         ShowMsgBox("第" & i + 1 & "行结束时间不能晚于父项计划结束时间", Microsoft.VisualBasic.MsgBoxStyle.Critical)
                         bCancel = True
                         Return
