@@ -63,8 +63,8 @@ Public Class BillTrans
                 If m_Trans.m_Bill.DG.Columns(e.ColumnIndex).Name.IndexOf("FEQtyEx_") <> -1 Then
                     SumOneRow(e.RowIndex)
                 End If
-                If m_Trans.m_Bill.DG.Columns(e.ColumnIndex).Name = "FEPrice" Then
-                    m_Trans.m_Bill.DG.SetGridCellText(e.RowIndex, "FEAmount", (Val(m_Trans.m_Bill.DG.GetGridCellValue(e.RowIndex, "FERowQty")) * Val(m_Trans.m_Bill.DG.GetGridCellValue(e.RowIndex, "FEPrice"))).ToString)
+                If m_Trans.m_Bill.DG.Columns(e.ColumnIndex).Name = If(m_Trans.m_Bill.m_TempID = 10164, "FEKCXZ_FEPrice", "FEPrice") Then
+                    m_Trans.m_Bill.DG.SetGridCellText(e.RowIndex, "FEAmount", (Val(m_Trans.m_Bill.DG.GetGridCellValue(e.RowIndex, "FERowQty")) * Val(m_Trans.m_Bill.DG.GetGridCellValue(e.RowIndex, If(m_Trans.m_Bill.m_TempID = 10164, "FEKCXZ_FEPrice", "FEPrice")))).ToString)
                     m_Trans.m_Bill.SetHeadCtlText("FHAmount", m_Trans.m_Bill.DataGridViewSumRow.GetGridCellValue(0, "FEAmount"))
                 End If
             End If
@@ -246,6 +246,9 @@ Public Class BillTrans
                 ' The transfer line's price is applied to the source quantity, e.g. price 12.5 and
                 ' feqty 4 give feamount 50.
                 Sql &= vbCrLf & "update b set b.feprice=a.feprice,b.feamount=a.feprice*b.feqty  from BPDiaoBoStoreEntry a inner join #TempEntry b on a.FESourBillID=b.feid and a.FESourBillIndex=b.feindex where a.feid=" & m_Trans.m_Bill.m_FID
+                ' Each copied line takes the index of its transfer line, so lines of two receipts
+                ' with the same index stay apart.
+                Sql &= vbCrLf & "update b set b.feindex=a.feindex from BPDiaoBoStoreEntry a inner join #TempEntry b on a.FESourBillID=b.feid and a.FESourBillIndex=b.feindex where a.feid=" & m_Trans.m_Bill.m_FID
                 ' The copied lines still carry FEIsOutStore=1, set on the source lines just above,
                 ' so it is reset here; otherwise the new receipt's stock would count as already
                 ' issued.

@@ -181,4 +181,25 @@ Public Class Part045_ReceiptTests
             ModalDriver.Boxes(Sub() f.Close())
         End Try
     End Sub
+
+    <Fact>
+    Public Sub Transfer_FromTwoReceiptsWithTheSameLineNumber_KeepsBothLinesApart()
+        ' A second receipt whose only line has number 2, as RK001's second line has.
+        BaseFunction.ExecNoReturn("insert into bsstore(FID,FNo,FHName,FHBuMenID,FParentID) values(919222,'K02','分仓',0,919115)" & vbCrLf &
+            "insert into BPInStore(FID,FNo,FHDate,FHStNoID,FHQty,FHAmount,FBiller) values(919240,'RK002','2026-01-12',919221,1,165,'Admin')" & vbCrLf &
+            "insert into BPInStoreEntry(FEID,FEIndex,FEGangHao,FEFuKuan,FEQtyEx_1,FEQtyEx_2,FERowQty,FERowTiaoShu,FEQty,FEPrice,FEAmount) values(919240,2,'G003','150',30,25,55,2,55,3,165)")
+        Dim f = Issue(10166, 2, 2)
+        Try
+            f.DG.Rows(1).Cells("FEKCXZ").Value = "G003"
+            f.DG.Rows(1).Cells("FEKCXZ_FESourBillID").Value = 919240
+            f.SetHeadCtlText("FHStNoIn", "K02") : f.SetHeadCtlText("FHStNoIn_FHStNoInID", "919222")
+            Assert.Equal({"保存成功"}, Click(f.TS, "Save"))
+            ' The new receipt holds the two lines under two different line numbers.
+            Dim lines = BaseFunction.GetDataTable("select FEIndex,FEGangHao from BPInStoreEntry where FEID=" & CInt(f.GetHeadText("FHFInStorBillID")) & " order by FEGangHao", "T").Rows.Cast(Of DataRow).ToArray()
+            Assert.Equal({"G002", "G003"}, lines.Select(Function(r) r("FEGangHao").ToString).ToArray())
+            Assert.Equal(2, lines.Select(Function(r) CInt(r("FEIndex"))).Distinct().Count())
+        Finally
+            ModalDriver.Boxes(Sub() f.Close())
+        End Try
+    End Sub
 End Class
