@@ -42,6 +42,7 @@ Public Class GuangDongHuiKa
             Return hr
         Catch ex As Exception
             MsgBox(ex.ToString)
+            Return -1
         End Try
     End Function
 
@@ -54,6 +55,7 @@ Public Class GuangDongHuiKa
             Return rl_webpay
         Catch ex As Exception
             MsgBox(ex.ToString)
+            Return -1
         End Try
     End Function
 
