@@ -307,7 +307,7 @@ Public Class BaseEditTans
 #Region "导入废钢"
     ''' <summary>
     ''' Rows are loaded as imported, with no lookups, defaults, blank-row removal or duplicate
-    ''' check. An exception here shows no message.
+    ''' check. An exception here is shown in a message box.
     ''' </summary>
     Private Sub ImportsExcelFeiGang()
         Try
@@ -325,7 +325,7 @@ Public Class BaseEditTans
             m_Trans.m_Bill.DG.ReadOnly = False
             oImportFromExcel = Nothing
         Catch ex As Exception
-
+            ShowMsgBox(ex.ToString)
         End Try
     End Sub
 #End Region
