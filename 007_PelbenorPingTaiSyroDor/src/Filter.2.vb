@@ -175,6 +175,9 @@ Partial Public Class Filter
                 Me.ComboBox4.SelectedIndex = Val(GetIniFileInfo(m_Path, m_Section, "ComboBox4"))
                 Me.ComboBox5.SelectedIndex = Val(GetIniFileInfo(m_Path, m_Section, "ComboBox5"))
                 Me.ComboBox6.SelectedIndex = Val(GetIniFileInfo(m_Path, m_Section, "ComboBox6"))
+                Me.ComboBox7.SelectedIndex = Val(GetIniFileInfo(m_Path, m_Section, "ComboBox7"))
+                Me.ComboBox8.SelectedIndex = Val(GetIniFileInfo(m_Path, m_Section, "ComboBox8"))
+                Me.ComboBox9.SelectedIndex = Val(GetIniFileInfo(m_Path, m_Section, "ComboBox9"))
             Catch ex As Exception
 
             End Try
