@@ -11,9 +11,9 @@ Public Class manuclick
                 Exit Sub
             End If
 
-            Dim c As SendMsg
-            c = New SendMsg()
-            c.ShowDialog()
+            Using c As New SendMsg()
+                c.ShowDialog()
+            End Using
         End If
 
         If ht.Item("FHKey") = "SendMobileMsgGroup" Then
@@ -22,9 +22,9 @@ Public Class manuclick
                 Exit Sub
             End If
 
-            Dim c As CustSendMsg
-            c = New CustSendMsg()
-            c.ShowDialog()
+            Using c As New CustSendMsg()
+                c.ShowDialog()
+            End Using
         End If
     End Sub
     ''' <summary>
