@@ -178,13 +178,15 @@ Partial Public Class BaseFunction
             sc.Credentials = New System.Net.NetworkCredential("sender@mail.example", "<password>")
             '邮件服务器地址   
             sc.Host = "smtp.126.com"
-            Dim userState As Object = mm
             Try
                 '发送邮件   
-                sc.SendAsync(mm, userState)
+                sc.Send(mm)
                 MsgBox("发送成功")
             Catch ex As System.Net.Mail.SmtpException
                 MsgBox(ex.Message, MsgBoxStyle.OkOnly, "发送邮件出错")
+            Finally
+                mm.Dispose()
+                sc.Dispose()
             End Try
         Catch ex As Exception
             MsgBox(ex.ToString)
