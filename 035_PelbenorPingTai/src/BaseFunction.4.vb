@@ -28,7 +28,7 @@ Partial Public Class BaseFunction
                     Cb.Items.Add("")
                 End If
                 For row As Integer = 0 To objResult.Rows.Count - 1
-                    Cb.Items.Add(Trim(objResult.Rows(row)("FName")))
+                    Cb.Items.Add(Trim(objResult.Rows(row)("FName").ToString))
                 Next
             End If
         Catch ex As Exception
