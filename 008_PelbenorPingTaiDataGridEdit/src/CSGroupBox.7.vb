@@ -135,9 +135,9 @@ Partial Public Class CSGroupBox
                 If MyStream.Length < 1024 Then
                     MyTakeCom.Parameters.Add("@FHSize", SqlDbType.VarChar, 20).Value = MyStream.Length.ToString & "byte"
                 ElseIf MyStream.Length >= 1024 And MyStream.Length <= 1048576 Then
-                    MyTakeCom.Parameters.Add("@FHSize", SqlDbType.VarChar, 20).Value = CInt(CType(MyStream.Length.ToString, Double) / 1024) & "kb"
+                    MyTakeCom.Parameters.Add("@FHSize", SqlDbType.VarChar, 20).Value = CInt(MyStream.Length / 1024) & "kb"
                 Else
-                    MyTakeCom.Parameters.Add("@FHSize", SqlDbType.VarChar, 20).Value = CInt(CType(MyStream.Length.ToString, Double) / 1048576) & "M"
+                    MyTakeCom.Parameters.Add("@FHSize", SqlDbType.VarChar, 20).Value = CInt(MyStream.Length / 1048576) & "M"
                 End If
 
                 ' Formatting to a date string and converting back drops the time of day, so only
