@@ -6,26 +6,34 @@ Imports PelbeNor.PingTai.ListGrid
 ''' </summary>
 Public Class Part019_ListGridTests
 
-    <Fact>
-    Public Sub Typed_rows_are_edited_through_their_editors_and_read_back_with_stored_values()
+    ' Shows a list grid on host, filled with the rows {FHeadText, FHValue, FNo, FHListValue,
+    ' FHRealValue, FHColTypeID}.
+    Private Shared Function Shown(host As Form, ParamArray rows()() As Object) As PelbeNorListGrid
         Dim dt As New DataTable
         For Each n As String In {"FHeadText", "FHValue", "FNo", "FHListValue", "FHRealValue"}
             dt.Columns.Add(n)
         Next
         dt.Columns.Add("FHColTypeID", GetType(Integer))
-        dt.Rows.Add("名称", "张三", "1", "", "", -100)
-        dt.Rows.Add("颜色", "红", "2", "红,蓝|R,B", "R", -101)
-        dt.Rows.Add("启用", "否", "3", "", "0", -102)
-        dt.Rows.Add("日期", "2024-01-02", "4", "", "", -103)
+        For Each r In rows
+            dt.Rows.Add(r)
+        Next
         Dim ds As New DataSet
         ds.Tables.Add(dt)
+        Dim lg As New PelbeNorListGrid With {.Dock = DockStyle.Fill}
+        host.Controls.Add(lg)
+        host.Show()
+        lg.InitRun()
+        lg.FillData(ds)
+        Return lg
+    End Function
 
+    <Fact>
+    Public Sub Typed_rows_are_edited_through_their_editors_and_read_back_with_stored_values()
         Using host As New Form
-            Dim lg As New PelbeNorListGrid With {.Dock = DockStyle.Fill}
-            host.Controls.Add(lg)
-            host.Show()
-            lg.InitRun()
-            lg.FillData(ds)
+            Dim lg = Shown(host, {"名称", "张三", "1", "", "", -100},
+                                 {"颜色", "红", "2", "红,蓝|R,B", "R", -101},
+                                 {"启用", "否", "3", "", "0", -102},
+                                 {"日期", "2024-01-02", "4", "", "", -103})
             Dim dg = CType(lg.Controls.Find("DG", True)(0), DataGridView)
             Dim cb = CType(lg.Controls.Find("CB", True)(0), ComboBox)
             Dim cbc = CType(lg.Controls.Find("CBC", True)(0), ComboBox)
@@ -61,22 +69,9 @@ Public Class Part019_ListGridTests
     Public Sub List_row_with_no_choice_made_reads_back_empty_and_other_rows_still_come_back()
         ' A list row whose shown text is none of its choices (here empty) reads back with an
         ' empty stored value; the call still returns every row and reports no error.
-        Dim dt As New DataTable
-        For Each n As String In {"FHeadText", "FHValue", "FNo", "FHListValue", "FHRealValue"}
-            dt.Columns.Add(n)
-        Next
-        dt.Columns.Add("FHColTypeID", GetType(Integer))
-        dt.Rows.Add("名称", "张三", "1", "", "", -100)
-        dt.Rows.Add("颜色", "", "2", "红,蓝|R,B", "", -101)
-        Dim ds As New DataSet
-        ds.Tables.Add(dt)
-
         Using host As New Form
-            Dim lg As New PelbeNorListGrid With {.Dock = DockStyle.Fill}
-            host.Controls.Add(lg)
-            host.Show()
-            lg.InitRun()
-            lg.FillData(ds)
+            Dim lg = Shown(host, {"名称", "张三", "1", "", "", -100},
+                                 {"颜色", "", "2", "红,蓝|R,B", "", -101})
 
             Dim data As Collection = Nothing
             Assert.Empty(ModalDriver.Boxes(Sub() data = lg.GetAllGridData()))
