@@ -72,6 +72,11 @@ Public Class TextTransHeTong
         End Try
     End Sub
 
+    Private Sub m_Trans_AEvNewBillEnd() Handles m_Trans.AEvNewBillEnd
+        ' A new bill drops a carried-over copy, so no later save closes its source.
+        m_FNoPre = ""
+    End Sub
+
     Private Sub m_Trans_AEvHeadButtonClick(ByVal sender As Object, ByVal e As System.EventArgs, ByRef bCancel As Boolean) Handles m_Trans.AEvHeadButtonClick
         Try
 

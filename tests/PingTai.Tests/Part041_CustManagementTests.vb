@@ -129,4 +129,18 @@ Public Class Part041_CustManagementTests
         Dim t = BaseFunction.GetDataTable("select FNo,FHKeHu,FHHTZTID,FHClosedID from SSHeTongGuanLi order by FNo", "T")
         Assert.Equal({"HT001|华东贸易公司|10073|55", "HT001_1|华东贸易公司|921420|54"}, t.Rows.Cast(Of DataRow)().Select(Function(x) String.Join("|", x.ItemArray)).ToArray())
     End Sub
+
+    <Fact>
+    Public Sub ContractCarriedOverThenDroppedForANewOne_LeavesTheSourceOpen()
+        BaseFunction.ExecNoReturn("delete from SSHeTongGuanLi insert into SSHeTongGuanLi(FID,FNo,FHKeHu,FHHTZTID,FHClosedID) values(51,'HT001','华东贸易公司',921420,54)")
+        Dim f = OpenEdit(Of BaseText)(10193, 51)
+        Assert.Empty(ModalDriver.Click(f.TS, "JieZhuan"))
+        ' 新增 drops the copy unsaved; the contract typed next is not carried from HT001.
+        ModalDriver.Click(f.TS, "Add", DialogResult.No)
+        f.SetHeadCtlText("FNo", "HT002")
+        f.SetHeadCtlText("FHKeHu", "华南贸易公司")
+        Assert.Equal({"保存成功"}, ModalDriver.Click(f.TS, "Save"))
+        Dim t = BaseFunction.GetDataTable("select FNo,FHClosedID from SSHeTongGuanLi order by FNo", "T")
+        Assert.Equal({"HT001|54", "HT002|54"}, t.Rows.Cast(Of DataRow)().Select(Function(x) String.Join("|", x.ItemArray)).ToArray())
+    End Sub
 End Class
