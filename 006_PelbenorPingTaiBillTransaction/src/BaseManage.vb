@@ -108,12 +108,15 @@ Public Class BaseManage
                         MyFrm.ShowDialog()
                     End If
                 Case "QuanXian" '权限
-                    Dim MyPub As New SyroDor.ClsPub
-                    Dim Hs As New Hashtable
-                    Hs("TempID") = Val(m_Trans.m_Bill.TV.SelectedNode.Tag) '切换主菜单
-                    Hs("FHKey") = m_Trans.m_Bill.DG.GetGridCurrentRowCellValue("FHKey").Trim
-                    Hs("FHParentID") = Val(m_Trans.m_Bill.TV.SelectedNode.Parent.Tag) '子菜单对应的父菜单
-                    MyPub.ShowEdit(-123, 0, Hs)
+                    ' The root node (Tag 0) has no parent and is no menu.
+                    If Not (m_Trans.m_Bill.TV.SelectedNode Is Nothing OrElse m_Trans.m_Bill.TV.SelectedNode.Parent Is Nothing) Then
+                        Dim MyPub As New SyroDor.ClsPub
+                        Dim Hs As New Hashtable
+                        Hs("TempID") = Val(m_Trans.m_Bill.TV.SelectedNode.Tag) '切换主菜单
+                        Hs("FHKey") = m_Trans.m_Bill.DG.GetGridCurrentRowCellValue("FHKey").Trim
+                        Hs("FHParentID") = Val(m_Trans.m_Bill.TV.SelectedNode.Parent.Tag) '子菜单对应的父菜单
+                        MyPub.ShowEdit(-123, 0, Hs)
+                    End If
 
                 Case "Cut" '剪切
                     If m_Trans.m_Bill.m_ActiveCtl <> ActiveCtl.DG Then
@@ -121,7 +124,9 @@ Public Class BaseManage
                     End If
                 Case "Export" '导出
                     bCancel = True
-                    ExportOneRow(Val(m_Trans.m_Bill.TV.SelectedNode.Tag))
+                    If Not (m_Trans.m_Bill.TV.SelectedNode Is Nothing) Then
+                        ExportOneRow(Val(m_Trans.m_Bill.TV.SelectedNode.Tag))
+                    End If
             End Select
         End If
         ' Unlike -100, Use and UnUse here change only the selected group, so several -105 groups

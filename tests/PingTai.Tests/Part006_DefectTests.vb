@@ -219,6 +219,18 @@ Public Class Part006_DefectTests
     End Sub
 
     <Fact>
+    Public Sub MenuManager_RightsOnTheRootAndExportWithNoNode_DoNothing()
+        Dim f As BaseTreeDG = OpenTreeAt(-100, 0)
+        Try
+            Assert.Empty(Click(f.TS, "QuanXian"))
+            ModalDriver.Watch(Sub() CType(f.Controls.Find("TV", True)(0), PelbeNorDataView.PelbeNorTreeView).TV.SelectedNode = Nothing)
+            Assert.Empty(Click(f.TS, "Export"))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MenuManager_NewGroupAfterCode100_IsProposedTheNextFreeCode()
         ' 平台管理 (9701) already has sub-groups 970199 and 9701100: a new one is proposed 9701101.
         BaseFunction.ExecNoReturn("insert into tgroup(FID,FNo,FName,FType,FParentID) values(991401,'970199','组99',-100,-33),(991402,'9701100','组100',-100,-33)")
