@@ -182,9 +182,8 @@ Partial Public Class Filter
                         End If
 
                         If FTyep = 1 Then '生成SQL
-                            ' Every SQL line is joined with " And ". The row's FLuoJi and bracket
-                            ' fields are not passed here; they reach only the m_FilterCol entry.
-                            FilterSQL = FilterSQL + vbCrLf + SaveFilterSQL(m_BsTemplateSettingHa.Item("HeadText"), m_BsTemplateSettingHa.Item("FRe"), m_BsTemplateSettingHa.Item("FValue"), m_BsTemplateSettingHa.Item("MapName"), m_BsTemplateSettingHa.Item("ColType"), m_BsTemplateSettingHa.Item("SelItemCls"), m_BsTemplateSettingHa.Item("SelParentID"), m_BsTemplateSettingHa.Item("SelFieldName"), " And ", "", "")
+                            ' The row's FLuoJi and bracket fields are saved with its SQL line.
+                            FilterSQL = FilterSQL + vbCrLf + SaveFilterSQL(m_BsTemplateSettingHa.Item("HeadText"), m_BsTemplateSettingHa.Item("FRe"), m_BsTemplateSettingHa.Item("FValue"), m_BsTemplateSettingHa.Item("MapName"), m_BsTemplateSettingHa.Item("ColType"), m_BsTemplateSettingHa.Item("SelItemCls"), m_BsTemplateSettingHa.Item("SelParentID"), m_BsTemplateSettingHa.Item("SelFieldName"), m_BsTemplateSettingHa.Item("FLuoJi"), m_BsTemplateSettingHa.Item("FKuoHao"), m_BsTemplateSettingHa.Item("FFanKuoHao"))
                         Else
                             m_FilterCol.Add(m_BsTemplateSettingHa)
                         End If
@@ -192,7 +191,7 @@ Partial Public Class Filter
                         ' Quick-filter SQL is built in both modes whenever m_SetQuickFilterSetting
                         ' is set, whatever the value of FTyep.
                         If m_SetQuickFilterSetting = True Then ''保存快速查询设置
-                            SaveFilterSetingSQL = SaveFilterSetingSQL + vbCrLf + SaveFilterSettingSQL(m_BsTemplateSettingHa.Item("HeadText"), m_BsTemplateSettingHa.Item("FRe"), m_BsTemplateSettingHa.Item("FValue"), m_BsTemplateSettingHa.Item("MapName"), m_BsTemplateSettingHa.Item("ColType"), m_BsTemplateSettingHa.Item("SelItemCls"), m_BsTemplateSettingHa.Item("SelParentID"), m_BsTemplateSettingHa.Item("SelFieldName"), " And ", "", "")
+                            SaveFilterSetingSQL = SaveFilterSetingSQL + vbCrLf + SaveFilterSettingSQL(m_BsTemplateSettingHa.Item("HeadText"), m_BsTemplateSettingHa.Item("FRe"), m_BsTemplateSettingHa.Item("FValue"), m_BsTemplateSettingHa.Item("MapName"), m_BsTemplateSettingHa.Item("ColType"), m_BsTemplateSettingHa.Item("SelItemCls"), m_BsTemplateSettingHa.Item("SelParentID"), m_BsTemplateSettingHa.Item("SelFieldName"), m_BsTemplateSettingHa.Item("FLuoJi"), m_BsTemplateSettingHa.Item("FKuoHao"), m_BsTemplateSettingHa.Item("FFanKuoHao"))
                         End If
 
                         If Filter_Setting = "" Then ''保存查询设置

@@ -165,6 +165,52 @@ Partial Public Class Part007_FormTests
         End Try
     End Sub
 
+    ' 保存方案 keeps the lines as the user joined them: (名称 等于 甲 或者 名称 等于 乙). Opened again, the
+    ' list runs the saved scheme and shows both rows.
+    <Fact>
+    Public Sub List_SavedFilterSchemeKeepsTheOrAndBracketsOfItsLines()
+        BaseFunction.ExecNoReturn("if object_id('T7Or') is null create table T7Or(FID int primary key, FNo varchar(50), FName varchar(50))" & vbCrLf &
+            "delete from T7Or insert into T7Or(FID,FNo,FName) values(1,'O1','甲') insert into T7Or(FID,FNo,FName) values(2,'O2','乙') insert into T7Or(FID,FNo,FName) values(3,'O3','丙')" & vbCrLf &
+            "delete from YQSFilterProfile where FHTempID=9830 delete from YQSFilterOrderProfile where FHTempID=9830")
+        Template(9830, -6, "T7Or", "", {"0|FID|内码|1", "0|FNo|编号|1", "0|FName|名称|1"})
+        Buttons(9830, 1, "Filter,Reflesh,Exits")
+        Dim saved = LoadFilterNames()
+        PelbeNorEnum.g_AppPath = IO.Path.Combine(IO.Path.GetTempPath(), "pt007-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(PelbeNorEnum.g_AppPath)
+        Dim f = OpenForm(Of BaseDGView)(9830)
+        Try
+            ModalDriver.RunModal(Of Filter)(
+                Sub(dlg)
+                    Dim grid = CType(dlg.Controls.Find("DG", True)(0), DataGridEdit.GalriFen)
+                    If grid.Rows.Count < 2 Then grid.Rows.Add()
+                    ' Logic, bracket, value and closing bracket of the two lines.
+                    Dim lines = {({"并且", "(", "甲", ""}), ({"或者", "", "乙", ")"})}
+                    For i As Integer = 0 To 1
+                        grid.Rows(i).Cells("FLuoJi").Value = lines(i)(0)
+                        grid.Rows(i).Cells("FKuoHao").Value = lines(i)(1)
+                        grid.Rows(i).Cells("FRe").Value = "等于"
+                        grid.Rows(i).Cells("FFanKuoHao").Value = lines(i)(3)
+                        grid.SetGridCellText(i, "HeadText", "名称")
+                        grid.SetGridCellText(i, "FValue", lines(i)(2))
+                        grid.SetGridCellText(i, "MapName", "FName")
+                        grid.SetGridCellText(i, "ColType", "1")
+                    Next
+                    Assert.Equal({"保存成功"}, Boxes(Sub() CType(dlg.Controls.Find("Button3", True)(0), Button).PerformClick()))
+                End Sub,
+                Sub() Assert.Empty(Click(f.DgView.TS, "Filter")))
+        Finally
+            f.Close()
+        End Try
+        f = OpenForm(Of BaseDGView)(9830)
+        Try
+            Assert.Equal({"O1", "O2"}, f.DgView.m_Ds.Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("FNo"))).OrderBy(Function(x) x).ToArray())
+        Finally
+            f.Close()
+            PelbeNorEnum.g_FilterDS_LuoJi = saved
+            IO.Directory.Delete(PelbeNorEnum.g_AppPath, True)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub EventFunctionConfiguredForTheTemplateRunsFrom040AndCancelsTheSave()
         BaseFunction.ExecNoReturn("if object_id('T7Ev') is null create table T7Ev(FID int primary key, FNo varchar(50), FName varchar(50))" & vbCrLf & "delete from T7Ev" & vbCrLf &
