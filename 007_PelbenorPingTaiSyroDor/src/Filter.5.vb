@@ -238,7 +238,7 @@ Partial Public Class Filter
                     PelbeNorsearchHashTable("FFanKuoHao") = ""
                     If FType = 1 Then
                         m_SQL = m_SQL & vbCrLf & SaveFilterSQL(PelbeNorsearchHashTable("HeadText"), _
-                             PelbeNorsearchHashTable("FRe"), "ThisMonth", PelbeNorsearchHashTable("MapName"), _
+                             PelbeNorsearchHashTable("FRe"), "LastMonth", PelbeNorsearchHashTable("MapName"), _
                              PelbeNorsearchHashTable("ColType"), PelbeNorsearchHashTable("SelItemCls"), _
                               PelbeNorsearchHashTable("SelParentID"), PelbeNorsearchHashTable("SelFieldName"), _
                               " And ", "", "")
@@ -286,7 +286,7 @@ Partial Public Class Filter
                     PelbeNorsearchHashTable("FFanKuoHao") = ""
                     If FType = 1 Then
                         m_SQL = m_SQL & vbCrLf & SaveFilterSQL(PelbeNorsearchHashTable("HeadText"), _
-                             PelbeNorsearchHashTable("FRe"), "ThisMonth", PelbeNorsearchHashTable("MapName"), _
+                             PelbeNorsearchHashTable("FRe"), "LastMonth", PelbeNorsearchHashTable("MapName"), _
                              PelbeNorsearchHashTable("ColType"), PelbeNorsearchHashTable("SelItemCls"), _
                               PelbeNorsearchHashTable("SelParentID"), PelbeNorsearchHashTable("SelFieldName"), _
                               " And ", "", "")
