@@ -19,7 +19,7 @@ namespace Pelbenor.PingTai.GarneVan
         {
             // The enum is written as its integer value, so the stored Ftype must use the same
             // numbering as MailDataTypeEnum.
-            string sqlReadAll = string.Format("select FId,FDate,FSubject,FTo FFrom from t_MailBody where FMailAddress = '{0}' and Ftype = '{1}' Order By FDate desc",
+            string sqlReadAll = string.Format("select FId,FDate,FSubject,FTo,FFrom from t_MailBody where FMailAddress = '{0}' and Ftype = '{1}' Order By FDate desc",
                 SqlEscape(mailServerAddr), (int)(type));
 
             return BaseFunctonWrapper.GetDataTable(sqlReadAll);

@@ -257,6 +257,24 @@ Public Class Part010_MailTests
     End Sub
 
     <Fact>
+    Public Sub Mail_list_shows_the_sender_under_发件人_and_the_recipient_under_收件人()
+        Dim subject = "回执 " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        BaseFunction.ExecParam("insert into t_MailBody(FID,FMailAddress,FTo,FFrom,FSubject,FDate,FType) values(920201,'sales@pingtai.local','sales@pingtai.local','kehu2@pingtai.local',@s,'2099-01-01',1)" & vbCrLf &
+            "insert into t_RecvMail_Data(FID,FFile) values(920201,@f)", "@s", subject, "@f", Text.Encoding.ASCII.GetBytes("From: kehu2@pingtai.local" & vbCrLf & "To: sales@pingtai.local" & vbCrLf & vbCrLf & "x"))
+        Try
+            Dim screen = OpenMailScreen()
+            ModalDriver.Watch(Sub() Pick(screen, "sales@pingtai.local", "接收"))
+            Dim list = Part(Of DataGridView)(screen, "lvwMailHeader")
+            Dim row = list.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("FSubject").Value) = subject)
+            Dim cell = Function(header As String) row.Cells.Cast(Of DataGridViewCell)().Single(Function(c) c.OwningColumn.HeaderText = header).Value
+            Assert.Equal("kehu2@pingtai.local", cell("发件人"))
+            Assert.Equal("sales@pingtai.local", cell("收件人"))
+        Finally
+            BaseFunction.ExecNoReturn("delete from t_MailBody where FID=920201" & vbCrLf & "delete from t_RecvMail_Data where FID=920201")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Send_refused_by_the_server_reports_the_error_and_leaves_the_mail_unsent()
         AddMailbox(920102, "kehu2", "wrong")
         Dim subject = "通知 " & Guid.NewGuid().ToString("N").Substring(0, 8)
