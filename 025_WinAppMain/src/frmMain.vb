@@ -820,6 +820,7 @@ Public Class frmMain
                     sql = sql & vbCrLf & line
                 End If
             End While
+            If sql.Trim.Length > 0 Then ExecCommandTimeOut(sql, 1000)
             Return True
         Catch ex As Exception
             MsgBox(ex.ToString)

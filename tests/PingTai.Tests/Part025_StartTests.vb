@@ -42,6 +42,25 @@ Public Class Part025_StartTests
     End Sub
 
     <Fact>
+    Public Sub Upgrade_menu_runs_every_batch_of_the_listed_script_the_last_one_with_no_go_after_it()
+        ' 数据库升级 runs the scripts that FileList.txt (in the program folder) names, each split at its "go" lines.
+        Dim script = "pt_upgrade_" & Guid.NewGuid().ToString("N") & ".sql"
+        Dim list = IO.Path.Combine(Application.StartupPath, "FileList.txt")
+        IO.File.WriteAllText(list, script & vbCrLf)
+        IO.File.WriteAllText(IO.Path.Combine(Application.StartupPath, script),
+            "insert into BsMsg(FNo,FHAccManID) values('UP1',25102)" & vbCrLf & "go" & vbCrLf & "insert into BsMsg(FNo,FHAccManID) values('UP2',25102)" & vbCrLf)
+        Dim f = MainWindow(False)
+        Try
+            Assert.Equal({"升级成功"}, ModalDriver.Boxes(Sub() FindItem(f.Menu.MenuItems, "-14").PerformClick()))
+            Assert.Equal({"UP1", "UP2"}, BaseFunction.GetDataTable("select FNo from BsMsg where FHAccManID=25102 order by FNo", "T").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("FNo"))).ToArray())
+        Finally
+            CloseMainWindow(f)
+            IO.File.Delete(list) : IO.File.Delete(IO.Path.Combine(Application.StartupPath, script))
+            BaseFunction.ExecNoReturn("delete from BsMsg where FHAccManID=25102" & vbCrLf & "delete from BsSystemProfile where FKey='UpdateFile'")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Due_daily_reminder_becomes_one_unread_message_for_its_user()
         PelbeNorEnum.g_UserFID = 25101
         PelbeNorEnum.g_SystemTime = Now
