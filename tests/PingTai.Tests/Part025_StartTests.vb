@@ -42,6 +42,20 @@ Public Class Part025_StartTests
     End Sub
 
     <Fact>
+    Public Sub FastOpenManu_menu_with_no_bill_opens_its_module_at_start()
+        Dim before = BaseFunction.GetSystemProfile("FastOpenManu")
+        BaseFunction.ExecParam("update BsSystemProfile set FValue=@v where FKey='FastOpenManu'", "@v", "104501")   ' 邮件 (920001)
+        Dim f As frmMain = Nothing
+        Try
+            f = MainWindow(True)
+            Assert.Contains("Pelbenor.PingTai.GarneVan.MailListForm", f.MdiChildren.Select(Function(c) c.GetType().FullName))
+        Finally
+            If f IsNot Nothing Then CloseMainWindow(f)
+            BaseFunction.ExecParam("update BsSystemProfile set FValue=@v where FKey='FastOpenManu'", "@v", before)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Upgrade_menu_runs_every_batch_of_the_listed_script_the_last_one_with_no_go_after_it()
         ' 数据库升级 runs the scripts that FileList.txt (in the program folder) names, each split at its "go" lines.
         Dim script = "pt_upgrade_" & Guid.NewGuid().ToString("N") & ".sql"
