@@ -279,7 +279,7 @@ Partial Public Class DgViewCtl
                             DgView.m_Ds = DsTmp
                             If Not DsTmp Is Nothing AndAlso DsTmp.Tables(0).Rows.Count > 0 Then
                                 If CheckRightRowEdit(DsTmp.Tables(0).Rows(0), m_TempID, Me.m_BsTemplateDs, Nothing, Nothing) = False Then
-                                    DG.ReadOnly = True
+                                    DgView.DG.ReadOnly = True
                                 End If
                             End If
                         End If

@@ -4,7 +4,7 @@ Imports Pelbenor.PingTai.SyroDor
 ''' 007's editors opened as the program opens them (ClsPub.ShowEdit), over the SQL Server stand-in:
 ''' a bill's sum row shows the totals of its lines; a saved bill refilled keeps the line being edited;
 ''' 附件 on a saved card opens the attachment manager (template -117) with the card's rows only, where a row is added as the card's
-''' (numbered apart from another card's) and changed in place.
+''' (numbered apart from another card's) and changed in place; a grid list's row the user may not edit opens read-only in its editor.
 ''' </summary>
 <Collection("Database")>
 Public Class Part007_DefectTests
@@ -99,6 +99,25 @@ Public Class Part007_DefectTests
         Attach(8, "Add", "发票", 0)
         Attach(7, "Edit", "合同二", 1)
         Assert.Equal({"7 合同二", "8 发票"}, BaseFunction.GetDataSet("select FHBillID,FHDescription from BsFuJianGuanLi where FHTempID=991312 order by FHBillID").Tables(0).Rows.Cast(Of DataRow)().Select(Function(r) r(0) & " " & r(1)).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub GridList_RowTheUserMayNotEdit_OpensReadOnlyInTheEditor()
+        BaseFunction.ExecNoReturn("create table T44Row(FID int primary key, FNo varchar(50), FBiller varchar(50))" & vbCrLf & "insert into T44Row values(1,'R1','李四')" & vbCrLf &
+            "insert into BsDataRightrow(FHTempID,FHUserID,FHMapName,FHValue,FHViewRight,FHEditRight) values(99144,9144,'FBiller','',3,0)" & vbCrLf &
+            "insert into BsDataRightrowJiaoSe(FHTempID,FHUserID,FHMapName,FHValue,FHViewRight,FHEditRight) values(99144,9144,'FBiller','',3,0)")
+        Part007_FormTests.Template(99144, -2, "T44Row", "", {"0|FID|内码|7", "0|FNo|编号|1", "0|FBiller|制单人|1"})
+        Dim l = OpenForm(Of BaseDGView)(99144)
+        Dim saved As Object() = {PelbeNorEnum.g_UserID, PelbeNorEnum.g_UserFID, PelbeNorEnum.g_UserName, PelbeNorEnum.g_JiaoSeID}
+        Try
+            SelectRow(l, 1)
+            ' A user whose row right (his and his role's) lets him edit only the rows he made; this row is 李四's.
+            PelbeNorEnum.g_UserID = "u9144" : PelbeNorEnum.g_UserFID = 9144 : PelbeNorEnum.g_UserName = "张三" : PelbeNorEnum.g_JiaoSeID = 9144
+            Assert.Empty(ClickInto(Of BaseDG)(l.DgView.TS, "Edit", Sub(d) Assert.Equal({"只读状态不能保存"}, Click(d.TS, "Save"))))
+        Finally
+            PelbeNorEnum.g_UserID = saved(0) : PelbeNorEnum.g_UserFID = saved(1) : PelbeNorEnum.g_UserName = saved(2) : PelbeNorEnum.g_JiaoSeID = saved(3)
+            l.Close()
+        End Try
     End Sub
 
     <Fact>
