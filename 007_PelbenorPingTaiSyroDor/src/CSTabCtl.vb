@@ -269,7 +269,7 @@ Public Class CSTabCtl
             AllCol = New Collection
             If m_FTabCtlType = TabCtlType.Dataview Then
                 For i = 0 To TabPages.Count - 1
-                    tDataGridView = GetControlCSGridView(i)
+                    tDataGridView = TryCast(GetControlCSGridView(i), DgViewCtl)
                     If Not tDataGridView Is Nothing Then
                         tCol = tDataGridView.DG.GetAllGridData
                         If AllCol.Count = 0 Then
