@@ -535,9 +535,10 @@ lll:    Select Case e.ClickedItem.Name
             Exit Sub
         End If
 
-        ' While a Word print object exists, further Word prints return silently. m_PrintObj is
-        ' cleared only in Timer1_Tick, and only Print starts that timer.
-        If Not m_PrintObj Is Nothing Then Exit Sub
+        ' While a print waits for Timer1 to quit Word, further Word prints return silently. The
+        ' object a preview leaves (preview does not start the timer) is quit here instead.
+        If Not m_PrintObj Is Nothing AndAlso Timer1.Enabled Then Exit Sub
+        If Not m_PrintObj Is Nothing Then m_PrintObj.QuitWord()
 
 
         Dim m_SqlBefore As String = "FHBeforeSQL"

@@ -119,3 +119,38 @@ Public Class Part007_EventFunctionTests
         End Try
     End Sub
 End Class
+
+<Collection("Database")>
+Public Class Part007_CardPrintTests
+    Inherits SignedInTests
+
+    Public Sub New(db As DatabaseFixture)
+        MyBase.New("管理员", "")
+    End Sub
+
+    <Fact>
+    Public Sub Card_PrintAfterAPreviewWithAWordTemplate_PrintsIt()
+        Dim id As Integer = Part006_DesignerTests.DefineForm("卡片", "货品", "PT7Card", Sub(f) f.SetHeadCtlText("FTaoDa", "PT7Card.docx"))
+        BaseFunction.ExecNoReturn("insert into PT7Card(FID,FNo,FHName) values(1,'K01','甲')")
+        ' The Word template in a program folder of its own; prints land in its print folder.
+        Dim dir = Path.Combine(Path.GetTempPath(), "pt007c-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        PelbeNorEnum.g_AppPath = dir
+        Environment.SetEnvironmentVariable("PINGTAI_PRINT_DIR", Path.Combine(dir, "print"))
+        Dim doc As New NPOI.XWPF.UserModel.XWPFDocument
+        doc.CreateParagraph().CreateRun().SetText("#编号#")
+        Using fs As New FileStream(Path.Combine(dir, "PT7Card.docx"), FileMode.Create)
+            doc.Write(fs)
+        End Using
+        Dim card = OpenEdit(Of BaseText)(id, 1)
+        Try
+            Assert.Empty(Click(card.TS, "PrintPreView"))
+            Assert.Empty(Click(card.TS, "Print"))
+        Finally
+            card.Close()
+        End Try
+        Dim pages = Directory.GetFiles(Path.Combine(dir, "print")).OrderBy(Function(x) x).ToArray()
+        Assert.Equal(2, pages.Length)
+        Assert.DoesNotContain("_preview", pages(1))
+    End Sub
+End Class
