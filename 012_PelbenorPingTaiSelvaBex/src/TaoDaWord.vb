@@ -296,8 +296,8 @@ Public Class TaoDaWord
                 End If
             Next
             ReplaceChar("#PrintDate#", Format(PelbeNorEnum.g_SystemTime, "yyyy-MM-dd"))
-            ' "hh" is a 12-hour value with no AM/PM mark, so 14:05 prints as 02:05.
-            ReplaceChar("#PrintTime#", Format(PelbeNorEnum.g_SystemTime, "yyyy-MM-dd hh:mm:ss"))
+            ' "HH" is the 24-hour value, so 14:05 prints as 14:05.
+            ReplaceChar("#PrintTime#", Format(PelbeNorEnum.g_SystemTime, "yyyy-MM-dd HH:mm:ss"))
         Catch ex As Exception
             MsgBox(ex.ToString)
         End Try

@@ -245,6 +245,7 @@ Public Class Part012_OutputTests
         bold.IsBold = True
         doc.CreateParagraph().CreateRun().SetText("金额：￥金额￥（#金额#）")
         doc.CreateTable(1, 1).GetRow(0).GetCell(0).Paragraphs(0).CreateRun().SetText("日期 #PrintDate#")
+        doc.CreateParagraph().CreateRun().SetText("时间 #PrintTime#")
         Using fs As New FileStream(Path.Combine(dir, "card.docx"), FileMode.Create)
             doc.Write(fs)
         End Using
@@ -252,7 +253,7 @@ Public Class Part012_OutputTests
         dt.Columns.Add("FCust", GetType(String))
         dt.Columns.Add("FAmount", GetType(Decimal))
         dt.Rows.Add("华美公司", 1234.5D)
-        PelbeNorEnum.g_SystemTime = #3/5/2024#
+        PelbeNorEnum.g_SystemTime = #3/5/2024 2:05:09 PM#
 
         RunWithin(60, Sub()
                           ' As 007's card editor prints (BaseText.PrintFile, preview).
@@ -272,6 +273,7 @@ Public Class Part012_OutputTests
             Assert.Equal("客户：华美公司", filled.Paragraphs(0).Text)
             Assert.Equal("金额：壹仟贰佰叁拾肆元伍角整（1234.5）", filled.Paragraphs(1).Text)
             Assert.Equal("日期 2024-03-05", filled.Tables(0).GetRow(0).GetCell(0).GetText())
+            Assert.Equal("时间 2024-03-05 14:05:09", filled.Paragraphs(2).Text)
         End Using
     End Sub
 
