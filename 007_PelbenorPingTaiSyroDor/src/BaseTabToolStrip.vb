@@ -182,11 +182,12 @@ Partial Public Class BaseTabToolStrip
         End If
 
 
-        ' While a Word print object exists, further print and preview requests are ignored. Only
-        ' Timer1_Tick clears it, and that timer is started only after printing.
-        If Not (m_PrintObj Is Nothing) Then
+        ' While a print waits for Timer1 to quit Word, further print and preview requests are
+        ' ignored. The object a preview leaves (preview does not start the timer) is quit here.
+        If Not (m_PrintObj Is Nothing) AndAlso Timer1.Enabled Then
             Exit Sub
         End If
+        If Not (m_PrintObj Is Nothing) Then m_PrintObj.QuitWord()
 
         m_PrintObj = New Pelbenor.PingTai.SelvaBex.TaoDaWord
         Try
