@@ -128,26 +128,53 @@ Public Class Part007_CardPrintTests
         MyBase.New("管理员", "")
     End Sub
 
-    <Fact>
-    Public Sub Card_PrintAfterAPreviewWithAWordTemplate_PrintsIt()
-        Dim id As Integer = Part006_DesignerTests.DefineForm("卡片", "货品", "PT7Card", Sub(f) f.SetHeadCtlText("FTaoDa", "PT7Card.docx"))
-        BaseFunction.ExecNoReturn("insert into PT7Card(FID,FNo,FHName) values(1,'K01','甲')")
-        ' The Word template in a program folder of its own; prints land in its print folder.
+    ' The Word template name in a program folder of its own; prints land in its print folder.
+    Private Shared Function WordTemplate(name As String) As String
         Dim dir = Path.Combine(Path.GetTempPath(), "pt007c-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         PelbeNorEnum.g_AppPath = dir
         Environment.SetEnvironmentVariable("PINGTAI_PRINT_DIR", Path.Combine(dir, "print"))
         Dim doc As New NPOI.XWPF.UserModel.XWPFDocument
         doc.CreateParagraph().CreateRun().SetText("#编号#")
-        Using fs As New FileStream(Path.Combine(dir, "PT7Card.docx"), FileMode.Create)
+        Using fs As New FileStream(Path.Combine(dir, name), FileMode.Create)
             doc.Write(fs)
         End Using
+        Return dir
+    End Function
+
+    <Fact>
+    Public Sub Card_PrintAfterAPreviewWithAWordTemplate_PrintsIt()
+        Dim id As Integer = Part006_DesignerTests.DefineForm("卡片", "货品", "PT7Card", Sub(f) f.SetHeadCtlText("FTaoDa", "PT7Card.docx"))
+        BaseFunction.ExecNoReturn("insert into PT7Card(FID,FNo,FHName) values(1,'K01','甲')")
+        Dim dir = WordTemplate("PT7Card.docx")
         Dim card = OpenEdit(Of BaseText)(id, 1)
         Try
             Assert.Empty(Click(card.TS, "PrintPreView"))
             Assert.Empty(Click(card.TS, "Print"))
         Finally
             card.Close()
+        End Try
+        Dim pages = Directory.GetFiles(Path.Combine(dir, "print")).OrderBy(Function(x) x).ToArray()
+        Assert.Equal(2, pages.Length)
+        Assert.DoesNotContain("_preview", pages(1))
+    End Sub
+
+    ' The same in the tab editor (BaseTabToolStrip) a tree form's record opens in.
+    <Fact>
+    Public Sub TabEditor_PrintAfterAPreviewWithAWordTemplate_PrintsIt()
+        BaseFunction.ExecNoReturn("if object_id('PT7Tab') is null create table PT7Tab(FID int primary key, FNo varchar(50), FHName varchar(50))" & vbCrLf &
+            "delete from PT7Tab" & vbCrLf & "insert into PT7Tab values(1,'K01','甲')")
+        Part007_FormTests.Template(9795, -1, "PT7Tab", "", {"0|FID|内码|7", "0|FNo|编号|1", "0|FHName|名称|1"})
+        ' 编辑方式 other than 0, -140 and -141: the record opens in the tab editor.
+        BaseFunction.ExecNoReturn("update BsTransaction set FHBillTypeID=1,FTaoDa='PT7Tab.docx' where FID=9795")
+        Dim dir = WordTemplate("PT7Tab.docx")
+        Dim t = OpenEdit(Of BaseTabToolStrip)(9795, 1)
+        Try
+            ' Each click also shows FillDate's NullReferenceException box (m_headcol is never set).
+            Click(t.TS, "PrintPreView")
+            Click(t.TS, "Print")
+        Finally
+            t.Close()
         End Try
         Dim pages = Directory.GetFiles(Path.Combine(dir, "print")).OrderBy(Function(x) x).ToArray()
         Assert.Equal(2, pages.Length)
