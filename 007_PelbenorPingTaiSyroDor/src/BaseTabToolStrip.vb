@@ -199,6 +199,8 @@ Partial Public Class BaseTabToolStrip
         Else
             m_PrintObj.OpenDoc(False)
         End If
+        ' The fields the template's #HeadText# markers take, from every page of the template.
+        If m_headcol Is Nothing Then m_headcol = BaseFunction.PackageHeadTextEx(m_TempID)
         m_PrintObj.FillDate(CsTab.m_DT, m_headcol)
         If FType = 1 Then
             m_PrintObj.PrintPreview()

@@ -170,9 +170,8 @@ Public Class Part007_CardPrintTests
         Dim dir = WordTemplate("PT7Tab.docx")
         Dim t = OpenEdit(Of BaseTabToolStrip)(9795, 1)
         Try
-            ' Each click also shows FillDate's NullReferenceException box (m_headcol is never set).
-            Click(t.TS, "PrintPreView")
-            Click(t.TS, "Print")
+            Assert.Empty(Click(t.TS, "PrintPreView"))
+            Assert.Empty(Click(t.TS, "Print"))
         Finally
             t.Close()
         End Try
