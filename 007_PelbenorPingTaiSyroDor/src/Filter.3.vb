@@ -439,8 +439,8 @@ Partial Public Class Filter
                 If PackageOrder(1) = False Then Exit Sub
                 ' The delete comes first, so saving replaces this user's scheme for this filter
                 ' type and template instead of adding to it.
-                m_SaveFilterSQL = "delete from TALTEVOFilterProfile where FHType=" & m_CreateFilteType & " and fhuserid=" & g_UserFID & " and FHTempID=" & m_TempID _
-                                & " delete from TALTEVOFilterOrderProfile where FHType=" & m_CreateFilteType & " and fhuserid= " & g_UserFID & " and FHTempID=" & m_TempID _
+                m_SaveFilterSQL = "delete from YQSFilterProfile where FHType=" & m_CreateFilteType & " and fhuserid=" & g_UserFID & " and FHTempID=" & m_TempID _
+                                & " delete from YQSFilterOrderProfile where FHType=" & m_CreateFilteType & " and fhuserid= " & g_UserFID & " and FHTempID=" & m_TempID _
                                 & vbCrLf & m_SaveFilterSQL
                 ExecNoReturn(m_SaveFilterSQL)
                 ShowMsgSaveSuccess()
@@ -478,8 +478,8 @@ Partial Public Class Filter
             Else '删除过滤保存的方案
 
                 ' The order-profile delete is limited to this filter type, user and template.
-                m_SaveFilterSQL = "delete from TALTEVOFilterProfile where FHType=" & m_CreateFilteType & " and fhuserid=" & g_UserFID & " and FHTempID=" & m_TempID _
-                                 & " delete from TALTEVOFilterOrderProfile where FHType=" & m_CreateFilteType & " and fhuserid= " & g_UserFID & " and FHTempID=" & m_TempID
+                m_SaveFilterSQL = "delete from YQSFilterProfile where FHType=" & m_CreateFilteType & " and fhuserid=" & g_UserFID & " and FHTempID=" & m_TempID _
+                                 & " delete from YQSFilterOrderProfile where FHType=" & m_CreateFilteType & " and fhuserid= " & g_UserFID & " and FHTempID=" & m_TempID
                 ExecNoReturn(m_SaveFilterSQL)
 
 

@@ -146,14 +146,6 @@ create table YQSFilterProfile (FID int identity(1,1) primary key, FHeadText varc
 create table YQSFilterOrderProfile (FID int identity(1,1) primary key, FHeadText varchar(100) not null default(''),
   FHMapName varchar(100) not null default(''), FHColType int not null default(0), FHSelFieldName varchar(100) not null default(''),
   OrderDesc int not null default(0), FHUserID int not null default(0), FHTempID int not null default(0), FHType int not null default(0))
-create table TALTEVOFilterProfile (FID int identity(1,1) primary key, FHeadText varchar(100) not null default(''), FHRe varchar(50) not null default(''),
-  FHValue varchar(500) not null default(''), FHMapName varchar(100) not null default(''), FHColType int not null default(0),
-  FHSelItemCls varchar(50) not null default(''), FHSelParentID int not null default(0), FHSelFieldName varchar(100) not null default(''),
-  FHLuoJi varchar(20) not null default(''), FHKuoHao varchar(20) not null default(''), FHFanKuoHao varchar(20) not null default(''),
-  FHUserID int not null default(0), FHTempID int not null default(0), FHType int not null default(0))
-create table TALTEVOFilterOrderProfile (FID int identity(1,1) primary key, FHeadText varchar(100) not null default(''),
-  FHMapName varchar(100) not null default(''), FHColType int not null default(0), FHSelFieldName varchar(100) not null default(''),
-  OrderDesc int not null default(0), FHUserID int not null default(0), FHTempID int not null default(0), FHType int not null default(0))
 
 -- messages, message rules, periodic reminders
 create table BsMsg (FID int identity(1,1) primary key, FNo varchar(50) not null default(''), FHMsg varchar(2000) not null default(''),

@@ -165,13 +165,14 @@ Partial Public Class Part007_FormTests
         End Try
     End Sub
 
-    ' 保存方案 keeps the lines as the user joined them: (名称 等于 甲 或者 名称 等于 乙). Opened again, the
-    ' list runs the saved scheme and shows both rows.
+    ' 保存方案 replaces the user's earlier scheme (名称 等于 丙) and keeps the lines as the user joined them:
+    ' (名称 等于 甲 或者 名称 等于 乙). Opened again, the list runs the saved scheme and shows both rows.
     <Fact>
     Public Sub List_SavedFilterSchemeKeepsTheOrAndBracketsOfItsLines()
         BaseFunction.ExecNoReturn("if object_id('T7Or') is null create table T7Or(FID int primary key, FNo varchar(50), FName varchar(50))" & vbCrLf &
             "delete from T7Or insert into T7Or(FID,FNo,FName) values(1,'O1','甲') insert into T7Or(FID,FNo,FName) values(2,'O2','乙') insert into T7Or(FID,FNo,FName) values(3,'O3','丙')" & vbCrLf &
-            "delete from YQSFilterProfile where FHTempID=9830 delete from YQSFilterOrderProfile where FHTempID=9830")
+            "delete from YQSFilterProfile where FHTempID=9830 delete from YQSFilterOrderProfile where FHTempID=9830" & vbCrLf &
+            "insert into YQSFilterProfile(FHeadText,FHRe,FHValue,FHMapName,FHColType,FHLuoJi,FHUserID,FHTempID,FHType) values('名称','-306','丙','FName',1,' And '," & PelbeNorEnum.g_UserFID & ",9830,0)")
         Template(9830, -6, "T7Or", "", {"0|FID|内码|1", "0|FNo|编号|1", "0|FName|名称|1"})
         Buttons(9830, 1, "Filter,Reflesh,Exits")
         Dim saved = LoadFilterNames()
