@@ -142,21 +142,26 @@ Public Class Part007_CardPrintTests
         Return dir
     End Function
 
+    ' 预览, then 打印 on the form, which is closed after: the preview and then the print land in dir's print folder.
+    Private Shared Sub PreviewThenPrint(f As Form, ts As ToolStrip, dir As String)
+        Try
+            Assert.Empty(Click(ts, "PrintPreView"))
+            Assert.Empty(Click(ts, "Print"))
+        Finally
+            f.Close()
+        End Try
+        Dim pages = Directory.GetFiles(Path.Combine(dir, "print")).OrderBy(Function(x) x).ToArray()
+        Assert.Equal(2, pages.Length)
+        Assert.DoesNotContain("_preview", pages(1))
+    End Sub
+
     <Fact>
     Public Sub Card_PrintAfterAPreviewWithAWordTemplate_PrintsIt()
         Dim id As Integer = Part006_DesignerTests.DefineForm("卡片", "货品", "PT7Card", Sub(f) f.SetHeadCtlText("FTaoDa", "PT7Card.docx"))
         BaseFunction.ExecNoReturn("insert into PT7Card(FID,FNo,FHName) values(1,'K01','甲')")
         Dim dir = WordTemplate("PT7Card.docx")
         Dim card = OpenEdit(Of BaseText)(id, 1)
-        Try
-            Assert.Empty(Click(card.TS, "PrintPreView"))
-            Assert.Empty(Click(card.TS, "Print"))
-        Finally
-            card.Close()
-        End Try
-        Dim pages = Directory.GetFiles(Path.Combine(dir, "print")).OrderBy(Function(x) x).ToArray()
-        Assert.Equal(2, pages.Length)
-        Assert.DoesNotContain("_preview", pages(1))
+        PreviewThenPrint(card, card.TS, dir)
     End Sub
 
     ' The same in the tab editor (BaseTabToolStrip) a tree form's record opens in.
@@ -169,14 +174,6 @@ Public Class Part007_CardPrintTests
         BaseFunction.ExecNoReturn("update BsTransaction set FHBillTypeID=1,FTaoDa='PT7Tab.docx' where FID=9795")
         Dim dir = WordTemplate("PT7Tab.docx")
         Dim t = OpenEdit(Of BaseTabToolStrip)(9795, 1)
-        Try
-            Assert.Empty(Click(t.TS, "PrintPreView"))
-            Assert.Empty(Click(t.TS, "Print"))
-        Finally
-            t.Close()
-        End Try
-        Dim pages = Directory.GetFiles(Path.Combine(dir, "print")).OrderBy(Function(x) x).ToArray()
-        Assert.Equal(2, pages.Length)
-        Assert.DoesNotContain("_preview", pages(1))
+        PreviewThenPrint(t, t.TS, dir)
     End Sub
 End Class
